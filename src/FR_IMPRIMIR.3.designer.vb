@@ -1,0 +1,4 @@
+Partial Class FR_IMPRIMIR
+    Inherits System.Windows.Forms.Form
+
+End Class

@@ -1,0 +1,2 @@
+Partial Class Frm_JalmeRa21
+End Class

@@ -1,0 +1,4 @@
+Partial Class Frm_Teleasiste
+
+
+End Class
