@@ -141,7 +141,7 @@ Partial Module Comun_Publico
         Get_Campos_WebService = NuevoArray
     End Function
 
-    Public Function Nada(Texto As Object, Cero As Boolean) As Boolean
+    Public Function Nada(Texto As Object, Optional Cero As Boolean = False) As Boolean
 
         If Texto Is System.DBNull.Value Then
             Nada = True

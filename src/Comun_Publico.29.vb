@@ -12,7 +12,9 @@ Imports System.Runtime.InteropServices
 
 Partial Module Comun_Publico
 
+#If False Then ' DUPLICATE SuperPass: built copy is Comun_Publico.vb:16 (see duplicates.md)
     Public Const SuperPass = "@#2233#@"
+#End If
 
     Private Function Usuario_Sql_Ok() As Boolean
         Dim Dt As DataSet

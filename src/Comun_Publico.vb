@@ -87,6 +87,7 @@ Partial Module Comun_Publico
     Public Rpts() As CrystalDecisions.CrystalReports.Engine.ReportDocument
     Public RptsCondicionFija() As String
     Public RptsCopias() As String
+#If False Then ' DUPLICATE Rdl_Str: built copy is Comun_Publico.42.vb:65-91 (see duplicates.md)
     ''' <summary>
     ''' Because this is a Structure, reading an element of Rdls() gives a copy. Setting Cond on that
     ''' copy leaves the array unchanged, so assign through Rdls(i) directly. Vis is a reference, so
@@ -97,6 +98,7 @@ Partial Module Comun_Publico
         Dim Vis As LocalReport
         Dim Cond As String
     End Structure
+#End If
     Public Rdls() As Rdl_Str
     Public Pantallas_Ram As String, Pantallas_Alt As String, Pantallas_Mod As String, Pantallas_Baj As String, Pantallas_NoBaj As String
     Public Existen_Tareas As Boolean, Existen_Tareas_PorSegundos As Boolean, Config_Sql As Boolean, Conexion_Siempre_Config As Boolean, Fuerza_Config_Mdb As Boolean
@@ -132,7 +134,9 @@ Partial Module Comun_Publico
 
     Public Glo_PathSinEmp As String
     Public Glo_PathSin As String
+#If False Then ' DUPLICATE Glo_Usu: built copy is Comun_Publico.24.vb:8 (see duplicates.md)
     Public Glo_Usu As String
+#End If
     Public Glo_Usu_Ok As String
     Public Glo_NomUsu As String
     Public Glo_UltUsu As String
@@ -143,6 +147,7 @@ Partial Module Comun_Publico
     Public Glo_SqlUser As String
     Public Glo_SqlPass As String
     Public Glo_UsuPorta As String, Glo_EmpDir As String, Glo_Dns_Config As String, Config_Path As String
+#If False Then ' DUPLICATE Glo_Emp_*: built copy is Comun_Publico.24.vb:9 (see duplicates.md)
     Public Glo_Emp_sub As String
     Public Glo_Emp_cif As String
     Public Glo_Emp_dir As String
@@ -150,6 +155,7 @@ Partial Module Comun_Publico
     Public Glo_Emp_pob As String
     Public Glo_Emp_prv As String
     Public Glo_Emp_tel As String, Glo_Emp_fax As String, Glo_Emp_ema As String, Glo_Emp_web As String, Glo_Emp_re1 As String, Glo_Emp_re2 As String
+#End If
     Public Accesos_Varios As String, Glo_Avisos As String, Glo_Fpa_Minimos As String, AppDrive As String, Glo_Hoy As String, Glo_HoyCambiado As String
     Public Glo_DepuraMsg As String, Glo_PantaOriginal As String, Glo_TextoOriginal As String
     Public Glo_MainEmpresa As String, Glo_MainUsuario As String, Glo_MainPassword As String, Glo_Instrucciones_Main As String

@@ -8,7 +8,7 @@ Imports System.ServiceProcess
 
 Partial Module Datos
 
-    Public Sub Sql(Sentencia As String, ConnStr As String, Optional ByRef Ok As Boolean = False, Optional ByRef AvisaError As Boolean = True)
+    Public Sub Sql(Sentencia As String, Optional ConnStr As String = "", Optional ByRef Ok As Boolean = False, Optional ByRef AvisaError As Boolean = True)
         Dim ComandoSQL As SqlCommand = Nothing
         Dim ms As Integer
         Dim ms2 As Integer

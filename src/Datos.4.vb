@@ -16,8 +16,8 @@ Imports System.Data.SqlTypes.SqlString
 Partial Module Datos
 
     Public Sub Graba(ByVal Fic As String, ByVal Campos As DataRow, _
-                     ByVal Alta_Modif_Solomodif As String, _
-                     ByVal Cnn_Str As String, _
+                     Optional ByVal Alta_Modif_Solomodif As String = "", _
+                     Optional ByVal Cnn_Str As String = "", _
                      Optional ByRef Ha_grabado As Boolean = False, _
                      Optional ByRef Datos_Ant As Object = "", _
                      Optional ByVal Modificados As String = "", _

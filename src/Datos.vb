@@ -49,8 +49,8 @@ Partial Module Datos
 
 #Region "Funciones de Acceso a Base de Datos"
 
-    Public Function Sel(Query As String, Parametros As String, ConnStr As String,
-                        Coge_Ram As Boolean, Optional ByRef Ha_grabado As Boolean = False, Optional ByRef Datos_Ant As Object = "",
+    Public Function Sel(Query As String, Optional Parametros As String = "", Optional ConnStr As String = "",
+                        Optional Coge_Ram As Boolean = False, Optional ByRef Ha_grabado As Boolean = False, Optional ByRef Datos_Ant As Object = "",
                         Optional Modificados As String = "", Optional No_Cambies_Comillas As Boolean = False) As DataSet
         '------------------------------------------------------
         Dim Rcn As New SqlDataAdapter

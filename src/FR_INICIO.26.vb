@@ -17,7 +17,7 @@ Imports Gma.QrCodeNet.Encoding.DataEncodation
 Imports Microsoft.PointOfService
 Imports System.Management
 Imports CrystalDecisions
-Imports Interop
+'Imports Interop
 
 Partial Public Class FR_INICIO
     Inherits System.Windows.Forms.Form

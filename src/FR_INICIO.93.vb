@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports Microsoft.PointOfService
 Imports System.Data.OleDb
 Imports System.Security.Cryptography
-Imports Interop
+'Imports Interop
 Imports CrystalDecisions.CrystalReports.Engine
 Imports CrystalDecisions.Shared
 

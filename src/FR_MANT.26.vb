@@ -17,7 +17,7 @@ Imports Microsoft.PointOfService
 Imports System.Media
 Imports System.Security.Cryptography
 Imports System.ServiceProcess
-Imports Interop.EpelOcx
+'Imports Interop.EpelOcx
 Imports Microsoft.Win32
 Imports [Select].Pdf
 Imports MailKit.Net.Imap

@@ -1,5 +1,5 @@
 Imports System.Drawing.Imaging
-Imports Interop.EpelOcx
+'Imports Interop.EpelOcx
 Imports CrystalDecisions.CrystalReports.Engine
 Imports CrystalDecisions.Shared
 Imports System.IO.Ports

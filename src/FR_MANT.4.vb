@@ -10,7 +10,7 @@ Imports System.Windows
 Imports System.Management
 Imports CrystalDecisions.Shared
 Imports AxEpelOcx
-Imports Interop.EpelOcx
+'Imports Interop.EpelOcx
 Imports System.ComponentModel
 Imports System.Data.SqlClient
 

@@ -16,6 +16,7 @@ Partial Public Class FR_MANT
 #Region "********** CALCULOS **********"
 
 
+#If False Then ' DUPLICATE Texto_Sql: built copy is FR_MANT.63.vb:221-224 (see duplicates.md)
     ''' <summary>
     ''' Doubles single quotes so the value can sit inside a quoted SQL literal; it is only valid
     ''' between quotes. Nothing and DBNull both come back as an empty string.
@@ -23,6 +24,7 @@ Partial Public Class FR_MANT
     Private Function Texto_Sql(ByVal valor As Object) As String
         Return Replace(Convert.ToString(valor), "'", "''")
     End Function
+#End If
 
     ''' <summary>
     ''' Assigns the reception's lines to the supplier's pending order lines and puts any remainder

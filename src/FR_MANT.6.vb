@@ -6,7 +6,7 @@ Imports System.Drawing.Printing
 Imports Microsoft.PointOfService
 Imports System.Net.Mail
 Imports System.Net.Http
-Imports Interop.EpelOcx
+'Imports Interop.EpelOcx
 Imports System.ServiceProcess
 Imports MailKit.Net.Pop3
 Imports MailKit.Net.Imap

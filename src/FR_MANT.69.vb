@@ -1,12 +1,14 @@
 Partial Public Class FR_MANT
     Inherits System.Windows.Forms.Form
 
+#If False Then ' DUPLICATE Texto_Sql: built copy is FR_MANT.63.vb:221-224 (see duplicates.md)
     ''' <summary>
     ''' Single quotes are doubled so the value can sit inside a SQL string literal.
     ''' </summary>
     Private Shared Function Texto_Sql(ByVal Valor As Object) As String
         Return Convert.ToString(Valor).Replace("'", "''")
     End Function
+#End If
 
     Public Sub Comprueba_WCFADPC_WCFAMAT()
         Dim Codigo As String

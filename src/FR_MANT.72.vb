@@ -254,6 +254,7 @@ otra_linea_con_otro_lote:
         Rnormal()
     End Sub
 
+#If False Then ' DUPLICATE Texto_Sql: built copy is FR_MANT.63.vb:221-224 (see duplicates.md)
     ''' <summary>
     ''' Doubling single quotes lets the value sit inside a quoted SQL literal. Prefixing "" makes
     ''' Nothing concatenate as empty text.
@@ -261,5 +262,6 @@ otra_linea_con_otro_lote:
     Private Function Texto_Sql(valor As Object) As String
         Return Replace("" & valor, "'", "''")
     End Function
+#End If
 #End Region
 End Class

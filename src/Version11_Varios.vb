@@ -8,10 +8,10 @@ Module Version11_Varios
     ''' <summary>
     ''' Shows the wait cursor during the long scans. Rnormal restores the arrow at the end.
     ''' </summary>
-    Private Sub Rarena()
+    Friend Sub Rarena()
         Cursor.Current = Cursors.WaitCursor
     End Sub
-    Private Sub Rnormal()
+    Friend Sub Rnormal()
         Cursor.Current = Cursors.Arrow
     End Sub
 
