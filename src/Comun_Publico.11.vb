@@ -60,7 +60,7 @@ Partial Module Comun_Publico
         If Not Empresa And Trozo_nombre = "NGESQL" Then If Empresa("SELRITIA") = True Then Empresa = True
         If Not Empresa And Trozo_nombre = "ARANDIGA" Then If Empresa("GALMETO") = True Or Empresa("ARÁNDIGA") Then Empresa = True
     End Function
-    Function Existe_dir(ByVal Directorio As String, ByVal Avisa As Boolean) As Boolean
+    Function Existe_dir(ByVal Directorio As String, Optional ByVal Avisa As Boolean = False) As Boolean
         ' A path with ".." returns False during a task. Otherwise it only shows a message and the
         ' check goes on.
         If InStr(Directorio, "..") > 0 Then

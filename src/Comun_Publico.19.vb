@@ -204,7 +204,7 @@ Partial Module Comun_Publico
     ''' <summary>
     ''' An existing parameter is left unchanged, and a warning appears only when Avisa is True.
     ''' </summary>
-    Sub Nuevo_Par(ByVal Parametro As String, ByVal WValor As String, ByVal Nombre As String, ByVal Avisa As Boolean)
+    Sub Nuevo_Par(ByVal Parametro As String, ByVal WValor As String, ByVal Nombre As String, Optional ByVal Avisa As Boolean = False)
         If Par_Tab.Columns.IndexOf(Parametro) <> -1 Then
             If Avisa Then MsgBox("AVISO: el parámetro " & Parametro & " ya existe en la tabla PAR")
         Else

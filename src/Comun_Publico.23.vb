@@ -4,7 +4,7 @@ Partial Module Comun_Publico
     ''' Converts Txt to the layout named by Mascara. With no mask, Txt becomes left-aligned text of
     ''' exactly Longitud characters. Unknown masks go to Format, with optional left padding.
     ''' </summary>
-    Public Function formato(ByVal Txt As Object, ByVal Mascara As String, Optional ByVal Longitud As Short = 0) As String
+    Public Function formato(ByVal Txt As Object, Optional ByVal Mascara As String = "", Optional ByVal Longitud As Short = 0) As String
         Dim Literal As String
         Dim x As Short
         Dim Mes, D, Año As String

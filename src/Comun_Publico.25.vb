@@ -3,7 +3,7 @@ Imports Microsoft.Win32
 
 Partial Module Comun_Publico
 
-    Public Sub Graba_Odbc(GrabaClave As String, Activar_Desactivar As String)
+    Public Sub Graba_Odbc(Optional GrabaClave As String = "", Optional Activar_Desactivar As String = "")
         '*++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
         '* Providencia : Seguridad
         '*               - Limitacion de uso de la aplicacion a un numero de usuarios/equipos.

@@ -283,7 +283,7 @@ Partial Module Comun_Publico
 
     End Function
 
-    Function Campos_Caption(ByVal Campos_Tab As Short, ByVal Campos_Ind As Short, ByVal Campos_Lis As String, ByVal Campos_Mod As String) As String
+    Function Campos_Caption(ByVal Campos_Tab As Short, ByVal Campos_Ind As Short, Optional ByVal Campos_Lis As String = "", Optional ByVal Campos_Mod As String = "") As String
 
         ' The readers below expect this layout: characters 1-2 are the tab, 3-7 the index, 8-17
         ' the list name and 18 the modified flag.

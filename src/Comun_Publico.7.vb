@@ -69,7 +69,7 @@ Partial Module Comun_Publico
         ' Any fraction counts as odd. For example, 2.5 returns True.
         If Numero = Int(Numero / 2) * 2 Then Impar = False Else Impar = True
     End Function
-    Function F_Redon(Precio As Double, Redondeo As Double, Alza As Boolean) As Double
+    Function F_Redon(Precio As Double, Optional Redondeo As Double = 0.01, Optional Alza As Boolean = False) As Double
         Dim p, v, n As Double
         Dim anti, siguiente As Double
         Dim M As Double

@@ -363,7 +363,7 @@ Partial Module Comun_Publico
     ''' (uno (dos)) + (tres) + (cuarto (q (w)))
     ''' ('uno (dos)' 'tres' 'cuarto (q (w))')
     ''' Es decir separamos usando los paréntesis (y con ) al cerrarlos</remarks>
-    Function Get_Campos(Txt As String) As String()
+    Function Get_Campos(Optional Txt As String = "") As String()
         ' Splits the same way as Get_Campos_OK, but empty input returns two Nothing elements
         ' instead of "" at index 1.
         Dim Auxili As New StringBuilder

@@ -4,7 +4,7 @@ Partial Module Comun_Publico
     ''' Turns Numero into display text using the pattern for the code in formato. When Espacios is
     ''' True, most codes left-pad the result to a fixed column width.
     ''' </summary>
-    Public Function mk_edit(ByVal formato As String, ByVal Numero As String, ByVal Espacios As Boolean) As String
+    Public Function mk_edit(ByVal formato As String, ByVal Numero As String, Optional ByVal Espacios As Boolean = False) As String
 
         Dim X As String
         Dim Num As Double

@@ -194,7 +194,7 @@ Partial Public Class FR_MANT
         Ultimo_Campo_Grid = ""
     End Function
 
-    Private Function Graba_Detalle(ByVal GridNum As Short, ByVal HazAcciones As Boolean, ByVal HazAag As Boolean) As Boolean
+    Private Function Graba_Detalle(ByVal GridNum As Short, Optional ByVal HazAcciones As Boolean = True, Optional ByVal HazAag As Boolean = True) As Boolean
         Dim Error_Grabando As Boolean
         Dim CondicionTabla As String, Errorr As Boolean
         Dim AccMod As String, Haz_Susti As Boolean, Sin_Codigo As Boolean
@@ -363,7 +363,7 @@ Partial Public Class FR_MANT
         Graba_Detalle = cambiado
     End Function
 
-    Private Sub Cancela_Detalle(ByVal GridNum As Short, ByVal Wopcion As String)
+    Private Sub Cancela_Detalle(ByVal GridNum As Short, Optional ByVal Wopcion As String = "")
         Dim NlineasViejo As Short
         If GridDs(GridNum).Tables.Count = 0 Then Exit Sub
 

@@ -220,7 +220,7 @@ Partial Public Class FR_MANT
         End If
     End Sub
 
-    Private Sub Graba_Grids(ByVal Wopcion As String)
+    Private Sub Graba_Grids(Optional ByVal Wopcion As String = "")
         Dim Lin As Short
         If Grabando_Grids Then Exit Sub
         Grabando_Grids = True
@@ -236,7 +236,7 @@ Partial Public Class FR_MANT
         Grabando_Grids = False
     End Sub
 
-    Private Sub Actualiza_Grids(ByVal Haz_acciones As Boolean, ByVal ActualizaSiempre As Boolean)
+    Private Sub Actualiza_Grids(Optional ByVal Haz_acciones As Boolean = True, Optional ByVal ActualizaSiempre As Boolean = False)
         Dim Lin As Short
         For Lin = 1 To Tot_Grids
             If Pantalla = "M-ART" And (Grid(Lin).Nombre = "HVEN" Or Grid(Lin).Nombre = "HCOM") Then

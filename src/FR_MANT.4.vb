@@ -228,7 +228,7 @@ sigo:
 				' Ctrl+Alt together is named ALTGR+. Otherwise the prefixes are added in the order
 				' CTR, ALT, MAY, so Shift+Ctrl+F2 becomes "MAY+CTR+F2", and that exact text must
 				' be the Teclas column name.
-				If e.Modifiers = Windows.Forms.Keys.Control + Windows.Forms.Keys.Alt Then
+				If e.Modifiers = Keys.Control + Keys.Alt Then
 					Tecla = "ALTGR+" & Tecla
 				Else
 

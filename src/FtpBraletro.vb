@@ -905,7 +905,7 @@ Actuacion:
         Return True
     End Function
 
-    Sub ConectaFtp(ByRef servidor As String, ByRef usuario As String, ByRef password As String, ByRef Conexion_Abierta As Boolean, ByVal Mensaje As Boolean)
+    Sub ConectaFtp(ByRef servidor As String, ByRef usuario As String, ByRef password As String, Optional ByRef Conexion_Abierta As Boolean = False, Optional ByVal Mensaje As Boolean = False)
         Dim secreto As String
         Dim INTERNET_FLAG_PASSIVE As Integer
 
