@@ -33,8 +33,8 @@ Module Bizerba
         For Each R_Bal In WDatosBal.Tables(0).Rows
 
             WResumen = ""
-            Forms.Item(IdPantalla).Panta.Msg1.Text = "Balanza ..." & R_Bal("CODBAL") & "-" & R_Bal("DESBAL")
-            Forms.Item(IdPantalla).Panta.Msg2.Text = "Enviando artículos a " & R_Bal("DESBAL")
+            Forms(IdPantalla).Panta.Msg1.Text = "Balanza ..." & R_Bal("CODBAL") & "-" & R_Bal("DESBAL")
+            Forms(IdPantalla).Panta.Msg2.Text = "Enviando artículos a " & R_Bal("DESBAL")
             Application.DoEvents()
             Cursor.Current = Cursors.WaitCursor
 
@@ -155,8 +155,8 @@ Module Bizerba
                 WCadena = WCadena & R_Art("TE1ART") & "|" 'Texto adicional
 
                 PrintLine(1, WCadena)
-                Forms.Item(IdPantalla).Panta.Msg1.Text = "Balanza " & R_Bal("CODBAL") & "-" & R_Bal("DESBAL")
-                Forms.Item(IdPantalla).Panta.Msg2.Text = "Enviando artículo " & R_Art("DESART")
+                Forms(IdPantalla).Panta.Msg1.Text = "Balanza " & R_Bal("CODBAL") & "-" & R_Bal("DESBAL")
+                Forms(IdPantalla).Panta.Msg2.Text = "Enviando artículo " & R_Art("DESART")
                 Application.DoEvents()
                 Cursor.Current = Cursors.WaitCursor
             Next
@@ -183,7 +183,7 @@ Module Bizerba
             ' The scale program must delete enviar.txt when it has finished. The loop polls up to
             ' 100 times with Retardo(10) between polls; after that the send counts as failed.
             While Existe_fic(WDirPath & "TO BIZERBA\enviar.txt") And i <= 100
-                Forms.Item(IdPantalla).Panta.Msg2.Text = "Conectando con balanza " & R_Bal("CODBAL") & "-" & R_Bal("DESBAL") & "... Intento- " & i
+                Forms(IdPantalla).Panta.Msg2.Text = "Conectando con balanza " & R_Bal("CODBAL") & "-" & R_Bal("DESBAL") & "... Intento- " & i
                 Application.DoEvents()
                 Cursor.Current = Cursors.WaitCursor
                 i = i + 1
@@ -241,8 +241,8 @@ Module Bizerba
 
         For Each R_Bal In WDatosBal.Tables(0).Rows
 
-            Forms.Item(IdPantalla).Panta.Msg1.Text = "Balanza ..." & R_Bal("CODBAL") & "-" & R_Bal("DESBAL")
-            Forms.Item(IdPantalla).Panta.Msg2.Text = "Recogiendo datos maestros de " & R_Bal("DESBAL")
+            Forms(IdPantalla).Panta.Msg1.Text = "Balanza ..." & R_Bal("CODBAL") & "-" & R_Bal("DESBAL")
+            Forms(IdPantalla).Panta.Msg2.Text = "Recogiendo datos maestros de " & R_Bal("DESBAL")
             Application.DoEvents()
             Cursor.Current = Cursors.WaitCursor
 
@@ -284,7 +284,7 @@ Module Bizerba
 
                 i = 1
                 While Existe_fic(WDirPath & "TO HOST\recuperardatos.txt") And i <= 100
-                    Forms.Item(IdPantalla).Panta.Msg2.Text = "Conectando con balanza " & R_Bal("CODBAL") & "-" & R_Bal("DESBAL") & "... Intento- " & i
+                    Forms(IdPantalla).Panta.Msg2.Text = "Conectando con balanza " & R_Bal("CODBAL") & "-" & R_Bal("DESBAL") & "... Intento- " & i
                     Application.DoEvents()
                     Cursor.Current = Cursors.WaitCursor
                     i = i + 1
@@ -353,7 +353,7 @@ Module Bizerba
                     R_Art = WDatosArticulo.Tables(0).Rows(0)
                 End If
 
-                Forms.Item(IdPantalla).Panta.Msg2.Text = "Cargando artículo " & R_Bal("CODBAL") & "-" & R_Bal("DESBAL") & "... " & WLineaArray(3)
+                Forms(IdPantalla).Panta.Msg2.Text = "Cargando artículo " & R_Bal("CODBAL") & "-" & R_Bal("DESBAL") & "... " & WLineaArray(3)
                 Application.DoEvents()
                 Cursor.Current = Cursors.WaitCursor
 
@@ -470,8 +470,8 @@ Module Bizerba
 
             WNro_Vuelta = 0
             WCadena = ""
-            Forms.Item(IdPantalla).Panta.Msg1.Text = "Balanza ..." & R_Bal("CODBAL") & "-" & R_Bal("DESBAL")
-            Forms.Item(IdPantalla).Panta.Msg2.Text = "Recogiendo tickets de " & R_Bal("CODBAL") & "-" & R_Bal("DESBAL")
+            Forms(IdPantalla).Panta.Msg1.Text = "Balanza ..." & R_Bal("CODBAL") & "-" & R_Bal("DESBAL")
+            Forms(IdPantalla).Panta.Msg2.Text = "Recogiendo tickets de " & R_Bal("CODBAL") & "-" & R_Bal("DESBAL")
             Application.DoEvents()
             Cursor.Current = Cursors.WaitCursor
 
@@ -531,7 +531,7 @@ Module Bizerba
                     P = 1
 
                     While Existe_fic(WDirPath & "TICKETS\BALANZA" & R_Bal("CODBAL") & "\recuperartickets.txt") And P <= 100
-                        Forms.Item(IdPantalla).Panta.Msg2.Text = "Conectando con balanza " & R_Bal("CODBAL") & "-" & R_Bal("DESBAL") & "... Intento- " & P
+                        Forms(IdPantalla).Panta.Msg2.Text = "Conectando con balanza " & R_Bal("CODBAL") & "-" & R_Bal("DESBAL") & "... Intento- " & P
                         Application.DoEvents()
                         Cursor.Current = Cursors.WaitCursor
                         P = P + 1
@@ -574,8 +574,8 @@ Module Bizerba
             For D = 1 To UBound(Fichero)
 
                 FileCopy(WDirPath & "TICKETS\BALANZA" & R_Bal("CODBAL") & "\" & Fichero(D), WDirPath & "TICKETS\BALANZA" & R_Bal("CODBAL") & "\" & newF & "\" & Fichero(D))
-                Forms.Item(IdPantalla).Panta.Msg1.Text = "Balanza ..." & R_Bal("CODBAL") & "-" & R_Bal("DESBAL")
-                Forms.Item(IdPantalla).Panta.Msg2.Text = "Haciendo copia del ticket " & Fichero(D)
+                Forms(IdPantalla).Panta.Msg1.Text = "Balanza ..." & R_Bal("CODBAL") & "-" & R_Bal("DESBAL")
+                Forms(IdPantalla).Panta.Msg2.Text = "Haciendo copia del ticket " & Fichero(D)
                 Application.DoEvents()
                 Cursor.Current = Cursors.WaitCursor
 
@@ -689,7 +689,7 @@ Module Bizerba
 
                             If DSAgentes.Tables(0).Rows.Count > 0 Then
 
-                                Forms.Item(IdPantalla).Panta.Msg2.Text = "Rechazando duplicado ..." & R_CAC("SRECAC")
+                                Forms(IdPantalla).Panta.Msg2.Text = "Rechazando duplicado ..." & R_CAC("SRECAC")
                                 Application.DoEvents()
                                 Cursor.Current = Cursors.WaitCursor
                                 ' Exit While leaves the rest of this file unread, not just the
@@ -715,12 +715,12 @@ Module Bizerba
                             While Existe_Cab(R_CAC("DOCCAC"), R_CAC("TIPCAC"), R_CAC("NUMCAC"), "E")
 
                                 R_CAC("NUMCAC") = R_CAC("NUMCAC") + 1
-                                Forms.Item(IdPantalla).Panta.Msg2.Text = "Buscando hueco..." & R_CAC("NUMCAC")
+                                Forms(IdPantalla).Panta.Msg2.Text = "Buscando hueco..." & R_CAC("NUMCAC")
                                 Application.DoEvents()
                                 Cursor.Current = Cursors.WaitCursor
 
                             End While
-                            Forms.Item(IdPantalla).Panta.Msg2.Text = "Creando ticket ..." & R_CAC("NUMCAC") & " " & D & "/" & UBound(Fichero)
+                            Forms(IdPantalla).Panta.Msg2.Text = "Creando ticket ..." & R_CAC("NUMCAC") & " " & D & "/" & UBound(Fichero)
                             Application.DoEvents()
                             Cursor.Current = Cursors.WaitCursor
 
@@ -1129,8 +1129,8 @@ Module Bizerba
         ' Leaves the shared BIZERBA.XML with neutral values once all scales are done.
         Bizerba_CambiaXML("00", "0.0.0.0", "0")
 
-        Forms.Item(IdPantalla).Panta.Msg1.Text = "Generando partes fabricación....Espere"
-        Forms.Item(IdPantalla).Panta.Msg2.Text = "Generando partes fabricación....Espere"
+        Forms(IdPantalla).Panta.Msg1.Text = "Generando partes fabricación....Espere"
+        Forms(IdPantalla).Panta.Msg2.Text = "Generando partes fabricación....Espere"
         Application.DoEvents()
         Cursor.Current = Cursors.Arrow
 
@@ -1142,8 +1142,8 @@ Module Bizerba
         Cursor.Current = Cursors.Arrow
         If Not Ejecutando_Tarea Then Shell("NOTEPAD " + WsofysPath + "\INFORME.TXT", AppWinStyle.MaximizedFocus)
 
-        Forms.Item(IdPantalla).Panta.Msg1.Text = "Proceso finalizado"
-        Forms.Item(IdPantalla).Panta.Msg2.Text = "Proceso finalizado"
+        Forms(IdPantalla).Panta.Msg1.Text = "Proceso finalizado"
+        Forms(IdPantalla).Panta.Msg2.Text = "Proceso finalizado"
         Application.DoEvents()
         Cursor.Current = Cursors.Arrow
 

@@ -6,7 +6,7 @@ Partial Module Comun_Publico
     Public Const Braletro_ServidorInternet As String = "203.0.113.20"
 #End If
 
-    Public Abrira_Config As Boolean
+    Public Abrira_Config As Boolean = True
 
 
     ''' <summary>

@@ -293,6 +293,6 @@ Partial Module Comun_Publico
 
     'El Indice debe ser el impar
     'El siguiente elemento la pantalla que sí que existe
-    Public Susti_Frms() As String
+    Public Susti_Frms(0) As String
 
 End Module

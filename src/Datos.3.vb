@@ -8,7 +8,7 @@ Imports System.ServiceProcess
 
 Partial Module Datos
 
-    Public Sub Sql(Sentencia As String, Optional ConnStr As String = "", Optional ByRef Ok As Boolean = False, Optional ByRef AvisaError As Boolean = True)
+    Public Function Sql(Sentencia As String, Optional ConnStr As String = "", Optional ByRef Ok As Boolean = False, Optional ByRef AvisaError As Boolean = True) As Boolean
         Dim ComandoSQL As SqlCommand = Nothing
         Dim ms As Integer
         Dim ms2 As Integer
@@ -36,12 +36,12 @@ Partial Module Datos
 
         Ok = True
 
-        If (InStr(UCase(Sentencia), "UPDATE") > 0 Or InStr(UCase(Sentencia), "DELETE") > 0 Or InStr(UCase(Sentencia), "INSERT") > 0) And Permiso_Solo_Consultas AndAlso Not Comprobando_Version And InStr(Sentencia, "ULTUSU") = 0 Then Exit Sub
+        If (InStr(UCase(Sentencia), "UPDATE") > 0 Or InStr(UCase(Sentencia), "DELETE") > 0 Or InStr(UCase(Sentencia), "INSERT") > 0) And Permiso_Solo_Consultas AndAlso Not Comprobando_Version And InStr(Sentencia, "ULTUSU") = 0 Then Return Ok
         If Sentencia <> "" Then
 
             If Not (SqlServer And InStr(ConnStr, ".MDB") = 0) And InStr(UCase(ConnStr), "INITIAL CATALOG") = 0 Then
                 Access_Sql(Sentencia, ConnStr, Ok)
-                Exit Sub
+                Return Ok
             End If
 
             If Haz_Susti_Tablas Then
@@ -256,7 +256,8 @@ Partial Module Datos
 
         End If
 
-    End Sub
+        Return Ok
+    End Function
 
     Public Function New_row(Fic As String) As System.Data.DataRow
         If Not Ds_Fic.Tables.IndexOf(Fic) <> -1 Then

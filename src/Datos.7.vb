@@ -4,7 +4,7 @@ Partial Module Datos
     ''' connection. A batch that still fails is shown to the user and skipped, so the batches after
     ''' it still run.
     ''' </summary>
-    Public Sub Ejecuta_Instrucciones_Sql(Instrucciones As String, ConnStr As String)
+    Public Sub Ejecuta_Instrucciones_Sql(Instrucciones As String, Optional ConnStr As String = "")
         Dim Instruc() As String
         Dim W_Cnn_Bd As SqlClient.SqlConnection
         Dim Linea As String

@@ -7,7 +7,7 @@ Partial Module Datos
 
 #Region "Definiciones"
 
-    Const Cnn_Std = "Provider=Microsoft.Jet.OLEDB.4.0;Password="";User ID=Admin;Data Source=MY.MDB;Mode=ReadWrite;Extended Properties="""";" &
+    Const Cnn_Std = "Provider=Microsoft.Jet.OLEDB.4.0;Password="""";User ID=Admin;Data Source=MY.MDB;Mode=ReadWrite;Extended Properties="""";" &
         "Jet OLEDB:System database="""";Jet OLEDB:Registry Path="""";Jet OLEDB:Database Password="""";Jet OLEDB:Engine Type=5;" &
         "Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Global Bulk Transactions=1;" &
         "Jet OLEDB:New Database Password="""";Jet OLEDB:Create System Database=False;Jet OLEDB:Encrypt Database=False;" &
@@ -318,7 +318,7 @@ Partial Module Datos
 
     End Function
 
-    Function Sel_Mdb(Query As String, MyMdb As String, Password As String) As DataSet
+    Function Sel_Mdb(Query As String, MyMdb As String, Optional Password As String = "") As DataSet
         '------------------------------------------------------
         Dim Str_Conn As String
         Dim Ds As DataSet

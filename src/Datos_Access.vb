@@ -10,7 +10,7 @@ Module Datos_Access
         Conexion = New OleDbConnection(ConnStr)
 
     End Sub
-    Public Sub Conexion_Config(ByVal ConnStr As String)
+    Public Sub Conexion_Config(Optional ByVal ConnStr As String = "")
 
         If InStr(ConnStr, "CONFIG") > 0 And InStr(Conexion.ConnectionString, "CONFIG") = 0 Then
             Conexion_Cierra(True)
@@ -25,7 +25,7 @@ Module Datos_Access
         End If
 
     End Sub
-    Public Sub Conexion_Abre(ByVal EsConfig As Boolean)
+    Public Sub Conexion_Abre(Optional ByVal EsConfig As Boolean = False)
 
         If Not SqlServer Or EsConfig Then
             If Conexion.State = System.Data.ConnectionState.Closed Then
@@ -48,7 +48,7 @@ Module Datos_Access
             End If
         End If
     End Sub
-    Public Sub Conexion_Cierra(ByVal Config As Boolean)
+    Public Sub Conexion_Cierra(Optional ByVal Config As Boolean = False)
 
 
         If Not SqlServer Or Config Then
@@ -998,7 +998,7 @@ Module Datos_Access
     End Function
 
     Public Function Excel_Ds(ByVal Fichero As String _
-                            , ByVal Hoja As String _
+                            , Optional ByVal Hoja As String = "" _
                             , Optional ByRef Existia_Hoja As Boolean = True) As DataSet
 
         Dim Str_Cnn As String

@@ -1,7 +1,7 @@
 Imports System.Data.Odbc
 Imports System.Windows.Forms
 Imports CrystalDecisions.CrystalReports.Engine
-Imports System.Text.Encoding
+'Imports System.Text.Encoding
 Imports System.Drawing.Imaging
 Imports System.Data.Common
 Imports System.Runtime.Serialization.Formatters.Binary

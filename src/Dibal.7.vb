@@ -159,7 +159,7 @@ Partial Module Dibal
             ' from the initial query, so nothing is cleared.
             For Each _MiFila As Object In _Mis_Arts.Tables(0).Rows
                 SQL = "UPDATE ART SET ESTART = '' WHERE CODART = '" & Replace(_MiFila("CODART") & "", "'", "''") & "'"
-                Sql(SQL)
+                Datos.Sql(SQL)
             Next
 
         End If

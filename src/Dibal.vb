@@ -159,7 +159,7 @@ Partial Module Dibal
                         Dim Codigo_Interno_Config As String = "00"
                         ' Fixed-width record, so the field widths and the literal zero runs must
                         ' keep their lengths.
-                        Linea = "00X" & "100" & "M" & Codart & Secc & Format(la.Item("DESART"), "", 48) & Formato_Cobol(BalPrecio, 4, 2) _
+                        Linea = "00X" & "100" & "M" & Codart & Secc & formato(la.Item("DESART"), "", 48) & Formato_Cobol(BalPrecio, 4, 2) _
                              & "000000000000" & U1 & "00000000000000000000000000000" & Codigo_Interno_Config & "0000000000000000"
                         PrintLine(1, Linea)
                     Case "L"
@@ -169,7 +169,7 @@ Partial Module Dibal
                         'codart    desct12         precio              
                         Dim Codart As String = Replace(Space(6 - Len(Comun_Publico.Cadena(la.Item("CODART")))) & Comun_Publico.Cadena(la.Item("CODART")), " ", "0")
                         Dim SECC As String = Space(3)
-                        Linea = "00L200A" & Codart & SECC & Format(la.Item("DESART"), "", 72) & Formato_Cobol(BalPrecio, 6, 2) _
+                        Linea = "00L200A" & Codart & SECC & formato(la.Item("DESART"), "", 72) & Formato_Cobol(BalPrecio, 6, 2) _
                              & "0000000000000000000000000000000000"
                         PrintLine(1, Linea)
                     Case Else

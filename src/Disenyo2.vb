@@ -29,10 +29,10 @@ Partial Public Class Diseny
         Ft = Campos_Tab(Objetos(Ind).Caption)
         If Ft = 0 Then
             Forms(Form).Panta.Controls(Campos_Ind(Objetos(Ind).Caption)).ForeColor = MiColor(Objetos(Ind).Col, Objetos(Ind).Nombre, Pantalla)
-            Forms(Form).Panta.Controls(Campos_Ind(Objetos(Ind).Caption)).COL = Objetos(Ind).Col
+            CObj(Forms(Form).Panta.Controls(Campos_Ind(Objetos(Ind).Caption))).COL = Objetos(Ind).Col
         Else
             Forms(Form).Panta.Tab.TabPages(Ft - 1).Controls(Campos_Ind(Objetos(Ind).Caption)).ForeColor = MiColor(Objetos(Ind).Col, Objetos(Ind).Nombre, Pantalla)
-            Forms(Form).Panta.Tab.TabPages(Ft - 1).Controls(Campos_Ind(Objetos(Ind).Caption)).COL = Objetos(Ind).Col
+            CObj(Forms(Form).Panta.Tab.TabPages(Ft - 1).Controls(Campos_Ind(Objetos(Ind).Caption))).COL = Objetos(Ind).Col
         End If
         ' Modificado makes Pend_Grabar count each object once, however many of its properties are
         ' edited. The warning shows for the 21st modified object and for every new one after it,
@@ -71,10 +71,10 @@ Partial Public Class Diseny
         Ft = Campos_Tab(Objetos(Ind).Caption)
         If Ft = 0 Then
             Forms(Form).Panta.Controls(Campos_Ind(Objetos(Ind).Caption)).BackColor = MiColor(Objetos(Ind).Cof, Objetos(Ind).Nombre, Pantalla)
-            Forms(Form).Panta.Controls(Campos_Ind(Objetos(Ind).Caption)).COF = Objetos(Ind).Cof
+            CObj(Forms(Form).Panta.Controls(Campos_Ind(Objetos(Ind).Caption))).COF = Objetos(Ind).Cof
         Else
             Forms(Form).Panta.Tab.TabPages(Ft - 1).Controls(Campos_Ind(Objetos(Ind).Caption)).BackColor = MiColor(Objetos(Ind).Cof, Objetos(Ind).Nombre, Pantalla)
-            Forms(Form).Panta.Tab.TabPages(Ft - 1).Controls(Campos_Ind(Objetos(Ind).Caption)).COF = Objetos(Ind).Cof
+            CObj(Forms(Form).Panta.Tab.TabPages(Ft - 1).Controls(Campos_Ind(Objetos(Ind).Caption))).COF = Objetos(Ind).Cof
         End If
         If Objetos(Ind).Modificado = False Then
             Objetos(Ind).Modificado = True
@@ -109,9 +109,9 @@ Partial Public Class Diseny
         Objetos(Ind).Act = sender.Text
         Ft = Campos_Tab(Objetos(Ind).Caption)
         If Ft = 0 Then
-            Forms(Form).Panta.Controls(Campos_Ind(Objetos(Ind).Caption)).ACT = Objetos(Ind).Act
+            CObj(Forms(Form).Panta.Controls(Campos_Ind(Objetos(Ind).Caption))).ACT = Objetos(Ind).Act
         Else
-            Forms(Form).Panta.Tab.TabPages(Ft - 1).Controls(Campos_Ind(Objetos(Ind).Caption)).ACT = Objetos(Ind).Act
+            CObj(Forms(Form).Panta.Tab.TabPages(Ft - 1).Controls(Campos_Ind(Objetos(Ind).Caption))).ACT = Objetos(Ind).Act
         End If
         If Objetos(Ind).Modificado = False Then
             Objetos(Ind).Modificado = True

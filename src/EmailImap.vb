@@ -2,6 +2,7 @@ Imports MailKit.Net.Imap
 Imports MimeKit
 Imports MailKit
 Imports System.IO
+Imports IO = System.IO
 Imports Prinerex.Comun_Publico
 Imports Prinerex.Datos
 Module EmailImap

@@ -232,6 +232,7 @@ Partial Class Epelsa
         Epelsa_Err = Werr & ":" & Epelsa_Err
     End Function
 
+#If False Then ' Out of the build: the header the ticket code fills is the scale's own EpelOcx.Epel_CabTick (date, Task, tipoPago)
     ''' <summary>
     ''' This is the ticket header. Lines is Nothing until it is sized, whatever NLines holds.
     ''' </summary>
@@ -252,6 +253,7 @@ Partial Class Epelsa
         Dim P1 As Int64
         Dim P2 As Int64
     End Structure
+#End If
     ''' <summary>
     ''' Net_ and Local_ fields come in matching pairs: Sale, Super, Mix, Pack1 and Pack2.
     ''' </summary>

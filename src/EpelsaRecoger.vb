@@ -3,7 +3,7 @@ Imports EpelOcx
 Partial Class Epelsa
     Inherits Form
 
-    Public WithEvents EpelTest As AxEpelOcx.AxEpel
+    Public WithEvents EpelTest As New AxEpelOcx.AxEpel
 
     ''' <summary>
     ''' Fetches the scale's ticket export and stores only ticket NumTicket, as a header plus lines

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 Imports Prinerex.ConectorSql
-Imports System.Windows
+'Imports System.Windows
 Imports System.Data.SqlTypes
 Imports System.Math
 Imports System.Net.Http

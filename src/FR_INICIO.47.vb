@@ -6,7 +6,7 @@ Imports MailKit
 Imports MailKit.Net.Smtp
 Imports MailKit.Net.Imap
 Imports MimeKit
-Imports System.Windows.Forms.CheckState
+'Imports System.Windows.Forms.CheckState
 Imports CrystalDecisions.CrystalReports.Engine
 
 Partial Public Class FR_INICIO

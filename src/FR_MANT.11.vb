@@ -17,12 +17,12 @@ Partial Public Class FR_MANT
         If e.Button.ToString = "Right" Then
             ' A right click opens control customisation. Buttons are registered under their name
             ' with the "BOT" prefix.
-            Call Activa_Objeto(Pantalla, IdPantalla, "BOT" & sender.NOMBRE, sender, Tamx, Tamy, EstFrm)
+            Call DiseñoFrm.Activa_Objeto(Pantalla, IdPantalla, "BOT" & sender.NOMBRE, sender, Tamx, Tamy, EstFrm)
         End If
     End Sub
     Private Sub Label_MouseUp(sender As Object, e As MouseEventArgs)
         If e.Button.ToString = "Right" Then
-            Call Activa_Objeto(Pantalla, IdPantalla, sender.NOMBRE, sender, Tamx, Tamy, EstFrm)
+            Call DiseñoFrm.Activa_Objeto(Pantalla, IdPantalla, sender.NOMBRE, sender, Tamx, Tamy, EstFrm)
         End If
     End Sub
     Private Sub Text_VisibleChanged(sender As Object, e As EventArgs)

@@ -759,8 +759,8 @@ Partial Public Class FR_MANT
                 End If
                 Sql = ""
 
-                Exporta_A_Excel(Sql, "Artículo,EAN,Descripción,Envase,Precio,Descuento,Fecha Mod.,Iva" _
-                              , Fich_Art, Abre_Excel, Qy_Ds, "ARTL06,EANL06,ENVL06,DESL06,PREL06,DT1L06,FMODCLNL06,PIVAL06")
+                Exportar_Tabulaciones(Fich_Art, Qy_Ds, Abre_Excel, "Artículo,EAN,Descripción,Envase,Precio,Descuento,Fecha Mod.,Iva" _
+                              , "ARTL06,EANL06,ENVL06,DESL06,PREL06,DT1L06,FMODCLNL06,PIVAL06")
             End If
         End If
 

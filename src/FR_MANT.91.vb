@@ -340,26 +340,26 @@ Partial Public Class FR_MANT
         ' With no port name configured, com1 stays Nothing.
         If ParPesajecom = "" Then Exit Sub
 
-        com1 = New IO.Ports.SerialPort()
+        com1 = New System.IO.Ports.SerialPort()
         ' OpenSerialPort returns a port that is already open, so the settings below are applied
         ' after opening.
         com1 = My.Computer.Ports.OpenSerialPort(ParPesajecom)
         com1.BaudRate = ParBaudrate
         ' Parity values other than E, O or N leave the port's default.
         If ParParity = "E" Then
-            com1.Parity = IO.Ports.Parity.Even
+            com1.Parity = System.IO.Ports.Parity.Even
         End If
         If ParParity = "O" Then
-            com1.Parity = IO.Ports.Parity.Odd
+            com1.Parity = System.IO.Ports.Parity.Odd
         End If
         If ParParity = "N" Then
-            com1.Parity = IO.Ports.Parity.None
+            com1.Parity = System.IO.Ports.Parity.None
         End If
 
 
         com1.DataBits = ParDataBits
         com1.StopBits = ParStopBits
-        com1.Handshake = IO.Ports.Handshake.XOnXOff
+        com1.Handshake = System.IO.Ports.Handshake.XOnXOff
         ' ReadChar throws after 100 ms without data, and the read loop treats that as an empty
         ' read and polls again.
         com1.ReadTimeout = 100

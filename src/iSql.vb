@@ -357,12 +357,12 @@ Public Class iSql
     Private Sub Exportar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Exportar.Click
         If MsgBoxResult.Yes = MsgBox("¿Desea Exportar los datos a " & WsofysPath & "\RESULT.TXT ?", MsgBoxStyle.DefaultButton2 + MsgBoxStyle.YesNo) Then
             If MsgBoxResult.Yes = MsgBox("¿Desea visualizar los datos con Ms Excel?", MsgBoxStyle.DefaultButton2 + MsgBoxStyle.YesNo) Then
-                Exportar_Datos_Txt(Wds, WsofysPath & "\RESULT.TXT", "", False, "", "")
+                Exportar_Tabulaciones(WsofysPath & "\RESULT.TXT", Wds, "N", "", "")
                 ' The Excel copy is the same text file under an .XLS name.
                 FileCopy(WsofysPath & "\RESULT.TXT", WsofysPath & "\RESULT.XLS")
-                Abre_Excel(WsofysPath & "\RESULT.XLS", True)
+                Abre_Fichero(WsofysPath & "\RESULT.XLS", "EXCEL")
             Else
-                Exportar_Datos_Txt(Wds, WsofysPath & "\RESULT.TXT", "", True, "", "")
+                Exportar_Tabulaciones(WsofysPath & "\RESULT.TXT", Wds, "S", "", "")
             End If
         End If
     End Sub

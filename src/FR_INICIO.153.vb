@@ -1,0 +1,140 @@
+Partial Public Class FR_INICIO
+    Inherits System.Windows.Forms.Form
+
+    ''' <summary>
+    ''' Un paso de la cadena de versiones: marca VERSION con X y la versión actual, ejecuta los
+    ''' cambios y anota la versión siguiente (la de MiVersion más uno, con Digitos cifras).
+    ''' </summary>
+    Private Sub Paso_Version(ByVal Digitos As Integer, ByVal ParamArray Cambios() As String)
+        Dim Version_Nueva As String = Mid(MiVersion, 1, 2) & Format(Val(Mid(MiVersion, 3, Digitos)) + 1, StrDup(Digitos, "0"))
+        Dim Cambio As String
+        Sql("UPDATE VERSION SET VER = 'X" & MiVersion & "'", "", False, True)
+        Depura("Actualizando versión " & MiVersion & " a " & Version_Nueva & "(" & Glo_Catalogo & ")", False)
+        Abriendo.Text = "(" & Glo_Catalogo & ") Actualizando versión " & MiVersion & " a " & Version_Nueva & ". Espere..."
+        Cursor.Current = Cursors.WaitCursor
+        Application.DoEvents()
+        If Iniciando7 Then On Error Resume Next
+        For Each Cambio In Cambios
+            Sql(Arregla_Sql(Cambio), "", False, True)
+        Next
+        MiVersion = Version_Nueva
+        Sql("UPDATE VERSION SET VER = '" & Version_Nueva & "'", "", False, True)
+        Abriendo.Text = "Nueva versión " & Version_Nueva & " actualizada"
+        Application.DoEvents()
+    End Sub
+
+    Public Sub Version_408_409()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_409_410()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_410_411()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_411_412()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_412_413()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_413_414()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_414_415()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_601_602()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_602_603()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_603_604()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_604_605()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_605_606()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_606_607()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_607_608()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_608_609()
+        Paso_Version(3)
+    End Sub
+
+    ' ETIEAN.TE2 y ETX.TE2ETX (segundo texto de etiqueta, como TE1 y TE1ETX): los usa la
+    ' versión 967, que los quita.
+    Public Sub Version_743_744()
+        Paso_Version(3, "ALTER TABLE ETIEAN ADD TE2 VARCHAR(50)", "ALTER TABLE ETX ADD TE2ETX CHAR(20)")
+    End Sub
+
+    Public Sub Version_744_745()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_745_746()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_746_747()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_747_748()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_748_749()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_749_750()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_750_751()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_751_752()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_752_753()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_753_754()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_754_755()
+        Paso_Version(3)
+    End Sub
+
+    Public Sub Version_1149_1150()
+        Paso_Version(4)
+    End Sub
+
+End Class

@@ -1,0 +1,277 @@
+Partial Public Class FR_MANT
+    Inherits System.Windows.Forms.Form
+
+    ''' <summary>
+    ''' Second group of scripted FUN- instructions: secondary lists and their lines, the main
+    ''' list, tabs, texts and the screens a script opens. Same contract as Procesa_Funcion_01:
+    ''' Funcion is the 11-character name with its "=", Parametros the text after it, and an
+    ''' unknown name only clears Funcion_Procesada.
+    ''' </summary>
+    Private Function Procesa_Funcion_02(ByVal LParametros_Llamada As String, ByVal Parametros As String, ByVal Funcion As String, ByRef Funcion_Procesada As Boolean) As String
+
+        Dim LFuncion As String
+        Dim LCadena As String
+        Dim LCampos() As String
+        Dim LPos_Grid As Short
+        Dim LTexto1 As MiTextbox
+        Dim LValor As Object
+
+        ' Every matched Case counts as handled; only Case Else clears it.
+        Funcion_Procesada = True
+
+        LFuncion = ""
+
+        Select Case Funcion
+
+            '   FUN-PROXIM-LIN=DAC   Va a la próxima línea de una lista secundaria
+            Case "PROXIM-LIN="
+
+                MoveNext_Detalle(Gi(Traduce_Campos(Parametros, False)), True)
+
+            '   FUN-ANTERI-LIN=DAC   Va a la línea anterior de una lista secundaria
+            Case "ANTERI-LIN="
+
+                MovePrevious_Detalle(Gi(Traduce_Campos(Parametros, False)), True)
+
+            '   FUN-PRIMER-LIN=DAC   Va a la primera línea de una lista secundaria
+            Case "PRIMER-LIN="
+
+                MoveFirst_Detalle(Gi(Traduce_Campos(Parametros, False)), True)
+
+            '   FUN-ULTIMA-LIN=DAC   Va a la última línea de una lista secundaria
+            Case "ULTIMA-LIN="
+
+                MoveLast_Detalle(Gi(Traduce_Campos(Parametros, False)), True)
+
+            '   FUN-AÑADELINEA=DAC   Genera una línea nueva en una lista secundaria
+            Case "AÑADELINEA="
+
+                Inserta_Linea(Gi(Traduce_Campos(Parametros, False)))
+
+            '   FUN-BORRALINEA=DAC   Borra la línea actual de una lista secundaria
+            Case "BORRALINEA="
+
+                Bajas_Grid_Linea(Traduce_Campos(Parametros, False), False)
+
+            '   FUN-GRABALINEA=DAC   Graba la línea actual de una lista secundaria
+            Case "GRABALINEA="
+
+                ' Saved the way Graba_Grids saves a pending line: only a valid line is written.
+                LPos_Grid = Gi(Traduce_Campos(Parametros, False))
+                If Linea_ok(LPos_Grid) Then Graba_Detalle(LPos_Grid, True, True)
+
+            '   FUN-GRABAR-LIS=      Graba todos los cambios pendientes en las listas
+            Case "GRABAR-LIS="
+
+                Graba_Grids("")
+
+            '   FUN-ACTIVA-LIS=DAC / FUN-DESACT-LIS=DAC   Activa o desactiva una lista secundaria
+            Case "ACTIVA-LIS=", "DESACT-LIS="
+
+                Act_Des_Lis(Gi(Traduce_Campos(Parametros, False)), Funcion = "ACTIVA-LIS=")
+
+            '   FUN-CALCMAXLIN=DFC|LINDFC   Valor máximo de una columna de la lista de ese nombre
+            Case "CALCMAXLIN="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                LPos_Grid = Gi(LCampos(1))
+
+                LFuncion = "0"
+                If GridDs(LPos_Grid) IsNot Nothing AndAlso GridDs(LPos_Grid).Tables.Count > 0 Then
+                    LValor = GridDs(LPos_Grid).Tables(0).Compute("MAX(" & LCampos(2) & ")", "")
+                    If LValor IsNot DBNull.Value Then LFuncion = CStr(LValor)
+                End If
+
+            '   FUN-ACTU-LIS-C=CAC|ESTCAC = 'P' AND ...   Actualiza la lista con esas condiciones
+            Case "ACTU-LIS-C="
+
+                ' The first field names the list. A secondary list is refreshed with the
+                ' condition in place of its own, any other name is the main list, whose search
+                ' is replaced by the condition.
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+
+                If Gi.Contains(LCampos(1)) Then
+                    Actualiza_Grid(Gi(LCampos(1)), True, LCampos(2), True)
+                Else
+                    Aceptar(LCampos(2), "", "")
+                End If
+
+            '   FUN-ACTULISTAS=      Actualiza todas las listas secundarias
+            Case "ACTULISTAS="
+
+                Actualiza_Grids(True, True)
+
+            '   FUN-REFRES-DAT=      Refresca los datos de la pantalla (NO-LISTAS: sin las listas)
+            Case "REFRES-DAT="
+
+                ' Nothing is reread while a record is being added or changed.
+                If Es_Alta Or Es_Modi Then GoTo Salir_Funcion
+
+                If Hay_Lista Then Aceptar("", "", "")
+                If Parametros <> "NO-LISTAS" Then Actualiza_Grids(True, True)
+
+            '   FUN-ENFOCA-LIS=      Enfoca la lista principal
+            Case "ENFOCA-LIS="
+
+                Enfoca_Lista()
+
+            '   FUN-ACEPTA-BUS=AND ...   Acepta la búsqueda añadiendo esa condición
+            Case "ACEPTA-BUS="
+
+                Aceptar("", Parametros, "")
+
+            '   FUN-BUSCAR-PAL= / BUSCAR-PCL= / BUSCAR-PPL=   Busca artículos, clientes o
+            '   proveedores por las palabras de su descripción o nombre
+            Case "BUSCAR-PAL=", "BUSCAR-PCL=", "BUSCAR-PPL="
+
+                ' The words go into the description (articles) or the name (customers,
+                ' suppliers) as a pattern, and the screen's own search runs with it.
+                If Funcion = "BUSCAR-PAL=" Then LCadena = "DES" & Fic Else LCadena = "NOM" & Fic
+
+                Buscar()
+                If Existe_Texto(LCadena) Then Texto(LCadena).Text = "*" & Replace(Trim(Parametros), " ", "*") & "*"
+                Aceptar("", "", "")
+
+            '   FUN-BUSCA-TODO=      Busca un texto en todos los datos de la pantalla
+            Case "BUSCA-TODO="
+
+                LCadena = InputBox("Texto a buscar", "Buscar en la pantalla")
+                If LCadena <> "" Then Busca_Texto(LCadena)
+
+            '   FUN-ACTIVA-TAB=3     Activa una pestaña (la primera es 1)
+            Case "ACTIVA-TAB="
+
+                LPos_Grid = Val(Traduce_Campos(Parametros, False))
+
+                If Tabs > 0 AndAlso LPos_Grid >= 1 AndAlso LPos_Grid <= Tab.TabPages.Count Then
+                    Tab.SelectedIndex = LPos_Grid - 1
+                    Tab_Cambiado_Acciones = True
+                End If
+
+            '   FUN-TABVISIBLE=2|NO  Oculta (NO) o muestra (SI) una pestaña (la primera es 1)
+            Case "TABVISIBLE="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                LPos_Grid = Val(LCampos(1))
+
+                If Tabs > 0 AndAlso LPos_Grid >= 1 AndAlso LPos_Grid <= Tab.TabPages.Count Then
+                    ' TabOcultos keeps the hidden tabs as "|n|", which the tab painting reads.
+                    TabOcultos = Replace(TabOcultos, "|" & LPos_Grid & "|", "")
+                    If LCampos(2) = "NO" Then
+                        TabOcultos = TabOcultos & "|" & LPos_Grid & "|"
+                        Tab.TabPages(LPos_Grid - 1).Hide()
+                    Else
+                        Tab.TabPages(LPos_Grid - 1).Show()
+                    End If
+                End If
+
+            '   FUN-ENFOCA-TXT=CODCLI   Pone el cursor en un texto
+            Case "ENFOCA-TXT="
+
+                LCadena = Traduce_Campos(Parametros, False)
+                If LCadena = "!ULTENF" Then LCadena = Ultimo_Txt
+
+                If Existe_Texto(LCadena) Then
+                    LTexto1 = Texto(LCadena)
+                    ' A text on another tab can only take the focus once its tab is shown.
+                    If Tabs > 0 AndAlso (Tab_Act() <> Campos_Tab(LTexto1.Caption) - 1 And Campos_Tab(LTexto1.Caption) <> 0) Then
+                        Tab.SelectedIndex = Campos_Tab(LTexto1.Caption) - 1
+                    End If
+                    LTexto1.Focus()
+                    Ultimo_Txt_Clickeado = LTexto1.Nombre
+                    ' The focus set here is kept: the screen's default focus and the move to the
+                    ' next text after Enter both leave it alone.
+                    Ha_Enfocado_Txt_En_Acciones = True
+                    Ha_Enfocado_Txt_En_Txt_Acd = True
+                End If
+
+            '   FUN-MUESTRATXT=      Muestra todos los textos de la pantalla
+            Case "MUESTRATXT="
+
+                For LPos_Grid = 0 To UBound(MTxt) - 1
+                    MTxt(LPos_Grid).Visible = True
+                Next
+
+            '   FUN-ENABLETTXT=      Habilita todos los textos de la pantalla
+            Case "ENABLETTXT="
+
+                For LPos_Grid = 0 To UBound(MTxt) - 1
+                    MTxt(LPos_Grid).ReadOnly = False
+                    Color_Texto(MTxt(LPos_Grid), False)
+                Next
+
+            '   FUN-ENABLETBOT=      Habilita todos los botones de la pantalla
+            Case "ENABLETBOT="
+
+                For LPos_Grid = 0 To UBound(MBot) - 1
+                    MBot(LPos_Grid).Enabled = True
+                Next
+
+            '   FUN-COMACT-CUA=@TEXTODELCUADRO   Activa el cuadro del texto según lo esté el texto
+            Case "COMACT-CUA="
+
+                ' The argument names the text, so its @ or # is dropped rather than translated.
+                LCadena = Replace(Replace(Parametros, "@", ""), "#", "")
+                If Existe_Texto(LCadena) Then Enable_Cuadro(Texto(LCadena))
+
+            '   FUN-TEXTOLABEL=DATO|Cantidad   Pone el texto de un label
+            Case "TEXTOLABEL="
+
+                LCampos = Get_Campos(Parametros)
+                If Existe_Label(LCampos(1)) Then Label(LCampos(1)).Text = Traduce_Campos(LCampos(2), False)
+
+            '   FUN-ABRE-PANTA=M-ART|(ACCIONES)|SI|MODAL   Abre una pantalla y le pasa las acciones
+            Case "ABRE-PANTA="
+
+                ' Field 3 SI loads the screen again even if it is kept in memory; field 4 MODAL
+                ' waits until it is closed. As with a button link, the actions are translated
+                ' here, so @ and ! name this screen's data, and run in the opened screen.
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(4)
+
+                LCadena = Traduce_Campos(LCampos(1), False)
+                Comm_Pantalla = LCadena
+                Comm_Pantalla_Acciones = Traduce_Campos(Cadena(LCampos(2)), False)
+
+                Abre_Form(LCadena, LCampos(3) = "SI", LCampos(4) = "MODAL")
+
+            '   FUN-PREP-ENVIO=ORIGEN|DESTINO|0|CAMPO|CAMPO...   Prepara el envío de datos a la
+            '   pantalla que abrió ésta (la que se está ejecutando)
+            Case "PREP-ENVIO="
+
+                ' The same set-up the screen makes when it is opened with Comm_Envio: it can
+                ' send once there are at least five fields.
+                Loc_Envio = Traduce_Campos(Parametros, False)
+                Enviable = UBound(Get_Campos(Loc_Envio)) >= 5
+                If Existe_Boton("HER-ENV") Then Boton("HER-ENV").Enabled = Enviable
+
+            '   FUN-ACC-ABRFRM=(ACCIONES)   Acciones que se ejecutan al cargar la pantalla
+            Case "ACC-ABRFRM="
+
+                Acc_AbrFrm_Pendientes = Parametros
+
+            '   FUN-EJECUTABOT=HER-BUS   Realiza las acciones de un botón (también BOT-HER-BUS)
+            Case "EJECUTABOT="
+
+                Boton_Click(Boton(Traduce_Campos(Parametros, False)), New EventArgs())
+
+            '   FUN-CANCELAR--=      Cancela lo que se esté haciendo (altas o modificaciones)
+            Case "CANCELAR--="
+
+                Cancelar()
+
+            Case Else
+
+                Funcion_Procesada = False
+
+        End Select
+
+Salir_Funcion:
+
+        If LCampos IsNot Nothing Then LCampos = Nothing
+
+        Procesa_Funcion_02 = LFuncion
+
+    End Function
+
+End Class

@@ -1,0 +1,269 @@
+Partial Public Class FR_MANT
+    Inherits System.Windows.Forms.Form
+
+    ''' <summary>
+    ''' Fourth group of scripted FUN- instructions: SQL and data. The SQL an instruction carries is
+    ''' the screen designer's and is run as written, after its @ and ! references are translated.
+    ''' Also loops over data, reading and writing records, filters, configuration, files,
+    ''' external programs and transfers. Same contract as Procesa_Funcion_01.
+    ''' </summary>
+    Private Function Procesa_Funcion_04(ByVal LParametros_Llamada As String, ByVal Parametros As String, ByVal Funcion As String, ByRef Funcion_Procesada As Boolean) As String
+
+        Dim LFuncion As String
+        Dim LCadena As String
+        Dim LCampos() As String
+        Dim LPartes() As String
+        Dim LDestinos() As String
+        Dim LPos_Grid As Short
+        Dim LDs As DataSet
+        Dim LFila As DataRow
+        Dim LOk As Boolean
+        Dim LValor As Object
+
+        ' Every matched Case counts as handled; only Case Else clears it.
+        Funcion_Procesada = True
+
+        LFuncion = ""
+
+        Select Case Funcion
+
+            '   FUN-INSTRUCSQL=UPDATE ART SET PV4ART = PV3ART   Ejecuta una instrucción SQL
+            Case "INSTRUCSQL="
+
+                Sql(Sql_Funcion(Parametros), Cnn, LOk, True)
+
+            '   FUN-SELECCIONA=SELECT NOMCLI FROM CLI WHERE CODCLI = 1   Devuelve el primer dato
+            Case "SELECCIONA="
+
+                LDs = Sel(Sql_Funcion(Parametros), "", Cnn)
+                If LDs.Tables.Count > 0 AndAlso LDs.Tables(0).Rows.Count > 0 Then
+                    LFuncion = Cadena(LDs.Tables(0).Rows(0).Item(0))
+                End If
+
+            '   FUN-ASIGNASELE=SELECT ...|CAMPO1|CAMPO2...   Pone en los textos de esos nombres las
+            '   columnas de la primera fila (en blanco si no hay)
+            Case "ASIGNASELE="
+
+                LCampos = Get_Campos(Parametros)
+                LDs = Sel(Sql_Funcion(LCampos(1)), "", Cnn)
+                If LDs.Tables.Count = 0 Then GoTo Salir_Funcion
+
+                For LPos_Grid = 2 To UBound(LCampos)
+                    If Existe_Texto(LCampos(LPos_Grid)) Then
+                        If LDs.Tables(0).Rows.Count > 0 AndAlso LDs.Tables(0).Columns.IndexOf(LCampos(LPos_Grid)) <> -1 Then
+                            Asigna_y_Edita(Texto(LCampos(LPos_Grid)), LDs.Tables(0).Rows(0).Item(LCampos(LPos_Grid)))
+                        Else
+                            Texto(LCampos(LPos_Grid)).Text = ""
+                        End If
+                    End If
+                Next
+
+            '   FUN-CALCULAMAX=DFC|LINDFC|CONDICION   Máximo valor de un campo de un fichero
+            Case "CALCULAMAX="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(3)
+                LFuncion = CStr(Datos.Max_Campo(LCampos(1), LCampos(2), Cadena(LCampos(3))))
+
+            '   FUN-LEER-REGIS=CLI;CODCLI|NOMCLI|TELCLI;CODCLI=30;#CODIGO|#NOMBRE|#TELEFONO
+            '   Lee esos campos del fichero y los pone en esos textos o variables, en orden
+            '   FUN-GRAB-REGIS=CLI;CODCLI|NOMCLI|TELCLI;CODCLI=30;#CODIGO|#NOMBRE|#TELEFONO
+            '   Escribe en esos campos del fichero lo que tienen esos textos, en orden
+            Case "LEER-REGIS=", "GRAB-REGIS="
+
+                ' Parts are file;fields;condition;texts. Fields may be split by | or by commas,
+                ' and with only three parts the condition is the last field of the second part.
+                LPartes = Split(Parametros, ";")
+                If UBound(LPartes) < 2 Then
+                    MsgBox("Error en la instrucción: " & LParametros_Llamada, MsgBoxStyle.SystemModal + MsgBoxStyle.Critical)
+                    GoTo Salir_Funcion
+                End If
+                LCampos = Get_Campos(Replace(LPartes(1), ",", "|"))
+                If UBound(LPartes) >= 3 Then
+                    LCadena = LPartes(2)
+                Else
+                    LCadena = LCampos(UBound(LCampos))
+                    ReDim Preserve LCampos(UBound(LCampos) - 1)
+                End If
+                LDestinos = Get_Campos(LPartes(UBound(LPartes)))
+
+                LDs = Sel(Traduce_Campos("SELECT * FROM " & Trim(LPartes(0)) & " WHERE " & LCadena, False), "", Cnn)
+                If LDs.Tables.Count = 0 Then GoTo Salir_Funcion
+
+                If Funcion = "LEER-REGIS=" Then
+
+                    For LPos_Grid = 1 To Math.Min(UBound(LCampos), UBound(LDestinos))
+                        If LDs.Tables(0).Rows.Count > 0 Then LValor = LDs.Tables(0).Rows(0).Item(Trim(LCampos(LPos_Grid))) Else LValor = ""
+                        If Existe_Texto(LDestinos(LPos_Grid)) Then
+                            Asigna_y_Edita(Texto(LDestinos(LPos_Grid)), LValor)
+                        Else
+                            ' Variables (#T-01, #N-01, #D-...) go through the assignment itself.
+                            Procesa_Funcion("(FUN-ASIGNACION=" & LDestinos(LPos_Grid) & "|" & Cadena(LValor) & ")")
+                        End If
+                    Next
+
+                Else
+
+                    ' An existing record is changed; otherwise a new one is added.
+                    If LDs.Tables(0).Rows.Count > 0 Then
+                        LFila = LDs.Tables(0).Rows(0)
+                        LCadena = "M"
+                    Else
+                        LFila = LDs.Tables(0).NewRow
+                        LCadena = "A"
+                    End If
+
+                    For LPos_Grid = 1 To Math.Min(UBound(LCampos), UBound(LDestinos))
+                        ' A screen text gives its text; #T-01 and the like give the variable.
+                        If Existe_Texto(LDestinos(LPos_Grid)) Then
+                            LValor = Texto(LDestinos(LPos_Grid)).Text
+                        Else
+                            LValor = Procesa_Funcion(Replace(LDestinos(LPos_Grid), "#", "!"))
+                        End If
+                        Select Case LFila.Table.Columns(Trim(LCampos(LPos_Grid))).DataType.ToString
+                            Case "System.Double", "System.Int32", "System.Int16", "System.Int64", "System.Single", "System.Decimal", "System.Byte"
+                                LValor = Valor(LValor)
+                            Case "System.DateTime"
+                                If IsDate(mk_fec(LValor)) Then LValor = CDate(mk_fec(LValor)) Else LValor = DBNull.Value
+                        End Select
+                        LFila.Item(Trim(LCampos(LPos_Grid))) = LValor
+                    Next
+
+                    Graba(Trim(LPartes(0)), LFila, LCadena, Cnn)
+
+                End If
+
+            '   FUN-GRABA-FILA=      Graba la fila de un bucle (FUN-BUCLEDATOS)
+            Case "GRABA-FILA="
+
+                ' In a loop inside another loop the current row is the inner one.
+                If Fila_Comu2 IsNot Nothing Then LFila = Fila_Comu2 Else LFila = Fila_Comun
+                If LFila IsNot Nothing Then Graba(LFila.Table.TableName, LFila, "M", Cnn)
+
+            '   FUN-BUCLEDATOS=SELECT * FROM CLI|(ACCIONES)   Ejecuta las acciones para cada fila
+            Case "BUCLEDATOS="
+
+                ' The selection may be a query, LISTA (the common data) or a table of the common
+                ' data; the actions read each row through !D-. A loop started inside another
+                ' one keeps its row apart, so both rows can be read.
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(2)
+                LCadena = Traduce_Campos(Cadena(LCampos(1)), False)
+
+                If InStr(UCase(LCadena), "SELECT") = 0 AndAlso LCadena <> "LISTA" AndAlso Ds_Comun IsNot Nothing AndAlso Ds_Comun.Tables.Contains(LCadena) Then
+                    XML_Ds_Comun_Tabla_Bucledatos(LCadena, LCampos(2))
+                ElseIf Procesando_Bucle Then
+                    Procesa_Bucle2(LCadena, LCampos(2))
+                Else
+                    Procesa_Bucle(LCadena, LCampos(2))
+                End If
+
+            '   FUN-CONSTRUYE-=N|CODCLI|1:10|N|NOMCLI|A*|A|...   Construye un filtro: S o N (si es
+            '   para un listado) y luego campo|valor|tipo. El catálogo lo escribe FUN-CONSTRUYE=N|...
+            Case "CONSTRUYE-=", "CONSTRUYE=N", "CONSTRUYE=S"
+
+                If Mid(Funcion, 10, 1) = "=" Then LCadena = Mid(Funcion, 11, 1) & Parametros Else LCadena = Parametros
+                LCampos = Get_Campos(LCadena)
+
+                For LPos_Grid = 2 To UBound(LCampos) - 2 Step 3
+                    LCadena = LCampos(LPos_Grid)
+                    ' A listing names the field as {TABLE.FIELD}, the table being the code that
+                    ' ends the field name (CODCLI is {CLI.CODCLI}).
+                    If LCampos(1) = "S" And InStr(LCadena, "{") = 0 Then LCadena = "{" & Mid(LCadena, 4) & "." & LCadena & "}"
+                    LFuncion = LFuncion & Construct(Procesa_Funcion(LCampos(LPos_Grid + 1)), LCadena, LCampos(LPos_Grid + 2), LCampos(1) = "S")
+                Next
+
+                LFuncion = Quita_and(LFuncion)
+
+            '   FUN-CARGA-CONF=      Carga de nuevo la configuración (FUN-CARGA-CONF=M-ART: la de
+            '   esa pantalla)
+            Case "CARGA-CONF="
+
+                LCadena = Traduce_Campos(Parametros, False)
+                If LCadena = "" Then
+                    Carga_Cfg(False, LOk)
+                Else
+                    Carga_Panta_Config(LCadena, False)
+                End If
+
+            '   FUN-COPIARPANT=      Copia una pantalla
+            Case "COPIARPANT="
+
+                Copiar_Una_Pantalla()
+
+            '   FUN-COPIARFICH=C:\FIC1.TXT|C:\FIC2.TXT   Copia un fichero
+            Case "COPIARFICH="
+
+                LCampos = Get_Campos(Parametros)
+                FileCopy(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)))
+
+            '   FUN-COPIAR-ESC=ARTICULO1|ARTICULO2   Copia el escandallo de un artículo a otro
+            Case "COPIAR-ESC="
+
+                LCampos = Get_Campos(Parametros)
+                LDs = Sel_Valores("", "SELECT * FROM DES WHERE ARTDES = @P1", Procesa_Funcion(LCampos(1)))
+                If LDs.Tables.Count = 0 Then GoTo Salir_Funcion
+                LCadena = Procesa_Funcion(LCampos(2))
+                For Each LFila In LDs.Tables(0).Rows
+                    LFila.Item("ARTDES") = LCadena
+                    Graba("DES", LFila, "A", Cnn)
+                Next
+
+            '   FUN-EJECUTAPRG=C:\PRUEBA.EXE   Ejecuta un programa externo
+            Case "EJECUTAPRG="
+
+                Shell(Procesa_Funcion(Parametros), AppWinStyle.NormalFocus)
+
+            '   FUN-ABRE-EXPLO=DIRECCION   Abre una dirección en el navegador
+            Case "ABRE-EXPLO="
+
+                Process.Start(Par("NAVEGADOR"), Procesa_Funcion(Parametros))
+
+            '   FUN-PROCESATRA=ENVIODATOS|CONDICION   Procesa una configuración CFGTRA
+            Case "PROCESATRA="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(2)
+                LFuncion = Procesa_Traspaso(LCampos(1), Cadena(LCampos(2)), "", "", "", "", "", "", "", "", "")
+
+            '   FUN-COMPROBAR-=      Comprueba la base de datos (tras un traspaso)
+            Case "COMPROBAR-="
+
+                Version7.Comprobacion("S", "N", "S", "N", "N", "", IdPantalla)
+
+            '   FUN-RECALC-PRE=FECHAINI|FECHAFIN|...   Recalcula los precios
+            Case "RECALC-PRE="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(4)
+                Version7.Recalcula_Precios(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), Procesa_Funcion(LCampos(3)), Procesa_Funcion(LCampos(4)), IdPantalla)
+
+            Case Else
+
+                Funcion_Procesada = False
+
+        End Select
+
+Salir_Funcion:
+
+        If LCampos IsNot Nothing Then LCampos = Nothing
+        If LPartes IsNot Nothing Then LPartes = Nothing
+        If LDs IsNot Nothing Then LDs = Nothing
+
+        Procesa_Funcion_04 = LFuncion
+
+    End Function
+
+    ''' <summary>
+    ''' The SQL of an instruction with its @ and ! references and any FUN- inside it replaced by
+    ''' their values.
+    ''' </summary>
+    Private Function Sql_Funcion(ByVal Instruccion As String) As String
+
+        Instruccion = Traduce_Campos(Instruccion, False)
+        If InStr(Instruccion, "FUN-") > 0 Then Instruccion = Traduce_Funciones(Instruccion)
+        Return Instruccion
+
+    End Function
+
+End Class

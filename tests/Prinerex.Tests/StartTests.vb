@@ -1,0 +1,147 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Microsoft.Win32
+Imports Prinerex
+
+' The start and the login form FR_INICIO: company folder split, read-only install folder, the
+' refusal of a wrong password and the keys of the login form.
+' Company folders are "C:\SOFYSDAT\..." as CONFIG.TXT names them; on Linux "C:" is a folder in the
+' current directory (MONO_IOMAP maps the backslashes), as in the program's own install layout.
+Public Class StartTests
+
+    ' Text of each message box the program shows; the box is closed at once.
+    Private Mensajes As New List(Of String)
+    Private WithEvents Cierra_Mensajes As New Timer With {.Interval = 100}
+
+    Private Sub Cierra_Mensajes_Tick(sender As Object, e As EventArgs) Handles Cierra_Mensajes.Tick
+        For Each F As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form)())
+            If F.GetType().Name.Contains("MessageBox") Then
+                Mensajes.Add(CStr(F.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F)))
+                F.Close()
+            End If
+        Next
+    End Sub
+
+    ' What Main sets before the login shows.
+    Private Function Prepara_Inicio() As String
+        Dim Carpeta As String = IO.Path.Combine(IO.Path.GetTempPath(), "WSOFYS-7-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(Carpeta)
+        Comun_Publico.WsofysPath = Carpeta
+        Comun_Publico.AppDrive = "C:"
+        Comun_Publico.Abrira_Config = True
+        Comun_Publico.CorrFuenteX = 1 : Comun_Publico.CorrFuenteY = 1
+        Comun_Publico.ResolucionX = 1 : Comun_Publico.ResolucionY = 1
+        Comun_Publico.Glo_Desarrollo = False
+        Comun_Publico.Glo_MainEmpresa = "" : Comun_Publico.Glo_MainUsuario = "" : Comun_Publico.Glo_MainPassword = ""
+        Comun_Publico.Depura_Fic = False : Comun_Publico.Depura_Men = False
+        ReDim Comun_Publico.Forms(0)
+        Mensajes.Clear()
+        Cierra_Mensajes.Start()
+        Return Carpeta
+    End Function
+
+    Private Function Campo(Of T)(Objeto As Object, Nombre As String) As T
+        Return CType(GetType(FR_INICIO).GetField(Nombre, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Objeto), T)
+    End Function
+
+    Private Sub Tecla(Control As Control, Codigo As Keys)
+        GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Control, {New KeyEventArgs(Codigo)})
+        Application.DoEvents()
+    End Sub
+
+    ' A company button holds the folder "C:\SOFYSDAT\EMP1" (with or without the last backslash,
+    ' or just the name under AppDrive\SOFYSDAT): Empresa_Ok gets the folder "C:\SOFYSDAT\" and the
+    ' company "EMP1\". A folder with no company data is refused with the program's message.
+    <Theory>
+    <InlineData("C:\SOFYSDAT\EMPNADA")>
+    <InlineData("C:\SOFYSDAT\EMPNADA\")>
+    <InlineData("EMPNADA")>
+    Public Sub Path_Completo_Ok_Parte_Carpeta_Y_Empresa(Acc As String)
+        Prepara_Inicio()
+        Using Inicio As New FR_INICIO
+            Assert.False(Inicio.Path_Completo_Ok(Acc))
+        End Using
+        Assert.Equal("EMPNADA", Comun_Publico.Glo_EmpDir)
+        Assert.Equal("C:\SOFYSDAT\", Comun_Publico.Glo_PathSinEmp)
+        Assert.Equal("C:\SOFYSDAT\EMPNADA\", Comun_Publico.Glo_Path)
+        Assert.Equal("", Comun_Publico.Glo_Usu)
+        Assert.Contains(Mensajes, Function(M) M.Contains("Empresa no encontrada en C:\SOFYSDAT\EMPNADA\"))
+    End Sub
+
+    ' Main ends when the install folder can't be written; a writable or missing folder is not
+    ' read-only. The read-only folder is an immutable one (chattr), which root can't write either.
+    <Fact>
+    Public Sub Solo_Lectura_Solo_Si_No_Se_Puede_Escribir()
+        Dim Carpeta As String = Prepara_Inicio()
+        Assert.False(Comun_Publico.Solo_Lectura(Carpeta, False))
+        Assert.Empty(IO.Directory.GetFiles(Carpeta))
+        Assert.False(Comun_Publico.Solo_Lectura(Carpeta & "\NO-EXISTE", False))
+
+        Diagnostics.Process.Start("chattr", "+i """ & Carpeta & """").WaitForExit()
+        Try
+            Assert.True(Comun_Publico.Solo_Lectura(Carpeta, False))
+        Finally
+            Diagnostics.Process.Start("chattr", "-i """ & Carpeta & """").WaitForExit()
+        End Try
+    End Sub
+
+    ' The login through the program's own routines refuses a user of the shipped company with a
+    ' wrong password: "Usuario no autorizado", no user, the form open for another try. Needs the SQL
+    ' Server stand-in and the shipped databases; the connection lines come from the settings
+    ' PRINEREX_CONFIG_SQL (configuration database) and PRINEREX_EMPRESA_SQL (the company).
+    <Fact>
+    Public Sub Login_Rechaza_Password_Erroneo()
+        Dim Carpeta As String = Prepara_Inicio()
+        Dim Linea_Config As String = If(Environment.GetEnvironmentVariable("PRINEREX_CONFIG_SQL"), "SQLSERVER|127.0.0.1,1433|CONFIG|sa|Prinerex.1")
+        Dim Linea_Empresa As String = If(Environment.GetEnvironmentVariable("PRINEREX_EMPRESA_SQL"), "SQLSERVER|127.0.0.1,1433|EMP1|sa|Prinerex.1")
+        IO.File.WriteAllLines(Carpeta & "/CONFIG.TXT", {Linea_Config, "EMPTEST|C:\SOFYSDAT\EMPTEST"})
+        IO.Directory.CreateDirectory("C:/SOFYSDAT/EMPTEST")
+        IO.File.WriteAllLines("C:/SOFYSDAT/EMPTEST/SOFYSSQL.TXT", {Linea_Empresa})
+        Registry.CurrentUser.CreateSubKey("Software\ODBC\ODBC.INI\BRALETRO").Close()
+        Comun_Publico.Config("*")
+        Assert.True(Comun_Publico.Config_Sql)
+
+        Using Inicio As New FR_INICIO
+            Inicio.Controls("USUARIO").Text = "ADMIN"
+            Inicio.Controls("PASSWORD").Text = "NO-ES-SU-PASSWORD"
+            Assert.False(Inicio.Path_Completo_Ok("C:\SOFYSDAT\EMPTEST"))
+            Assert.True(Inicio.Controls("PASSWORD").Enabled)
+        End Using
+        Assert.Equal("", Comun_Publico.Glo_Usu)
+        Assert.Contains("Usuario no autorizado", Mensajes)
+    End Sub
+
+    ' Keys of the login form: Enter in the user goes to the password, Enter in the password logs in
+    ' with the company button, Escape closes the form.
+    <Fact>
+    Public Sub Teclas_Del_Login()
+        Dim Carpeta As String = Prepara_Inicio()
+        IO.File.WriteAllLines(Carpeta & "/CONFIG.TXT", {"EMPNADA|C:\SOFYSDAT\EMPNADA"})
+        Dim Inicio As New FR_INICIO
+        Inicio.Show()
+        For I As Integer = 1 To 50
+            Application.DoEvents()
+            If Campo(Of Object)(Inicio, "Boton1") IsNot Nothing Then Exit For
+            Threading.Thread.Sleep(20)
+        Next
+        Assert.NotNull(Campo(Of Object)(Inicio, "Boton1"))
+        Dim Usuario As Control = Inicio.Controls("USUARIO"), Password As Control = Inicio.Controls("PASSWORD")
+
+        Usuario.Focus()
+        Usuario.Text = "ADMIN"
+        Tecla(Usuario, Keys.Enter)
+        Assert.Same(Password, Inicio.ActiveControl)
+
+        Password.Text = "ADMIN"
+        Tecla(Password, Keys.Enter)
+        Assert.Equal("C:\SOFYSDAT\EMPNADA\", Comun_Publico.Glo_Path)
+        Assert.Contains(Mensajes, Function(M) M.Contains("Empresa no encontrada"))
+        Assert.False(Campo(Of Boolean)(Inicio, "Iniciando"))
+
+        ' Closing with an unopened company ends the program (FR_INICIO_Closing); here only the form.
+        GetType(FR_INICIO).GetField("Conexión_erronea", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Inicio, False)
+        Tecla(Inicio, Keys.Escape)
+        Assert.True(Inicio.IsDisposed Or Not Inicio.Visible)
+    End Sub
+
+End Class
