@@ -121,7 +121,7 @@ Partial Public Class FR_MANT
             Procesa_Funcion("(FUN-ACTULISTAS=)")
         End If
         If Pantalla = "U-ETI-CPC" Or Pantalla = "U-ETI-CPC2" Or Pantalla = "U-ETI-CPC3" Or Pantalla = "U-ETI-DPC" Then
-            If Tab_Act() = Tab.ETIQUETAS And Texto("LEERPESO").Text = "S" Then
+            If Tabs > 0 AndAlso Trim(Tab.SelectedTab.Text) = "ETIQUETAS" And Texto("LEERPESO").Text = "S" Then
                 Temp1 = ""
                 Get_Peso(Peso, Marca1, Temp1, "N", IdPantalla)
                 If Marca1 Then Texto("PESOBRU").Text = Peso

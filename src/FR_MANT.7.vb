@@ -284,13 +284,13 @@ Partial Public Class FR_MANT
                                     MiXX = 40 + 4.5 * MiBot.Size.Width
                             End Select
                             If Par("POSICBOT") = "I" Then
-                                MiBot.Location = New Point(MiXX + Grid.Item(Gi(NomEnl_Act)).Location.X, Grid.Item(Gi(NomEnl_Act)).Location.Y)
+                                MiBot.Location = New Point(MiXX + Grid(Gi(NomEnl_Act)).Location.X, Grid(Gi(NomEnl_Act)).Location.Y)
                             Else
                                 ' Any POSICBOT other than "I" measures from the grid width
                                 ' instead. For a grid at X 20 that is 600 wide, the ULTIMA button
                                 ' goes to 600 - 5 - (10 + 20) = 565, against 30 with "I". In both
                                 ' cases Y is the grid's top.
-                                MiBot.Location = New Point(Grid.Item(Gi(NomEnl_Act)).Width - 5 - (MiXX + Grid.Item(Gi(NomEnl_Act)).Location.X), Grid.Item(Gi(NomEnl_Act)).Location.Y)
+                                MiBot.Location = New Point(Grid(Gi(NomEnl_Act)).Width - 5 - (MiXX + Grid(Gi(NomEnl_Act)).Location.X), Grid(Gi(NomEnl_Act)).Location.Y)
                             End If
                             ' Grids_Con_Botones wraps every name in commas, so searching for
                             ' ",name," cannot match part of a longer name, and each grid is listed

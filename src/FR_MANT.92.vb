@@ -44,8 +44,6 @@ Partial Module Comun_Publico
         Dim Desde As String, Hasta As String
         Dim Pos As Integer
 
-        If Crystal And Mid(Campo, 1, 1) <> "{" And InStr(Campo, "(") = 0 Then Campo = "{" & Campo & "}"
-
         ' Rango desde:hasta
         Pos = InStr(Parte, ":")
         If Pos > 0 And Not (Tipo = "F" And IsDate(Parte)) Then

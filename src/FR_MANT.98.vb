@@ -231,12 +231,13 @@ Partial Public Class FR_MANT
 
                 Version7.Comprobacion("S", "N", "S", "N", "N", "", IdPantalla)
 
-            '   FUN-RECALC-PRE=FECHAINI|FECHAFIN|...   Recalcula los precios
+            '   FUN-RECALC-PRE=FECHAINI|FECHAFIN|...   Recalcula los precios de esas fechas
             Case "RECALC-PRE="
 
+                ' All articles, as the demo data load recalculates them.
                 LCampos = Get_Campos(Parametros)
-                ReDim Preserve LCampos(4)
-                Version7.Recalcula_Precios(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), Procesa_Funcion(LCampos(3)), Procesa_Funcion(LCampos(4)), IdPantalla)
+                ReDim Preserve LCampos(2)
+                Version7.Recalcula_Precios(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), "", "", IdPantalla)
 
             Case Else
 

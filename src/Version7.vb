@@ -140,9 +140,10 @@ Module Version7
     '------------------------------------------------------------------------------------------------------------
 
     ''' <summary>
-    ''' Valor de una constante "!" de las acciones y parámetros: !HOY (dd/MM/yyyy), !HORA (10,30),
+    ''' Valor de una constante "!" de las acciones y parámetros: !HOY (dd/MM/yyyy; !HOYSEL entre
+    ''' comillas, para la condición de una SQL), !HORA (10,30),
     ''' !HORASQL (10.30, para el texto de una SQL), !HORAPUN (10:30), !DIR y !DIRSIN (carpeta de la
-    ''' empresa con y sin la barra final), !USUARIO, !EMPRESA, !PANTALLA, !ULTTXT (último campo
+    ''' empresa con y sin la barra final), !USUARIO, !PANTALLA, !ULTTXT (último campo
     ''' tecleado) y !TITFRM, !FI1FRM, !FI2FRM de la pantalla. Con SQL Server la fecha y la hora son
     ''' las del servidor. Encontrado queda False (y vuelve el nombre) si no es una de ellas.
     ''' </summary>
@@ -155,6 +156,8 @@ Module Version7
         Select Case UCase(Trim(Nombre))
             Case "!HOY"
                 Return Format(Ahora(), "dd/MM/yyyy")
+            Case "!HOYSEL"
+                Return "'" & Format(Ahora(), "dd/MM/yyyy") & "'"
             Case "!HORA"
                 Momento = Ahora()
                 Return Format(Momento.Hour, "00") & "," & Format(Momento.Minute, "00")
@@ -170,8 +173,6 @@ Module Version7
                 Return Glo_PathSin
             Case "!USUARIO"
                 Return Glo_Usu
-            Case "!EMPRESA"
-                Return Glo_Catalogo
             Case "!PANTALLA"
                 Return Pantalla
             Case "!ULTTXT"

@@ -50,8 +50,6 @@ Friend Class Ejecutor
     Private Comando As MySqlCommand     ' the one running, for a cancel
     Private Cancelado As Boolean
     Private ReadOnly Traductor As Traductor
-    Private Clases As Dictionary(Of String, Char)               ' column name -> F date, T text, N other, ? mixed
-    Private ColumnasTabla As Dictionary(Of String, List(Of String))
 
     ' Statement starters; a statement ends where the next one starts (T-SQL needs no semicolons).
     Private Shared ReadOnly Inicios As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
@@ -94,9 +92,9 @@ Friend Class Ejecutor
         End Try
     End Function
 
-    Private Sub Abre(base As String)
+    Private Sub Abre(nombre As String)
         Cierra()
-        Db = New MySqlConnection(Cadena(Usuario, Clave, base))
+        Db = New MySqlConnection(Cadena(Usuario, Clave, nombre))
         Db.Open()
         ' Comparisons like SQL Server's Modern_Spanish_CI_AS (case-insensitive, trailing blanks ignored), CHAR
         ' columns read back padded, backslashes as plain characters, READ COMMITTED.
@@ -104,8 +102,7 @@ Friend Class Ejecutor
                 "NO_BACKSLASH_ESCAPES,PAD_CHAR_TO_FULL_LENGTH', collation_connection = '" & Traductor.Colacion & "', tx_isolation = 'READ-COMMITTED'", Db)
             c.ExecuteNonQuery()
         End Using
-        Base = If(base = "", "master", base)
-        Clases = Nothing
+        Base = If(nombre = "", "master", nombre)
         Transacciones = 0
     End Sub
 
@@ -126,7 +123,6 @@ Friend Class Ejecutor
             Else
                 Db.ChangeDatabase(nombre)
                 Base = nombre
-                Clases = Nothing
             End If
         Catch ex As MySqlException
             Throw TraduceError(ex, "USE")
@@ -183,8 +179,8 @@ Friend Class Ejecutor
     End Sub
 
     ' Runs one MariaDB statement. Result sets go to the client when enviar; a statement without rows ends
-    ' with a DONE for comando (INSERT / UPDATE / DELETE, 0 for others). Gives the row count.
-    Private Function Ejecuta(sql As String, comando As Integer, enviar As Boolean, Optional tdsSql As String = Nothing) As Long
+    ' with a DONE for cmdTds (INSERT / UPDATE / DELETE, 0 for others). Gives the row count.
+    Private Function Ejecuta(sql As String, cmdTds As Integer, enviar As Boolean) As Long
         Dim c = Nuevo(sql)
         Try
             Dim Total As Long = -1
@@ -197,13 +193,13 @@ Friend Class Ejecutor
                 Loop While Rd.NextResult()
                 If Total < 0 Then
                     Total = Math.Max(Rd.RecordsAffected, 0)
-                    If enviar Then R.FinSentencia(comando, Total, comando <> 0 AndAlso Not SinCuenta)
+                    If enviar Then R.FinSentencia(cmdTds, Total, cmdTds <> 0 AndAlso Not SinCuenta)
                 End If
             End Using
             Return Total
         Catch ex As MySqlException
             If Cancelado Then Throw New Cancelacion
-            Throw TraduceError(ex, If(tdsSql, sql))
+            Throw TraduceError(ex, sql)
         Finally
             Termina(c)
         End Try
@@ -230,6 +226,8 @@ Friend Class Ejecutor
         For i = 0 To n - 1
             Tipos(i) = TipoDe(rd.GetFieldType(i), Esquema(i))
             Nombres(i) = rd.GetName(i)
+            ' an expression without an alias has no name in SQL Server (MariaDB names it by its text)
+            If String.IsNullOrEmpty(Esquema(i).BaseColumnName) AndAlso Not Regex.IsMatch(Nombres(i), "^[\p{L}_#$][\p{L}\d_#@$]*$") Then Nombres(i) = ""
         Next
         If enviar Then R.Columnas(Tipos, Nombres)
         Dim Cuenta As Long = 0
@@ -288,39 +286,27 @@ Friend Class Ejecutor
 
     ' ---- what the translator asks about the current database ---------------------------------------------
 
-    Private Sub CargaColumnas()
-        If Clases IsNot Nothing Then Return
-        Clases = New Dictionary(Of String, Char)(StringComparer.OrdinalIgnoreCase)
-        ColumnasTabla = New Dictionary(Of String, List(Of String))(StringComparer.OrdinalIgnoreCase)
-        If Base = "master" Then Return
-        Dim c = Nuevo("SELECT TABLE_NAME, COLUMN_NAME, DATA_TYPE FROM information_schema.COLUMNS WHERE TABLE_SCHEMA = DATABASE() ORDER BY TABLE_NAME, ORDINAL_POSITION")
+    ' "T" when every column of that name in the current database holds text, else "?".
+    Function ClaseColumna(nombre As String) As Char
+        If Base = "master" Then Return "?"c
+        Dim v = Escalar("SELECT GROUP_CONCAT(DISTINCT DATA_TYPE) FROM information_schema.COLUMNS WHERE TABLE_SCHEMA = DATABASE() AND COLUMN_NAME = " & Literal(nombre))
+        If v Is Nothing OrElse IsDBNull(v) Then Return "?"c
+        Return If(CStr(v).Split(","c).All(Function(t) t.Contains("char") OrElse t.Contains("text")), "T"c, "?"c)
+    End Function
+
+    Function ColumnasDe(tabla As String) As List(Of String)
+        Dim r As New List(Of String)
+        Dim c = Nuevo("SELECT COLUMN_NAME FROM information_schema.COLUMNS WHERE TABLE_SCHEMA = DATABASE() AND TABLE_NAME = " & Literal(tabla) & " ORDER BY ORDINAL_POSITION")
         Try
             Using Rd = c.ExecuteReader()
                 While Rd.Read()
-                    Dim Tipo = Rd.GetString(2).ToLowerInvariant()
-                    Dim Clase = If(Tipo.Contains("date") OrElse Tipo.Contains("time"), "F"c, If(Tipo.Contains("char") OrElse Tipo.Contains("text"), "T"c, "N"c))
-                    Dim Col = Rd.GetString(1)
-                    Dim Previa As Char
-                    Clases(Col) = If(Clases.TryGetValue(Col, Previa) AndAlso Previa <> Clase, "?"c, Clase)
-                    If Not ColumnasTabla.ContainsKey(Rd.GetString(0)) Then ColumnasTabla(Rd.GetString(0)) = New List(Of String)
-                    ColumnasTabla(Rd.GetString(0)).Add(Col)
+                    r.Add(Rd.GetString(0))
                 End While
             End Using
         Finally
             Termina(c)
         End Try
-    End Sub
-
-    Function ClaseColumna(nombre As String) As Char
-        CargaColumnas()
-        Dim c As Char
-        Return If(Clases.TryGetValue(nombre, c), c, "?"c)
-    End Function
-
-    Function ColumnasDe(tabla As String) As List(Of String)
-        CargaColumnas()
-        Dim l As List(Of String) = Nothing
-        Return If(ColumnasTabla.TryGetValue(tabla, l), l, New List(Of String))
+        Return r
     End Function
 
     Function DefectoColumna(tabla As String, columna As String) As String
@@ -441,11 +427,11 @@ Friend Class Ejecutor
                 ElseIf Casos = 0 AndAlso t.Tipo = TipoTok.Palabra AndAlso Not t.Citado AndAlso Inicios.Contains(t.Texto) Then
                     Dim Ant = l(i - 1)
                     Dim Sig = If(i + 1 < l.Count, l(i + 1), Nothing)
-                    Dim Sigue = Ant.Es("ON", "FOR") OrElse (Clase = "GRANT" OrElse Clase = "REVOKE" OrElse Clase = "DENY") AndAlso Not VistoTo
+                    Dim Sigue = (Ant.Es("ON") AndAlso t.Es("DELETE", "UPDATE")) OrElse Ant.Es("FOR") OrElse (Clase = "GRANT" OrElse Clase = "REVOKE" OrElse Clase = "DENY") AndAlso Not VistoTo
                     Select Case t.Texto.ToUpperInvariant()
                         Case "SELECT"
                             If Ant.Es("UNION", "ALL", "EXCEPT", "INTERSECT") Then Sigue = True
-                            If (Clase = "INSERT" OrElse EsVista) AndAlso Not VistoSelect Then Sigue = True
+                            If (Clase = "INSERT" OrElse Clase = "WITH" OrElse EsVista) AndAlso Not VistoSelect Then Sigue = True
                             VistoSelect = VistoSelect OrElse Sigue
                         Case "EXEC", "EXECUTE"
                             If Clase = "INSERT" AndAlso Not VistoSelect Then Sigue = True
@@ -492,7 +478,7 @@ Friend Class Ejecutor
     End Function
 
     Private Function Condicion(cond As List(Of Tok)) As Boolean
-        Dim v = Escalar(Traductor.Traduce(Une("SELECT CASE WHEN", New List(Of Tok)(cond), "THEN 1 ELSE 0 END")))
+        Dim v = Escalar(Traduce(Une("SELECT CASE WHEN", cond, "THEN 1 ELSE 0 END")))
         Return v IsNot Nothing AndAlso Not IsDBNull(v) AndAlso Convert.ToInt64(v) = 1
     End Function
 
@@ -528,7 +514,6 @@ Friend Class Ejecutor
                     Throw NoAdmitido("ALTER DATABASE")
                 Else
                     Ejecuta(Traduce(l), 0, True)
-                    Clases = Nothing
                 End If
             Case "DECLARE"
                 Declara(l)

@@ -92,7 +92,7 @@ Friend Class TipoTds
     Public Const INTN As Byte = &H26, BITN As Byte = &H68, FLTN As Byte = &H6D, DECIMALN As Byte = &H6A
     Public Const NUMERICN As Byte = &H6C, MONEYN As Byte = &H6E, DATETIMN As Byte = &H6F
     Public Const NVARCHAR As Byte = &HE7, NCHAR As Byte = &HEF, BIGVARCHR As Byte = &HA7, BIGCHAR As Byte = &HAF
-    Public Const BIGVARBIN As Byte = &HA5, BIGBINARY As Byte = &HAD, IMAGE As Byte = &H22, TEXTO As Byte = &H23
+    Public Const BIGVARBIN As Byte = &HA5, BIGBINARY As Byte = &HAD, IMAGE As Byte = &H22, TEXT As Byte = &H23
     Public Const NTEXT As Byte = &H63, GUID As Byte = &H24, DATEN As Byte = &H28, NULO As Byte = &H1F
 
     ' Modern_Spanish_CI_AS: LCID 0x0C0A (code page 1252), ignore case, kana and width.
@@ -145,7 +145,7 @@ Friend Class TipoTds
             Case BIGVARBIN, BIGBINARY
                 Dim n = l.U16()
                 Return New TipoTds(c, If(n = &HFFFF, -1, n))
-            Case TEXTO, NTEXT
+            Case TEXT, NTEXT
                 Dim t As New TipoTds(c, l.I32())
                 t.Colacion = l.Bytes(5)
                 Return t
@@ -157,7 +157,7 @@ Friend Class TipoTds
 
     Private ReadOnly Property EsTexto As Boolean
         Get
-            Return Codigo = NVARCHAR OrElse Codigo = NCHAR OrElse Codigo = BIGVARCHR OrElse Codigo = BIGCHAR OrElse Codigo = TEXTO OrElse Codigo = NTEXT
+            Return Codigo = NVARCHAR OrElse Codigo = NCHAR OrElse Codigo = BIGVARCHR OrElse Codigo = BIGCHAR OrElse Codigo = TEXT OrElse Codigo = NTEXT
         End Get
     End Property
 
@@ -185,7 +185,7 @@ Friend Class TipoTds
                     End If
                     If b Is Nothing Then Return DBNull.Value
                     Return If(EsTexto, CObj(Cadena(b)), b)
-                Case TEXTO, NTEXT, IMAGE
+                Case TEXT, NTEXT, IMAGE
                     Dim m = l.I32()
                     If m = -1 Then Return DBNull.Value
                     Dim b = l.Bytes(m)

@@ -136,7 +136,7 @@ Friend Module Lexico
     Function Escribe(t As Tok) As String
         Select Case t.Tipo
             Case TipoTok.Palabra
-                If t.Citado OrElse ReservadasMariaDb.Contains(t.Texto) Then Return "`" & t.Texto.Replace("`", "``") & "`"
+                If t.Citado OrElse ReservadasMariaDb.Contains(t.Texto) OrElse t.Texto.Contains("#"c) Then Return "`" & t.Texto.Replace("`", "``") & "`"
                 Return t.Texto
             Case TipoTok.Cadena
                 Return "'" & t.Texto.Replace("'", "''") & "'"
@@ -233,6 +233,10 @@ Friend Class Traductor
         "RTRIM", "LTRIM", "SUBSTRING", "LEFT", "RIGHT", "UPPER", "LOWER", "REPLACE", "CHAR", "NCHAR", "SPACE",
         "REPLICATE", "STR", "STUFF", "CONCAT", "FORMAT", "DB_NAME", "QUOTENAME", "HOST_NAME", "APP_NAME", "SUSER_SNAME"}
     Private Shared ReadOnly TiposTexto As String() = {"VARCHAR", "NVARCHAR", "CHAR", "NCHAR", "TEXT", "NTEXT", "SYSNAME"}
+    Private Shared ReadOnly TiposDdl As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
+        "INT", "INTEGER", "SMALLINT", "TINYINT", "BIGINT", "BIT", "DECIMAL", "NUMERIC", "MONEY", "SMALLMONEY", "FLOAT", "REAL",
+        "DATETIME", "DATETIME2", "SMALLDATETIME", "DATE", "TIME", "CHAR", "VARCHAR", "NCHAR", "NVARCHAR", "TEXT", "NTEXT",
+        "IMAGE", "BINARY", "VARBINARY", "UNIQUEIDENTIFIER", "SYSNAME"}
 
     Sub New(sesion As Ejecutor)
         S = sesion
@@ -241,6 +245,7 @@ Friend Class Traductor
     ' limite: SET ROWCOUNT, for a SELECT or a one-table UPDATE / DELETE.
     Function Traduce(l As List(Of Tok), Optional limite As Long = 0) As String
         Nombres(l)
+        If l.Count > 0 AndAlso l(0).Es("CREATE", "ALTER") Then Defectos(l)
         Catalogo(l)
         Dim r = Concatena(l)
         Funciones(r)
@@ -284,12 +289,30 @@ Friend Class Traductor
                     End If
                 End While
                 Dim Esquema = Function(t As Tok) t Is Nothing OrElse String.Equals(t.Texto, "dbo", StringComparison.OrdinalIgnoreCase)
-                If Piezas.Count = 3 AndAlso Esquema(Piezas(1)) AndAlso Piezas(2) IsNot Nothing Then
+                If Piezas.Count = 4 AndAlso i > 0 AndAlso (l(i - 1).Es("FROM", "JOIN", "INTO", "UPDATE", "TABLE") OrElse l(i - 1).EsSimbolo(",")) Then
+                    ' srv.db.dbo.t: a linked server, and this server has none
+                    Throw New ErrorSql(7202, "No se encontró el servidor '" & l(i).Texto & "' en sys.servers. Compruebe que se especificó el nombre de servidor " &
+                        "correcto. Si es necesario, ejecute el procedimiento almacenado sp_addlinkedserver para agregar el servidor a sys.servers.")
+                ElseIf Piezas.Count = 3 AndAlso Esquema(Piezas(1)) AndAlso Piezas(2) IsNot Nothing Then
                     Cambia(l, i, k - 1, Une(Piezas(0), New Tok(TipoTok.Simbolo, "."), Piezas(2)))
                 ElseIf Piezas.Count = 2 AndAlso Piezas(1) IsNot Nothing AndAlso Esquema(Piezas(0)) Then
                     Cambia(l, i, k - 1, Une(Piezas(1)))
                 End If
             End If
+            i += 1
+        End While
+    End Sub
+
+    ' DEFAULT GETDATE(): MariaDB wants a default expression in parentheses. Bracketed types ([varchar](10))
+    ' lose their brackets.
+    Private Sub Defectos(l As List(Of Tok))
+        Dim i = 0
+        While i < l.Count
+            If l(i).Es("DEFAULT") AndAlso i + 2 < l.Count AndAlso l(i + 1).Tipo = TipoTok.Palabra AndAlso l(i + 2).EsSimbolo("(") Then
+                l.Insert(Math.Min(Cierre(l, i + 2) + 1, l.Count), New Tok(TipoTok.Simbolo, ")"))
+                l.Insert(i + 1, New Tok(TipoTok.Simbolo, "("))
+            End If
+            If l(i).Citado AndAlso i > 0 AndAlso l(i - 1).Tipo = TipoTok.Palabra AndAlso TiposDdl.Contains(l(i).Texto) Then l(i).Citado = False
             i += 1
         End While
     End Sub
@@ -333,8 +356,8 @@ Friend Class Traductor
             "WHEN DATA_TYPE='float' THEN 4 WHEN DATA_TYPE='datetime' THEN IF(DATETIME_PRECISION=0,4,8) WHEN DATA_TYPE='date' THEN 3 " &
             "WHEN DATA_TYPE LIKE '%text' OR DATA_TYPE LIKE '%blob' THEN 16 ELSE 8 END"
         Return "SELECT " & Nombre("COLUMN_NAME") & " AS NAME, " & Id("TABLE_NAME", "T") & " AS ID, " & XType & " AS XTYPE, " &
-            XType & " AS XUSERTYPE, " & Largo & " AS LENGTH, ORDINAL_POSITION AS COLID, ORDINAL_POSITION AS COLORDER, " &
-            "IF(IS_NULLABLE='YES',1,0) AS ISNULLABLE, NUMERIC_PRECISION AS PREC, NUMERIC_SCALE AS SCALE, 0 AS CDEFAULT " &
+            XType & " AS XUSERTYPE, CAST(" & Largo & " AS SIGNED) AS LENGTH, ORDINAL_POSITION AS COLID, ORDINAL_POSITION AS COLORDER, " &
+            "IF(IS_NULLABLE='YES',1,0) AS ISNULLABLE, CAST(NUMERIC_PRECISION AS SIGNED) AS PREC, CAST(NUMERIC_SCALE AS SIGNED) AS SCALE, 0 AS CDEFAULT " &
             "FROM information_schema.COLUMNS WHERE TABLE_SCHEMA = " & esquema
     End Function
 
@@ -377,7 +400,7 @@ Friend Class Traductor
                 If t.Es("DATABASES") AndAlso Not Sys Then Sql = Nothing
                 If Sql IsNot Nothing AndAlso Ini > 0 AndAlso (l(Ini - 1).Es("FROM", "JOIN") OrElse l(Ini - 1).EsSimbolo(",")) Then
                     Dim ConAlias = i + 1 < l.Count AndAlso l(i + 1).Tipo = TipoTok.Palabra AndAlso Not NoAlias.Contains(l(i + 1).Texto)
-                    Cambia(l, Ini, i, Une("(" & Sql & ")" & If(ConAlias, "", " AS " & If(Sys, "DATABASES", t.Texto.ToUpperInvariant()))))
+                    Cambia(l, Ini, i, Une("(" & Sql & ")" & If(ConAlias, "", " AS `" & t.Texto.ToUpperInvariant() & "`")))
                     i = Ini + 1
                     Continue While
                 End If
@@ -677,7 +700,18 @@ Friend Class Traductor
                     Case "ROUND"
                         If a.Count = 3 AndAlso Not (a(2).Count = 1 AndAlso a(2)(0).Texto = "0") Then Nuevo = Une("TRUNCATE(", a(0), ",", a(1), ")")
                     Case "DB_NAME"
-                        If a(0).Count = 0 Then Nuevo = Une("IFNULL(DATABASE(),'master')")
+                        If a(0).Count = 0 Then Nuevo = Une(New Tok(TipoTok.Cadena, S.Base))
+                    Case "OPENQUERY"
+                        Throw New ErrorSql(7202, "No se encontró el servidor '" & a(0)(0).Texto & "' en sys.servers. Compruebe que se especificó el nombre de servidor " &
+                            "correcto. Si es necesario, ejecute el procedimiento almacenado sp_addlinkedserver para agregar el servidor a sys.servers.")
+                    Case "OPENROWSET", "OPENDATASOURCE"
+                        Throw New ErrorSql(50000, "Este servidor (sustituto de SQL Server sobre MariaDB) no admite " & t.Texto.ToUpperInvariant() & ".")
+                    Case "SERVERPROPERTY"
+                        ' what this server announces at login (LOGINACK: version 11.0)
+                        Dim Prop = If(a(0).Count = 1, a(0)(0).Texto.ToUpperInvariant(), "")
+                        Dim Valores As New Dictionary(Of String, String) From {{"PRODUCTVERSION", "11.0.0.0"}, {"PRODUCTMAJORVERSION", "11"},
+                            {"COLLATION", "Modern_Spanish_CI_AS"}, {"SERVERNAME", Environment.MachineName}, {"MACHINENAME", Environment.MachineName}}
+                        Nuevo = Une(If(Valores.ContainsKey(Prop), CObj(New Tok(TipoTok.Cadena, Valores(Prop))), "NULL"))
                     Case "HOST_NAME" : Nuevo = Une(New Tok(TipoTok.Cadena, S.Equipo))
                     Case "APP_NAME" : Nuevo = Une(New Tok(TipoTok.Cadena, S.Aplicacion))
                     Case "SUSER_SNAME", "SUSER_NAME", "USER_NAME" : Nuevo = Une(New Tok(TipoTok.Cadena, S.Usuario))
@@ -736,6 +770,7 @@ Friend Class Traductor
     ' 'dd/mm/yyyy [h:m[:s]]', 'dd-mm-yyyy' and a bare 'h:m:s' (day 1900-01-01), as SQL Server reads them
     ' in Spanish, become 'yyyy-mm-dd hh:mm:ss' unless they go to or are compared with a text column.
     Private Sub Fechas(l As List(Of Tok))
+        If Not l.Any(Function(t) t.Tipo = TipoTok.Cadena AndAlso AIso(t.Texto) IsNot Nothing) Then Return
         Dim Destinos = ColumnasDeValores(l)
         For i = 0 To l.Count - 1
             Dim t = l(i)
@@ -835,6 +870,16 @@ Friend Class Traductor
                 l.RemoveRange(i, Cierre(l, i + 1) - i + 1)
                 Continue While
             End If
+            If l(i).Es("LIKE") AndAlso i > 0 Then
+                ' SQL Server ignores the trailing blanks of the value matched (CHAR columns come padded)
+                Dim k = If(l(i - 1).Es("NOT"), i - 2, i - 1)
+                Dim Ini = InicioOperando(l, k)
+                If Ini >= 0 Then
+                    l.Insert(k + 1, Tok.C(")"))
+                    l.Insert(Ini, Tok.C("RTRIM("))
+                    i += 2
+                End If
+            End If
             If l(i).Tipo = TipoTok.Variable Then
                 Select Case l(i).Texto.ToUpperInvariant()
                     Case "@@SPID" : l(i) = Tok.C("CONNECTION_ID()")
@@ -851,6 +896,26 @@ Friend Class Traductor
             i += 1
         End While
     End Sub
+
+    ' Where the operand that ends at k starts: a (qualified) name, a variable, a literal or a call.
+    Private Shared Function InicioOperando(l As List(Of Tok), k As Integer) As Integer
+        If k < 0 Then Return -1
+        If l(k).EsSimbolo(")") Then
+            Dim Nivel = 0
+            For j = k To 0 Step -1
+                If l(j).EsSimbolo(")") Then Nivel += 1
+                If l(j).EsSimbolo("(") Then Nivel -= 1
+                If Nivel = 0 Then Return If(j > 0 AndAlso l(j - 1).Tipo = TipoTok.Palabra AndAlso Not NoAlias.Contains(l(j - 1).Texto), j - 1, j)
+            Next
+            Return -1
+        End If
+        If l(k).Tipo = TipoTok.Cadena OrElse l(k).Tipo = TipoTok.Variable Then Return k
+        If l(k).Tipo <> TipoTok.Palabra Then Return -1
+        While k >= 2 AndAlso l(k - 1).EsSimbolo(".") AndAlso l(k - 2).Tipo = TipoTok.Palabra
+            k -= 2
+        End While
+        Return k
+    End Function
 
     ' ---- statement forms ---------------------------------------------------------------------------------
 

@@ -8,10 +8,15 @@ Imports Prinerex
 ' Company folders are "C:\SOFYSDAT\..." as CONFIG.TXT names them; on Linux "C:" is a folder in the
 ' current directory (MONO_IOMAP maps the backslashes), as in the program's own install layout.
 Public Class StartTests
+    Implements IDisposable
 
     ' Text of each message box the program shows; the box is closed at once.
     Private Mensajes As New List(Of String)
     Private WithEvents Cierra_Mensajes As New Timer With {.Interval = 100}
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Cierra_Mensajes.Dispose()
+    End Sub
 
     Private Sub Cierra_Mensajes_Tick(sender As Object, e As EventArgs) Handles Cierra_Mensajes.Tick
         For Each F As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form)())
@@ -98,6 +103,10 @@ Public Class StartTests
         IO.Directory.CreateDirectory("C:/SOFYSDAT/EMPTEST")
         IO.File.WriteAllLines("C:/SOFYSDAT/EMPTEST/SOFYSSQL.TXT", {Linea_Empresa})
         Registry.CurrentUser.CreateSubKey("Software\ODBC\ODBC.INI\BRALETRO").Close()
+        ' Without the server the login's own retry prompts end the process: fail here instead.
+        Using Cnn As New Data.SqlClient.SqlConnection(Datos.Genera_Cnn(Linea_Empresa, ""))
+            Cnn.Open()
+        End Using
         Comun_Publico.Config("*")
         Assert.True(Comun_Publico.Config_Sql)
 

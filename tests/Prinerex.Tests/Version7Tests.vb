@@ -97,7 +97,7 @@ Public Class Version7Tests
         Assert.Equal(0.0, C("IIVCAC"))
         Assert.Equal(C("BAICAC"), C("TOTCAC"))
 
-        Assert.Nothing(Version7.Actualiza_Totales_Doc("E", "ALB", "0", "999999"))
+        Assert.Null(Version7.Actualiza_Totales_Doc("E", "ALB", "0", "999999"))
     End Sub
 
     ' Sales price: the customer's tariff picks PVn (an unknown tariff or an empty PVn falls back to

@@ -1,0 +1,75 @@
+# Sourced by scripts/test.sh and scripts/start.sh: starts the database services the program talks to.
+#
+#  MariaDB   127.0.0.1:3306, its own data folder $PRINEREX_DB (default /var/tmp/prinerex-db, outside the
+#            checkout), created on first use with lower_case_table_names=1 (the code writes table names in
+#            any case) and the collation utf8mb4_uca1400_spanish_as_ci (compares as SQL Server's
+#            Modern_Spanish_CI_AS: case-insensitive, trailing blanks ignored).
+#  Databases CONFIG (screens: db/config.sql) and EMP1 (the company: db/empresa.sql), loaded only when they
+#            don't exist yet, so a second start keeps the data. MariaDB account sa / clave: the login that
+#            install/CONFIG.TXT and install/SOFYSSQL.TXT give, which the stand-in passes on to MariaDB.
+#  Stand-in  stubs/SqlServer (SQL Server on TDS) on 127.0.0.1:1433, handing the statements to MariaDB.
+# Each step is skipped when it is already done or already running.
+
+prinerex_servicios() {
+  local raiz datos sock log i
+  raiz=$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)
+  datos=${PRINEREX_DB:-/var/tmp/prinerex-db}
+  sock=$datos/mysqld.sock
+  log=$datos/servicios.log
+  mkdir -p "$datos"
+
+  if ! mariadb-admin --no-defaults --socket="$sock" -u "$(id -un)" ping >/dev/null 2>&1; then
+    cat >"$datos/my.cnf" <<EOF
+[mysqld]
+datadir=$datos/data
+socket=$sock
+pid-file=$datos/mysqld.pid
+port=3306
+bind-address=127.0.0.1
+lower_case_table_names=1
+character_set_server=utf8mb4
+collation_server=utf8mb4_uca1400_spanish_as_ci
+skip-name-resolve
+log-error=$datos/mariadb.err
+EOF
+    if [ ! -d "$datos/data/mysql" ]; then
+      mariadb-install-db --defaults-file="$datos/my.cnf" --user="$(id -un)" \
+        --auth-root-authentication-method=socket >>"$log" 2>&1
+    fi
+    (setsid mariadbd --defaults-file="$datos/my.cnf" --user="$(id -un)" >>"$log" 2>&1 &)
+    for i in $(seq 60); do
+      mariadb-admin --no-defaults --socket="$sock" -u "$(id -un)" ping >/dev/null 2>&1 && break
+      sleep 1
+    done
+  fi
+
+  local sql="mariadb --no-defaults --socket=$sock -u $(id -un)"
+  $sql -e "CREATE USER IF NOT EXISTS 'sa'@'127.0.0.1' IDENTIFIED BY 'clave';
+           CREATE USER IF NOT EXISTS 'sa'@'localhost' IDENTIFIED BY 'clave';
+           GRANT ALL PRIVILEGES ON *.* TO 'sa'@'127.0.0.1'; GRANT ALL PRIVILEGES ON *.* TO 'sa'@'localhost';"
+  local base fichero
+  for base in CONFIG:config EMP1:empresa; do
+    fichero=$raiz/db/${base#*:}.sql
+    base=${base%%:*}
+    if [ -z "$($sql -N -e "SELECT SCHEMA_NAME FROM information_schema.SCHEMATA WHERE SCHEMA_NAME = '$base'")" ]; then
+      $sql -e "CREATE DATABASE $base"
+      if ! $sql "$base" <"$fichero"; then
+        $sql -e "DROP DATABASE $base"
+        echo "services.sh: $fichero no se pudo cargar" >&2
+        return 1
+      fi
+    fi
+  done
+
+  if ! (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null; then
+    dotnet build "$raiz/stubs/SqlServer/SqlServer.vbproj" -nologo -v q -clp:ErrorsOnly >>"$log" 2>&1 || {
+      echo "services.sh: stubs/SqlServer no compila (ver $log)" >&2; return 1; }
+    (setsid dotnet "$raiz/stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll" 1433 --mariadb 127.0.0.1:3306 >>"$log" 2>&1 &)
+    for i in $(seq 60); do
+      (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null && break
+      sleep 1
+    done
+  fi
+}
+
+prinerex_servicios

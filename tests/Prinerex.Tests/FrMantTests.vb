@@ -1,0 +1,161 @@
+Imports Prinerex
+
+' The maintenance form FR_MANT and the routines its screens rest on: search conditions (Construct),
+' counters (Contador_Acu), the screen language (Idioma), the user operations log (Controla) and the
+' lots with stock (Busca_Lotes_Disponibles). Database tests use PRINEREX_EMPRESA, a SOFYSSQL.TXT line.
+Public Class FrMantTests
+
+    Public Sub New()
+        ' As an unattended run: no message box may stop a test.
+        Comun_Publico.Ejecutando_Tarea = True
+        Comun_Publico.Depura_Men = False
+        Comun_Publico.SqlServer = True
+    End Sub
+
+    Private Sub Conecta_Empresa()
+        Comun_Publico.SqlDatos = Datos.Genera_Cnn(If(Environment.GetEnvironmentVariable("PRINEREX_EMPRESA"), "SQLSERVER|127.0.0.1,1433|EMP1|sa|clave"), "")
+        Datos.Conecta(Comun_Publico.SqlDatos)
+    End Sub
+
+    ' The patterns a user types in a search (Buscar, then Aceptar): value, operators, ranges, * and ?
+    ' wildcards and | alternatives, for text (A), numbers (N) and dates (F).
+    <Theory>
+    <InlineData("ALB", "A", " AND CAMPO = 'ALB'")>
+    <InlineData("AL*", "A", " AND CAMPO LIKE 'AL%'")>
+    <InlineData("A?B*", "A", " AND CAMPO LIKE 'A_B%'")>
+    <InlineData("<>TIC", "A", " AND CAMPO <> 'TIC'")>
+    <InlineData(">=B", "A", " AND CAMPO >= 'B'")>
+    <InlineData("O'BRIEN", "A", " AND CAMPO = 'O''BRIEN'")>
+    <InlineData("PED|PEW|AL*", "A", " AND (CAMPO = 'PED' OR CAMPO = 'PEW' OR CAMPO LIKE 'AL%')")>
+    <InlineData("10:20", "N", " AND CAMPO BETWEEN 10 AND 20")>
+    <InlineData("10:", "N", " AND CAMPO >= 10")>
+    <InlineData(":20", "N", " AND CAMPO <= 20")>
+    <InlineData("<1.234,5", "N", " AND CAMPO < 1234.5")>
+    <InlineData("01/03/2024:31/03/2024", "F", " AND CAMPO BETWEEN '01/03/2024' AND '31/03/2024'")>
+    <InlineData(">15/03/2024", "F", " AND CAMPO > '15/03/2024'")>
+    Public Sub Construct_Patrones_De_Busqueda(Patron As String, Tipo As String, Esperado As String)
+        Assert.Equal(Esperado, Comun_Publico.Construct(Patron, "CAMPO", Tipo, False))
+    End Sub
+
+    ' Nothing typed gives no condition; a number or a date that is not one gives a condition that
+    ' matches nothing, so nothing the user types reaches the SQL as code.
+    <Fact>
+    Public Sub Construct_Entrada_Erronea()
+        Assert.Equal("", Comun_Publico.Construct("", "CAMPO", "A", False))
+        Assert.Equal("", Comun_Publico.Construct(DBNull.Value, "CAMPO", "N", False))
+        Assert.Equal(" AND 1=0", Comun_Publico.Construct("ABC", "CAMPO", "N", False))
+        Assert.Equal(" AND 1=0", Comun_Publico.Construct("1 OR 1=1", "CAMPO", "N", False))
+        Assert.Equal(" AND 1=0", Comun_Publico.Construct("31/02/2024", "CAMPO", "F", False))
+        Assert.Equal(" AND 1=0", Comun_Publico.Construct("5:X", "CAMPO", "N", False))
+        Assert.Equal(" AND (CAMPO = 7 OR 1=0)", Comun_Publico.Construct("7|X", "CAMPO", "N", False))
+    End Sub
+
+    ' Printing filters are Crystal selection formulas; when a listing has no SQL condition the
+    ' program turns the formula into SQL (Condicion_Crystal_Sql), and it must mean the same.
+    <Fact>
+    Public Sub Construct_Crystal_Vuelve_A_Sql()
+        Dim Formula As String = Comun_Publico.Quita_and(Comun_Publico.Construct("01/03/2024:31/03/2024", "{CDC.FECCDC}", "F", True) &
+                                                      Comun_Publico.Construct("PED|AL*", "{CDC.DOCCDC}", "A", True))
+        Assert.Equal(" {CDC.FECCDC} in Date (2024,03,01) to Date (2024,03,31) AND ({CDC.DOCCDC} = ""PED"" or {CDC.DOCCDC} like ""AL*"")", Formula)
+        Assert.Equal(" CDC.FECCDC BETWEEN '01/03/2024' AND '31/03/2024' AND (CDC.DOCCDC = 'PED' or CDC.DOCCDC like 'AL%')",
+                     Comun_Publico.Condicion_Crystal_Sql(Formula))
+    End Sub
+
+    ' Screen texts are translated with IDITRA in ORDIDITRA order, so a longer phrase listed first wins.
+    <Fact>
+    Public Sub Idioma_Traduce_En_Orden()
+        Dim Ds As New DataSet
+        Ds.Tables.Add("IDITRA")
+        Ds.Tables(0).Columns.Add("ORIIDITRA") : Ds.Tables(0).Columns.Add("FINIDITRA")
+        Ds.Tables(0).Rows.Add("Cliente nuevo", "New customer")
+        Ds.Tables(0).Rows.Add("Cliente", "Customer")
+        Comun_Publico.DsIDITRA = Ds
+        Dim F As New FR_MANT
+        Assert.Equal("New customer", F.Idioma("Cliente nuevo"))
+        Assert.Equal("Customer: 7", F.Idioma("Cliente: 7"))
+        Assert.Equal("", F.Idioma(""))
+    End Sub
+
+    ' Document numbers: G gives the next number of the counter (by DRNACU, or by DESACU for a
+    ' series), L reads it, R gives a number back only while it is still the last one given, and a
+    ' counter that does not exist is an error and gives 0.
+    <Fact>
+    Public Sub Contador_Acu_Da_El_Siguiente_Numero()
+        Dim Creada, Ok, Err As Boolean
+        Conecta_Empresa()
+        Datos.Sql("CREATE TABLE ACU (NUMACU DECIMAL(16,0), DESACU VARCHAR(30), DRNACU INT)", "", Creada, False)
+        Try
+            Comun_Publico.Sql_Valores("", "DELETE FROM ACU WHERE DRNACU IN (9901, 9902)")
+            Comun_Publico.Sql_Valores("", "INSERT INTO ACU (NUMACU, DESACU, DRNACU) VALUES (250000, 'PRUEBAS', 9901)")
+            Comun_Publico.Sql_Valores("", "INSERT INTO ACU (NUMACU, DESACU, DRNACU) VALUES (0, 'SERIE-PRUEBAS-R', 9902)")
+
+            Assert.Equal(250001L, Comun_Publico.Contador_Acu(Err, "", "G", 9901))
+            Assert.False(Err)
+            Assert.Equal(250002L, Comun_Publico.Contador_Acu(Err, "", "G", 9901, "", "", "", "", "", "", ""))
+            Assert.Equal(250002L, Comun_Publico.Contador_Acu(Err, "", "L", "9901"))
+            Assert.Equal(250001L, Comun_Publico.Contador_Acu(Err, "", "R", 9901, "250002"))
+            Assert.Equal(250001L, Comun_Publico.Contador_Acu(Err, "", "R", 9901, "250000"))
+            Assert.Equal(1L, Comun_Publico.Contador_Acu(Err, "", "G", 0, "", "", "", "", "", "SERIE-PRUEBAS-R", ""))
+            Assert.False(Err)
+
+            Assert.Equal(0L, Comun_Publico.Contador_Acu(Err, "", "G", 0, "", "", "", "", "", "SERIE-NO-EXISTE", ""))
+            Assert.True(Err)
+        Finally
+            Comun_Publico.Sql_Valores("", "DELETE FROM ACU WHERE DRNACU IN (9901, 9902)")
+            If Creada Then Datos.Sql("DROP TABLE ACU", "", Ok, False)
+        End Try
+    End Sub
+
+    ' With parameter CTR = S every operation is written to CTR with the user; without it, nothing.
+    <Fact>
+    Public Sub Controla_Anota_Las_Operaciones()
+        Dim Creada, Ok As Boolean
+        Conecta_Empresa()
+        Datos.Sql("CREATE TABLE CTR (USUCTR CHAR(8), HORCTR CHAR(25), TXTCTR CHAR(250), CODCTR DECIMAL(16,0))", "", Creada, False)
+        Comun_Publico.Glo_Usu = "PRUEBAS"
+        Try
+            Comun_Publico.Control = False
+            Comun_Publico.Controla("Consulta M-CLI. (oculta)")
+            Comun_Publico.Control = True
+            Comun_Publico.Controla("Borra M-CLI. Registro : 7")
+            Dim Ds As DataSet = Comun_Publico.Sel_Valores("", "SELECT TXTCTR FROM CTR WHERE USUCTR = @P1", "PRUEBAS")
+            Assert.Equal(1, Ds.Tables(0).Rows.Count)
+            Assert.Equal("Borra M-CLI. Registro : 7", Trim(Ds.Tables(0).Rows(0)(0)))
+        Finally
+            Comun_Publico.Control = False
+            Comun_Publico.Sql_Valores("", "DELETE FROM CTR WHERE USUCTR = @P1", "PRUEBAS")
+            If Creada Then Datos.Sql("DROP TABLE CTR", "", Ok, False)
+        End Try
+    End Sub
+
+    ' Lots offered for a line: only those with stock (units or weight) in that warehouse, oldest
+    ' entry first, and with a date only those that had come in by then.
+    <Fact>
+    Public Sub Lotes_Disponibles_Por_Antiguedad()
+        Dim Creada, Ok As Boolean
+        Dim Ds As DataSet = Nothing
+        Conecta_Empresa()
+        Datos.Sql("CREATE TABLE ARA (ARTARA VARCHAR(15), ALMARA INT, LOTARA VARCHAR(20), ENTARA DECIMAL(16,4), SALARA DECIMAL(16,4), " &
+                  "PESARA DECIMAL(16,4), FECEARA DATETIME)", "", Creada, False)
+        Try
+            Comun_Publico.Sql_Valores("", "DELETE FROM ARA WHERE ARTARA = 'PRUEBA-LOT'")
+            For Each L In {New Object() {"L1", 1, 10, 10, 0, "2024-03-01"}, New Object() {"L2", 1, 5, 0, 0, "2024-03-05"},
+                           New Object() {"L3", 1, 3, 1, 0, "2024-03-02"}, New Object() {"L4", 1, 0, 0, 2.5, "2024-03-03"},
+                           New Object() {"L5", 2, 9, 0, 0, "2024-03-01"}}
+                Comun_Publico.Sql_Valores("", "INSERT INTO ARA (ARTARA, ALMARA, LOTARA, ENTARA, SALARA, PESARA, FECEARA) VALUES ('PRUEBA-LOT', @P1, @P2, @P3, @P4, @P5, @P6)",
+                                          L(1), L(0), L(2), L(3), L(4), Date.Parse(L(5), Globalization.CultureInfo.InvariantCulture))
+            Next
+
+            Comun_Publico.Busca_Lotes_Disponibles("PRUEBA-LOT", 1, 0, 0, "", Ds)
+            Assert.Equal({"L3", "L4", "L2"}, Ds.Tables(0).Rows.Cast(Of DataRow).Select(Function(R) Trim(R("LOTARA"))).ToArray)
+            Assert.Equal(2.0, CDbl(Ds.Tables(0).Rows(0)("EXIS")))
+
+            Comun_Publico.Busca_Lotes_Disponibles("PRUEBA-LOT", 1, 0, 0, "", Ds, "", New Date(2024, 3, 4), "")
+            Assert.Equal({"L3", "L4"}, Ds.Tables(0).Rows.Cast(Of DataRow).Select(Function(R) Trim(R("LOTARA"))).ToArray)
+        Finally
+            Comun_Publico.Sql_Valores("", "DELETE FROM ARA WHERE ARTARA = 'PRUEBA-LOT'")
+            If Creada Then Datos.Sql("DROP TABLE ARA", "", Ok, False)
+        End Try
+    End Sub
+
+End Class
