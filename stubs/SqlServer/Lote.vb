@@ -87,8 +87,10 @@ Friend Class Ejecutor
             Return Nothing
         Catch ex As MySqlException When ex.Number = 1049
             Return New ErrorSql(4060, "No se puede abrir la base de datos """ & base & """ solicitada por el inicio de sesión. Error de inicio de sesión.", 11)
-        Catch ex As MySqlException
+        Catch ex As MySqlException When ex.Number = 1045 OrElse ex.Number = 1044
             Return New ErrorSql(18456, "Error de inicio de sesión del usuario '" & usuario & "'.", 14)
+        Catch ex As Exception
+            Return New ErrorSql(50000, "El servidor sustituto no pudo conectar con MariaDB: " & ex.Message, 14)
         End Try
     End Function
 
@@ -99,7 +101,8 @@ Friend Class Ejecutor
         ' Comparisons like SQL Server's Modern_Spanish_CI_AS (case-insensitive, trailing blanks ignored), CHAR
         ' columns read back padded, backslashes as plain characters, READ COMMITTED.
         Using c As New MySqlCommand("SET SESSION sql_mode = 'STRICT_TRANS_TABLES,ERROR_FOR_DIVISION_BY_ZERO,NO_ENGINE_SUBSTITUTION," &
-                "NO_BACKSLASH_ESCAPES,PAD_CHAR_TO_FULL_LENGTH', collation_connection = '" & Traductor.Colacion & "', tx_isolation = 'READ-COMMITTED'", Db)
+                "NO_BACKSLASH_ESCAPES,PAD_CHAR_TO_FULL_LENGTH', collation_connection = '" & Traductor.Colacion & "'; " &
+                "SET SESSION TRANSACTION ISOLATION LEVEL READ COMMITTED", Db)
             c.ExecuteNonQuery()
         End Using
         Base = If(nombre = "", "master", nombre)

@@ -101,9 +101,10 @@ Friend Class Sesion
                 End If
                 If Datos IsNot Nothing Then Envia(Datos)
             Next
-        Catch ex As IOException
-        Catch ex As SocketException
-        Catch ex As ObjectDisposedException
+        Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is SocketException OrElse TypeOf ex Is ObjectDisposedException
+            ' the client went away
+        Catch ex As Exception
+            Console.WriteLine("Conexión cerrada por un error del servidor sustituto: " & ex.ToString())
         Finally
             E.Cierra()
             Cliente.Close()
