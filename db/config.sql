@@ -321,3 +321,37 @@ CREATE TABLE COL (
   PRIMARY KEY (FICCOL, NOMCOL)
 );
 
+-- ---------------------------------------------------------------------------------------------------
+-- Tables and their key columns (Clv tables; Graba and each screen's key fields come from here)
+
+INSERT INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
+('ACU', 'Contadores', 'DRNACU'),
+('AGE', 'Agentes', 'CODAGE'),
+('ALM', 'Almacenes', 'CODALM'),
+('ARA', 'Existencias por almacén', 'ARTARA,ALMARA,LOTARA'),
+('ART', 'Artículos', 'CODART'),
+('BAL', 'Balanzas', 'CODBAL'),
+('CAC', 'Albaranes de clientes', 'DOCCAC,TIPCAC,NUMCAC'),
+('CAR', 'Recibos de clientes', 'DOCCAR,TIPCAR,CDCCAR,NRCCAR'),
+('CFC', 'Facturas de clientes', 'DOCCFC,TIPCFC,NUMCFC'),
+('CFGLIS', 'Listados por usuario', 'USUCFGLIS,NOMCFGLIS'),
+('CFGPRE', 'Preferencias', 'USUCFGPRE,CLACFGPRE'),
+('CFGRAM', 'Tablas en memoria', 'USUCFGRAM,FICCFGRAM'),
+('CFGTAR', 'Tareas programadas', 'USUCFGTAR,NOMCFGTAR'),
+('CLI', 'Clientes', 'CODCLI'),
+('COB', 'Cobros', 'DOCCOB,TIPCOB,CDCCOB,NRCCOB,ORDCOB'),
+('CPC', 'Pedidos de clientes', 'DOCCPC,TIPCPC,NUMCPC'),
+('CRC', 'Presupuestos de clientes', 'DOCCRC,TIPCRC,NUMCRC'),
+('CTS', 'Registro de procesos', 'CODCTS'),
+('DAC', 'Líneas de albaranes de clientes', 'DOCDAC,TIPDAC,CDCDAC,LINDAC'),
+('DFC', 'Líneas de facturas de clientes', 'DOCDFC,TIPDFC,CDCDFC,LINDFC'),
+('DPC', 'Líneas de pedidos de clientes', 'DOCDPC,TIPDPC,CDCDPC,LINDPC'),
+('EMP', 'Empresas', 'CODEMP'),
+('FAM', 'Familias', 'CODFAM'),
+('FPA', 'Formas de pago', 'CODFPA'),
+('OPE', 'Operarios', 'CODOPE'),
+('PAR', 'Parámetros', 'USUPAR,CODPAR'),
+('PRO', 'Proveedores', 'CODPRO'),
+('PTOS', 'Puestos', 'NPCPTOS,CLVPTOS'),
+('USU', 'Usuarios', 'CODUSU');
+

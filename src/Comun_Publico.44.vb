@@ -7,7 +7,7 @@ Partial Module Comun_Publico
     '------------------------------------------------------------------------------------------------------------
 
     Function Existe_fic(ByVal Fichero As String, Optional ByVal Avisa As Boolean = False) As Boolean
-        If Not Nada(Fichero, False) AndAlso IO.File.Exists(Fichero) Then
+        If Not Nada(Fichero, False) AndAlso Not Nada(Dir(Fichero), False) Then
             Existe_fic = True
         Else
             If Avisa Then

@@ -256,10 +256,11 @@ Friend Class Ejecutor
     ' The CLR types SQL Server would give: Int32 for COUNT(*) and other integers, Int16, Byte, Decimal,
     ' Double, DateTime, String, Byte().
     Private Shared Function TipoDe(clr As Type, col As DbColumn) As TipoTds
+        If String.Equals(col.DataTypeName, "BIT", StringComparison.OrdinalIgnoreCase) AndAlso If(col.ColumnSize, 1) = 1 Then Return New TipoTds(TipoTds.BITN, 1)
         Select Case Type.GetTypeCode(clr)
             Case TypeCode.Boolean : Return New TipoTds(TipoTds.BITN, 1)
-            Case TypeCode.Byte : Return New TipoTds(TipoTds.INTN, 1)
-            Case TypeCode.SByte, TypeCode.Int16 : Return New TipoTds(TipoTds.INTN, 2)
+            Case TypeCode.Byte, TypeCode.SByte : Return New TipoTds(TipoTds.INTN, 1)     ' SQL Server's tinyint is 0-255
+            Case TypeCode.Int16 : Return New TipoTds(TipoTds.INTN, 2)
             Case TypeCode.UInt16, TypeCode.Int32, TypeCode.UInt32, TypeCode.Int64, TypeCode.UInt64 : Return New TipoTds(TipoTds.INTN, 4)
             Case TypeCode.Single : Return New TipoTds(TipoTds.FLTN, 4)
             Case TypeCode.Double : Return New TipoTds(TipoTds.FLTN, 8)
@@ -558,6 +559,8 @@ Friend Class Ejecutor
             Case Else
                 Filas = Ejecuta(Traduce(l), 0, True)
         End Select
+        ' as in SQL Server, these set @@ROWCOUNT to 0
+        If {"USE", "BEGIN", "COMMIT", "ROLLBACK", "SAVE", "RAISERROR", "PRINT"}.Contains(Primera) Then Filas = 0
         Return Salida.Sigue
     End Function
 
@@ -600,8 +603,10 @@ Friend Class Ejecutor
         If l(1).Tipo = TipoTok.Variable Then
             If l.Count < 4 OrElse Not l(2).EsSimbolo("=") Then Throw NoAdmitido("esta forma de SET @variable")
             Ejecuta(Traduce(l), 0, False)
+            Filas = 1
             Return
         End If
+        Filas = 0
         Dim Opcion = l(1).Texto.ToUpperInvariant()
         Dim Resto = Texto(l.GetRange(2, l.Count - 2)).ToUpperInvariant()
         Select Case Opcion
@@ -687,16 +692,16 @@ Friend Class Ejecutor
         If l(1).Tipo = TipoTok.Variable Then Throw NoAdmitido("EXEC @variable")
         ' the name: [db.][dbo.]proc
         Dim k = 1
-        Dim Partes1 As New List(Of String) From {l(1).Texto}
+        Dim Trozos As New List(Of String) From {l(1).Texto}
         While k + 1 < l.Count AndAlso l(k + 1).EsSimbolo(".")
             k += 1
             If k + 1 < l.Count AndAlso l(k + 1).Tipo = TipoTok.Palabra Then
                 k += 1
-                Partes1.Add(l(k).Texto)
+                Trozos.Add(l(k).Texto)
             End If
         End While
-        Dim Nombre = Partes1.Last
-        Dim BaseProc = If(Partes1.Count >= 3, Partes1(0), Nothing)
+        Dim Nombre = Trozos.Last
+        Dim BaseProc = If(Trozos.Count >= 3, Trozos(0), Nothing)
         If Ignorados.Contains(Nombre) Then
             R.FinSentencia(0, 0, False)
             Return
@@ -777,8 +782,8 @@ Friend Class Ejecutor
         If Ejecutesql Then
             EjecutaLote(CStr(ps(0).Valor))
         Else
-            Dim Partes1 = nombre.Replace("[", "").Replace("]", "").Split("."c)
-            LlamaProcedimiento(If(Partes1.Length >= 3 AndAlso Partes1(0) <> "", Partes1(0), Nothing), Partes1.Last,
+            Dim Trozos = nombre.Replace("[", "").Replace("]", "").Split("."c)
+            LlamaProcedimiento(If(Trozos.Length >= 3 AndAlso Trozos(0) <> "", Trozos(0), Nothing), Trozos.Last,
                                ps.Select(Function(p) New KeyValuePair(Of String, String)(p.Nombre, p.Nombre)).ToList())
         End If
         R.ReturnStatus(0)

@@ -92,13 +92,13 @@ Public Class StartTests
 
     ' The login through the program's own routines refuses a user of the shipped company with a
     ' wrong password: "Usuario no autorizado", no user, the form open for another try. Needs the SQL
-    ' Server stand-in and the shipped databases; the connection lines come from the settings
-    ' PRINEREX_CONFIG_SQL (configuration database) and PRINEREX_EMPRESA_SQL (the company).
+    ' Server stand-in and the shipped databases (the lines of install/CONFIG.TXT and SOFYSSQL.TXT,
+    ' or the settings PRINEREX_CONFIG_SQL and PRINEREX_EMPRESA_SQL).
     <Fact>
     Public Sub Login_Rechaza_Password_Erroneo()
         Dim Carpeta As String = Prepara_Inicio()
-        Dim Linea_Config As String = If(Environment.GetEnvironmentVariable("PRINEREX_CONFIG_SQL"), "SQLSERVER|127.0.0.1,1433|CONFIG|sa|Prinerex.1")
-        Dim Linea_Empresa As String = If(Environment.GetEnvironmentVariable("PRINEREX_EMPRESA_SQL"), "SQLSERVER|127.0.0.1,1433|EMP1|sa|Prinerex.1")
+        Dim Linea_Config As String = If(Environment.GetEnvironmentVariable("PRINEREX_CONFIG_SQL"), "SQLSERVER|127.0.0.1,1433|CONFIG|sa|clave")
+        Dim Linea_Empresa As String = If(Environment.GetEnvironmentVariable("PRINEREX_EMPRESA_SQL"), "SQLSERVER|127.0.0.1,1433|EMP1|sa|clave")
         IO.File.WriteAllLines(Carpeta & "/CONFIG.TXT", {Linea_Config, "EMPTEST|C:\SOFYSDAT\EMPTEST"})
         IO.Directory.CreateDirectory("C:/SOFYSDAT/EMPTEST")
         IO.File.WriteAllLines("C:/SOFYSDAT/EMPTEST/SOFYSSQL.TXT", {Linea_Empresa})
