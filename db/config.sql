@@ -355,3 +355,70 @@ INSERT INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 ('PTOS', 'Puestos', 'NPCPTOS,CLVPTOS'),
 ('USU', 'Usuarios', 'CODUSU');
 
+-- ---------------------------------------------------------------------------------------------------
+-- Screens. Positions and sizes are for a 1024 x 768 design (Resolu scales them to the screen).
+
+-- The tool bar of the maintenance screens: FR_MANT looks these buttons up by name (Tb_Consulta,
+-- Boton_Click: HER-BUS search, HER-ACE accept, HER-CAN cancel, HER-ALT add, HER-MOD modify, HER-BAJ
+-- delete, HER-GRA save, HER-PRI/ANT/SIG/ULT move, HER-IMP/IM1/IM2 print, HER-AYU help, HER-SAL leave).
+CREATE TEMPORARY TABLE BARRA (NOMBOT VARCHAR(50), ORDBOT INT, POXBOT INT, TXTBOT VARCHAR(200), DEFBOT TEXT);
+INSERT INTO BARRA VALUES
+('HER-BUS', 1, 5, 'Buscar', 'Buscar (F4)'),
+('HER-ACE', 2, 65, 'Aceptar', 'Aceptar la búsqueda (F5)'),
+('HER-CAN', 3, 125, 'Cancelar', 'Cancelar'),
+('HER-ALT', 4, 185, 'Altas', 'Crear (F7)'),
+('HER-MOD', 5, 245, 'Modificar', 'Modificar (F9)'),
+('HER-BAJ', 6, 305, 'Bajas', 'Borrar (F8)'),
+('HER-GRA', 7, 365, 'Grabar', 'Grabar (F10)'),
+('HER-PRI', 8, 445, 'Primero', 'Primer registro'),
+('HER-ANT', 9, 505, 'Anterior', 'Registro anterior'),
+('HER-SIG', 10, 565, 'Siguiente', 'Registro siguiente'),
+('HER-ULT', 11, 625, 'Último', 'Último registro'),
+('HER-IMP', 12, 705, 'Imprimir', 'Imprimir la búsqueda'),
+('HER-IM1', 13, 765, 'Ficha', 'Imprimir la ficha'),
+('HER-IM2', 14, 825, 'Informes', 'Otros informes'),
+('HER-AYU', 15, 885, 'Ayuda', 'Ayuda (F1)'),
+('HER-SAL', 16, 945, 'Salir', 'Salir (Esc)');
+
+-- PRINCIPAL: the main screen, one button per screen of the program's jobs (ENLBOT opens it).
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, POSFRM, LISFRM) VALUES ('PRINCIPAL', 'Prinerex', 1000, 700, '1', 'N');
+INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL, FTALBL) VALUES
+('PRINCIPAL', 'TITULO', 1, 40, 20, 900, 40, 'Menú principal', 'S', 16);
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
+('PRINCIPAL', 'ARTICULOS', 1, 60, 90, 400, 60, 'Artículos', 'Mantenimiento de artículos', 'M-ART', 'S'),
+('PRINCIPAL', 'CLIENTES', 2, 60, 170, 400, 60, 'Clientes', 'Mantenimiento de clientes', 'M-CLI', 'S'),
+('PRINCIPAL', 'PROVEEDORES', 3, 60, 250, 400, 60, 'Proveedores', 'Mantenimiento de proveedores', 'M-PRO', 'S'),
+('PRINCIPAL', 'PARAMETROS', 4, 60, 330, 400, 60, 'Parámetros', 'Parámetros de la empresa', 'M-PAR', 'S'),
+('PRINCIPAL', 'ALBARANES', 5, 520, 90, 400, 60, 'Albaranes de clientes', 'Albaranes de venta con sus líneas', 'M-CAC', 'S'),
+('PRINCIPAL', 'TPV', 6, 520, 170, 400, 60, 'Punto de venta', 'Venta en el TPV', 'TPV-TAC', 'S'),
+('PRINCIPAL', 'TAREAS', 7, 520, 250, 400, 60, 'Tareas programadas', 'Tareas que el programa lanza solo', 'M-CFGTAR', 'S'),
+('PRINCIPAL', 'ACERCADE', 8, 520, 330, 400, 60, 'Acerca de', 'Versión y actualizaciones', 'U-ACERCADE', 'S'),
+('PRINCIPAL', 'HER-SAL', 9, 800, 600, 120, 50, 'Salir', 'Salir de Prinerex', '', 'S');
+
+-- M-ART: articles. Tab 1 the list (SELFRM/NSEFRM/TSEFRM: columns, titles, widths), tab 2 the record.
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-ART', 'Artículos', 'ART', 'artículo', 'artículos', 1000, 700, 2, 1, 5, 5, 985, 610,
+  'M', 'Lista', 'Ficha', 'S', 1, 5, 5, 965, 570,
+  'CODART|DESART|FAMART|PV1ART|IVAART|EANART', 'Código|Descripción|Familia|P.V.P.|IVA|Código de barras', '120|400|70|100|50|150', 'CODART', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT) VALUES
+('M-ART', 'CODART', 2, 1, 'Código del artículo', 200, 30, 150, 25, 15, 'A', 'M', 'S'),
+('M-ART', 'DESART', 2, 2, 'Descripción', 200, 65, 500, 25, 50, 'A', 'M', 'S'),
+('M-ART', 'FAMART', 2, 3, 'Familia', 200, 100, 80, 25, 4, 'N', '0', 'S'),
+('M-ART', 'PV1ART', 2, 4, 'Precio de venta', 200, 135, 120, 25, 12, 'N', '2', 'S'),
+('M-ART', 'IVAART', 2, 5, 'Tipo de IVA (1, 2 o 3)', 200, 170, 40, 25, 1, 'A', 'M', 'S'),
+('M-ART', 'EANART', 2, 6, 'Código de barras', 200, 205, 200, 25, 20, 'A', 'M', 'S'),
+('M-ART', 'UPCART', 2, 7, 'Último precio de compra', 200, 240, 120, 25, 12, 'N', '2', 'S'),
+('M-ART', 'PROART', 2, 8, 'Proveedor', 200, 275, 80, 25, 6, 'N', '0', 'S');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('M-ART', 'L_CODART', 2, 1, 20, 30, 170, 25, 'Código', 'S'),
+('M-ART', 'L_DESART', 2, 2, 20, 65, 170, 25, 'Descripción', 'S'),
+('M-ART', 'L_FAMART', 2, 3, 20, 100, 170, 25, 'Familia', 'S'),
+('M-ART', 'L_PV1ART', 2, 4, 20, 135, 170, 25, 'P.V.P.', 'S'),
+('M-ART', 'L_IVAART', 2, 5, 20, 170, 170, 25, 'IVA', 'S'),
+('M-ART', 'L_EANART', 2, 6, 20, 205, 170, 25, 'Código de barras', 'S'),
+('M-ART', 'L_UPCART', 2, 7, 20, 240, 170, 25, 'Último precio compra', 'S'),
+('M-ART', 'L_PROART', 2, 8, 20, 275, 170, 25, 'Proveedor', 'S');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT)
+  SELECT 'M-ART', NOMBOT, 0, ORDBOT, POXBOT, 625, 58, 40, TXTBOT, DEFBOT, 'S' FROM BARRA;
+

@@ -1270,3 +1270,85 @@ CREATE TABLE BAL (
   PRIMARY KEY (CODBAL)
 );
 
+-- ---------------------------------------------------------------------------------------------------
+-- What the start reads, and a few rows to work with.
+
+-- Check_Version (FR_INICIO.8.vb) takes 7.1165 as current: no upgrade step runs.
+INSERT INTO VERSION (VER) VALUES ('7.1165');
+
+-- The administrator (Usuario_Sql_Ok, Comun_Publico.29.vb); its password is ADMIN.
+INSERT INTO USU (CODUSU, PASUSU, NOMUSU, GRUUSU, FRMUSU, CAJUSU, INVUSU, ADMUSU) VALUES
+('ADMIN', 'ADMIN', 'ADMINISTRADOR DEL SISTEMA', '', '', 1, 'N', 'S');
+
+INSERT INTO EMP (CODEMP, NOMEMP, CATEMP) VALUES ('1', 'EMPRESA 1', 'EMP1');
+
+-- Parameters read at the start (Main, Empresa_Ok, Comprobaciones, Check_Ame; built-in defaults for
+-- the rest in Comun_Publico.19.vb). ANO 1900 lets Get_Par set the year and number the counters on the
+-- first start. BRALETRO-AME is the customisation level (AME) the company is at.
+INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
+('XTODOS', 'ANO', 'Año en curso', '1900', 'GEN'),
+('XTODOS', 'EMP01', 'Nombre de la Empresa', 'EMPRESA 1', 'GEN'),
+('XTODOS', 'EMP02', 'Subnombre de la Empresa', '', 'GEN'),
+('XTODOS', 'EMP03', 'Cif de la empresa', 'B00000000', 'GEN'),
+('XTODOS', 'EMP04', 'Dirección de la empresa', 'CALLE MAYOR, 1', 'GEN'),
+('XTODOS', 'EMP05', 'Población de la empresa', 'VALENCIA', 'GEN'),
+('XTODOS', 'EMP06', 'Código postal de la empresa', '46001', 'GEN'),
+('XTODOS', 'EMP07', 'Provincia de la empresa', 'VALENCIA', 'GEN'),
+('XTODOS', 'EMP08', 'Teléfono de la empresa', '', 'GEN'),
+('XTODOS', 'EMP09', 'Fax de la empresa', '', 'GEN'),
+('XTODOS', 'EMP10', 'E-mail de la empresa', '', 'GEN'),
+('XTODOS', 'EMP11', 'Web de la empresa', '', 'GEN'),
+('XTODOS', 'EMP12', 'Registro mercantil', '', 'GEN'),
+('XTODOS', 'EMP13', 'Otros datos', '', 'GEN'),
+('XTODOS', 'IV1', 'IVA general', '21', 'IVA'),
+('XTODOS', 'IV2', 'IVA reducido', '10', 'IVA'),
+('XTODOS', 'IV3', 'IVA superreducido', '4', 'IVA'),
+('XTODOS', 'RQ1', 'Recargo de equivalencia del IVA general', '5.2', 'IVA'),
+('XTODOS', 'RQ2', 'Recargo de equivalencia del IVA reducido', '1.4', 'IVA'),
+('XTODOS', 'RQ3', 'Recargo de equivalencia del IVA superreducido', '0.5', 'IVA'),
+('XTODOS', 'WAL', 'Almacén por defecto', '1', 'ALM'),
+('XTODOS', 'DEC', 'Decimales de los precios', '2', 'GEN'),
+('XTODOS', 'BRALETRO-AME', 'Nivel de personalizaciones aplicadas', '1000', 'GEN'),
+('XTODOS', 'TPVTACDOC', 'Documento del TPV', 'TIC', 'TPV');
+
+-- Counters (ACU): DRNACU 2 numbers the customer delivery notes and tickets (CAC).
+INSERT INTO ACU (DRNACU, DESACU, NUMACU) VALUES
+(1, 'PRESUPUESTOS DE CLIENTES', 0),
+(2, 'ALBARANES DE CLIENTES', 0),
+(3, 'FACTURAS DE CLIENTES', 0),
+(4, 'PEDIDOS DE CLIENTES', 0),
+(7, 'ALBARANES DE PROVEEDORES', 0),
+(8, 'FACTURAS DE PROVEEDORES', 0);
+
+INSERT INTO ALM (CODALM, NOMALM) VALUES (1, 'ALMACEN CENTRAL');
+INSERT INTO FPA (CODFPA, DESFPA, ESTFPA) VALUES (1, 'CONTADO', 'S'), (2, 'RECIBO A 30 DIAS', 'S');
+INSERT INTO AGE (CODAGE, NOMAGE) VALUES (1, 'AGENTE GENERAL');
+INSERT INTO FAM (CODFAM, NOMFAM) VALUES (1, 'FRUTA'), (2, 'BEBIDAS'), (3, 'DROGUERIA');
+
+INSERT INTO ART (CODART, DESART, FAMART, PV1ART, IVAART, EANART, UPCART, PROART, INVART, ESTART) VALUES
+('0001', 'MANZANA GOLDEN KG', 1, 2.10, '3', '8400000000017', 1.20, 1, 'S', 'N'),
+('0002', 'NARANJA VALENCIA KG', 1, 1.80, '3', '8400000000024', 0.90, 1, 'S', 'N'),
+('0003', 'AGUA MINERAL 1,5 L', 2, 0.65, '2', '8400000000031', 0.30, 1, 'S', 'N'),
+('0004', 'ZUMO DE NARANJA 1 L', 2, 1.95, '2', '8400000000048', 1.05, 1, 'S', 'N'),
+('0005', 'DETERGENTE 3 L', 3, 6.50, '1', '8400000000055', 3.80, 1, 'S', 'N');
+INSERT INTO ARA (ARTARA, ALMARA, LOTARA, ENTARA, SALARA) VALUES
+('0001', 1, '', 100, 10), ('0002', 1, '', 80, 5), ('0003', 1, '', 240, 24), ('0004', 1, '', 60, 6), ('0005', 1, '', 20, 2);
+
+INSERT INTO CLI (CODCLI, NOMCLI, RZSCLI, CIFCLI, DIRCLI, POBCLI, CPOCLI, PROCLI, TELCLI, FPACLI, AGECLI, IVACLI, REQCLI, BLQCLI) VALUES
+(1, 'CLIENTE CONTADO', 'CLIENTE CONTADO', '', '', 'VALENCIA', '46001', 'VALENCIA', '', 1, 1, 'S', 'N', 'N'),
+(2, 'ACME', 'ACME COMERCIAL SL', 'B12345678', 'AVENIDA DEL PUERTO, 10', 'VALENCIA', '46023', 'VALENCIA', '960000001', 2, 1, 'S', 'N', 'N'),
+(3, 'FRUTAS GARCIA', 'GARCIA PEREZ JUAN', '12345678Z', 'MERCADO CENTRAL, 5', 'VALENCIA', '46001', 'VALENCIA', '960000002', 1, 1, 'S', 'S', 'N');
+
+INSERT INTO PRO (CODPRO, NOMPRO, RZSPRO, CIFPRO, DIRPRO, POBPRO, CPOPRO, PROPRO, TELPRO, FPAPRO, BLQPRO) VALUES
+(1, 'DISTRIBUCIONES LEVANTE', 'DISTRIBUCIONES LEVANTE SA', 'A46000000', 'POLIGONO NORTE, 3', 'PATERNA', '46980', 'VALENCIA', '961000000', 2, 'N'),
+(2, 'BEBIDAS DEL SUR', 'BEBIDAS DEL SUR SL', 'B41000000', 'CALLE FERIA, 20', 'SEVILLA', '41003', 'SEVILLA', '954000000', 2, 'N');
+
+-- A delivery note of customer 2 with its lines.
+INSERT INTO CAC (DOCCAC, TIPCAC, NUMCAC, SERCAC, ESTCAC, FECCAC, CLICAC, DIECAC, FPACAC, AGECAC, IVACAC, REQCAC,
+  BA1CAC, IV1CAC, BA2CAC, IV2CAC, BA3CAC, IV3CAC, BRUCAC, BAICAC, IIVCAC, TOTCAC) VALUES
+('ALB', '0', 1, 'ALA', 'P', '2026-12-01', 2, 1, 2, 1, 'S', 'N', 6.50, 1.37, 3.25, 0.33, 4.20, 0.17, 13.95, 13.95, 1.87, 15.82);
+INSERT INTO DAC (DOCDAC, TIPDAC, CDCDAC, LINDAC, CODDAC, DESDAC, CANDAC, PREDAC, TOTDAC, IVADAC, ALMDAC) VALUES
+('ALB', '0', 1, 1, '0001', 'MANZANA GOLDEN KG', 2, 2.10, 4.20, '3', 1),
+('ALB', '0', 1, 2, '0003', 'AGUA MINERAL 1,5 L', 5, 0.65, 3.25, '2', 1),
+('ALB', '0', 1, 3, '0005', 'DETERGENTE 3 L', 1, 6.50, 6.50, '1', 1);
+

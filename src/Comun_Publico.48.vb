@@ -28,8 +28,9 @@ Partial Module Comun_Publico
 
     ''' <summary>
     ''' Licencia de la pantalla. Sin número de licencia (LicenciaBRALETRO, que Graba_Odbc lee y
-    ''' comprueba contra CONFIG..LICEN) o con la clave ClaveBraletro por defecto (todo ceros) no
-    ''' hay licencia y la pantalla no está autorizada.
+    ''' comprueba contra CONFIG..LICEN), con la clave ClaveBraletro por defecto (todo ceros) o sin
+    ''' que el servidor de licencias tenga activos ese número y esa clave, la pantalla no está
+    ''' autorizada.
     ''' </summary>
     Public Function Check_Licen(ByVal Pantalla As String) As Boolean
         Dim Clave As String
@@ -43,7 +44,12 @@ Partial Module Comun_Publico
             Depura("Check_Licen " & Pantalla & ": clave de licencia no grabada", False)
             Exit Function
         End If
-        Check_Licen = True
+        ' La licencia y su clave solo valen si el servidor de licencias las tiene activas.
+        Dim Avisa_Ant As Boolean = Avisa_Error
+        Avisa_Error = False
+        Dim Ds As DataSet = Sel_Valores(Licen_ConnSql, "SELECT LICLICEN FROM CONFIG..LICEN WHERE ACTLICEN = 'A' AND LICLICEN = @P1 AND CLVLICEN = @P2", Glo_Licencia, Clave)
+        Avisa_Error = Avisa_Ant
+        Check_Licen = Ds.Tables.Count > 0 AndAlso Ds.Tables(0).Rows.Count > 0
     End Function
 
     ''' <summary>

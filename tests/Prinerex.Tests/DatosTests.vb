@@ -56,6 +56,49 @@ Public Class DatosTests
         Comun_Publico.Config_Sql = False
     End Sub
 
+    ' Against the company database (SQL Server stand-in): the row helpers read with the key as a parameter.
+    Private Sub Conecta_Empresa()
+        Comun_Publico.SqlServer = True
+        Datos.Conecta(Datos.Genera_Cnn(If(Environment.GetEnvironmentVariable("PRINEREX_EMPRESA"), "SQLSERVER|127.0.0.1,1433|EMP1|sa|clave"), ""))
+    End Sub
+
+    ' Get_Cli gives the customer's columns, or sets its flag when the code doesn't exist.
+    <Fact>
+    Public Sub Get_Cli_Lee_El_Cliente_O_Marca_Que_No_Existe()
+        Dim No_Existe As Boolean
+        Conecta_Empresa()
+        Datos.Sql("DELETE FROM CLI WHERE CODCLI IN (990001, 990002)")
+        Datos.Sql("INSERT INTO CLI (CODCLI, NOMCLI, IVACLI) VALUES (990001, 'CLIENTE DE PRUEBA', 'I')")
+        Try
+            Dim Ds As DataSet = Datos.Get_Cli(No_Existe, "990001", "CODCLI,NOMCLI,IVACLI", False)
+            Assert.False(No_Existe)
+            Assert.Equal("CLIENTE DE PRUEBA", Trim(Ds.Tables(0).Rows(0)("NOMCLI")))
+            Assert.Equal("I", Trim(Ds.Tables(0).Rows(0)("IVACLI")))
+
+            Ds = Datos.Get_Cli(No_Existe, 990002, "*", False)
+            Assert.True(No_Existe)
+            Assert.Equal(0, Ds.Tables(0).Rows.Count)
+        Finally
+            Datos.Sql("DELETE FROM CLI WHERE CODCLI = 990001")
+        End Try
+    End Sub
+
+    ' Existe_Cab finds a document's header in the table its type names (a sales delivery note: CAC).
+    <Fact>
+    Public Sub Existe_Cab_Busca_La_Cabecera_Del_Documento()
+        Conecta_Empresa()
+        Datos.Sql("DELETE FROM CAC WHERE NUMCAC IN (990001, 990002)")
+        Datos.Sql("INSERT INTO CAC (DOCCAC, TIPCAC, NUMCAC) VALUES ('ALB', '0', 990001)")
+        Try
+            Assert.True(Datos.Existe_Cab("ALB", "0", 990001))
+            Assert.True(Datos.Existe_Cab("ALB", "0", "990001", "E"))
+            Assert.False(Datos.Existe_Cab("ALB", "0", 990002))
+            Assert.False(Datos.Existe_Cab("TIC", "0", 990001))
+        Finally
+            Datos.Sql("DELETE FROM CAC WHERE NUMCAC = 990001")
+        End Try
+    End Sub
+
     Private Function Origen_Jet(Cnn As String) As String
         Dim B As New DbConnectionStringBuilder()
         B.ConnectionString = Cnn
