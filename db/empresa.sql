@@ -607,6 +607,11 @@ CREATE TABLE CAC (
   PRIMARY KEY (DOCCAC, TIPCAC, NUMCAC)
 );
 
+-- Main (Comun_Publico.2.vb) takes a missing CAC_RESTRICCIONES as switched-off database checks; this is
+-- the rule its database check (Version8.2.vb) puts on the delivery notes.
+ALTER TABLE CAC ADD CONSTRAINT CAC_RESTRICCIONES CHECK (SUBSTRING(DOCCAC,1,2) IN ('AL','TI') AND TIPCAC > ''
+  AND NUMCAC > 0 AND NUMCAC < 9999999 AND CLICAC > 0 AND DIECAC > 0 AND FPACAC > 0 AND AGECAC > 0 AND ESTCAC NOT IN ('', ' '));
+
 CREATE TABLE CFC (
   DOCCFC CHAR(3) NOT NULL,
   TIPCFC CHAR(1) NOT NULL,

@@ -131,6 +131,8 @@ Partial Module Comun_Publico
         Dim Txt As String = Trim(Cadena(Codigo))
         Dim Suma As Integer = 0
         Dim I As Integer
+        ' Un UPC-A de 12 cifras es el EAN-13 con un cero delante.
+        If Len(Txt) = 12 Then Txt = "0" & Txt
         If Len(Txt) <> 13 Then Return False
         For I = 1 To 13
             If Not Char.IsDigit(Txt, I - 1) Then Return False

@@ -89,7 +89,7 @@ Partial Module Comun_Publico
     ' 12 = 2014...).
     Private Versiones_Servidor As New Dictionary(Of String, Integer)
 
-    Private Function Version_Servidor(ByVal Cnn As String) As Integer
+    Friend Function Version_Servidor(ByVal Cnn As String) As Integer
         Dim Ds As DataSet
         Dim Avisa_Ant As Boolean = Avisa_Error
 

@@ -1346,15 +1346,7 @@ Module Version7
     ''' True si el servidor de Cnn es SQL Server 2017 o posterior (versión 14).
     ''' </summary>
     Public Function Sql2017(Optional ByVal Cnn As String = "") As Boolean
-        Dim Ds As DataSet
-        Dim Avisa_Ant As Boolean = Avisa_Error
-
-        If Not SqlServer And InStr(Cnn, "Catalog=") = 0 Then Return False
-        Avisa_Error = False
-        Ds = Datos.Sel("SELECT CAST(SERVERPROPERTY('ProductVersion') AS VARCHAR(20))", "", Cnn, False, False, "", "", False)
-        Avisa_Error = Avisa_Ant
-        If Ds.Tables.Count = 0 OrElse Ds.Tables(0).Rows.Count = 0 Then Return False
-        Return Val(Cadena(Ds.Tables(0).Rows(0)(0))) >= 14
+        Return Version_Servidor(Cnn) >= 14
     End Function
 
     ''' <summary>
