@@ -11,8 +11,8 @@ Imports System.Diagnostics.Eventing
 
 Partial Module Comun_Publico
 
-    Public Num_Comun() As Double      'Variables numéricas a emplear en formularios  311220
-    Public Txt_Comun() As String      'Variables alfanuméricas a emplear según necesidades de cada forumulario
+    Public Num_Comun(Max_Comun) As Double      'Variables numéricas a emplear en formularios  311220
+    Public Txt_Comun(Max_Comun) As String      'Variables alfanuméricas a emplear según necesidades de cada forumulario
 
     Public Function Nif(ByVal Wnif As String) As String
         Dim Letra_Nif, Num_Nif, WNif_Salida As String

@@ -28,12 +28,12 @@ Public Class DatosTests
         Comun_Publico.SqlDatos = "Data Source=127.0.0.1,1433;Initial Catalog=EMP1;User ID=sa;Password=clave;Workstation ID=ADMIN"
         Comun_Publico.Glo_Path = "/C/SOFYSDAT/EMP1/"
 
+        Comun_Publico.SqlServer = False
+        Assert.Equal("/C/SOFYSDAT/EMP1/BRALETRO.MDB", Origen_Jet(Datos.Genera_Cnn()))
+
         Comun_Publico.SqlServer = True
         Assert.Equal(Comun_Publico.SqlDatos, Datos.Genera_Cnn("", ""))
         Assert.Equal(Comun_Publico.SqlDatos, Datos.Genera_Cnn())
-
-        Comun_Publico.SqlServer = False
-        Assert.Equal("/C/SOFYSDAT/EMP1/BRALETRO.MDB", Origen_Jet(Datos.Genera_Cnn()))
     End Sub
 
     ' Access names and paths give the Jet string on that file (".MDB" upper case, as Sel and Conecta
