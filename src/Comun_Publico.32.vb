@@ -11,7 +11,7 @@ Module Comun_Publico
     Public MiVersion As String
     Public Iniciando7 As Boolean
 
-#If False Then ' DEAD COPIES of FR_INICIO.147/.145/.148 Version_14_15/23_24/00_01 (see duplicates.md)
+#If False Then ' DEAD COPIES of FR_INICIO.147/.145/.148 Version_14_15/23_24/00_01 (see README.md)
     Sub Version_14_15()
         Dim MiNewVersion As String
         Dim X As Integer, Sql As String, Rs As String

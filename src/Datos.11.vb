@@ -64,44 +64,6 @@ Partial Module Datos
 
 #Region "Lecturas con parámetros"
 
-    ' Select con los valores como parámetros @P1, @P2... en el orden dado.
-    Private Function Sel_Parametros(ByVal Query As String, ByVal ParamArray Valores() As Object) As DataSet
-        Dim Ds As New DataSet
-        Dim Da As System.Data.Common.DbDataAdapter
-        Dim I As Integer
-
-        If Haz_Susti_Tablas Then Query = Sustituye_Tablas(Query)
-        Depura("AccesoDatos: " & Query, False)
-
-        Try
-            If SqlServer Then
-                Dim DaSql As New SqlDataAdapter(Query, ConexionSQL)
-                For I = 0 To UBound(Valores)
-                    DaSql.SelectCommand.Parameters.AddWithValue("@P" & (I + 1), Valor_Parametro(Valores(I)))
-                Next
-                DaSql.SelectCommand.CommandTimeout = 300
-                Da = DaSql
-            Else
-                ' Jet toma los parámetros por su orden.
-                Dim DaOle As New OleDbDataAdapter(Query, Genera_Cnn("", ""))
-                For I = 0 To UBound(Valores)
-                    DaOle.SelectCommand.Parameters.AddWithValue("@P" & (I + 1), Valor_Parametro(Valores(I)))
-                Next
-                Da = DaOle
-            End If
-            Da.Fill(Ds)
-            Da.Dispose()
-        Catch ex As Exception
-            Depura("### Error function Sel ### " & Query & " " & ex.Message, False)
-            If Avisa_Error And Not Ejecutando_Tarea Then
-                MsgBox(ex.ToString & " en " & vbLf & Query, MsgBoxStyle.Critical, "AVISO IMPORTANTE")
-            End If
-        End Try
-
-        Return Ds
-
-    End Function
-
     ' Los códigos van como texto: el servidor lo convierte al tipo de la columna.
     Private Function Valor_Parametro(ByVal Dato As Object) As Object
         If Dato Is Nothing OrElse Dato Is DBNull.Value Then Return DBNull.Value
@@ -125,7 +87,7 @@ Partial Module Datos
             Texto = Texto & " " & Cadena(Valores(I))
         Next
 
-        Ds = Sel_Parametros("SELECT " & Campos & " FROM " & Fic & Union & " WHERE " & Quita_and(Donde) & Orden, Valores)
+        Ds = Sel_Valores("", "SELECT " & Campos & " FROM " & Fic & Union & " WHERE " & Quita_and(Donde) & Orden, Array.ConvertAll(Valores, AddressOf Valor_Parametro))
 
         No_Existe = (Ds.Tables.Count = 0)
         If Not No_Existe Then No_Existe = (Ds.Tables(0).Rows.Count = 0)

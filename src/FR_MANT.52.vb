@@ -16,7 +16,7 @@ Partial Public Class FR_MANT
 #Region "********** CALCULOS **********"
 
 
-#If False Then ' DUPLICATE Texto_Sql: built copy is FR_MANT.63.vb:221-224 (see duplicates.md)
+#If False Then ' DUPLICATE Texto_Sql: built copy is FR_MANT.63.vb:221-224 (see README.md)
     ''' <summary>
     ''' Doubles single quotes so the value can sit inside a quoted SQL literal; it is only valid
     ''' between quotes. Nothing and DBNull both come back as an empty string.

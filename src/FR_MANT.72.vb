@@ -254,7 +254,7 @@ otra_linea_con_otro_lote:
         Rnormal()
     End Sub
 
-#If False Then ' DUPLICATE Texto_Sql: built copy is FR_MANT.63.vb:221-224 (see duplicates.md)
+#If False Then ' DUPLICATE Texto_Sql: built copy is FR_MANT.63.vb:221-224 (see README.md)
     ''' <summary>
     ''' Doubling single quotes lets the value sit inside a quoted SQL literal. Prefixing "" makes
     ''' Nothing concatenate as empty text.
