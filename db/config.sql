@@ -360,25 +360,26 @@ INSERT INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 
 -- The tool bar of the maintenance screens: FR_MANT looks these buttons up by name (Tb_Consulta,
 -- Boton_Click: HER-BUS search, HER-ACE accept, HER-CAN cancel, HER-ALT add, HER-MOD modify, HER-BAJ
--- delete, HER-GRA save, HER-PRI/ANT/SIG/ULT move, HER-IMP/IM1/IM2 print, HER-AYU help, HER-SAL leave).
+-- delete, HER-GRA save, HER-ENV send back, HER-PRI/ANT/SIG/ULT move, HER-IMP/IM1/IM2 print, HER-AYU help, HER-SAL leave).
 CREATE TEMPORARY TABLE BARRA (NOMBOT VARCHAR(50), ORDBOT INT, POXBOT INT, TXTBOT VARCHAR(200), DEFBOT TEXT);
 INSERT INTO BARRA VALUES
 ('HER-BUS', 1, 5, 'Buscar', 'Buscar (F4)'),
-('HER-ACE', 2, 65, 'Aceptar', 'Aceptar la búsqueda (F5)'),
-('HER-CAN', 3, 125, 'Cancelar', 'Cancelar'),
-('HER-ALT', 4, 185, 'Altas', 'Crear (F7)'),
-('HER-MOD', 5, 245, 'Modificar', 'Modificar (F9)'),
-('HER-BAJ', 6, 305, 'Bajas', 'Borrar (F8)'),
-('HER-GRA', 7, 365, 'Grabar', 'Grabar (F10)'),
-('HER-PRI', 8, 445, 'Primero', 'Primer registro'),
-('HER-ANT', 9, 505, 'Anterior', 'Registro anterior'),
-('HER-SIG', 10, 565, 'Siguiente', 'Registro siguiente'),
-('HER-ULT', 11, 625, 'Último', 'Último registro'),
-('HER-IMP', 12, 705, 'Imprimir', 'Imprimir la búsqueda'),
-('HER-IM1', 13, 765, 'Ficha', 'Imprimir la ficha'),
-('HER-IM2', 14, 825, 'Informes', 'Otros informes'),
-('HER-AYU', 15, 885, 'Ayuda', 'Ayuda (F1)'),
-('HER-SAL', 16, 945, 'Salir', 'Salir (Esc)');
+('HER-ACE', 2, 63, 'Aceptar', 'Aceptar la búsqueda (F5)'),
+('HER-CAN', 3, 121, 'Cancelar', 'Cancelar'),
+('HER-ALT', 4, 179, 'Altas', 'Crear (F7)'),
+('HER-MOD', 5, 237, 'Modificar', 'Modificar (F9)'),
+('HER-BAJ', 6, 295, 'Bajas', 'Borrar (F8)'),
+('HER-GRA', 7, 353, 'Grabar', 'Grabar (F10)'),
+('HER-ENV', 8, 411, 'Enviar', 'Enviar el registro a la pantalla que abrió ésta (F12)'),
+('HER-PRI', 9, 469, 'Primero', 'Primer registro'),
+('HER-ANT', 10, 527, 'Anterior', 'Registro anterior'),
+('HER-SIG', 11, 585, 'Siguiente', 'Registro siguiente'),
+('HER-ULT', 12, 643, 'Último', 'Último registro'),
+('HER-IMP', 13, 701, 'Imprimir', 'Imprimir la búsqueda'),
+('HER-IM1', 14, 759, 'Ficha', 'Imprimir la ficha'),
+('HER-IM2', 15, 817, 'Informes', 'Otros informes'),
+('HER-AYU', 16, 875, 'Ayuda', 'Ayuda (F1)'),
+('HER-SAL', 17, 933, 'Salir', 'Salir (Esc)');
 
 -- PRINCIPAL: the main screen, one button per screen of the program's jobs (ENLBOT opens it).
 INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, POSFRM, LISFRM) VALUES ('PRINCIPAL', 'Prinerex', 1000, 700, '1', 'N');
@@ -398,8 +399,8 @@ INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT,
 -- M-ART: articles. Tab 1 the list (SELFRM/NSEFRM/TSEFRM: columns, titles, widths), tab 2 the record.
 INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
   TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
-('M-ART', 'Artículos', 'ART', 'artículo', 'artículos', 1000, 700, 2, 1, 5, 5, 985, 610,
-  'M', 'Lista', 'Ficha', 'S', 1, 5, 5, 965, 570,
+('M-ART', 'Artículos', 'ART', 'artículo', 'artículos', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Ficha', 'S', 1, 5, 5, 965, 520,
   'CODART|DESART|FAMART|PV1ART|IVAART|EANART', 'Código|Descripción|Familia|P.V.P.|IVA|Código de barras', '120|400|70|100|50|150', 'CODART', '1');
 INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT) VALUES
 ('M-ART', 'CODART', 2, 1, 'Código del artículo', 200, 30, 150, 25, 15, 'A', 'M', 'S'),
@@ -420,5 +421,235 @@ INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL,
 ('M-ART', 'L_UPCART', 2, 7, 20, 240, 170, 25, 'Último precio compra', 'S'),
 ('M-ART', 'L_PROART', 2, 8, 20, 275, 170, 25, 'Proveedor', 'S');
 INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT)
-  SELECT 'M-ART', NOMBOT, 0, ORDBOT, POXBOT, 625, 58, 40, TXTBOT, DEFBOT, 'S' FROM BARRA;
+  SELECT 'M-ART', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S' FROM BARRA;
 
+-- M-CLI: customers.
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-CLI', 'Clientes', 'CLI', 'cliente', 'clientes', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Ficha', 'S', 1, 5, 5, 965, 520,
+  'CODCLI|NOMCLI|RZSCLI|CIFCLI|POBCLI|TELCLI', 'Código|Nombre|Razón social|NIF|Población|Teléfono', '70|220|250|110|150|120', 'CODCLI', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT) VALUES
+('M-CLI', 'CODCLI', 2, 1, 'Código del cliente', 200, 30, 100, 25, 6, 'N', '0', 'S'),
+('M-CLI', 'NOMCLI', 2, 2, 'Nombre comercial', 200, 65, 500, 25, 50, 'A', 'M', 'S'),
+('M-CLI', 'RZSCLI', 2, 3, 'Razón social', 200, 100, 500, 25, 50, 'A', 'M', 'S'),
+('M-CLI', 'CIFCLI', 2, 4, 'NIF', 200, 135, 200, 25, 20, 'A', 'M', 'S'),
+('M-CLI', 'DIRCLI', 2, 5, 'Dirección', 200, 170, 500, 25, 100, 'A', 'M', 'S'),
+('M-CLI', 'POBCLI', 2, 6, 'Población', 200, 205, 300, 25, 35, 'A', 'M', 'S'),
+('M-CLI', 'CPOCLI', 2, 7, 'Código postal', 200, 240, 100, 25, 8, 'A', 'M', 'S'),
+('M-CLI', 'PROCLI', 2, 8, 'Provincia', 200, 275, 300, 25, 35, 'A', 'M', 'S'),
+('M-CLI', 'TELCLI', 2, 9, 'Teléfono', 200, 310, 200, 25, 30, 'A', 'M', 'S'),
+('M-CLI', 'EMACLI', 2, 10, 'Correo electrónico', 200, 345, 400, 25, 150, 'A', '', 'S'),
+('M-CLI', 'FPACLI', 2, 11, 'Forma de pago', 200, 380, 80, 25, 4, 'N', '0', 'S'),
+('M-CLI', 'AGECLI', 2, 12, 'Agente', 200, 415, 80, 25, 4, 'N', '0', 'S'),
+('M-CLI', 'IVACLI', 2, 13, 'Lleva IVA (S/N)', 200, 450, 40, 25, 1, 'A', 'M', 'S'),
+('M-CLI', 'REQCLI', 2, 14, 'Recargo de equivalencia (S/N)', 200, 485, 40, 25, 1, 'A', 'M', 'S'),
+('M-CLI', 'BLQCLI', 2, 15, 'Bloqueado (S/N)', 200, 520, 40, 25, 1, 'A', 'M', 'S');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL)
+  SELECT 'M-CLI', CONCAT('L_', NOMTXT), 2, ORDTXT, 20, POYTXT, 170, 25, TXTTXT, 'S' FROM TXT WHERE FRMTXT = 'M-CLI';
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT)
+  SELECT 'M-CLI', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S' FROM BARRA;
+
+-- M-PRO: suppliers.
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-PRO', 'Proveedores', 'PRO', 'proveedor', 'proveedores', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Ficha', 'S', 1, 5, 5, 965, 520,
+  'CODPRO|NOMPRO|RZSPRO|CIFPRO|POBPRO|TELPRO', 'Código|Nombre|Razón social|NIF|Población|Teléfono', '70|220|250|110|150|120', 'CODPRO', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT) VALUES
+('M-PRO', 'CODPRO', 2, 1, 'Código del proveedor', 200, 30, 100, 25, 6, 'N', '0', 'S'),
+('M-PRO', 'NOMPRO', 2, 2, 'Nombre comercial', 200, 65, 500, 25, 50, 'A', 'M', 'S'),
+('M-PRO', 'RZSPRO', 2, 3, 'Razón social', 200, 100, 500, 25, 50, 'A', 'M', 'S'),
+('M-PRO', 'CIFPRO', 2, 4, 'NIF', 200, 135, 200, 25, 20, 'A', 'M', 'S'),
+('M-PRO', 'DIRPRO', 2, 5, 'Dirección', 200, 170, 500, 25, 100, 'A', 'M', 'S'),
+('M-PRO', 'POBPRO', 2, 6, 'Población', 200, 205, 300, 25, 35, 'A', 'M', 'S'),
+('M-PRO', 'CPOPRO', 2, 7, 'Código postal', 200, 240, 100, 25, 8, 'A', 'M', 'S'),
+('M-PRO', 'PROPRO', 2, 8, 'Provincia', 200, 275, 300, 25, 35, 'A', 'M', 'S'),
+('M-PRO', 'TELPRO', 2, 9, 'Teléfono', 200, 310, 200, 25, 30, 'A', 'M', 'S'),
+('M-PRO', 'EMAPRO', 2, 10, 'Correo electrónico', 200, 345, 400, 25, 150, 'A', '', 'S'),
+('M-PRO', 'FPAPRO', 2, 11, 'Forma de pago', 200, 380, 80, 25, 4, 'N', '0', 'S'),
+('M-PRO', 'BLQPRO', 2, 12, 'Bloqueado (S/N)', 200, 415, 40, 25, 1, 'A', 'M', 'S');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL)
+  SELECT 'M-PRO', CONCAT('L_', NOMTXT), 2, ORDTXT, 20, POYTXT, 170, 25, TXTTXT, 'S' FROM TXT WHERE FRMTXT = 'M-PRO';
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT)
+  SELECT 'M-PRO', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S' FROM BARRA;
+
+-- M-PAR: parameters, the list and the record on one tab (FR_MANT handles M-PAR's texts on tab 1).
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-PAR', 'Parámetros', 'PAR', 'parámetro', 'parámetros', 1000, 700, 1, 1, 5, 5, 985, 560,
+  'M', 'Parámetros', 'S', 1, 5, 5, 965, 320,
+  'USUPAR|CODPAR|NOMPAR|VALPAR|CATPAR', 'Usuario|Parámetro|Descripción|Valor|Categoría', '90|130|420|220|80', 'CATPAR,CODPAR_ESP', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT) VALUES
+('M-PAR', 'USUPAR', 1, 1, 'Usuario o grupo (XTODOS: todos)', 150, 345, 120, 25, 10, 'A', 'M', 'S'),
+('M-PAR', 'CODPAR', 1, 2, 'Código del parámetro', 150, 380, 200, 25, 20, 'A', 'M', 'S'),
+('M-PAR', 'NOMPAR', 1, 3, 'Descripción', 150, 415, 600, 25, 150, 'A', '', 'S'),
+('M-PAR', 'VALPAR', 1, 4, 'Valor', 150, 450, 600, 25, 300, 'A', '', 'S'),
+('M-PAR', 'CATPAR', 1, 5, 'Categoría', 150, 485, 100, 25, 5, 'A', 'M', 'S');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('M-PAR', 'L_USUPAR', 1, 1, 20, 345, 120, 25, 'Usuario', 'S'),
+('M-PAR', 'L_CODPAR', 1, 2, 20, 380, 120, 25, 'Parámetro', 'S'),
+('M-PAR', 'L_NOMPAR', 1, 3, 20, 415, 120, 25, 'Descripción', 'S'),
+('M-PAR', 'L_VALPAR', 1, 4, 20, 450, 120, 25, 'Valor', 'S'),
+('M-PAR', 'L_CATPAR', 1, 5, 20, 485, 120, 25, 'Categoría', 'S');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT)
+  SELECT 'M-PAR', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S' FROM BARRA;
+
+-- M-CAC: customer delivery notes, with their lines (grid DAC on the record's tab: CONLIS pairs each
+-- line column with the header field it takes its value from; the LISTXT DAC texts edit a line).
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-CAC', 'Albaranes de clientes', 'CAC', 'albarán', 'albaranes', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Albarán', 'S', 1, 5, 5, 965, 520,
+  'DOCCAC|TIPCAC|NUMCAC|FECCAC|CLICAC|ESTCAC|TOTCAC', 'Doc.|Tipo|Número|Fecha|Cliente|Estado|Total', '60|50|90|110|80|60|110', 'DOCCAC,TIPCAC,NUMCAC', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT) VALUES
+('M-CAC', 'DOCCAC', 2, 1, 'Documento (ALB albarán, TIC ticket)', 120, 20, 60, 25, 3, 'A', 'M', 'S', 'ALB', '', ''),
+('M-CAC', 'TIPCAC', 2, 2, 'Tipo', 250, 20, 40, 25, 1, 'A', 'M', 'S', '0', '', ''),
+('M-CAC', 'NUMCAC', 2, 3, 'Número', 380, 20, 100, 25, 7, 'N', '0', 'S', '', '', ''),
+('M-CAC', 'FECCAC', 2, 4, 'Fecha', 580, 20, 120, 25, 10, 'F', '', 'S', '!HOY', '', ''),
+('M-CAC', 'CLICAC', 2, 5, 'Cliente', 120, 55, 80, 25, 6, 'N', '0', 'S', '', '', ''),
+('M-CAC', 'FPACAC', 2, 6, 'Forma de pago', 380, 55, 60, 25, 4, 'N', '0', 'S', '1', '', ''),
+('M-CAC', 'AGECAC', 2, 7, 'Agente', 580, 55, 60, 25, 4, 'N', '0', 'S', '1', '', ''),
+('M-CAC', 'DIECAC', 2, 8, 'Dirección de entrega', 780, 55, 60, 25, 4, 'N', '0', 'S', '1', '', ''),
+('M-CAC', 'ESTCAC', 2, 9, 'Estado (P pendiente, X facturado)', 120, 90, 40, 25, 1, 'A', 'M', 'S', 'P', '', ''),
+('M-CAC', 'TOTCAC', 2, 10, 'Total', 780, 90, 120, 25, 12, 'N', '2', 'S', '', '', ''),
+('M-CAC', 'DOCDAC', 2, 11, 'Documento de la línea', 10, 10, 10, 10, 3, 'A', 'M', 'S', '', 'DAC', 'N'),
+('M-CAC', 'TIPDAC', 2, 12, 'Tipo de la línea', 10, 10, 10, 10, 1, 'A', 'M', 'S', '', 'DAC', 'N'),
+('M-CAC', 'CDCDAC', 2, 13, 'Número de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '', 'DAC', 'N'),
+('M-CAC', 'LINDAC', 2, 14, 'Línea', 20, 495, 50, 25, 4, 'N', '0', 'S', '', 'DAC', ''),
+('M-CAC', 'CODDAC', 2, 15, 'Artículo', 80, 495, 120, 25, 15, 'A', 'M', 'S', '', 'DAC', ''),
+('M-CAC', 'DESDAC', 2, 16, 'Descripción', 210, 495, 350, 25, 50, 'A', 'M', 'S', '', 'DAC', ''),
+('M-CAC', 'CANDAC', 2, 17, 'Cantidad', 570, 495, 90, 25, 10, 'N', '3', 'S', '', 'DAC', ''),
+('M-CAC', 'PREDAC', 2, 18, 'Precio', 670, 495, 100, 25, 12, 'N', '2', 'S', '', 'DAC', ''),
+('M-CAC', 'TOTDAC', 2, 19, 'Importe', 780, 495, 120, 25, 12, 'N', '2', 'S', '', 'DAC', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('M-CAC', 'L_DOCCAC', 2, 1, 20, 20, 95, 25, 'Documento', 'S'),
+('M-CAC', 'L_TIPCAC', 2, 2, 190, 20, 55, 25, 'Tipo', 'S'),
+('M-CAC', 'L_NUMCAC', 2, 3, 300, 20, 75, 25, 'Número', 'S'),
+('M-CAC', 'L_FECCAC', 2, 4, 500, 20, 75, 25, 'Fecha', 'S'),
+('M-CAC', 'L_CLICAC', 2, 5, 20, 55, 95, 25, 'Cliente', 'S'),
+('M-CAC', 'L_FPACAC', 2, 6, 250, 55, 125, 25, 'Forma de pago', 'S'),
+('M-CAC', 'L_AGECAC', 2, 7, 500, 55, 75, 25, 'Agente', 'S'),
+('M-CAC', 'L_DIECAC', 2, 8, 660, 55, 115, 25, 'Dir. entrega', 'S'),
+('M-CAC', 'L_ESTCAC', 2, 9, 20, 90, 95, 25, 'Estado', 'S'),
+('M-CAC', 'L_TOTCAC', 2, 10, 660, 90, 115, 25, 'Total', 'S');
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, ULTLIS) VALUES
+('M-CAC', 'DAC', 'DAC', 1, 10, 125, 950, 360, 2,
+  'DOCDAC|TIPDAC|CDCDAC|LINDAC|CODDAC|DESDAC|CANDAC|PREDAC|TOTDAC', 'Doc.|Tipo|Número|Línea|Artículo|Descripción|Cantidad|Precio|Importe',
+  '0|0|0|50|120|350|90|100|120', 'DOCDAC|''@DOCCAC''|TIPDAC|''@TIPCAC''|CDCDAC|@NUMCAC', 'LINDAC', 'S', 'TOTDAC');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT)
+  SELECT 'M-CAC', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S' FROM BARRA;
+
+-- TPV-TAC: the point of sale. Tab 1 the tickets (CAC, document TIC); tab 2 the sale: the families
+-- (grid FAM) and articles (grid ART) to pick from, the ticket's lines (grid DAC), the quantity to sell
+-- (CANTIDAD) and the total. A new ticket starts with Altas.
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, CONFRM, POSFRM) VALUES
+('TPV-TAC', 'Punto de venta', 'CAC', 'ticket', 'tickets', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Tickets', 'Venta', 'S', 1, 5, 5, 965, 520,
+  'DOCCAC|TIPCAC|NUMCAC|FECCAC|CLICAC|TOTCAC', 'Doc.|Tipo|Ticket|Fecha|Cliente|Total', '60|50|90|110|80|110', 'NUMCAC', 'DOCCAC = ''TIC''', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT) VALUES
+('TPV-TAC', 'DOCCAC', 2, 1, 'Documento', 90, 10, 60, 25, 3, 'A', 'M', 'S', 'TIC', '', ''),
+('TPV-TAC', 'TIPCAC', 2, 2, 'Tipo', 160, 10, 40, 25, 1, 'A', 'M', 'S', '0', '', ''),
+('TPV-TAC', 'NUMCAC', 2, 3, 'Número de ticket', 320, 10, 100, 25, 7, 'N', '0', 'S', '', '', ''),
+('TPV-TAC', 'FECCAC', 2, 4, 'Fecha', 500, 10, 120, 25, 10, 'F', '', 'S', '!HOY', '', ''),
+('TPV-TAC', 'CLICAC', 2, 5, 'Cliente', 720, 10, 80, 25, 6, 'N', '0', 'S', '1', '', ''),
+('TPV-TAC', 'FPACAC', 2, 6, 'Forma de pago', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', '', 'N'),
+('TPV-TAC', 'AGECAC', 2, 7, 'Agente', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', '', 'N'),
+('TPV-TAC', 'DIECAC', 2, 8, 'Dirección de entrega', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', '', 'N'),
+('TPV-TAC', 'ESTCAC', 2, 9, 'Estado', 10, 10, 10, 10, 1, 'A', 'M', 'S', 'P', '', 'N'),
+('TPV-TAC', 'TOTCAC', 2, 10, 'Total del ticket', 800, 480, 150, 40, 12, 'N', '2', 'S', '', '', ''),
+('TPV-TAC', 'CANTIDAD', 2, 11, 'Cantidad a vender', 610, 480, 120, 40, 10, 'N', '3', 'S', '1', '', ''),
+('TPV-TAC', 'CODFAM', 2, 12, 'Familia', 10, 10, 10, 10, 4, 'N', '0', 'S', '', 'FAM', 'N'),
+('TPV-TAC', 'NOMFAM', 2, 13, 'Nombre de la familia', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', 'FAM', 'N'),
+('TPV-TAC', 'CODART', 2, 14, 'Artículo', 10, 10, 10, 10, 15, 'A', 'M', 'S', '', 'ART', 'N'),
+('TPV-TAC', 'DESART', 2, 15, 'Descripción del artículo', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', 'ART', 'N'),
+('TPV-TAC', 'PV1ART', 2, 16, 'Precio del artículo', 10, 10, 10, 10, 12, 'N', '2', 'S', '', 'ART', 'N'),
+('TPV-TAC', 'DOCDAC', 2, 17, 'Documento de la línea', 10, 10, 10, 10, 3, 'A', 'M', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'TIPDAC', 2, 18, 'Tipo de la línea', 10, 10, 10, 10, 1, 'A', 'M', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'CDCDAC', 2, 19, 'Ticket de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'LINDAC', 2, 20, 'Línea', 10, 10, 10, 10, 4, 'N', '0', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'CODDAC', 2, 21, 'Artículo de la línea', 10, 10, 10, 10, 15, 'A', 'M', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'DESDAC', 2, 22, 'Descripción de la línea', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'CANDAC', 2, 23, 'Cantidad de la línea', 10, 10, 10, 10, 10, 'N', '3', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'PREDAC', 2, 24, 'Precio de la línea', 10, 10, 10, 10, 12, 'N', '2', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'TOTDAC', 2, 25, 'Importe de la línea', 10, 10, 10, 10, 12, 'N', '2', 'S', '', 'DAC', 'N');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('TPV-TAC', 'L_DOCCAC', 2, 1, 10, 10, 75, 25, 'Ticket', 'S'),
+('TPV-TAC', 'L_NUMCAC', 2, 2, 240, 10, 75, 25, 'Número', 'S'),
+('TPV-TAC', 'L_FECCAC', 2, 3, 430, 10, 65, 25, 'Fecha', 'S'),
+('TPV-TAC', 'L_CLICAC', 2, 4, 640, 10, 75, 25, 'Cliente', 'S'),
+('TPV-TAC', 'L_CANTIDAD', 2, 5, 610, 450, 120, 25, 'Cantidad', 'S'),
+('TPV-TAC', 'L_TOTCAC', 2, 6, 800, 450, 150, 25, 'Total', 'S');
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, INSLIS) VALUES
+('TPV-TAC', 'FAM', 'FAM', 1, 10, 50, 200, 390, 2, 'CODFAM|NOMFAM', 'Fam.|Familia', '40|140', '', 'CODFAM', 'S', 'N'),
+('TPV-TAC', 'ART', 'ART', 2, 220, 50, 380, 390, 2, 'CODART|DESART|PV1ART|FAMART', 'Código|Artículo|Precio|Fam.', '70|200|70|0', '', 'FAMART,CODART', 'S', 'N'),
+('TPV-TAC', 'DAC', 'DAC', 3, 610, 50, 360, 390, 2,
+  'DOCDAC|TIPDAC|CDCDAC|LINDAC|CODDAC|DESDAC|CANDAC|PREDAC|TOTDAC', 'Doc.|Tipo|Número|Lín.|Art.|Descripción|Cant.|Precio|Importe',
+  '0|0|0|30|50|120|50|50|55', 'DOCDAC|''@DOCCAC''|TIPDAC|''@TIPCAC''|CDCDAC|@NUMCAC', 'LINDAC', 'S', '');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT)
+  SELECT 'TPV-TAC', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S' FROM BARRA;
+
+-- M-CFGTAR: scheduled tasks (Carga_Tareas reads the active ones for the user or XTODOS; the main screen
+-- runs their ACCCFGTAR actions from FEICFGTAR to FEFCFGTAR, between HINCFGTAR and HFICFGTAR, every
+-- CADCFGTAR).
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-CFGTAR', 'Tareas programadas', 'CFGTAR', 'tarea', 'tareas', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Tarea', 'S', 1, 5, 5, 965, 520,
+  'USUCFGTAR|NOMCFGTAR|DESCFGTAR|ACTCFGTAR|FULCFGTAR|CONCFGTAR', 'Usuario|Tarea|Descripción|Activa|Última vez|Veces', '100|200|350|60|110|70',
+  'USUCFGTAR,NOMCFGTAR', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT) VALUES
+('M-CFGTAR', 'USUCFGTAR', 2, 1, 'Usuario (XTODOS: todos)', 200, 20, 120, 25, 10, 'A', 'M', 'S', 'XTODOS'),
+('M-CFGTAR', 'NOMCFGTAR', 2, 2, 'Nombre de la tarea', 200, 55, 400, 25, 35, 'A', 'M', 'S', ''),
+('M-CFGTAR', 'DESCFGTAR', 2, 3, 'Descripción', 200, 90, 600, 25, 65, 'A', '', 'S', ''),
+('M-CFGTAR', 'ACTCFGTAR', 2, 4, 'Activa (S/N)', 200, 125, 40, 25, 1, 'A', 'M', 'S', 'S'),
+('M-CFGTAR', 'FEICFGTAR', 2, 5, 'Desde el día', 200, 160, 120, 25, 10, 'F', '', 'S', ''),
+('M-CFGTAR', 'FEFCFGTAR', 2, 6, 'Hasta el día', 500, 160, 120, 25, 10, 'F', '', 'S', ''),
+('M-CFGTAR', 'HINCFGTAR', 2, 7, 'Desde la hora (hh,mm)', 200, 195, 80, 25, 5, 'N', '2', 'S', ''),
+('M-CFGTAR', 'HFICFGTAR', 2, 8, 'Hasta la hora (hh,mm)', 500, 195, 80, 25, 5, 'N', '2', 'S', ''),
+('M-CFGTAR', 'CADCFGTAR', 2, 9, 'Cada (minutos)', 200, 230, 80, 25, 6, 'N', '2', 'S', ''),
+('M-CFGTAR', 'SEMCFGTAR', 2, 10, 'Día de la semana (1 lunes .. 7 domingo)', 500, 230, 40, 25, 1, 'A', '', 'S', ''),
+('M-CFGTAR', 'DIACFGTAR', 2, 11, 'Día del mes', 800, 230, 50, 25, 2, 'N', '0', 'S', ''),
+('M-CFGTAR', 'ACCCFGTAR', 2, 12, 'Acciones', 200, 265, 700, 150, 9999, 'M', '', 'S', ''),
+('M-CFGTAR', 'FULCFGTAR', 2, 13, 'Última vez', 200, 430, 120, 25, 10, 'F', '', 'S', ''),
+('M-CFGTAR', 'HULCFGTAR', 2, 14, 'Hora de la última vez', 500, 430, 80, 25, 5, 'N', '2', 'S', ''),
+('M-CFGTAR', 'CONCFGTAR', 2, 15, 'Veces que se ha hecho', 800, 430, 80, 25, 8, 'N', '0', 'S', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('M-CFGTAR', 'L_USUCFGTAR', 2, 1, 20, 20, 170, 25, 'Usuario', 'S'),
+('M-CFGTAR', 'L_NOMCFGTAR', 2, 2, 20, 55, 170, 25, 'Tarea', 'S'),
+('M-CFGTAR', 'L_DESCFGTAR', 2, 3, 20, 90, 170, 25, 'Descripción', 'S'),
+('M-CFGTAR', 'L_ACTCFGTAR', 2, 4, 20, 125, 170, 25, 'Activa', 'S'),
+('M-CFGTAR', 'L_FEICFGTAR', 2, 5, 20, 160, 170, 25, 'Desde el día', 'S'),
+('M-CFGTAR', 'L_FEFCFGTAR', 2, 6, 360, 160, 130, 25, 'Hasta el día', 'S'),
+('M-CFGTAR', 'L_HINCFGTAR', 2, 7, 20, 195, 170, 25, 'Desde la hora', 'S'),
+('M-CFGTAR', 'L_HFICFGTAR', 2, 8, 360, 195, 130, 25, 'Hasta la hora', 'S'),
+('M-CFGTAR', 'L_CADCFGTAR', 2, 9, 20, 230, 170, 25, 'Cada (minutos)', 'S'),
+('M-CFGTAR', 'L_SEMCFGTAR', 2, 10, 360, 230, 130, 25, 'Día de la semana', 'S'),
+('M-CFGTAR', 'L_DIACFGTAR', 2, 11, 660, 230, 130, 25, 'Día del mes', 'S'),
+('M-CFGTAR', 'L_ACCCFGTAR', 2, 12, 20, 265, 170, 25, 'Acciones', 'S'),
+('M-CFGTAR', 'L_FULCFGTAR', 2, 13, 20, 430, 170, 25, 'Última vez', 'S'),
+('M-CFGTAR', 'L_HULCFGTAR', 2, 14, 360, 430, 130, 25, 'A las', 'S'),
+('M-CFGTAR', 'L_CONCFGTAR', 2, 15, 660, 430, 130, 25, 'Veces', 'S');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT)
+  SELECT 'M-CFGTAR', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S' FROM BARRA;
+
+-- U-ACERCADE: about the program. MODCONFIG holds the date of the screens' last update (FtpBraletro
+-- writes it); the other texts take their value when the screen opens (DEFTXT).
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES
+('U-ACERCADE', 'Acerca de Prinerex', 700, 450, 0, 'U', 'N', '1');
+INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL, FTALBL, FTILBL) VALUES
+('U-ACERCADE', 'PROGRAMA', 1, 30, 20, 640, 40, 'Prinerex', 'S', 18, '1'),
+('U-ACERCADE', 'L_EMPRESA', 2, 30, 90, 200, 25, 'Empresa', 'S', 0, ''),
+('U-ACERCADE', 'L_USUARIO', 3, 30, 125, 200, 25, 'Usuario', 'S', 0, ''),
+('U-ACERCADE', 'L_VERSIONBD', 4, 30, 160, 200, 25, 'Versión de la base de datos', 'S', 0, ''),
+('U-ACERCADE', 'L_FECHA', 5, 30, 195, 200, 25, 'Fecha', 'S', 0, ''),
+('U-ACERCADE', 'L_MODCONFIG', 6, 30, 230, 200, 25, 'Configuración de pantallas', 'S', 0, '');
+INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, ACTTXT) VALUES
+('U-ACERCADE', 'EMPRESA', 1, 'Empresa', 250, 90, 400, 25, 100, 'A', '', 'S', '(FUN-SELECCIONA=SELECT VALPAR FROM PAR WHERE CODPAR = ''EMP01'' AND USUPAR = ''XTODOS'')', 'N'),
+('U-ACERCADE', 'USUARIO', 2, 'Usuario', 250, 125, 200, 25, 10, 'A', '', 'S', '!USUARIO', 'N'),
+('U-ACERCADE', 'VERSIONBD', 3, 'Versión de la base de datos', 250, 160, 200, 25, 10, 'A', '', 'S', '(FUN-SELECCIONA=SELECT VER FROM VERSION)', 'N'),
+('U-ACERCADE', 'FECHA', 4, 'Fecha', 250, 195, 200, 25, 10, 'A', '', 'S', '!HOY', 'N'),
+('U-ACERCADE', 'MODCONFIG', 5, 'Fecha de la configuración de pantallas', 250, 230, 200, 25, 30, 'A', '', 'S', '', 'N');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
+('U-ACERCADE', 'HER-SAL', 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S');

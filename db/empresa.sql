@@ -1363,6 +1363,12 @@ INSERT INTO DAC (DOCDAC, TIPDAC, CDCDAC, LINDAC, CODDAC, DESDAC, CANDAC, PREDAC,
 ('ALB', '0', 1, 2, '0003', 'AGUA MINERAL 1,5 L', 5, 0.65, 3.25, '2', 1),
 ('ALB', '0', 1, 3, '0005', 'DETERGENTE 3 L', 1, 6.50, 6.50, '1', 1);
 
+-- A scheduled task, switched off (M-CFGTAR).
+INSERT INTO CFGTAR (USUCFGTAR, NOMCFGTAR, DESCFGTAR, ACTCFGTAR, FEICFGTAR, FEFCFGTAR, HINCFGTAR, HFICFGTAR, CADCFGTAR, SEMCFGTAR,
+  DIACFGTAR, ACCCFGTAR, FULCFGTAR, HULCFGTAR, CONCFGTAR) VALUES
+('XTODOS', 'PURGA PUESTOS', 'Borra los puestos que no han entrado en un año', 'N', '2026-01-01', '2030-12-31', 2.00, 3.00, 1440, '',
+  0, '(FUN-INSTRUCSQL=DELETE FROM PTOS WHERE FEUPTOS < GETDATE() - 365)', NULL, 0, 0);
+
 -- ---------------------------------------------------------------------------------------------------
 -- Stored procedures that module Datos calls by name (Datos.6.vb) and the functions the program's SQL
 -- calls (DBO.FN_x). The stand-in runs an RPC by name as CALL with the parameters matched by name

@@ -4,8 +4,9 @@
 #  cupsd     a scheduler of its own, config and spool in $PRINEREX_CUPS (default /var/tmp/prinerex-cups),
 #            listening only on the socket $PRINEREX_CUPS/cups.sock; CUPS_SERVER is exported to it, so
 #            the programs started from this shell (lpstat, mono) use it.
-#  Queue     PRINEREX, the default printer: a raw queue whose device is a file, so each job's PostScript
-#            lands in $PRINEREX_CUPS/salida/PRINEREX.ps (overwritten by the next job).
+#  Queue     PRINEREX, the default printer: CUPS's generic PostScript printer whose device is a file, so
+#            each job's PostScript (one "%%Page:" per page) lands in $PRINEREX_CUPS/salida/PRINEREX.ps,
+#            overwritten by the next job. (A raw queue writes nothing to a file device.)
 #  Exported  CUPS_SERVER, PRINEREX_IMPRESORA (the queue's name), PRINEREX_IMPRESION (the output file).
 # Each step is skipped when it is already done or already running. Needs root (cupsd runs as root and
 # the file device writes as its user lp).
@@ -46,7 +47,6 @@ StateDir $datos/state
 ErrorLog $datos/log/error_log
 AccessLog $datos/log/access_log
 PageLog $datos/log/page_log
-PidFile $datos/cupsd.pid
 SystemGroup root
 EOF
     (setsid cupsd -c "$datos/cupsd.conf" -s "$datos/cups-files.conf" >>"$datos/log/cupsd.out" 2>&1 &)
@@ -57,7 +57,8 @@ EOF
   fi
 
   if ! lpstat -p PRINEREX >/dev/null 2>&1; then
-    lpadmin -p PRINEREX -E -v "file://$datos/salida/PRINEREX.ps" -D "Prinerex (fichero)" || {
+    lpadmin -p PRINEREX -E -v "file://$datos/salida/PRINEREX.ps" -m drv:///sample.drv/generic.ppd \
+            -D "Prinerex (fichero)" 2>/dev/null || {
       echo "cups.sh: no se pudo crear la cola PRINEREX (ver $datos/log/error_log)" >&2; return 1; }
     lpadmin -d PRINEREX
   fi

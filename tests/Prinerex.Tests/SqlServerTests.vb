@@ -1,0 +1,146 @@
+Imports Prinerex
+
+' Module Datos through the SQL Server stand-in (stubs/SqlServer, on MariaDB): Sel, Sql and Graba as the
+' program calls them, on the company database (PRINEREX_EMPRESA, a SOFYSSQL.TXT line).
+Public Class SqlServerTests
+
+    Public Sub New()
+        ' As an unattended run: no message box may stop a test.
+        Comun_Publico.Ejecutando_Tarea = True
+        Comun_Publico.Avisa_Error = False
+        Comun_Publico.Depura_Men = False
+        Comun_Publico.SqlServer = True
+        Datos.Conecta(Datos.Genera_Cnn(If(Environment.GetEnvironmentVariable("PRINEREX_EMPRESA"), "SQLSERVER|127.0.0.1,1433|EMP1|sa|clave"), ""))
+        ' Graba takes the key columns from Clv, as the start loads it from CONFIG's FIC (CLI: CODCLI).
+        If Comun_Publico.Clv Is Nothing Then Comun_Publico.Clv = New DataSet
+        If Comun_Publico.Clv.Tables.IndexOf("CLI") = -1 Then
+            Comun_Publico.Clv.Tables.Add(New DataTable("CLI"))
+            Comun_Publico.Clv.Tables("CLI").Columns.Add("CODCLI", GetType(String))
+        End If
+    End Sub
+
+    ' A customer saved as the screens save one: a row from New_row (SELECT * ... WHERE 1=0) given to
+    ' Graba "" (UPDATE ... IF @@ROWCOUNT = 0 INSERT, the date in the current culture), read with Sel,
+    ' saved again changed and unchanged (@@ROWCOUNT counts the rows found, so no second INSERT), and
+    ' deleted with Sql.
+    <Fact>
+    Public Sub Graba_Sel_Y_Sql_Dan_De_Alta_Leen_Modifican_Y_Borran()
+        Dim Grabado As Boolean, Ok As Boolean
+        Datos.Sql("DELETE FROM CLI WHERE CODCLI = 990101")
+        Try
+            Dim Fila As DataRow = Datos.New_row("CLI")
+            Version7.QuitarNulos(Fila, True, False, "")
+            Fila("CODCLI") = 990101
+            Fila("NOMCLI") = "CLIENTE D'ALTA"
+            Fila("DCOCLI") = 12.5D
+            Fila("FNACLI") = New Date(2024, 3, 5)
+            Datos.Graba("CLI", Fila, "", "", Grabado)
+            Assert.True(Grabado)
+
+            Dim Leida As DataRow = Datos.Sel("SELECT * FROM CLI WHERE CODCLI = 990101").Tables(0).Rows(0)
+            Assert.Equal("CLIENTE D'ALTA", Trim(Leida("NOMCLI")))
+            Assert.Equal(Of Object)(12.5D, Leida("DCOCLI"))
+            Assert.Equal(Of Object)(New Date(2024, 3, 5), Leida("FNACLI"))
+
+            Leida("NOMCLI") = "CLIENTE MODIFICADO"
+            Datos.Graba("CLI", Leida, "", "", Grabado)
+            Assert.True(Grabado)
+            Datos.Graba("CLI", Leida, "", "", Grabado)
+            Assert.True(Grabado)
+            Dim Ds As DataSet = Datos.Sel("SELECT NOMCLI FROM CLI WHERE CODCLI = 990101")
+            Assert.Equal(1, Ds.Tables(0).Rows.Count)
+            Assert.Equal("CLIENTE MODIFICADO", Trim(Ds.Tables(0).Rows(0)("NOMCLI")))
+
+            Assert.True(Datos.Sql("DELETE FROM CLI WHERE CODCLI = 990101", "", Ok, False))
+            Assert.Equal(0, Datos.Sel("SELECT CODCLI FROM CLI WHERE CODCLI = 990101").Tables(0).Rows.Count)
+        Finally
+            Datos.Sql("DELETE FROM CLI WHERE CODCLI = 990101")
+        End Try
+    End Sub
+
+    ' A failing statement reaches Datos as SqlClient's SqlException with SQL Server's text, and each entry
+    ' point tells its caller the way the callers test it: Sql gives Ok = False, Sel a DataSet with no
+    ' table, Graba Ha_grabado = False, and nothing is changed. With Avisa_Error off (a task) the error
+    ' only goes to the log.
+    <Fact>
+    Public Sub Sentencia_Erronea_Llega_Como_SqlException()
+        Dim Ok As Boolean = True, Grabado As Boolean = True
+        Dim Dir As String = Path.Combine(Path.GetTempPath(), "sqt-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Dir)
+        Comun_Publico.WsofysPath = Dir
+        Comun_Publico.Depura_Fic = True
+        Datos.Sql("DELETE FROM CLI WHERE CODCLI = 990201")
+        Datos.Sql("INSERT INTO CLI (CODCLI, NOMCLI) VALUES (990201, 'PRIMERO')")
+        Try
+            Assert.False(Datos.Sql("INSERT INTO CLI (CODCLI, NOMCLI) VALUES (990201, 'SEGUNDO')", "", Ok, False))
+            Assert.False(Ok)
+            Assert.Equal(0, Datos.Sel("SELECT NOMCLI FROM CLINOEXISTE WHERE CODCLI = 990201").Tables.Count)
+
+            Dim Fila As DataRow = Datos.Sel("SELECT * FROM CLI WHERE CODCLI = 990201").Tables(0).Rows(0)
+            Fila("NOMCLI") = "TERCERO"
+            Datos.Graba("CLI", Fila, "A", "", Grabado)
+            Assert.False(Grabado)
+            Fila("NOMCLI") = New String("X"c, 51)
+            Datos.Graba("CLI", Fila, "", "", Grabado)
+            Assert.False(Grabado)
+            Assert.Equal("PRIMERO", Trim(Datos.Sel("SELECT NOMCLI FROM CLI WHERE CODCLI = 990201").Tables(0).Rows(0)("NOMCLI")))
+
+            Dim Log As String = File.ReadAllText(Path.Combine(Dir, "DEPURA.TXT"))
+            Assert.Contains("System.Data.SqlClient.SqlException", Log)
+            Assert.Contains("Infracción de la restricción PRIMARY KEY", Log)
+            Assert.Contains("### Error function Sel ### SELECT NOMCLI FROM CLINOEXISTE", Log)
+            Assert.Contains("### Error sub Graba ### INSERT INTO CLI", Log)
+            Assert.Contains("se truncarían", Log)
+        Finally
+            Comun_Publico.Depura_Fic = False
+            Datos.Sql("DELETE FROM CLI WHERE CODCLI = 990201")
+            Directory.Delete(Dir, True)
+        End Try
+    End Sub
+
+    ' The T-SQL forms of the program's queries give SQL Server's answers: dd/mm/yyyy and dd-mm-yyyy dates
+    ' in a range under ISNULL(SUM()) (FR_MANT.67), the next line as 10+ISNULL(MAX(LINDAC),0) (Bizerba,
+    ' Dibal), TOP 1 with ORDER BY, + joining strings beside + adding numbers, and comparisons blind to
+    ' case and trailing blanks (Sel upper-cases every query that names CODPAR).
+    <Fact>
+    Public Sub Formas_TSql_Dan_Lo_Que_Da_SqlServer()
+        Dim Cac As String = "INSERT INTO CAC (DOCCAC, TIPCAC, NUMCAC, FECCAC, TOTCAC) VALUES ('ALB', '0', "
+        Datos.Sql("DELETE FROM CAC WHERE NUMCAC BETWEEN 990301 AND 990309")
+        Datos.Sql("DELETE FROM DAC WHERE CDCDAC = 990301")
+        Datos.Sql("DELETE FROM PAR WHERE CODPAR = 'SQLPRUEBA'")
+        Try
+            Datos.Sql(Cac & "990301, '15/02/2024', 1)")
+            Datos.Sql(Cac & "990302, '01/03/2024', 10)")
+            Datos.Sql(Cac & "990303, '05/03/2024 18:30:00', 100)")
+            Datos.Sql(Cac & "990304, '12/03/2024 10:30:00', 1000)")
+            Datos.Sql(Cac & "990305, '03/01/2024', 10000)")
+            Datos.Sql(Cac & "990306, '06-03-2024', 100000)")
+            Dim Rango As String = " AND NUMCAC BETWEEN 990301 AND 990309"
+            Assert.Equal(Of Object)(100110D, Datos.Sel("SELECT ISNULL(SUM(TOTCAC),0) FROM CAC WHERE FECCAC >= '01/03/2024' AND FECCAC <= '12/03/2024'" & Rango).Tables(0).Rows(0)(0))
+            Assert.Equal(0, Valor(Datos.Sel("SELECT ISNULL(SUM(TOTCAC),0) FROM CAC WHERE FECCAC >= '01/01/1990' AND FECCAC <= '31/01/1990'" & Rango).Tables(0).Rows(0)(0)))
+            Assert.Equal(Of Object)(New Date(2024, 3, 5, 18, 30, 0), Datos.Sel("SELECT FECCAC FROM CAC WHERE NUMCAC = 990303").Tables(0).Rows(0)(0))
+
+            Dim Linea As String = "SELECT 10+ISNULL(MAX(LINDAC),0) FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 990301"
+            Assert.Equal(10, Valor(Datos.Sel(Linea).Tables(0).Rows(0).Item(0)))
+            Datos.Sql("INSERT INTO DAC (DOCDAC, TIPDAC, CDCDAC, LINDAC) VALUES ('ALB', '0', 990301, 10)")
+            Assert.Equal(20, Valor(Datos.Sel(Linea).Tables(0).Rows(0).Item(0)))
+
+            Dim Ds As DataSet = Datos.Sel("SELECT TOP 1 NUMCAC FROM CAC WHERE TIPCAC = '0'" & Rango & " ORDER BY FECCAC DESC")
+            Assert.Equal(1, Ds.Tables(0).Rows.Count)
+            Assert.Equal(Of Object)(990304, Ds.Tables(0).Rows(0)("NUMCAC"))
+            Dim Fila As DataRow = Datos.Sel("SELECT DOCCAC + '/' + CAST(NUMCAC AS VARCHAR(10)) AS DOC, NUMCAC + 1 AS SIG FROM CAC WHERE NUMCAC = 990301").Tables(0).Rows(0)
+            Assert.Equal("ALB/990301", Fila("DOC"))
+            Assert.Equal(Of Object)(990302, Fila("SIG"))
+
+            Datos.Sql("INSERT INTO PAR (USUPAR, CODPAR, VALPAR) VALUES ('Prueba', 'SqlPrueba', 'Valor')")
+            Ds = Datos.Sel("SELECT VALPAR FROM PAR WHERE USUPAR = 'prueba ' AND CODPAR = 'sqlprueba'")
+            Assert.Equal("Valor", Trim(Ds.Tables(0).Rows(0)("VALPAR")))
+            Assert.Equal(1, Datos.Sel("SELECT CODPAR FROM PAR WHERE RTRIM(USUPAR) = 'PRUEBA' AND CODPAR = 'SQLPRUEBA'").Tables(0).Rows.Count)
+        Finally
+            Datos.Sql("DELETE FROM CAC WHERE NUMCAC BETWEEN 990301 AND 990309")
+            Datos.Sql("DELETE FROM DAC WHERE CDCDAC = 990301")
+            Datos.Sql("DELETE FROM PAR WHERE CODPAR = 'SQLPRUEBA'")
+        End Try
+    End Sub
+
+End Class
