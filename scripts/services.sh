@@ -1,6 +1,6 @@
 # Sourced by scripts/test.sh and scripts/start.sh: starts the database services the program talks to.
 #
-#  MariaDB   127.0.0.1:3306, its own data folder $PRINEREX_DB (default /var/tmp/prinerex-db, outside the
+#  MariaDB   127.0.0.1:3316, its own data folder $PRINEREX_DB (default /var/tmp/prinerex-db, outside the
 #            checkout), created on first use with lower_case_table_names=1 (the code writes table names in
 #            any case) and the collation utf8mb4_uca1400_spanish_as_ci (compares as SQL Server's
 #            Modern_Spanish_CI_AS: case-insensitive, trailing blanks ignored).
@@ -24,7 +24,7 @@ prinerex_servicios() {
 datadir=$datos/data
 socket=$sock
 pid-file=$datos/mysqld.pid
-port=3306
+port=3316
 bind-address=127.0.0.1
 lower_case_table_names=1
 character_set_server=utf8mb4
@@ -41,12 +41,14 @@ EOF
       mariadb-admin --no-defaults --socket="$sock" -u "$(id -un)" ping >/dev/null 2>&1 && break
       sleep 1
     done
+    if ! mariadb-admin --no-defaults --socket="$sock" -u "$(id -un)" ping >/dev/null 2>&1; then
+      echo "services.sh: MariaDB no arranca (¿otro servidor en el puerto 3316?); ver $datos/mariadb.err" >&2
+      return 1
+    fi
   fi
 
   local sql="mariadb --no-defaults --socket=$sock -u $(id -un)"
-  $sql -e "CREATE USER IF NOT EXISTS 'sa'@'127.0.0.1' IDENTIFIED BY 'clave';
-           CREATE USER IF NOT EXISTS 'sa'@'localhost' IDENTIFIED BY 'clave';
-           GRANT ALL PRIVILEGES ON *.* TO 'sa'@'127.0.0.1'; GRANT ALL PRIVILEGES ON *.* TO 'sa'@'localhost';"
+  $sql -e "CREATE USER IF NOT EXISTS 'sa'@'127.0.0.1' IDENTIFIED BY 'clave'; GRANT ALL PRIVILEGES ON *.* TO 'sa'@'127.0.0.1';"
   local base fichero
   for base in CONFIG:config EMP1:empresa; do
     fichero=$raiz/db/${base#*:}.sql
@@ -64,11 +66,12 @@ EOF
   if ! (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null; then
     dotnet build "$raiz/stubs/SqlServer/SqlServer.vbproj" -nologo -v q -clp:ErrorsOnly >>"$log" 2>&1 || {
       echo "services.sh: stubs/SqlServer no compila (ver $log)" >&2; return 1; }
-    (setsid dotnet "$raiz/stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll" 1433 --mariadb 127.0.0.1:3306 >>"$log" 2>&1 &)
+    (setsid dotnet "$raiz/stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll" 1433 --mariadb 127.0.0.1:3316 >>"$log" 2>&1 &)
     for i in $(seq 60); do
       (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null && break
       sleep 1
     done
+    (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null || { echo "services.sh: el sustituto de SQL Server no escucha en 1433; ver $log" >&2; return 1; }
   fi
 }
 

@@ -85,25 +85,25 @@ Public Class ScreensTests
         End Using
     End Sub
 
-    ' A delivery note: its header and, in grid DAC, its lines, the first one in the line fields.
+    ' A delivery note: going from the list to its tab reads the header and, in grid DAC, its lines,
+    ' the first one in the line fields.
     <Fact>
     Public Sub Albaran_Con_Sus_Lineas()
         Using F As FR_MANT = Abre("M-CAC")
             Paso(F, "Selecciona", False, "DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 1", "", "", "")
-            Paso(F, "Copy_Dt_Mk", True, False)
+            F.Tab.SelectedIndex = 1
             Assert.Equal("2", Trim(F.Texto("CLICAC").Text))
             Assert.Equal(3, Lineas(F, "DAC").Rows.Count)
             Assert.Equal("0001", Trim(F.Texto("CODDAC").Text))
         End Using
     End Sub
 
-    ' The point of sale starts a ticket: its defaults, the articles and families to sell and no lines.
+    ' The point of sale starts a ticket (Altas): its defaults, the articles and families to sell and
+    ' no lines yet.
     <Fact>
     Public Sub Tpv_Empieza_Un_Ticket_Con_Los_Articulos()
         Using F As FR_MANT = Abre("TPV-TAC")
-            Paso(F, "Mk_Normal")
-            Paso(F, "Mk_Enabled", True)
-            Paso(F, "Scr_Init", True, False)
+            Paso(F, "Altas")
             Assert.Equal("TIC", F.Texto("DOCCAC").Text)
             Assert.Equal("1", F.Texto("CANTIDAD").Text)
             Assert.Equal(5, Lineas(F, "ART").Rows.Count)
