@@ -361,7 +361,6 @@ Partial Public Class FR_IMPRIMIR
         AddHandler TxtFormulas.GotFocus, AddressOf CambiarTab_False
         AddHandler TxtFormulas.LostFocus, AddressOf CambiarTab_True
 
-        Listados.TableStyles.Add(Estilo)
 
         Dim RowY As DataRow
         Dim Filas As DataRow()

@@ -34,12 +34,12 @@ Public Class TopazForm
             If Not Existe_fic(WsofysPath & "\" & "Firma1.bmp", True) Then
                 Exit Sub
             End If
-            Fondo = New Bitmap(WsofysPath & "\" & "Firma1.bmp")
+            Fondo = New Bitmap(IO.Path.Combine(WsofysPath, "Firma1.bmp"))
         Else
             If Not Existe_fic(WsofysPath & "\" & "Firma.bmp", True) Then
                 Exit Sub
             End If
-            Fondo = New Bitmap(WsofysPath & "\" & "Firma.bmp")
+            Fondo = New Bitmap(IO.Path.Combine(WsofysPath, "Firma.bmp"))
         End If
 
         SigPlusNET1.LCDSendGraphic(1, 2, 0, 0, Fondo)
@@ -219,7 +219,9 @@ Public Class TopazForm
     End Sub
 
     Private Sub TopazForm_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
-        Fichero_Firma = WsofysPath & "\" & "FIRMA.JPG"
+        ' Joined for this system: the picture is read and written by System.Drawing, which takes the
+        ' path as it is (a "\" is no separator on Linux).
+        Fichero_Firma = IO.Path.Combine(WsofysPath, "FIRMA.JPG")
         ' Deletes any earlier file so the existence checks in FormClosing reflect only this
         ' session. A missing file raises no error here.
         On Error Resume Next

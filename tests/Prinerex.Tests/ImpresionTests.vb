@@ -108,26 +108,113 @@ Public Class ImpresionTests
         Assert.False(File.Exists(Path.Combine(Carpeta, "VIEJO.PDF")))
     End Sub
 
-    ' Imprimir: the listing goes to the printer queue the screen names, with its copies; the job is
-    ' the listing's pages (scripts/cups.sh: queue PRINEREX writing each job to PRINEREX_IMPRESION).
-    ' Its settings come from CFGLIS, so this needs the company database of scripts/services.sh.
+    ' The print screen from its buttons, as a screen's print option opens it (Imprimir with a pattern
+    ' of listings: FR_IMPRIMIR lists those of the company's source folder). Exportar PDF and Excel
+    ' write their files in EXPORTDIR; Enviar email exports the PDF and mails it, attached, through the
+    ' company's SMTP server (a receiver in the test on 127.0.0.1); Imprimir sends the listing's pages
+    ' to the printer queue named on the screen (scripts/cups.sh: queue PRINEREX writing each job to
+    ' PRINEREX_IMPRESION). Needs the company database of scripts/services.sh (CFGLIS).
     <Fact>
-    Public Sub Imprime_En_La_Cola_De_Impresion()
+    Public Sub Botones_De_La_Pantalla_De_Impresion()
         Dim Cola As String = If(Environment.GetEnvironmentVariable("PRINEREX_IMPRESORA"), "PRINEREX")
         Dim Salida As String = If(Environment.GetEnvironmentVariable("PRINEREX_IMPRESION"), "/var/tmp/prinerex-cups/salida/PRINEREX.ps")
+        Dim Fuentes As String = Carpeta_Nueva("listados")
+        File.Move(Path.Combine(Carpeta, "L06.RPT"), Path.Combine(Fuentes, "L06.RPT"))
+        Comun_Publico.Glo_PathSin = Fuentes
+        Comun_Publico.AppDrive = Carpeta
+        Comun_Publico.CorrFuenteX = 1 : Comun_Publico.CorrFuenteY = 1 : Comun_Publico.ResolucionX = 1 : Comun_Publico.ResolucionY = 1
         Conecta_Empresa()
+        Dim Correo As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        Correo.Start()
+        Dim Recibido As Task(Of String) = Task.Run(Function() Recibe_Correo(Correo))
+        Parametros("EXPORTDIR", Carpeta & "\EXPORT", "EMAEMAIL", "tienda@ejemplo.test", "EMASMTP", "127.0.0.1:" & CType(Correo.LocalEndpoint, Net.IPEndPoint).Port)
+        ' The screen that opens the print screen, whose instructions send the mail.
+        ReDim Comun_Publico.Forms(1)
+        Comun_Publico.Forms(1).Panta = New FR_MANT
         If File.Exists(Salida) Then File.Delete(Salida)
 
-        Comun_Publico.Imprime(Carpeta & "\L06.RPT", "{L06.CLIL06} = 7", "", Cola, "(TITULO|Tarifa de marzo)", "", "1")
-        Assert.Empty(Mensajes.Textos)
+        Comun_Publico.Imprimir("L06*.RPT", "{L06.CLIL06} = 7", "", "", "(TITULO|Tarifa de marzo)", "1", False)
+        Dim Pantalla As FR_IMPRIMIR = System.Windows.Forms.Application.OpenForms.OfType(Of FR_IMPRIMIR).Single()
+        Try
+            Espera(Function() Pantalla.Listado.Text <> "")
+            Assert.Equal(Fuentes & "\L06.RPT", Pantalla.Listado.Text)
+            Pantalla.Abre_Fic.Checked = False
 
-        For I As Integer = 1 To 100
-            If File.Exists(Salida) AndAlso New FileInfo(Salida).Length > 0 Then Exit For
-            Threading.Thread.Sleep(100)
-        Next
-        Dim Trabajo As String = File.ReadAllText(Salida)
-        Assert.StartsWith("%!PS", Trabajo)
-        Assert.Equal(2, Text.RegularExpressions.Regex.Matches(Trabajo, "^%%Page: ", Text.RegularExpressions.RegexOptions.Multiline).Count)
+            Pantalla.Tab1.SelectedTab = Pestaña(Pantalla.Exportar_PDF)
+            Espera(Function() Pantalla.Fic_Exportar.Text <> "")
+            Pantalla.Exportar_PDF.PerformClick()
+            Pantalla.Exporta_Xls.PerformClick()
+            Assert.True(File.Exists(Path.Combine(Carpeta, "EXPORT", "L06.PDF")))
+            Assert.True(File.Exists(Path.Combine(Carpeta, "EXPORT", "L06.XLS")))
+
+            Pantalla.Tab1.SelectedTab = Pestaña(Pantalla.Enviar_ema)
+            Espera(Function() Pantalla.Enviar_ema.Visible)
+            Pantalla.Email.Text = "cliente@ejemplo.test"
+            Pantalla.Enviar_ema.PerformClick()
+            Assert.True(Recibido.Wait(10000))
+            Espera(Function() Mensajes.Textos.Count > 0) : File.WriteAllText("/tmp/mail.txt", Recibido.Result & String.Join("//", Mensajes.Textos))
+            Assert.Contains("RCPT TO:<cliente@ejemplo.test>", Recibido.Result)
+            Assert.Contains("L06.PDF", Recibido.Result.Substring(Recibido.Result.IndexOf("DATA")))
+            Assert.Contains("Envío realizado", Mensajes.Textos)
+
+            Pantalla.Tab1.SelectedIndex = 0
+            Espera(Function() Pantalla.Imprimir.Visible)
+            Pantalla.Impresora.Text = Cola
+            Pantalla.Imprimir.PerformClick()
+            Espera(Function() File.Exists(Salida) AndAlso New FileInfo(Salida).Length > 0)
+            Dim Trabajo As String = File.ReadAllText(Salida)
+            Assert.StartsWith("%!PS", Trabajo)
+            Assert.Equal(2, Text.RegularExpressions.Regex.Matches(Trabajo, "^%%Page: ", Text.RegularExpressions.RegexOptions.Multiline).Count)
+            Assert.DoesNotContain(Mensajes.Textos, Function(M) M.Contains("AVISO"))
+        Finally
+            Pantalla.Close()
+            Correo.Stop()
+        End Try
     End Sub
+
+    Private Shared Function Pestaña(Boton As System.Windows.Forms.Control) As System.Windows.Forms.TabPage
+        Do Until TypeOf Boton Is System.Windows.Forms.TabPage
+            Boton = Boton.Parent
+        Loop
+        Return Boton
+    End Function
+
+    ''' <summary>Lets the screen run (paint, tab changes, jobs) until the condition holds, 10 s at most.</summary>
+    Private Shared Sub Espera(Condicion As Func(Of Boolean))
+        For I As Integer = 1 To 200
+            System.Windows.Forms.Application.DoEvents()
+            If Condicion() Then Exit Sub
+            Threading.Thread.Sleep(50)
+        Next
+    End Sub
+
+    ''' <summary>The SMTP conversation of one mail, answered as a server that takes it.</summary>
+    Private Shared Function Recibe_Correo(Servidor As Net.Sockets.TcpListener) As String
+        Using Cliente As Net.Sockets.TcpClient = Servidor.AcceptTcpClient(),
+              Lector As New StreamReader(Cliente.GetStream()),
+              Escritor As New StreamWriter(Cliente.GetStream()) With {.AutoFlush = True, .NewLine = vbCrLf}
+            Dim Todo As New Text.StringBuilder
+            Escritor.WriteLine("220 prueba")
+            Do
+                Dim Linea As String = Lector.ReadLine()
+                If Linea Is Nothing Then Exit Do
+                Todo.AppendLine(Linea)
+                If Linea.StartsWith("DATA") Then
+                    Escritor.WriteLine("354 adelante")
+                    Do
+                        Linea = Lector.ReadLine()
+                        Todo.AppendLine(Linea)
+                    Loop Until Linea Is Nothing OrElse Linea = "."
+                    Escritor.WriteLine("250 recibido")
+                ElseIf Linea.StartsWith("QUIT") Then
+                    Escritor.WriteLine("221 adios")
+                    Exit Do
+                Else
+                    Escritor.WriteLine("250 bien")
+                End If
+            Loop
+            Return Todo.ToString()
+        End Using
+    End Function
 
 End Class
