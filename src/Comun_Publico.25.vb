@@ -158,6 +158,7 @@ Partial Module Comun_Publico
 
     Public Function HayInternet1(Optional ByVal pUrl As String = "http://www.google.com") As Boolean
         Depura("Comprobando acceso a internet....", False)
+        If Glo_Sin_Internet Then Return False
         Try
             ' Any failure to open the URL, including a timeout or an HTTP error, counts as no
             ' internet.

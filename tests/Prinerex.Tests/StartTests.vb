@@ -99,7 +99,7 @@ Public Class StartTests
         Dim Carpeta As String = Prepara_Inicio()
         Dim Linea_Config As String = If(Environment.GetEnvironmentVariable("PRINEREX_CONFIG_SQL"), "SQLSERVER|127.0.0.1,1433|CONFIG|sa|clave")
         Dim Linea_Empresa As String = If(Environment.GetEnvironmentVariable("PRINEREX_EMPRESA_SQL"), "SQLSERVER|127.0.0.1,1433|EMP1|sa|clave")
-        IO.File.WriteAllLines(Carpeta & "/CONFIG.TXT", {Linea_Config, "EMPTEST|C:\SOFYSDAT\EMPTEST"})
+        IO.File.WriteAllLines(Carpeta & "/CONFIG.TXT", {Linea_Config, "SIN-INTERNET", "EMPTEST|C:\SOFYSDAT\EMPTEST"})
         IO.Directory.CreateDirectory("C:/SOFYSDAT/EMPTEST")
         IO.File.WriteAllLines("C:/SOFYSDAT/EMPTEST/SOFYSSQL.TXT", {Linea_Empresa})
         Registry.CurrentUser.CreateSubKey("Software\ODBC\ODBC.INI\BRALETRO").Close()
@@ -125,7 +125,7 @@ Public Class StartTests
     <Fact>
     Public Sub Teclas_Del_Login()
         Dim Carpeta As String = Prepara_Inicio()
-        IO.File.WriteAllLines(Carpeta & "/CONFIG.TXT", {"EMPNADA|C:\SOFYSDAT\EMPNADA"})
+        IO.File.WriteAllLines(Carpeta & "/CONFIG.TXT", {"SIN-INTERNET", "EMPNADA|C:\SOFYSDAT\EMPNADA"})
         Dim Inicio As New FR_INICIO
         Inicio.Show()
         For I As Integer = 1 To 50
