@@ -3,9 +3,13 @@
 set -euo pipefail
 cd "$(dirname "$0")/.."
 dotnet build tests/Prinerex.Tests/Prinerex.Tests.vbproj -nologo -v q -clp:ErrorsOnly
-# CI starts from empty databases, loaded from the db/ of this checkout.
-if [ -n "${CI:-}" ]; then export PRINEREX_DB=$(mktemp -d /var/tmp/prinerex-ci-XXXX); fi
+# CI starts from empty databases, loaded from the db/ of this checkout, and empty print and FTP folders.
+if [ -n "${CI:-}" ]; then
+  export PRINEREX_DB=$(mktemp -d /var/tmp/prinerex-ci-XXXX) PRINEREX_CUPS=$(mktemp -d /var/tmp/prinerex-cups-XXXX) PRINEREX_FTP_DIR=$(mktemp -d /var/tmp/prinerex-ftp-XXXX)
+fi
 source scripts/services.sh
+source scripts/cups.sh
+source scripts/ftp.sh
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 cd tests/Prinerex.Tests/bin/Debug/net48
 export LANG=es_ES.UTF-8 MONO_IOMAP=all

@@ -163,7 +163,8 @@ Partial Module Comun_Publico
                 If Trim(Dir_Destino) <> "" Then Correo.To.Add(Trim(Dir_Destino))
             Next
             Correo.Subject = Asunto
-            Correo.Body = Replace(Texto, "#NL#", vbCrLf)
+            ' Replace gives Nothing for an empty text, and a mail with attachments needs a body.
+            Correo.Body = Replace(Texto, "#NL#", vbCrLf) & ""
             Correo.IsBodyHtml = (Html = "S")
             For Each Adjunto As String In Split(Adjuntos, ";")
                 If Trim(Adjunto) <> "" Then Correo.Attachments.Add(New Attachment(Trim(Adjunto)))

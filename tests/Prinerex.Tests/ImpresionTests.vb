@@ -152,20 +152,19 @@ Public Class ImpresionTests
             Pantalla.Email.Text = "cliente@ejemplo.test"
             Pantalla.Enviar_ema.PerformClick()
             Assert.True(Recibido.Wait(10000))
-            Espera(Function() Mensajes.Textos.Count > 0) : File.WriteAllText("/tmp/mail.txt", Recibido.Result & String.Join("//", Mensajes.Textos))
             Assert.Contains("RCPT TO:<cliente@ejemplo.test>", Recibido.Result)
-            Assert.Contains("L06.PDF", Recibido.Result.Substring(Recibido.Result.IndexOf("DATA")))
+            Assert.Contains("content-disposition: attachment; filename=L06.PDF", Recibido.Result)
             Assert.Contains("Envío realizado", Mensajes.Textos)
 
             Pantalla.Tab1.SelectedIndex = 0
             Espera(Function() Pantalla.Imprimir.Visible)
             Pantalla.Impresora.Text = Cola
             Pantalla.Imprimir.PerformClick()
+            Assert.DoesNotContain(Mensajes.Textos, Function(M) M.Contains("AVISO"))
             Espera(Function() File.Exists(Salida) AndAlso New FileInfo(Salida).Length > 0)
             Dim Trabajo As String = File.ReadAllText(Salida)
             Assert.StartsWith("%!PS", Trabajo)
             Assert.Equal(2, Text.RegularExpressions.Regex.Matches(Trabajo, "^%%Page: ", Text.RegularExpressions.RegexOptions.Multiline).Count)
-            Assert.DoesNotContain(Mensajes.Textos, Function(M) M.Contains("AVISO"))
         Finally
             Pantalla.Close()
             Correo.Stop()
