@@ -6,6 +6,7 @@ dotnet build tests/Prinerex.Tests/Prinerex.Tests.vbproj -nologo -v q -clp:Errors
 # CI starts from empty databases, loaded from the db/ of this checkout, and empty print and FTP folders.
 if [ -n "${CI:-}" ]; then
   export PRINEREX_DB=$(mktemp -d /var/tmp/prinerex-ci-XXXX) PRINEREX_CUPS=$(mktemp -d /var/tmp/prinerex-cups-XXXX) PRINEREX_FTP_DIR=$(mktemp -d /var/tmp/prinerex-ftp-XXXX)
+  chmod 755 "$PRINEREX_CUPS" "$PRINEREX_FTP_DIR"  # their users (lp, the FTP account) go through them
 fi
 source scripts/services.sh
 source scripts/cups.sh
