@@ -31,11 +31,7 @@ Public Class ExternosTests
     ' scripts/services.sh (the column is the one the upgrade step of FR_INICIO.9.vb adds).
     <Fact>
     Public Sub Qr_De_La_Factura_Se_Lee_Con_Su_Texto()
-        Dim Ok As Boolean, Creada As Boolean
         Conecta_Empresa()
-        If Comun_Publico.Sel_Valores("", "SELECT COUNT(*) FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'CFC' AND COLUMN_NAME = 'VFQRCFC'").Tables(0).Rows(0)(0) = 0 Then
-            Creada = Datos.Sql("ALTER TABLE CFC ADD VFQRCFC IMAGE", "", Ok, False) And Ok
-        End If
         Comun_Publico.Glo_Emp_cif = "B-12345678"
         Try
             Comun_Publico.Sql_Valores("", "DELETE FROM CFC WHERE DOCCFC = 'FAC' AND TIPCFC = 'Q' AND NUMCFC = 990001")
@@ -54,7 +50,6 @@ Public Class ExternosTests
             End Using
         Finally
             Comun_Publico.Sql_Valores("", "DELETE FROM CFC WHERE DOCCFC = 'FAC' AND TIPCFC = 'Q' AND NUMCFC = 990001")
-            If Creada Then Datos.Sql("ALTER TABLE CFC DROP COLUMN VFQRCFC", "", Ok, False)
         End Try
     End Sub
 

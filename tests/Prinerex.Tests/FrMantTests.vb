@@ -81,9 +81,8 @@ Public Class FrMantTests
     ' counter that does not exist is an error and gives 0.
     <Fact>
     Public Sub Contador_Acu_Da_El_Siguiente_Numero()
-        Dim Creada, Ok, Err As Boolean
+        Dim Err As Boolean
         Conecta_Empresa()
-        Datos.Sql("CREATE TABLE ACU (NUMACU DECIMAL(16,0), DESACU VARCHAR(30), DRNACU INT)", "", Creada, False)
         Try
             Comun_Publico.Sql_Valores("", "DELETE FROM ACU WHERE DRNACU IN (9901, 9902)")
             Comun_Publico.Sql_Valores("", "INSERT INTO ACU (NUMACU, DESACU, DRNACU) VALUES (250000, 'PRUEBAS', 9901)")
@@ -102,16 +101,13 @@ Public Class FrMantTests
             Assert.True(Err)
         Finally
             Comun_Publico.Sql_Valores("", "DELETE FROM ACU WHERE DRNACU IN (9901, 9902)")
-            If Creada Then Datos.Sql("DROP TABLE ACU", "", Ok, False)
         End Try
     End Sub
 
     ' With parameter CTR = S every operation is written to CTR with the user; without it, nothing.
     <Fact>
     Public Sub Controla_Anota_Las_Operaciones()
-        Dim Creada, Ok As Boolean
         Conecta_Empresa()
-        Datos.Sql("CREATE TABLE CTR (USUCTR CHAR(8), HORCTR CHAR(25), TXTCTR CHAR(250), CODCTR DECIMAL(16,0))", "", Creada, False)
         Comun_Publico.Glo_Usu = "PRUEBAS"
         Try
             Comun_Publico.Control = False
@@ -124,7 +120,6 @@ Public Class FrMantTests
         Finally
             Comun_Publico.Control = False
             Comun_Publico.Sql_Valores("", "DELETE FROM CTR WHERE USUCTR = @P1", "PRUEBAS")
-            If Creada Then Datos.Sql("DROP TABLE CTR", "", Ok, False)
         End Try
     End Sub
 
@@ -132,11 +127,8 @@ Public Class FrMantTests
     ' entry first, and with a date only those that had come in by then.
     <Fact>
     Public Sub Lotes_Disponibles_Por_Antiguedad()
-        Dim Creada, Ok As Boolean
         Dim Ds As DataSet = Nothing
         Conecta_Empresa()
-        Datos.Sql("CREATE TABLE ARA (ARTARA VARCHAR(15), ALMARA INT, LOTARA VARCHAR(20), ENTARA DECIMAL(16,4), SALARA DECIMAL(16,4), " &
-                  "PESARA DECIMAL(16,4), FECEARA DATETIME)", "", Creada, False)
         Try
             Comun_Publico.Sql_Valores("", "DELETE FROM ARA WHERE ARTARA = 'PRUEBA-LOT'")
             For Each L In {New Object() {"L1", 1, 10, 10, 0, "2024-03-01"}, New Object() {"L2", 1, 5, 0, 0, "2024-03-05"},
@@ -154,7 +146,6 @@ Public Class FrMantTests
             Assert.Equal({"L3", "L4"}, Ds.Tables(0).Rows.Cast(Of DataRow).Select(Function(R) Trim(R("LOTARA"))).ToArray)
         Finally
             Comun_Publico.Sql_Valores("", "DELETE FROM ARA WHERE ARTARA = 'PRUEBA-LOT'")
-            If Creada Then Datos.Sql("DROP TABLE ARA", "", Ok, False)
         End Try
     End Sub
 
