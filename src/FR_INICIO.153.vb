@@ -8,7 +8,7 @@ Partial Public Class FR_INICIO
     Private Sub Paso_Version(ByVal Digitos As Integer, ByVal ParamArray Cambios() As String)
         Dim Version_Nueva As String = Mid(MiVersion, 1, 2) & Format(Val(Mid(MiVersion, 3, Digitos)) + 1, StrDup(Digitos, "0"))
         Dim Cambio As String
-        Sql("UPDATE VERSION SET VER = 'X" & MiVersion & "'", "", False, True)
+        Sql_Valores("", "UPDATE VERSION SET VER = @P1", "X" & MiVersion)
         Depura("Actualizando versión " & MiVersion & " a " & Version_Nueva & "(" & Glo_Catalogo & ")", False)
         Abriendo.Text = "(" & Glo_Catalogo & ") Actualizando versión " & MiVersion & " a " & Version_Nueva & ". Espere..."
         Cursor.Current = Cursors.WaitCursor
@@ -18,7 +18,7 @@ Partial Public Class FR_INICIO
             Sql(Arregla_Sql(Cambio), "", False, True)
         Next
         MiVersion = Version_Nueva
-        Sql("UPDATE VERSION SET VER = '" & Version_Nueva & "'", "", False, True)
+        Sql_Valores("", "UPDATE VERSION SET VER = @P1", Version_Nueva)
         Abriendo.Text = "Nueva versión " & Version_Nueva & " actualizada"
         Application.DoEvents()
     End Sub
