@@ -72,7 +72,7 @@ Partial Module Datos
 
     ' Filas de Fic cuyas columnas Claves ("CODCLI" o "DOCCAC,TIPCAC,NUMCAC") valen Valores.
     ' No_Existe queda True si no hay ninguna; con Avisa se dice al usuario.
-    Private Function Get_Fic(ByRef No_Existe As Boolean, ByVal Fic As String, ByVal Campos As String,
+    Friend Function Lee_Fic(ByRef No_Existe As Boolean, ByVal Fic As String, ByVal Campos As String,
                              ByVal Claves As String, ByVal Valores() As Object, ByVal Avisa As Boolean,
                              Optional ByVal Union As String = "", Optional ByVal Orden As String = "") As DataSet
         Dim Ds As DataSet
@@ -105,66 +105,66 @@ Partial Module Datos
 #Region "Maestros"
 
     Public Function Get_Cli(ByRef No_Existe As Boolean, ByVal Codigo As Object, Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
-        Return Get_Fic(No_Existe, "CLI", Campos, "CODCLI", {Codigo}, Avisa)
+        Return Lee_Fic(No_Existe, "CLI", Campos, "CODCLI", {Codigo}, Avisa)
     End Function
 
     Public Function Get_Pro(ByRef No_Existe As Boolean, ByVal Codigo As Object, Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
-        Return Get_Fic(No_Existe, "PRO", Campos, "CODPRO", {Codigo}, Avisa)
+        Return Lee_Fic(No_Existe, "PRO", Campos, "CODPRO", {Codigo}, Avisa)
     End Function
 
     Public Function Get_Art(ByRef No_Existe As Boolean, ByVal Codigo As Object, Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
-        Return Get_Fic(No_Existe, "ART", Campos, "CODART", {Codigo}, Avisa)
+        Return Lee_Fic(No_Existe, "ART", Campos, "CODART", {Codigo}, Avisa)
     End Function
 
     Public Function Get_Fpa(ByRef No_Existe As Boolean, ByVal Codigo As Object, Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
-        Return Get_Fic(No_Existe, "FPA", Campos, "CODFPA", {Codigo}, Avisa)
+        Return Lee_Fic(No_Existe, "FPA", Campos, "CODFPA", {Codigo}, Avisa)
     End Function
 
     Public Function Get_Tal(ByRef No_Existe As Boolean, ByVal Codigo As Object, Optional ByVal Campos As String = "*") As DataSet
-        Return Get_Fic(No_Existe, "TAL", Campos, "CODTAL", {Codigo}, False)
+        Return Lee_Fic(No_Existe, "TAL", Campos, "CODTAL", {Codigo}, False)
     End Function
 
     Public Function Get_Clr(ByRef No_Existe As Boolean, ByVal Codigo As Object, Optional ByVal Campos As String = "*") As DataSet
-        Return Get_Fic(No_Existe, "CLR", Campos, "CODCLR", {Codigo}, False)
+        Return Lee_Fic(No_Existe, "CLR", Campos, "CODCLR", {Codigo}, False)
     End Function
 
     Public Function Get_Mode(ByRef No_Existe As Boolean, ByVal Codigo As Object, Optional ByVal Campos As String = "*") As DataSet
-        Return Get_Fic(No_Existe, "MODE", Campos, "CODMODE", {Codigo}, False)
+        Return Lee_Fic(No_Existe, "MODE", Campos, "CODMODE", {Codigo}, False)
     End Function
 
     ' Precio y referencia del artículo para el proveedor.
     Public Function Get_Prm(ByRef No_Existe As Boolean, ByVal Articulo As Object, ByVal Proveedor As Object) As DataSet
-        Return Get_Fic(No_Existe, "PRM", "*", "ARTPRM,PROPRM", {Articulo, Proveedor}, False)
+        Return Lee_Fic(No_Existe, "PRM", "*", "ARTPRM,PROPRM", {Articulo, Proveedor}, False)
     End Function
 
     Public Function Existe_Cli(ByVal Codigo As Object) As Boolean
         Dim No_Existe As Boolean
-        Get_Fic(No_Existe, "CLI", "CODCLI", "CODCLI", {Codigo}, False)
+        Lee_Fic(No_Existe, "CLI", "CODCLI", "CODCLI", {Codigo}, False)
         Return Not No_Existe
     End Function
 
     Public Function Existe_Art(ByVal Codigo As Object) As Boolean
         Dim No_Existe As Boolean
-        Get_Fic(No_Existe, "ART", "CODART", "CODART", {Codigo}, False)
+        Lee_Fic(No_Existe, "ART", "CODART", "CODART", {Codigo}, False)
         Return Not No_Existe
     End Function
 
     Public Function Existe_Alm(ByVal Codigo As Object) As Boolean
         Dim No_Existe As Boolean
-        Get_Fic(No_Existe, "ALM", "CODALM", "CODALM", {Codigo}, False)
+        Lee_Fic(No_Existe, "ALM", "CODALM", "CODALM", {Codigo}, False)
         Return Not No_Existe
     End Function
 
     Public Function Existe_Fam(ByVal Codigo As Object) As Boolean
         Dim No_Existe As Boolean
-        Get_Fic(No_Existe, "FAM", "CODFAM", "CODFAM", {Codigo}, False)
+        Lee_Fic(No_Existe, "FAM", "CODFAM", "CODFAM", {Codigo}, False)
         Return Not No_Existe
     End Function
 
     ' Dirección de envío Codigo del cliente.
     Public Function Existe_Die(ByVal Cliente As Object, ByVal Codigo As Object) As Boolean
         Dim No_Existe As Boolean
-        Get_Fic(No_Existe, "DIE", "CLIDIE", "CLIDIE,CODDIE", {Cliente, Codigo}, False)
+        Lee_Fic(No_Existe, "DIE", "CLIDIE", "CLIDIE,CODDIE", {Cliente, Codigo}, False)
         Return Not No_Existe
     End Function
 
@@ -178,19 +178,19 @@ Partial Module Datos
         Dim Ds As DataSet
         Dim Aux As DataSet
 
-        Ds = Get_Fic(No_Existe, "ART", Campos, "CODART", {Codigo}, False)
-        If No_Existe Then Ds = Get_Fic(No_Existe, "ART", Campos, "EANART", {Codigo}, False)
+        Ds = Lee_Fic(No_Existe, "ART", Campos, "CODART", {Codigo}, False)
+        If No_Existe Then Ds = Lee_Fic(No_Existe, "ART", Campos, "EANART", {Codigo}, False)
         If No_Existe Then
-            Aux = Get_Fic(No_Existe, "AEA", "ARTAEA, CANAEA", "EANAEA", {Codigo}, False)
+            Aux = Lee_Fic(No_Existe, "AEA", "ARTAEA, CANAEA", "EANAEA", {Codigo}, False)
             If Not No_Existe Then
                 Cantidad = Valor(Aux.Tables(0).Rows(0).Item("CANAEA"))
-                Ds = Get_Fic(No_Existe, "ART", Campos, "CODART", {Aux.Tables(0).Rows(0).Item("ARTAEA")}, False)
+                Ds = Lee_Fic(No_Existe, "ART", Campos, "CODART", {Aux.Tables(0).Rows(0).Item("ARTAEA")}, False)
             End If
         End If
-        If No_Existe Then Ds = Get_Fic(No_Existe, "ART", Campos, "CO1ART", {Codigo}, False)
+        If No_Existe Then Ds = Lee_Fic(No_Existe, "ART", Campos, "CO1ART", {Codigo}, False)
         If No_Existe And Proveedor <> 0 Then
-            Aux = Get_Fic(No_Existe, "PRM", "ARTPRM", "SREPRM,PROPRM", {Codigo, Proveedor}, False)
-            If Not No_Existe Then Ds = Get_Fic(No_Existe, "ART", Campos, "CODART", {Aux.Tables(0).Rows(0).Item("ARTPRM")}, False)
+            Aux = Lee_Fic(No_Existe, "PRM", "ARTPRM", "SREPRM,PROPRM", {Codigo, Proveedor}, False)
+            If Not No_Existe Then Ds = Lee_Fic(No_Existe, "ART", Campos, "CODART", {Aux.Tables(0).Rows(0).Item("ARTPRM")}, False)
         End If
 
         If No_Existe And Avisa And Not Ejecutando_Tarea Then
@@ -206,7 +206,7 @@ Partial Module Datos
         Dim No_Existe As Boolean
         Dim Fila As DataRow
 
-        Get_Fic(No_Existe, "MAE", "CLVMAE", "CLVMAE", {Cuenta}, False)
+        Lee_Fic(No_Existe, "MAE", "CLVMAE", "CLVMAE", {Cuenta}, False)
         If Not No_Existe Then Exit Sub
 
         Fila = Valores_Defecto_Fic(New_row("MAE"))
@@ -225,12 +225,12 @@ Partial Module Datos
 
     Public Function Get_Ara(ByRef No_Existe As Boolean, ByVal Articulo As Object, ByVal Almacen As Object, ByVal Lote As Object,
                             Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
-        Return Get_Fic(No_Existe, "ARA", Campos, "ARTARA,ALMARA,LOTARA", {Articulo, Almacen, Lote}, Avisa)
+        Return Lee_Fic(No_Existe, "ARA", Campos, "ARTARA,ALMARA,LOTARA", {Articulo, Almacen, Lote}, Avisa)
     End Function
 
     Public Function Existe_Ara(ByVal Articulo As Object, ByVal Almacen As Object, ByVal Lote As Object) As Boolean
         Dim No_Existe As Boolean
-        Get_Fic(No_Existe, "ARA", "ARTARA", "ARTARA,ALMARA,LOTARA", {Articulo, Almacen, Lote}, False)
+        Lee_Fic(No_Existe, "ARA", "ARTARA", "ARTARA,ALMARA,LOTARA", {Articulo, Almacen, Lote}, False)
         Return Not No_Existe
     End Function
 
@@ -249,14 +249,14 @@ Partial Module Datos
 
     Public Function Tiene_Escandallo(ByVal Articulo As Object) As Boolean
         Dim No_Existe As Boolean
-        Get_Fic(No_Existe, "DES", "ARTDES", "ARTDES", {Articulo}, False)
+        Lee_Fic(No_Existe, "DES", "ARTDES", "ARTDES", {Articulo}, False)
         Return Not No_Existe
     End Function
 
     ' Cabecera del escandallo del artículo para el cliente (0: el general) y el tipo.
     Public Function Get_Ces(ByRef No_Existe As Boolean, ByVal Articulo As Object, ByVal Cliente As Object, ByVal Tipo As Object,
                             Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
-        Return Get_Fic(No_Existe, "CES", Campos, "ARTCES,CLICES,TIPCES", {Articulo, Cliente, Tipo}, Avisa)
+        Return Lee_Fic(No_Existe, "CES", Campos, "ARTCES,CLICES,TIPCES", {Articulo, Cliente, Tipo}, Avisa)
     End Function
 
     ''' <summary>
@@ -266,7 +266,7 @@ Partial Module Datos
     Public Function Get_Des_All(ByRef No_Existe As Boolean, ByVal Articulo As Object, ByVal Cliente As Object, ByVal Tipo As Object,
                                 ByRef Articulo_Ces As String, Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
         Articulo_Ces = Cadena(Articulo)
-        Return Get_Fic(No_Existe, "DES", Campos, "ARTDES,CLIDES,TIPDES", {Articulo, Cliente, Tipo}, Avisa, "", " ORDER BY LINDES")
+        Return Lee_Fic(No_Existe, "DES", Campos, "ARTDES,CLIDES,TIPDES", {Articulo, Cliente, Tipo}, Avisa, "", " ORDER BY LINDES")
     End Function
 
 #End Region
@@ -277,13 +277,13 @@ Partial Module Datos
     Public Function Get_Cab(ByRef No_Existe As Boolean, ByVal Doc As Object, ByVal Tip As Object, ByVal Num As Object,
                             Optional ByVal Eor As String = "E", Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
         Dim Cab As String = Set_Fic_Cab(Cadena(Doc), Eor)
-        Return Get_Fic(No_Existe, Cab, Campos, "DOC" & Cab & ",TIP" & Cab & ",NUM" & Cab, {Doc, Tip, Num}, Avisa)
+        Return Lee_Fic(No_Existe, Cab, Campos, "DOC" & Cab & ",TIP" & Cab & ",NUM" & Cab, {Doc, Tip, Num}, Avisa)
     End Function
 
     Public Function Existe_Cab(ByVal Doc As Object, ByVal Tip As Object, ByVal Num As Object, Optional ByVal Eor As String = "E") As Boolean
         Dim No_Existe As Boolean
         Dim Cab As String = Set_Fic_Cab(Cadena(Doc), Eor)
-        Get_Fic(No_Existe, Cab, "NUM" & Cab, "DOC" & Cab & ",TIP" & Cab & ",NUM" & Cab, {Doc, Tip, Num}, False)
+        Lee_Fic(No_Existe, Cab, "NUM" & Cab, "DOC" & Cab & ",TIP" & Cab & ",NUM" & Cab, {Doc, Tip, Num}, False)
         Return Not No_Existe
     End Function
 
@@ -292,9 +292,9 @@ Partial Module Datos
                                 Optional ByVal Eor As String = "E", Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
         Dim Cab As String = Set_Fic_Cab_Tyc(Cadena(Doc), Eor)
         If Cadena(Ser) = "" Then
-            Return Get_Fic(No_Existe, Cab, Campos, "DOC" & Cab & ",TIP" & Cab & ",NUM" & Cab, {Doc, Tip, Num}, Avisa)
+            Return Lee_Fic(No_Existe, Cab, Campos, "DOC" & Cab & ",TIP" & Cab & ",NUM" & Cab, {Doc, Tip, Num}, Avisa)
         End If
-        Return Get_Fic(No_Existe, Cab, Campos, "DOC" & Cab & ",TIP" & Cab & ",SER" & Cab & ",NUM" & Cab, {Doc, Tip, Ser, Num}, Avisa)
+        Return Lee_Fic(No_Existe, Cab, Campos, "DOC" & Cab & ",TIP" & Cab & ",SER" & Cab & ",NUM" & Cab, {Doc, Tip, Ser, Num}, Avisa)
     End Function
 
     ' Claves de las líneas del documento: DOCDAC, TIPDAC, CDCDAC (CDPDAP en los de proveedor).
@@ -306,14 +306,14 @@ Partial Module Datos
                             Optional ByVal Eor As String = "E", Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
         If Eor = "6" Then Eor = "E"
         Dim Det As String = Set_Fic_Det(Cadena(Doc), Eor)
-        Return Get_Fic(No_Existe, Det, Campos, Claves_Det(Det, Eor) & ",LIN" & Det, {Doc, Tip, Num, Lin}, Avisa)
+        Return Lee_Fic(No_Existe, Det, Campos, Claves_Det(Det, Eor) & ",LIN" & Det, {Doc, Tip, Num, Lin}, Avisa)
     End Function
 
     Public Function Get_Det_All(ByRef No_Existe As Boolean, ByVal Doc As Object, ByVal Tip As Object, ByVal Num As Object,
                                 Optional ByVal Eor As String = "E", Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
         If Eor = "6" Then Eor = "E"
         Dim Det As String = Set_Fic_Det(Cadena(Doc), Eor)
-        Return Get_Fic(No_Existe, Det, Campos, Claves_Det(Det, Eor), {Doc, Tip, Num}, Avisa, "", " ORDER BY LIN" & Det)
+        Return Lee_Fic(No_Existe, Det, Campos, Claves_Det(Det, Eor), {Doc, Tip, Num}, Avisa, "", " ORDER BY LIN" & Det)
     End Function
 
     ' Las líneas con los datos de su artículo.
@@ -321,25 +321,25 @@ Partial Module Datos
                                     Optional ByVal Eor As String = "E", Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
         If Eor = "6" Then Eor = "E"
         Dim Det As String = Set_Fic_Det(Cadena(Doc), Eor)
-        Return Get_Fic(No_Existe, Det, Campos, Claves_Det(Det, Eor), {Doc, Tip, Num}, Avisa, " INNER JOIN ART ON COD" & Det & " = CODART", " ORDER BY LIN" & Det)
+        Return Lee_Fic(No_Existe, Det, Campos, Claves_Det(Det, Eor), {Doc, Tip, Num}, Avisa, " INNER JOIN ART ON COD" & Det & " = CODART", " ORDER BY LIN" & Det)
     End Function
 
     ' Recibo de cliente (CAR).
     Public Function Get_Car(ByRef No_Existe As Boolean, ByVal Doc As Object, ByVal Tip As Object, ByVal Cdc As Object, ByVal Nrc As Object,
                             Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
-        Return Get_Fic(No_Existe, "CAR", Campos, "DOCCAR,TIPCAR,CDCCAR,NRCCAR", {Doc, Tip, Cdc, Nrc}, Avisa)
+        Return Lee_Fic(No_Existe, "CAR", Campos, "DOCCAR,TIPCAR,CDCCAR,NRCCAR", {Doc, Tip, Cdc, Nrc}, Avisa)
     End Function
 
     ' Recibo de proveedor (CPR).
     Public Function Get_Cpr(ByRef No_Existe As Boolean, ByVal Doc As Object, ByVal Tip As Object, ByVal Cdp As Object, ByVal Nrc As Object,
                             Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
-        Return Get_Fic(No_Existe, "CPR", Campos, "DOCCPR,TIPCPR,CDPCPR,NRCCPR", {Doc, Tip, Cdp, Nrc}, Avisa)
+        Return Lee_Fic(No_Existe, "CPR", Campos, "DOCCPR,TIPCPR,CDPCPR,NRCCPR", {Doc, Tip, Cdp, Nrc}, Avisa)
     End Function
 
     ' Cabecera de fabricación (CFA).
     Public Function Get_Cfa(ByRef No_Existe As Boolean, ByVal Doc As Object, ByVal Tip As Object, ByVal Num As Object,
                             Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
-        Return Get_Fic(No_Existe, "CFA", Campos, "DOCCFA,TIPCFA,NUMCFA", {Doc, Tip, Num}, Avisa)
+        Return Lee_Fic(No_Existe, "CFA", Campos, "DOCCFA,TIPCFA,NUMCFA", {Doc, Tip, Num}, Avisa)
     End Function
 
     ''' <summary>

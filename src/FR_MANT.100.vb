@@ -3,26 +3,6 @@ Partial Public Class FR_MANT
 
 #Region "LECTURAS DE FICHEROS"
 
-    ' Filas de Fic cuyas columnas Claves ("TIPCAS,ASICAS") valen Valores; No_Existe si no hay ninguna.
-    Private Function Lee_Fic(ByRef No_Existe As Boolean, ByVal Fic As String, ByVal Campos As String, ByVal Claves As String,
-                             ByVal Valores() As Object, ByVal Avisa As Boolean, Optional ByVal Orden As String = "") As DataSet
-        Dim Columnas() As String = Split(Claves, ",")
-        Dim Donde As String = ""
-        Dim Ds As DataSet
-
-        If Nada(Campos, False) Then Campos = "*"
-        For I As Integer = 0 To UBound(Columnas)
-            Donde &= " AND " & Columnas(I) & " = @P" & (I + 1)
-        Next
-        Ds = Sel_Valores("", "SELECT " & Campos & " FROM " & Fic & " WHERE " & Quita_and(Donde) & Orden, Valores)
-        If Ds.Tables.Count = 0 Then Ds.Tables.Add(New DataTable(Fic))
-        No_Existe = (Ds.Tables(0).Rows.Count = 0)
-        If No_Existe And Avisa And Not Ejecutando_Tarea Then
-            MsgBox("AVISO: No existe en " & Fic & ": " & Join(Array.ConvertAll(Valores, Function(V) Cadena(V)), " "), MsgBoxStyle.Exclamation)
-        End If
-        Return Ds
-    End Function
-
     ' Cabecera del asiento.
     Private Function Get_Cas(ByRef No_Existe As Boolean, ByVal Tip As Object, ByVal Asi As Object, Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
         Return Lee_Fic(No_Existe, "CAS", Campos, "TIPCAS,ASICAS", {Tip, Asi}, Avisa)
@@ -30,7 +10,7 @@ Partial Public Class FR_MANT
 
     ' Todos los apuntes del asiento, por línea.
     Private Function Get_Das_All(ByRef No_Existe As Boolean, ByVal Tip As Object, ByVal Asi As Object, Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
-        Return Lee_Fic(No_Existe, "DAS", Campos, "TIPDAS,ASIDAS", {Tip, Asi}, Avisa, " ORDER BY LINDAS")
+        Return Lee_Fic(No_Existe, "DAS", Campos, "TIPDAS,ASIDAS", {Tip, Asi}, Avisa, "", " ORDER BY LINDAS")
     End Function
 
     ' Concepto contable.
@@ -53,7 +33,7 @@ Partial Public Class FR_MANT
                                          ByVal Eor As String, Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
         Dim Det As String = If(Eor = "E", "DDCTC", "DDPTC")
         Return Lee_Fic(No_Existe, Det & " LEFT OUTER JOIN MODE ON MOD" & Det & " = CODMODE", Campos,
-                       "DOC" & Det & ",TIP" & Det & ",SER" & Det & ",NUM" & Det, {Doc, Tip, Ser, Num}, Avisa, " ORDER BY LIN" & Det)
+                       "DOC" & Det & ",TIP" & Det & ",SER" & Det & ",NUM" & Det, {Doc, Tip, Ser, Num}, Avisa, "", " ORDER BY LIN" & Det)
     End Function
 
     Private Function Existe_Mae(ByVal Cuenta As Object) As Boolean
