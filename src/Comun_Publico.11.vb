@@ -1,6 +1,6 @@
 Partial Module Comun_Publico
 
-#If False Then ' DUPLICATE Braletro_Servidor*: built copy is Comun_Publico.vb:19-21 (see README.md)
+#If False Then ' DUPLICADO Braletro_Servidor*: la copia compilada está en Comun_Publico.vb:19-21 (ver README.md)
     Public Const Braletro_ServidorSQL As String = "virtualserver2.example\SQLEXPRESS2019,1433"
     Public Const Braletro_ServidorVirtual As String = "vserver01.example"
     Public Const Braletro_ServidorInternet As String = "203.0.113.20"

@@ -12,7 +12,7 @@ Imports System.Runtime.InteropServices
 
 Partial Module Comun_Publico
 
-#If False Then ' DUPLICATE SuperPass: built copy is Comun_Publico.vb:16 (see README.md)
+#If False Then ' DUPLICADO SuperPass: la copia compilada está en Comun_Publico.vb:16 (ver README.md)
     Public Const SuperPass = "@#2233#@"
 #End If
 

@@ -11,7 +11,6 @@ Module Comun_Publico
     Public MiVersion As String
     Public Iniciando7 As Boolean
 
-#If False Then ' DEAD COPIES of FR_INICIO.147/.145/.148 Version_14_15/23_24/00_01 (see README.md)
     Sub Version_14_15()
         Dim MiNewVersion As String
         Dim X As Integer, Sql As String, Rs As String
@@ -290,6 +289,5 @@ Module Comun_Publico
         Sql = "UPDATE VERSION SET VER = '" & MiNewVersion & "'"
         Call Datos.Sql(Sql, "", False, True)
     End Sub
-#End If
 
 End Module

@@ -124,7 +124,7 @@ Partial Module Comun_Publico
                 Sql2008("") = False And
                 Sql2012("") = False And
                 Sql2014("") = False Then
-                ' On servers older than 2005, "(max)" is dropped, so VARCHAR(max) becomes
+                ' On servers other than 2005 to 2014, "(max)" is dropped, so VARCHAR(max) becomes
                 ' VARCHAR.
                 Txt = Replace(Txt, "(max)", "")
             End If

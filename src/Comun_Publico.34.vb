@@ -69,7 +69,8 @@ Partial Module Comun_Publico
 
         Version7.Reduce_Log_Mdf(True)
 
-        ' Triggers and constraints are switched off before any delete or insert.
+        ' Triggers and constraints are switched off before any delete or insert. This routine
+        ' makes no later call switching them back.
         Version7.Triggers(False, "")
 
         Version7.Restricciones(False, False, "")

@@ -232,7 +232,7 @@ Partial Class Epelsa
         Epelsa_Err = Werr & ":" & Epelsa_Err
     End Function
 
-#If False Then ' Out of the build: the header the ticket code fills is the scale's own EpelOcx.Epel_CabTick (date, Task, tipoPago)
+#If False Then ' Fuera de la compilación: la cabecera que rellena el código de tickets es EpelOcx.Epel_CabTick de la balanza (date, Task, tipoPago)
     ''' <summary>
     ''' This is the ticket header. Lines is Nothing until it is sized, whatever NLines holds.
     ''' </summary>
