@@ -513,9 +513,9 @@ INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT,
 ('M-CAC', 'DIECAC', 2, 8, 'Dirección de entrega', 780, 55, 60, 25, 4, 'N', '0', 'S', '1', '', ''),
 ('M-CAC', 'ESTCAC', 2, 9, 'Estado (P pendiente, X facturado)', 120, 90, 40, 25, 1, 'A', 'M', 'S', 'P', '', ''),
 ('M-CAC', 'TOTCAC', 2, 10, 'Total', 780, 90, 120, 25, 12, 'N', '2', 'S', '', '', ''),
-('M-CAC', 'DOCDAC', 2, 11, 'Documento de la línea', 10, 10, 10, 10, 3, 'A', 'M', 'S', '', 'DAC', 'N'),
-('M-CAC', 'TIPDAC', 2, 12, 'Tipo de la línea', 10, 10, 10, 10, 1, 'A', 'M', 'S', '', 'DAC', 'N'),
-('M-CAC', 'CDCDAC', 2, 13, 'Número de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '', 'DAC', 'N'),
+('M-CAC', 'DOCDAC', 2, 11, 'Documento de la línea', 10, 10, 10, 10, 3, 'A', 'M', 'S', '@DOCCAC', 'DAC', 'N'),
+('M-CAC', 'TIPDAC', 2, 12, 'Tipo de la línea', 10, 10, 10, 10, 1, 'A', 'M', 'S', '@TIPCAC', 'DAC', 'N'),
+('M-CAC', 'CDCDAC', 2, 13, 'Número de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '@NUMCAC', 'DAC', 'N'),
 ('M-CAC', 'LINDAC', 2, 14, 'Línea', 20, 495, 50, 25, 4, 'N', '0', 'S', '', 'DAC', ''),
 ('M-CAC', 'CODDAC', 2, 15, 'Artículo', 80, 495, 120, 25, 15, 'A', 'M', 'S', '', 'DAC', ''),
 ('M-CAC', 'DESDAC', 2, 16, 'Descripción', 210, 495, 350, 25, 50, 'A', 'M', 'S', '', 'DAC', ''),
@@ -653,3 +653,8 @@ INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT,
 ('U-ACERCADE', 'MODCONFIG', 5, 'Fecha de la configuración de pantallas', 250, 230, 200, 25, 30, 'A', '', 'S', '', 'N');
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
 ('U-ACERCADE', 'HER-SAL', 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S');
+
+-- Required key fields: Campos_Ok refuses to save a record whose field is below its minimum value
+-- (MIVTXT; text fields compare as text, so an empty one is below '0').
+UPDATE TXT SET MIVTXT = '0' WHERE (FRMTXT, NOMTXT) IN (('M-ART', 'CODART'), ('M-PAR', 'USUPAR'), ('M-PAR', 'CODPAR'), ('M-CAC', 'DOCCAC'), ('M-CAC', 'TIPCAC'), ('M-CFGTAR', 'USUCFGTAR'), ('M-CFGTAR', 'NOMCFGTAR'));
+UPDATE TXT SET MIVTXT = '1' WHERE (FRMTXT, NOMTXT) IN (('M-CLI', 'CODCLI'), ('M-PRO', 'CODPRO'), ('M-CAC', 'NUMCAC'));

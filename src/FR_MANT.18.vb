@@ -393,8 +393,8 @@ control:
             Lista.Enabled = True
             LisCtr_Enable(True)
             Lista.SetDataBinding(Nothing, Nothing)
-            Lista.DataSource = ListaDs
-            Lista.DataMember = "Table"
+            ' Origen y miembro a la vez: enlazado primero sin miembro, Mono vacía los estilos de columna.
+            Lista.SetDataBinding(ListaDs, "Table")
 
 
             If ListaDs Is Nothing OrElse ListaDs.Tables.Count = 0 Then Exit Sub

@@ -151,7 +151,7 @@ Partial Public Class FR_MANT
         Campo = Grid(GridNum).Foa
         ' The grid's Foa field, when visible and editable, takes focus first. Deshabilita_Edicion
         ' is True only while it is focused.
-        If Campo <> "" AndAlso MTxt(ITxt(Campo)).Visible And MTxt(ITxt(Campo)).ReadOnly = False Then
+        If Campo <> "" AndAlso MTxt(ITxt(Campo)).Visible AndAlso MTxt(ITxt(Campo)).ReadOnly = False Then
             Deshabilita_Edicion = True
             MTxt(ITxt(Campo)).Focus()
             Color_Texto(MTxt(ITxt(Campo)), True)
@@ -161,7 +161,7 @@ Partial Public Class FR_MANT
         End If
 
         Campo = Ultimo_Campo_Clave_Grid(GridNum)
-        If Campo <> "" AndAlso MTxt(ITxt(Campo)).Visible And MTxt(ITxt(Campo)).ReadOnly = False Then
+        If Campo <> "" AndAlso MTxt(ITxt(Campo)).Visible AndAlso MTxt(ITxt(Campo)).ReadOnly = False Then
             MTxt(ITxt(Campo)).Focus()
         End If
 

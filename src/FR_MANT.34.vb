@@ -140,8 +140,7 @@ Partial Public Class FR_MANT
                         Exit Sub
                     End If
                     Grid(Num_Grid).SetDataBinding(Nothing, Nothing)
-                    Grid(Num_Grid).DataSource = GridDs(Num_Grid)
-                    Grid(Num_Grid).DataMember = "Table"
+                    Grid(Num_Grid).SetDataBinding(GridDs(Num_Grid), "Table")
                     Grid_Modif(Num_Grid) = False
                     Grid_Insert(Num_Grid) = False
                     Modificando_Linea = False
@@ -190,8 +189,7 @@ Partial Public Class FR_MANT
             Exit Sub
         End If
         Grid(Num_Grid).SetDataBinding(Nothing, Nothing)
-        Grid(Num_Grid).DataSource = GridDs(Num_Grid)
-        Grid(Num_Grid).DataMember = "Table"
+        Grid(Num_Grid).SetDataBinding(GridDs(Num_Grid), "Table")
         Grid_Modif(Num_Grid) = False
         Grid_Insert(Num_Grid) = False
         If GridDs(Num_Grid).Tables(0).Rows.Count = 0 Then

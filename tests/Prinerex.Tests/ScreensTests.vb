@@ -52,7 +52,7 @@ Public Class ScreensTests
         Iniciado = True
     End Sub
 
-    Private Shared Function Abre(Pantalla As String) As FR_MANT
+    Friend Shared Function Abre(Pantalla As String) As FR_MANT
         Inicia()
         Comun_Publico.Comm_Pantalla = Pantalla
         Comun_Publico.Abre_Form(Pantalla, True)
@@ -61,11 +61,11 @@ Public Class ScreensTests
         Return F
     End Function
 
-    Private Shared Function Paso(F As FR_MANT, Nombre As String, ParamArray Argumentos() As Object) As Object
+    Friend Shared Function Paso(F As FR_MANT, Nombre As String, ParamArray Argumentos() As Object) As Object
         Return GetType(FR_MANT).GetMethod(Nombre, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(F, Argumentos)
     End Function
 
-    Private Shared Function Lineas(F As FR_MANT, Lista As String) As DataTable
+    Friend Shared Function Lineas(F As FR_MANT, Lista As String) As DataTable
         Dim Ds() As DataSet = CType(GetType(FR_MANT).GetField("GridDs", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F), DataSet())
         Return Ds(CInt(F.Gi(Lista))).Tables(0)
     End Function
