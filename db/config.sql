@@ -653,3 +653,70 @@ INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT,
 ('U-ACERCADE', 'MODCONFIG', 5, 'Fecha de la configuración de pantallas', 250, 230, 200, 25, 30, 'A', '', 'S', '', 'N');
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
 ('U-ACERCADE', 'HER-SAL', 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S');
+
+-- Keys of the tables of the clock-in, race and wholesaler jobs (issue 23).
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
+('CPP', 'Pedidos de proveedores', 'DOCCPP,TIPCPP,NUMCPP'),
+('DPP', 'Líneas de pedidos de proveedores', 'DOCDPP,TIPDPP,CDPDPP,LINDPP'),
+('M_CLA', 'Clasificación de las marchas', 'MARM_CLA,DORM_CLA'),
+('M_COR', 'Corredores', 'CODM_COR');
+
+-- U-PIST-CLU: clocking in and out (FR_MANT's timer puts the time and date each minute, read-only, and
+-- shows the user's clock-ins of the day in FICHAJES; FICHAR records one). Opened at the start with
+-- FICHAUT S. U-TAC-CLU: the touch screen, which clocks in on opening and closes after CONTADOR seconds.
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES
+('U-PIST-CLU', 'Fichaje', 700, 450, 0, 'U', 'N', '1'),
+('U-TAC-CLU', 'Fichaje', 700, 450, 0, 'U', 'N', '1');
+INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('U-PIST-CLU', 'L_FECHA', 1, 30, 40, 150, 25, 'Fecha', 'S'),
+('U-PIST-CLU', 'L_HORA', 2, 30, 75, 150, 25, 'Hora', 'S'),
+('U-PIST-CLU', 'L_FICHADO', 3, 30, 150, 150, 25, 'Fichado', 'S'),
+('U-PIST-CLU', 'L_FICHAJES', 4, 30, 185, 150, 25, 'Fichajes de hoy', 'S'),
+('U-TAC-CLU', 'L_FICHADO', 1, 30, 40, 150, 25, 'Fichado', 'S'),
+('U-TAC-CLU', 'L_FICHAJES', 2, 30, 75, 150, 25, 'Fichajes de hoy', 'S'),
+('U-TAC-CLU', 'L_CONTADOR', 3, 30, 110, 150, 25, 'Se cierra en', 'S');
+INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, ACTTXT) VALUES
+('U-PIST-CLU', 'FECHA', 1, 'Fecha', 200, 40, 120, 25, 10, 'A', '', 'S', '!HOY', 'N'),
+('U-PIST-CLU', 'HORA', 2, 'Hora', 200, 75, 80, 25, 5, 'A', '', 'S', '!HORAPUN', 'N'),
+('U-PIST-CLU', 'FICHADO', 3, 'Fichaje hecho en esta pantalla', 200, 150, 200, 25, 20, 'A', '', 'S', '', 'N'),
+('U-PIST-CLU', 'FICHAJES', 4, 'Fichajes de hoy del usuario', 200, 185, 450, 25, 200, 'A', '', 'S', '(FUN-FICHAR-VER=)', 'N'),
+('U-TAC-CLU', 'FICHADO', 1, 'Fichaje hecho en esta pantalla', 200, 40, 200, 25, 20, 'A', '', 'S', '', 'N'),
+('U-TAC-CLU', 'FICHAJES', 2, 'Fichajes de hoy del usuario', 200, 75, 450, 25, 200, 'A', '', 'S', '(FUN-FICHAR-VER=)', 'N'),
+('U-TAC-CLU', 'CONTADOR', 3, 'Segundos hasta cerrar', 200, 110, 60, 25, 3, 'N', '0', 'S', '10', 'N');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('U-PIST-CLU', 'HORAMEN', 1, 300, 75, 40, 25, '-', 'Un minuto menos', 'S', ''),
+('U-PIST-CLU', 'HORAMAS', 2, 345, 75, 40, 25, '+', 'Un minuto más', 'S', ''),
+('U-PIST-CLU', 'FICHAR', 3, 200, 230, 200, 60, 'Fichar', 'Fichar la entrada o la salida', 'S', '(FUN-FICHAR-CLU=)(FUN-FICHAR-VER=)'),
+('U-PIST-CLU', 'HER-SAL', 4, 540, 300, 120, 45, 'Salir', 'Volver', 'S', ''),
+('U-TAC-CLU', 'HER-SAL', 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S', '');
+
+-- U-M_TAREAS: the race's tasks (FR_MANT's timer runs FUN-TARMARCHAS every 15 seconds, 5 with 0TIPO
+-- V). U-M_CRONO: the race clock: time since the start (0INICIO), runners arrived (PUESTO) and still
+-- to come (FALTAN) in MARCHA, the first of each category (grid M_CLA, NUMCAT categories); with
+-- SELEC A it alternates the data and the grid.
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES
+('U-M_TAREAS', 'Tareas de la marcha', 700, 450, 0, 'U', 'N', '1'),
+('U-M_CRONO', 'Cronómetro de la marcha', 1000, 700, 0, 'U', 'N', '1');
+INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('U-M_TAREAS', 'TITULO', 1, 30, 40, 600, 25, 'Las llegadas toman su puesto mientras esta pantalla está abierta', 'S'),
+('U-M_CRONO', 'PUBLI', 1, 30, 20, 900, 40, 'Prinerex', 'S'),
+('U-M_CRONO', 'PUBLI1', 2, 30, 600, 900, 40, '', 'S'),
+('U-M_CRONO', 'INICIO', 3, 30, 90, 200, 30, 'Salida', 'S'),
+('U-M_CRONO', 'HORA', 4, 30, 130, 200, 30, 'Hora', 'S'),
+('U-M_CRONO', 'PUESTO', 5, 30, 210, 200, 30, 'Han llegado', 'S'),
+('U-M_CRONO', 'FALTAN', 6, 30, 250, 200, 30, 'Faltan', 'S');
+INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, ACTTXT, VISTXT) VALUES
+('U-M_CRONO', 'MARCHA', 1, 'Marcha', 250, 60, 200, 25, 20, 'A', '', 'S', '(FUN-SELECCIONA=SELECT VALPAR FROM PAR WHERE CODPAR = ''0MARCHA'' AND USUPAR = ''XTODOS'')', 'N', ''),
+('U-M_CRONO', 'INICIO', 2, 'Hora de salida', 250, 90, 200, 30, 10, 'A', '', 'S', '', 'N', ''),
+('U-M_CRONO', 'HORA', 3, 'Hora', 250, 130, 200, 30, 10, 'A', '', 'S', '', 'N', ''),
+('U-M_CRONO', 'TIEMPO', 4, 'Tiempo de carrera', 250, 170, 200, 30, 10, 'A', '', 'S', '', 'N', ''),
+('U-M_CRONO', 'PUESTO', 5, 'Corredores llegados', 250, 210, 200, 30, 6, 'N', '0', 'S', '0', 'N', ''),
+('U-M_CRONO', 'FALTAN', 6, 'Corredores por llegar', 250, 250, 200, 30, 6, 'N', '0', 'S', '0', 'N', ''),
+('U-M_CRONO', 'NUMCAT', 7, 'Categorías', 10, 10, 10, 10, 3, 'N', '0', 'S', '5', 'N', 'N'),
+('U-M_CRONO', 'SELEC', 8, 'A: alterna datos y clasificación', 10, 10, 10, 10, 1, 'A', '', 'S', 'A', 'N', 'N');
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, INSLIS) VALUES
+('U-M_CRONO', 'M_CLA', 'M_CLA', 1, 500, 90, 450, 450, 0, 'POSM_CLA|DORM_CLA|CATM_CLA|MARM_CLA', 'Puesto|Dorsal|Categoría|Marcha', '60|60|200|0',
+  'MARM_CLA|''@MARCHA''', 'POSM_CLA', 'S', 'N');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
+('U-M_TAREAS', 'HER-SAL', 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S'),
+('U-M_CRONO', 'HER-SAL', 1, 840, 620, 120, 45, 'Salir', 'Volver', 'S');

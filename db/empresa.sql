@@ -413,6 +413,7 @@ CREATE TABLE ART (
   AGRMART CHAR(1),
   AGRVART CHAR(1),
   DTECART TEXT,
+  F_DISART VARCHAR(10),
   PRIMARY KEY (CODART)
 );
 
@@ -1160,6 +1161,16 @@ CREATE TABLE CPC (
   FEEPRECPC DATETIME,
   RETEN2CPC DECIMAL(19,6),
   IMHORCPC DECIMAL(19,6),
+  C_GARCPC CHAR(1),
+  C_PRICPC CHAR(1),
+  C_ESTCPC CHAR(3),
+  C_ESTNCPC VARCHAR(50),
+  C_MARCPC CHAR(1),
+  C_SUBCPC CHAR(1),
+  C_MODCPC VARCHAR(50),
+  C_DESCPC CHAR(1),
+  C_OBSCPC TEXT,
+  C_XMLCPC TEXT,
   PRIMARY KEY (DOCCPC, TIPCPC, NUMCPC)
 );
 
@@ -2018,6 +2029,72 @@ INSERT INTO CFGTAR (USUCFGTAR, NOMCFGTAR, DESCFGTAR, ACTCFGTAR, FEICFGTAR, FEFCF
 ('XTODOS', 'PURGA PUESTOS', 'Borra los puestos que no han entrado en un año', 'N', '2026-01-01', '2030-12-31', 2.00, 3.00, 1440, '',
   0, '(FUN-INSTRUCSQL=DELETE FROM PTOS WHERE FEUPTOS < GETDATE() - 365)', NULL, 0, 0);
 
+-- Clock-in, race timing and the pharmacy wholesaler (issue 23). Supplier orders (CPP, lines DPP)
+-- as the order to the wholesaler reads and writes them (Pedido_Farmaceutico, JalmeraSockets.vb).
+CREATE TABLE CPP (
+  DOCCPP CHAR(3) NOT NULL,
+  TIPCPP CHAR(1) NOT NULL,
+  NUMCPP INT NOT NULL,
+  PROCPP INT,
+  FECCPP DATETIME,
+  FEECPP DATETIME,
+  NRECPP VARCHAR(20) DEFAULT '',
+  ENVSNCPP CHAR(1) DEFAULT 'N',
+  FENVCPP DATETIME,
+  PRIMARY KEY (DOCCPP, TIPCPP, NUMCPP)
+);
+
+CREATE TABLE DPP (
+  DOCDPP CHAR(3) NOT NULL,
+  TIPDPP CHAR(1) NOT NULL,
+  CDPDPP INT NOT NULL,
+  LINDPP INT NOT NULL,
+  CODDPP VARCHAR(15),
+  CANDPP DECIMAL(19,6) DEFAULT 0,
+  FALDPP DECIMAL(19,6) DEFAULT 0,
+  PRIMARY KEY (DOCDPP, TIPDPP, CDPDPP, LINDPP)
+);
+
+-- Races (U-M_TAREAS, U-M_CRONO): the runners (M_COR) and each march's classification (M_CLA): the
+-- runner of each bib (DORM_CLA) with his category, his arrival (LLEM_CLA), the position FUN-TARMARCHAS
+-- gives him (POSM_CLA, 0 while he has none) and whether the speaker has called him (SPEM_CLA 'S').
+CREATE TABLE M_COR (
+  CODM_COR INT NOT NULL,
+  NOMM_COR VARCHAR(50) DEFAULT '',
+  CLUXM_COR VARCHAR(50) DEFAULT '',
+  POBM_COR VARCHAR(50) DEFAULT '',
+  PRIMARY KEY (CODM_COR)
+);
+
+CREATE TABLE M_CLA (
+  MARM_CLA VARCHAR(20) NOT NULL,
+  DORM_CLA INT NOT NULL,
+  CORM_CLA INT,
+  CATM_CLA VARCHAR(20) DEFAULT '',
+  LLEM_CLA DATETIME,
+  POSM_CLA INT DEFAULT 0,
+  SPEM_CLA CHAR(1) DEFAULT 'N',
+  PRIMARY KEY (MARM_CLA, DORM_CLA)
+);
+
+-- Parameters of these jobs: FICHAUT S opens the clock-in screen at the start; FIRMASPOT the
+-- coordinates of the signature pad's touch zones; 0INICIO (HH:MM:SS, 0 not started), 0MARCHA,
+-- 0MARCHA2, 0SPEAKER (N no speaker, P positions only) and 0TIPO (V quicker tasks) the race;
+-- SERVFARMA the wholesaler's order server and FOTOSSERV/FOTOSCTA/FOTOSCLA the mail of the photos,
+-- both on this machine (scripts/servidores.sh, scripts/imap.sh).
+INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
+('XTODOS', 'FICHAUT', 'Abre el fichaje al entrar (S/N)', 'N', 'GEN'),
+('XTODOS', 'FIRMASPOT', 'Coordenadas de las zonas de la tableta de firmas', '0', 'GEN'),
+('XTODOS', '0INICIO', 'Hora de salida de la marcha (HH:MM:SS, 0 sin salir)', '0', 'MAR'),
+('XTODOS', '0MARCHA', 'Marcha en curso', '', 'MAR'),
+('XTODOS', '0MARCHA2', 'Segunda marcha en curso', '', 'MAR'),
+('XTODOS', '0SPEAKER', 'Speaker de la marcha (N no, P solo puestos, S)', 'N', 'MAR'),
+('XTODOS', '0TIPO', 'Tipo de marcha (V tareas cada 5 segundos)', '', 'MAR'),
+('XTODOS', 'SERVFARMA', 'Servidor de pedidos del mayorista farmacéutico (servidor:puerto)', '127.0.0.1:5000', 'GEN'),
+('XTODOS', 'FOTOSSERV', 'Servidor IMAP de las fotos (servidor:puerto)', '127.0.0.1:1143', 'GEN'),
+('XTODOS', 'FOTOSCTA', 'Cuenta de correo de las fotos', 'fotos', 'GEN'),
+('XTODOS', 'FOTOSCLA', 'Clave de la cuenta de correo de las fotos', 'clave', 'GEN');
+
 -- ---------------------------------------------------------------------------------------------------
 -- Stored procedures that module Datos calls by name (Datos.6.vb) and the functions the program's SQL
 -- calls (DBO.FN_x). The stand-in runs an RPC by name as CALL with the parameters matched by name
@@ -2106,5 +2183,10 @@ BEGIN
       WHERE R.DOCCAR = DOC AND R.TIPCAR = TIP AND R.CDCCAR = CDC AND R.NRCCAR = NRC;
   END IF;
 END//
+
+-- The position of a runner in his category (CATM_CLA) in a march: 1 the first of his category to arrive.
+CREATE FUNCTION FN_POSICION_EDAD(CORREDOR INT, MARCHA VARCHAR(20)) RETURNS INT READS SQL DATA
+  RETURN (SELECT COUNT(*) FROM M_CLA C INNER JOIN M_CLA R ON R.MARM_CLA = C.MARM_CLA AND R.CATM_CLA = C.CATM_CLA
+          WHERE R.MARM_CLA = MARCHA AND R.CORM_CLA = CORREDOR AND R.POSM_CLA > 0 AND C.POSM_CLA > 0 AND C.POSM_CLA <= R.POSM_CLA)//
 
 DELIMITER ;

@@ -10,6 +10,7 @@ raiz=$(pwd)
 
 dotnet build src/Prinerex.vbproj -nologo -v q -clp:ErrorsOnly
 source scripts/services.sh
+source scripts/servidores.sh
 
 bin=$raiz/src/bin/Debug/net48
 mkdir -p /C/WSOFYS-7 /C/SOFYSDAT/EMP1 /C/BRALETRO-10

@@ -11,6 +11,8 @@ fi
 source scripts/services.sh
 source scripts/cups.sh
 source scripts/ftp.sh
+source scripts/servidores.sh
+source scripts/imap.sh
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 cd tests/Prinerex.Tests/bin/Debug/net48
 export LANG=es_ES.UTF-8 MONO_IOMAP=all

@@ -1,4 +1,6 @@
 Module Centralita
+    ' Las funciones de las librerías nativas las da aquí su sustituto (stubs/Centralita), con sus mismos nombres.
+#If False Then
     'Llamadas
     Declare Sub PhoneLinkBindRpc Lib "PhoneLinkAPI.dll" ()
     Declare Sub PhoneLinkUnbindRpc Lib "PhoneLinkAPI.dll" ()
@@ -8,6 +10,7 @@ Module Centralita
     Declare Sub SMSServerBindRpc Lib "SMSServerAPI.dll" (ByVal pszIPAddress As String, ByVal pszTCPPort As String)
     Declare Sub SMSServerUnbindRpc Lib "SMSServerAPI.dll" ()
     Declare Function SMSServerSendMessage Lib "SMSServerAPI.dll" (ByVal pszPhoneNumber As String, ByVal pszMessageText As String, ByRef ulRPCExceptionCode As Long) As Integer
+#End If
 
     Public Sub Telefono_llamada(Numero As String)
         Dim Rpc_Exc_Code As Long, Call_Ret_Val As Integer

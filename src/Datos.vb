@@ -24,6 +24,7 @@ Partial Module Datos
         '------------------------------------------------------
         Glo_Usu = UCase(Lusuario)
         Glo_Path = Path & EmpDir & "\"
+        Glo_Hoy = Format(Today, "dd/MM/yyyy") : Glo_HoyCambiado = ""
 
     End Sub
 

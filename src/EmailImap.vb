@@ -9,8 +9,9 @@ Module EmailImap
 
     Public Sub FotosTecnicos_Dorvarix()
 
-        Const Cuenta As String = "fotostecnicos@correo.example"
-        Const Clave As String = "CLAVE_DEL_CORREO"
+        ' Cuenta y clave del correo de las fotos: parámetros FOTOSCTA y FOTOSCLA.
+        Dim Cuenta As String = Par("FOTOSCTA")
+        Dim Clave As String = Par("FOTOSCLA")
         Dim Servidor As String = ""
         Dim Mensaje As MimeMessage
         Dim Puerto As Integer
@@ -34,14 +35,15 @@ Module EmailImap
         Carga = 0                   'ficheros ya existían
 
         Dim Host As String
-        Host = "mail.correo.example" : Puerto = 993
+        ' Servidor IMAP del parámetro FOTOSSERV (servidor:puerto).
+        Host = Mid(Par("FOTOSSERV"), 1, InStr(Par("FOTOSSERV") & ":", ":") - 1) : Puerto = Val(Mid(Par("FOTOSSERV"), InStr(Par("FOTOSSERV") & ":", ":") + 1))
 
         Using Cliente As New ImapClient()             'información extra
 
             Using Cancelacion As New Threading.CancellationTokenSource()
 
-                ' Port 993 with SSL set to True opens the connection over TLS from the start.
-                Cliente.Connect(Host, Puerto, True, Cancelacion.Token)
+                ' El puerto 993 abre la conexión cifrada (TLS) desde el principio; los demás, sin cifrar.
+                Cliente.Connect(Host, Puerto, Puerto = 993, Cancelacion.Token)
                 Cliente.Authenticate(Cuenta, Clave, Cancelacion.Token)
 
                 CarpetaActiva = Cliente.Inbox
@@ -573,14 +575,14 @@ Module EmailImap
                 ' before the name does not leave header text in front of the data.
                 Base64 = Trim(Mid(DatoCompleto, I + Len(c_size) + 1, Len(DatoCompleto)))
             End If
-            ' Each cut drops text up to a CRLF, leaving its LF. Convert.FromBase64String skips
-            ' line breaks and spaces, so the remaining line breaks in the body do not stop
-            ' decoding.
-            I = InStr(Base64, Chr(13) & Chr(10))
+            ' Cada corte quita el texto hasta un fin de línea, sea CRLF o LF solo.
+            ' Convert.FromBase64String salta los saltos de línea y los espacios, así que los que
+            ' quedan en el cuerpo no paran la decodificación.
+            I = InStr(Base64, Chr(10))
             If I > 0 Then
                 Base64 = Trim(Mid(Base64, I + 1, Len(Base64)))
             End If
-            I = InStr(Base64, Chr(13) & Chr(10))
+            I = InStr(Base64, Chr(10))
             If I > 0 Then
                 Base64 = Trim(Mid(Base64, I + 1, Len(Base64)))
             End If

@@ -37,7 +37,7 @@ Partial Public Class FR_INICIO
     ''' Con el parámetro FICHAUT, al entrar se abre la pantalla de fichaje U-PIST-CLU.
     ''' </summary>
     Private Sub Fichaje_Automatico()
-        Abre_Form("U-PIST-CLU", True, True)
+        Abre_Pantalla("U-PIST-CLU", "", True, True)
     End Sub
 
     ''' <summary>

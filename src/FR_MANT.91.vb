@@ -506,7 +506,8 @@ Partial Public Class FR_MANT
     Private Sub Firmar_Guardar()
         ' Any earlier FIRMA.jpg is deleted before the new one is written.
         If Existe_fic(WsofysPath + "\FIRMA.jpg", False) = True Then Kill(WsofysPath + "\FIRMA.jpg")
-        Firmar_bit.Save(WsofysPath + "\FIRMA.jpg")
+        ' Unido para este sistema: System.Drawing toma la ruta tal cual ("\" no separa en Linux).
+        Firmar_bit.Save(System.IO.Path.Combine(WsofysPath, "FIRMA.jpg"))
     End Sub
 
 

@@ -137,6 +137,100 @@ Partial Public Class FR_MANT
                 ReDim Preserve LCampos(5)
                 Carga_Co1_Pa1(If(Funcion = "HAZ-COBROS=", "E", "R"), Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)))
 
+            '   FUN-FICHAR-CLU=      Ficha la entrada o la salida del usuario (en el registro CTR,
+            '   FICHAJE: ENTRADA o SALIDA, alternas en el día). Una vez por pantalla: el texto FICHADO
+            '   guarda el fichaje hecho. Devuelve ENTRADA o SALIDA
+            Case "FICHAR-CLU="
+
+                If Existe_Texto("FICHADO") AndAlso TextoText("FICHADO") <> "" Then GoTo Salir_Funcion
+                LDs = Sel_Valores("", "SELECT COUNT(*) FROM CTR WHERE USUCTR = @P1 AND TXTCTR LIKE @P2 AND HORCTR LIKE @P3",
+                                  Mid(Glo_Usu, 1, 8), "FICHAJE%", Format(Now, "dd/MM/yyyy") & "%")
+                LFuncion = If(Valor(LDs.Tables(0).Rows(0)(0)) Mod 2 = 0, "ENTRADA", "SALIDA")
+                Controla_Braletro(LFuncion, "FICHAJE")
+                If Existe_Texto("FICHADO") Then Texto("FICHADO").Text = LFuncion & " " & Format(Now, "HH:mm")
+
+            '   FUN-FICHAR-VER=      Devuelve los fichajes de hoy del usuario (ENTRADA 08:00  SALIDA
+            '   14:00...) y los muestra en el texto FICHAJES
+            Case "FICHAR-VER="
+
+                LDs = Sel_Valores("", "SELECT HORCTR, TXTCTR FROM CTR WHERE USUCTR = @P1 AND TXTCTR LIKE @P2 AND HORCTR LIKE @P3 ORDER BY CODCTR",
+                                  Mid(Glo_Usu, 1, 8), "FICHAJE%", Format(Now, "dd/MM/yyyy") & "%")
+                For Each LFila In LDs.Tables(0).Rows
+                    LFuncion = Trim(LFuncion & "  " & Trim(Mid(LFila("TXTCTR"), 10)) & " " & Mid(LFila("HORCTR"), 12, 5))
+                Next
+                If Existe_Texto("FICHAJES") Then Texto("FICHAJES").Text = LFuncion
+
+            '   FUN-TARMARCHAS=      Tareas de las marchas (0MARCHA y 0MARCHA2): da puesto a las
+            '   llegadas de la clasificación (M_CLA), por su hora de llegada
+            Case "TARMARCHAS="
+
+                For Each LListado In {Par("0MARCHA"), Par("0MARCHA2")}
+                    If Nada(LListado, False) Then Continue For
+                    LDs = Sel_Valores("", "SELECT DORM_CLA FROM M_CLA WHERE MARM_CLA = @P1 AND POSM_CLA = 0 AND LLEM_CLA IS NOT NULL ORDER BY LLEM_CLA, DORM_CLA", LListado)
+                    LLinea = Valor(Sel_Valores("", "SELECT MAX(POSM_CLA) FROM M_CLA WHERE MARM_CLA = @P1", LListado).Tables(0).Rows(0)(0))
+                    For Each LFila In LDs.Tables(0).Rows
+                        LLinea = LLinea + 1
+                        Sql_Valores("", "UPDATE M_CLA SET POSM_CLA = @P1 WHERE MARM_CLA = @P2 AND DORM_CLA = @P3", LLinea, LListado, LFila("DORM_CLA"))
+                    Next
+                Next
+
+            '   FUN-TOPAZFORM-=      Toma la firma en la tableta de firmas; queda en FIRMA.JPG, en la
+            '   carpeta del programa
+            Case "TOPAZFORM-="
+
+                Using LFirma As New TopazForm
+                    LFirma.ShowDialog()
+                End Using
+
+            '   FUN-FIRMAR-BOR=LINEA1|LINEA2|LINEA3   Pone en blanco el recuadro de firma de la
+            '   pantalla, con esas líneas de texto arriba
+            Case "FIRMAR-BOR="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(3)
+                Firma_Linea1 = Cadena(LCampos(1)) : Firma_Linea2 = Cadena(LCampos(2)) : Firma_Linea3 = Cadena(LCampos(3))
+                If Not Controls.Contains(FirmaPicture) Then Controls.Add(FirmaPicture)
+                FirmaPicture.BringToFront()
+                Firmar_Borrar()
+
+            '   FUN-FIRMAR-GUA=      Guarda la firma del recuadro en FIRMA.jpg, en la carpeta del programa
+            Case "FIRMAR-GUA="
+
+                Firmar_Guardar()
+
+            '   FUN-ARTCENTROF=C:\FICHERO.TXT   Importa el catálogo de artículos del mayorista farmacéutico
+            Case "ARTCENTROF="
+
+                Articulos_Centro_Farmaceutico(Procesa_Funcion(Parametros))
+
+            '   FUN-PEDIDOFARM=PED|0|NUMERO   Envía al mayorista farmacéutico el pedido de proveedor
+            '   (cerrado) y apunta sus faltas. Devuelve la respuesta del mayorista
+            Case "PEDIDOFARM="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(3)
+                Pedido_Farmaceutico(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), LFuncion)
+
+            '   FUN-TELEFONO-L=NUMERO   Llama a ese teléfono por la centralita
+            '   FUN-TELEFONO-M=NUMERO|MENSAJE   Envía un SMS a ese teléfono
+            Case "TELEFONO-L=", "TELEFONO-M="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(2)
+                If Funcion = "TELEFONO-L=" Then Telefono_llamada(Cadena(LCampos(1))) Else Telefono_Mensaje(Cadena(LCampos(1)), Cadena(LCampos(2)))
+
+            '   FUN-FOTOSTECNI=      Guarda en la carpeta de cada pedido las fotos que llegan por
+            '   correo (cuenta de los parámetros FOTOSSERV, FOTOSCTA, FOTOSCLA)
+            Case "FOTOSTECNI="
+
+                FotosTecnicos_Dorvarix()
+
+            '   FUN-GENERALIED=      Crea los pedidos de los correos de encargos de la bandeja de
+            '   entrada y añade los diálogos a sus observaciones
+            Case "GENERALIED="
+
+                GENERALI_Encargos_Dialogos()
+
             Case Else
 
                 Funcion_Procesada = False

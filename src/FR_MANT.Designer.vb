@@ -278,6 +278,7 @@ Partial Class FR_MANT
         Me.Msg1 = New System.Windows.Forms.TextBox()
         Me.Msg2 = New System.Windows.Forms.TextBox()
         Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
+        Me.FirmaPicture = New System.Windows.Forms.PictureBox()
         Me.SuspendLayout()
         '
         'Msg1
@@ -300,6 +301,17 @@ Partial Class FR_MANT
         Me.Msg2.Size = New System.Drawing.Size(256, 20)
         Me.Msg2.TabIndex = 1
         Me.Msg2.Text = ""
+        '
+        'FirmaPicture: el recuadro de la firma en pantalla; FUN-FIRMAR-BOR= lo pone en la pantalla.
+        '
+        Me.FirmaPicture.BackColor = System.Drawing.Color.White
+        Me.FirmaPicture.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.FirmaPicture.Location = New System.Drawing.Point(8, 80)
+        Me.FirmaPicture.Name = "FirmaPicture"
+        Me.FirmaPicture.Size = New System.Drawing.Size(600, 200)
+        AddHandler Me.FirmaPicture.MouseDown, AddressOf FirmaPicture_MouseDown
+        AddHandler Me.FirmaPicture.MouseMove, AddressOf FirmaPicture_MouseMove
+        AddHandler Me.FirmaPicture.MouseUp, AddressOf FirmaPicture_MouseUp
         '
         'FR_MANT
         '

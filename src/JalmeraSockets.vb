@@ -121,6 +121,11 @@ Module JalmeraSockets
             Servidor = "192.168.168.192"
             Puerto = 5000
         End If
+        ' Con el parámetro SERVFARMA (servidor:puerto) el pedido va a ese servidor en lugar del del mayorista.
+        If Servidor <> "" And InStr(Par("SERVFARMA"), ":") > 0 Then
+            Servidor = Mid(Par("SERVFARMA"), 1, InStr(Par("SERVFARMA"), ":") - 1)
+            Puerto = Val(Mid(Par("SERVFARMA"), InStr(Par("SERVFARMA"), ":") + 1))
+        End If
         If Conexion = "" Or Servidor = "" Then
             MsgBox("Datos de conexión al proveedor incorrectos")
             Exit Sub
@@ -349,6 +354,8 @@ SiguienteLinea:
         Dim CampPen As String
         Dim Enc As Boolean
 
+        ' El fichero se cierra también cuando una línea falla, para que la próxima importación lo abra.
+        Try
         Do While Not EOF(1)
             Linea = LineInput(1)
             Valor = Mid(Linea, 1, 1)
@@ -382,7 +389,7 @@ SiguienteLinea:
                 ' Familia
                 Valor = Mid(Linea, 57, 1)
                 Valor = Mid(Linea, 58, 2)
-                Fila("FAMART") = Valor
+                Fila("FAMART") = Comun_Publico.Valor(Valor)
                 If Nada(Fila("FAMART"), True) Then
                     Fila("FAMART") = 1
                 End If
@@ -444,8 +451,9 @@ SiguienteLinea:
             QuitarNulos(Fila, True, False, "")
             Graba("ART", Fila, Alta, "", False, "", CampPen, "", "", "")
         Loop
-
+        Finally
         FileClose(1)
+        End Try
     End Sub
 
     ''' <summary>
