@@ -34,9 +34,11 @@ Partial Public Class FR_INICIO
     End Function
 
     ''' <summary>
-    ''' Con el parámetro FICHAUT, al entrar se abre la pantalla de fichaje U-PIST-CLU.
+    ''' Con el parámetro FICHAUT, al entrar se abre la pantalla de fichaje U-PIST-CLU. Su reloj
+    ''' repasa también las tareas programadas, que el inicio aún no ha cargado.
     ''' </summary>
     Private Sub Fichaje_Automatico()
+        Carga_Tareas()
         Abre_Pantalla("U-PIST-CLU", "", True, True)
     End Sub
 

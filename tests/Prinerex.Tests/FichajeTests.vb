@@ -31,8 +31,9 @@ Public Class FichajeTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        ' The screens close, and their timers with them.
+        ' The screens close as by their exit button (Saliendo), and their timers stop with them.
         For Each Abierta In If(Comun_Publico.Forms, {}).Where(Function(P) P.Panta IsNot Nothing AndAlso Not P.Panta.IsDisposed)
+            GetType(FR_MANT).GetField("Saliendo", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Abierta.Panta, True)
             Abierta.Panta.Close()
         Next
         Mensajes.Dispose()
@@ -74,7 +75,8 @@ Public Class FichajeTests
         Comun_Publico.Carga_Cfg(True, Ok)
         Assert.True(Ok)
         Comun_Publico.Get_Par(True)
-        Comun_Publico.Carga_Tareas()
+        ' The scheduled tasks load later in the start (Carga_Tareas), after the clock-in of FICHAUT.
+        Comun_Publico.DsTAR = Nothing
     End Sub
 
     Private Shared Function Pantalla(Nombre As String) As FR_MANT
