@@ -17,6 +17,7 @@ runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.conso
 cd tests/Prinerex.Tests/bin/Debug/net48
 export LANG=es_ES.UTF-8 MONO_IOMAP=all
 resultado=0
+rm -f resultados.xml
 xvfb-run -a mono "$runner" Prinerex.Tests.dll -parallel none -xml resultados.xml "$@" || resultado=$?
 python3 - <<'EOF2'
 import xml.etree.ElementTree as ET
