@@ -14,14 +14,34 @@ source scripts/ftp.sh
 source scripts/servidores.sh
 source scripts/imap.sh
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
+# Each test class runs in a process of its own (the program keeps its session in shared variables, which
+# one class's screens leave behind), with a time limit; options given to this script make one run instead.
+clases=()
+if [ $# -eq 0 ]; then
+  for f in tests/Prinerex.Tests/*.vb; do
+    grep -q "<Fact\|<Theory" "$f" && clases+=($(sed -n 's/^Public Class \([A-Za-z0-9_]*\).*/Prinerex.Tests.\1/p' "$f"))
+  done
+fi
 cd tests/Prinerex.Tests/bin/Debug/net48
 export LANG=es_ES.UTF-8 MONO_IOMAP=all
 resultado=0
-rm -f resultados.xml
-xvfb-run -a mono "$runner" Prinerex.Tests.dll -parallel none -xml resultados.xml "$@" || resultado=$?
-python3 - <<'EOF2'
-import xml.etree.ElementTree as ET
-a = ET.parse('resultados.xml').getroot().find('assembly')
-print(f"{int(a.get('passed'))} passed, {int(a.get('failed')) + int(a.get('errors', 0))} failed, {int(a.get('skipped'))} skipped")
+rm -f resultados*.xml
+if [ ${#clases[@]} -eq 0 ]; then
+  timeout 1800 xvfb-run -a mono "$runner" Prinerex.Tests.dll -parallel none -xml resultados.xml "$@" || resultado=$?
+else
+  for c in "${clases[@]}"; do
+    timeout 900 xvfb-run -a mono "$runner" Prinerex.Tests.dll -parallel none -xml "resultados-$c.xml" -class "$c" || { resultado=1; echo "test.sh: $c falló o no acabó" >&2; }
+  done
+fi
+python3 - "${clases[@]}" <<'EOF2'
+import sys, xml.etree.ElementTree as ET
+passed = failed = skipped = 0
+for c in sys.argv[1:] or ['']:
+    try:
+        a = ET.parse(f'resultados-{c}.xml' if c else 'resultados.xml').getroot().find('assembly')
+    except (OSError, ET.ParseError):
+        print(f'{c or "tests"}: no results (the run stopped)'); failed += 1; continue
+    passed += int(a.get('passed')); failed += int(a.get('failed')) + int(a.get('errors', 0)); skipped += int(a.get('skipped'))
+print(f"{passed} passed, {failed} failed, {skipped} skipped")
 EOF2
 exit $resultado
