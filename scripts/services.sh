@@ -4,6 +4,9 @@
 #            checkout), created on first use with lower_case_table_names=1 (the code writes table names in
 #            any case) and the collation utf8mb4_uca1400_spanish_as_ci (compares as SQL Server's
 #            Modern_Spanish_CI_AS: case-insensitive, trailing blanks ignored).
+#            innodb_strict_mode=0: a table whose widest row passes InnoDB's page takes it with a warning,
+#            as SQL Server creates one past its 8060 bytes (the company's ART, CLI... are that wide).
+#            tmpdir in the data folder: servers in other namespaces name their temporary files alike.
 #  Databases CONFIG (screens: db/config.sql) and EMP1 (the company: db/empresa.sql), loaded only when they
 #            don't exist yet, so a second start keeps the data. MariaDB account sa / clave: the login that
 #            install/CONFIG.TXT and install/SOFYSSQL.TXT give, which the stand-in passes on to MariaDB.
@@ -29,6 +32,8 @@ bind-address=127.0.0.1
 lower_case_table_names=1
 character_set_server=utf8mb4
 collation_server=utf8mb4_uca1400_spanish_as_ci
+innodb_strict_mode=0
+tmpdir=$datos
 skip-name-resolve
 log-error=$datos/mariadb.err
 EOF
