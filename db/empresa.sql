@@ -8656,6 +8656,17 @@ CREATE TABLE Z14 (
   PRIMARY KEY (POLZ14, LINZ14)
 );
 
+-- The update triggers of the quote and order lines, which the database check switches on by name
+-- (Version8.vb, ALTER TABLE ... ENABLE TRIGGER). What they did in the company template is not in the
+-- program; the pending quantities of the order lines are recounted by Recalcula_PSC_PSP. They change
+-- nothing.
+DELIMITER //
+CREATE TRIGGER TR_DRC_UPD AFTER UPDATE ON DRC FOR EACH ROW BEGIN END//
+CREATE TRIGGER TR_DPC_UPD AFTER UPDATE ON DPC FOR EACH ROW BEGIN END//
+CREATE TRIGGER TR_DRP_UPD AFTER UPDATE ON DRP FOR EACH ROW BEGIN END//
+CREATE TRIGGER TR_DPP_UPD AFTER UPDATE ON DPP FOR EACH ROW BEGIN END//
+DELIMITER ;
+
 -- ---------------------------------------------------------------------------------------------------
 -- What the start reads, and a few rows to work with.
 

@@ -326,6 +326,22 @@ Friend Class Ejecutor
         Return If(v Is Nothing OrElse IsDBNull(v), "", CStr(v))
     End Function
 
+    Function ExisteDisparador(tabla As String, nombre As String) As Boolean
+        Return Convert.ToInt64(Escalar("SELECT COUNT(*) FROM information_schema.TRIGGERS WHERE TRIGGER_SCHEMA = DATABASE() AND EVENT_OBJECT_TABLE = " &
+                                       Literal(tabla) & If(nombre = "", "", " AND TRIGGER_NAME = " & Literal(nombre)))) > 0
+    End Function
+
+    ' The columns of an index of the table that are these columns in some order, in their order there
+    ' (Nothing if none).
+    Function OrdenIndice(tabla As String, columnas As List(Of String)) As List(Of String)
+        Dim Lista = Escalar("SELECT MIN(L) FROM (SELECT INDEX_NAME, GROUP_CONCAT(COLUMN_NAME ORDER BY SEQ_IN_INDEX) AS L, COUNT(*) AS N " &
+                            "FROM information_schema.STATISTICS WHERE TABLE_SCHEMA = DATABASE() AND TABLE_NAME = " & Literal(tabla) &
+                            " AND SEQ_IN_INDEX <= " & columnas.Count & " GROUP BY INDEX_NAME) I WHERE N = " & columnas.Count &
+                            String.Concat(columnas.Select(Function(c) " AND FIND_IN_SET(" & Literal(c) & ", L) > 0")))
+        If Lista Is Nothing OrElse IsDBNull(Lista) Then Return Nothing
+        Return CStr(Lista).Split(","c).ToList()
+    End Function
+
     ' ---- batches -----------------------------------------------------------------------------------------
 
     Sub EjecutaLote(texto As String)
@@ -516,6 +532,14 @@ Friend Class Ejecutor
                     R.FinSentencia(0, 0, False)         ' bound defaults and rules: accepted, no effect here
                 ElseIf Primera = "ALTER" AndAlso l.Count > 1 AndAlso l(1).Es("DATABASE") Then
                     Throw NoAdmitido("ALTER DATABASE")
+                ElseIf Primera = "ALTER" AndAlso Busca(l, 1, "NOCHECK") > 1 AndAlso l(Busca(l, 1, "NOCHECK") - 1).Es("WITH") Then
+                    ' WITH NOCHECK: the rows already there are not tested against the new constraint
+                    Ejecuta("SET SESSION check_constraint_checks = 0, foreign_key_checks = 0", 0, False)
+                    Try
+                        Ejecuta(Traduce(l), 0, True)
+                    Finally
+                        Ejecuta("SET SESSION check_constraint_checks = 1, foreign_key_checks = 1", 0, False)
+                    End Try
                 Else
                     Ejecuta(Traduce(l), 0, True)
                 End If

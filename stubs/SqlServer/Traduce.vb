@@ -382,6 +382,33 @@ Friend Class Traductor
         Return Nothing
     End Function
 
+    ' The catalog views sys.tables, sys.columns, sys.indexes and sys.index_columns of the current
+    ' database. An index's INCLUDE columns are kept in its comment as a JSON list (see Ddl).
+    Private Shared Function CatalogoSys(vista As String) As String
+        Dim Indice = Function(t As String) "IF(" & t & ".INDEX_NAME = 'PRIMARY', 1, CAST(CRC32(UPPER(" & t & ".INDEX_NAME)) DIV 4 AS SIGNED) + 2)"
+        Dim Columna = " JOIN information_schema.COLUMNS C ON C.TABLE_SCHEMA = S.TABLE_SCHEMA AND C.TABLE_NAME = S.TABLE_NAME AND "
+        Select Case vista.ToUpperInvariant()
+            Case "TABLES"
+                Return "SELECT " & Nombre("UPPER(TABLE_NAME)") & " AS name, " & Id("TABLE_NAME", "T") & " AS object_id " &
+                    "FROM information_schema.TABLES WHERE TABLE_SCHEMA = DATABASE() AND TABLE_TYPE = 'BASE TABLE'"
+            Case "COLUMNS"
+                Return "SELECT " & Nombre("COLUMN_NAME") & " AS name, " & Id("TABLE_NAME", "T") & " AS object_id, ORDINAL_POSITION AS column_id, " &
+                    "IF(IS_NULLABLE = 'YES', 1, 0) AS is_nullable FROM information_schema.COLUMNS WHERE TABLE_SCHEMA = DATABASE()"
+            Case "INDEXES"
+                Return "SELECT DISTINCT " & Nombre("S.INDEX_NAME") & " AS name, " & Id("S.TABLE_NAME", "T") & " AS object_id, " & Indice("S") & " AS index_id, " &
+                    "IF(S.INDEX_NAME = 'PRIMARY', 'CLUSTERED', 'NONCLUSTERED') AS type_desc, 1 - S.NON_UNIQUE AS is_unique, " &
+                    "IF(S.INDEX_NAME = 'PRIMARY', 1, 0) AS is_primary_key FROM information_schema.STATISTICS S WHERE S.TABLE_SCHEMA = DATABASE()"
+            Case "INDEX_COLUMNS"
+                Return "SELECT " & Id("S.TABLE_NAME", "T") & " AS object_id, " & Indice("S") & " AS index_id, C.ORDINAL_POSITION AS column_id, " &
+                    "S.SEQ_IN_INDEX AS key_ordinal, 0 AS is_included_column FROM information_schema.STATISTICS S" & Columna & "C.COLUMN_NAME = S.COLUMN_NAME " &
+                    "WHERE S.TABLE_SCHEMA = DATABASE() UNION ALL SELECT " & Id("S.TABLE_NAME", "T") & ", " & Indice("S") & ", C.ORDINAL_POSITION, 0, 1 " &
+                    "FROM (SELECT DISTINCT TABLE_SCHEMA, TABLE_NAME, INDEX_NAME, INDEX_COMMENT FROM information_schema.STATISTICS " &
+                    "WHERE TABLE_SCHEMA = DATABASE() AND INDEX_COMMENT LIKE '[%') S JOIN JSON_TABLE(S.INDEX_COMMENT, '$[*]' COLUMNS (COLUMNA VARCHAR(128) PATH '$')) J" &
+                    Columna & Nombre("UPPER(C.COLUMN_NAME)") & " = " & Nombre("UPPER(J.COLUMNA)")
+        End Select
+        Return Nothing
+    End Function
+
     Private Sub Catalogo(l As List(Of Tok))
         Dim i = 0
         While i < l.Count
@@ -396,7 +423,7 @@ Friend Class Traductor
                     Sys = l(i - 2).Es("SYS")
                     Esquema = "'" & l(i - 2).Texto.Replace("'", "''") & "'"
                 End If
-                Dim Sql = If(Sys AndAlso Not t.Es("DATABASES"), Nothing, Catalogo(t.Texto, Esquema))
+                Dim Sql = If(Sys AndAlso Not t.Es("DATABASES"), CatalogoSys(t.Texto), Catalogo(t.Texto, Esquema))
                 If t.Es("DATABASES") AndAlso Not Sys Then Sql = Nothing
                 If Sql IsNot Nothing AndAlso Ini > 0 AndAlso (l(Ini - 1).Es("FROM", "JOIN") OrElse l(Ini - 1).EsSimbolo(",")) Then
                     Dim ConAlias = i + 1 < l.Count AndAlso l(i + 1).Tipo = TipoTok.Palabra AndAlso Not NoAlias.Contains(l(i + 1).Texto)
@@ -650,7 +677,7 @@ Friend Class Traductor
                         Dim EsTipo = i > 0 AndAlso (l(i - 1).Es("AS") OrElse (l(i - 1).Tipo = TipoTok.Palabra AndAlso
                             Not l(i - 1).Es("SELECT", "THEN", "ELSE", "WHEN", "AND", "OR", "NOT", "IN", "LIKE", "RETURN", "PRINT", "DISTINCT")))
                         If a.Count = 1 AndAlso Not EsTipo Then
-                            Nuevo = Une("CHAR(", a(0), "USING utf8mb4)")
+                            Nuevo = Une("CHAR(", a(0), "USING utf8mb4) COLLATE " & Colacion)
                         End If
                     Case "CAST"
                         Dim k = Busca(l, i + 2, "AS")
@@ -1021,6 +1048,12 @@ Friend Class Traductor
                 l.RemoveRange(i, 2)
                 Continue While
             End If
+            If Nivel = 0 AndAlso t.Es("INCLUDE") AndAlso i + 1 < l.Count AndAlso l(i + 1).EsSimbolo("(") Then
+                ' MariaDB has no included columns: the index keeps them in its comment (sys.index_columns)
+                Dim Json = "[" & String.Join(",", Partes(l, i + 2, Cierre(l, i + 1)).Select(Function(p) """" & p.Last.Texto.ToUpperInvariant() & """")) & "]"
+                Cambia(l, i, Cierre(l, i + 1), Une(Tok.C("COMMENT"), New Tok(TipoTok.Cadena, Json)))
+                Continue While
+            End If
             If i + 2 < l.Count AndAlso l(i + 1).EsSimbolo("(") AndAlso ((Nivel = 0 AndAlso t.Es("INCLUDE")) OrElse (t.Es("WITH") AndAlso
                     l(i + 2).Es("PAD_INDEX", "FILLFACTOR", "IGNORE_DUP_KEY", "STATISTICS_NORECOMPUTE", "ALLOW_ROW_LOCKS", "ALLOW_PAGE_LOCKS", "SORT_IN_TEMPDB", "ONLINE", "DROP_EXISTING", "DATA_COMPRESSION"))) Then
                 l.RemoveRange(i, Cierre(l, i + 1) - i + 1)
@@ -1053,8 +1086,36 @@ Friend Class Traductor
         Dim Tabla = l(PosTabla).Texto
         Dim Accion = PosTabla + 1
         If Accion >= l.Count Then Return
-        If l(Accion).Es("ENABLE", "DISABLE") Then
-            Throw New ErrorSql(50000, "Este servidor no puede activar ni desactivar desencadenadores (MariaDB no lo admite).")
+        If l(Accion).Es("ENABLE", "DISABLE", "CHECK", "NOCHECK") AndAlso Accion + 2 < l.Count Then
+            ' MariaDB can't switch a trigger or a constraint off: here they are always on, so switching on
+            ' one that exists is done, and switching one off can't be
+            If l(Accion).Es("DISABLE", "NOCHECK") Then
+                Throw New ErrorSql(50000, "Este servidor no puede desactivar desencadenadores ni restricciones (MariaDB no lo admite).")
+            End If
+            Dim Nombre = l(Accion + 2).Texto
+            Dim Todos = l(Accion + 2).Es("ALL")
+            If l(Accion).Es("ENABLE") AndAlso Not S.ExisteDisparador(Tabla, If(Todos, "", Nombre)) AndAlso Not Todos Then
+                Throw New ErrorSql(1088, "No se encuentra el objeto """ & Nombre & """ porque no existe o no tiene permisos.")
+            ElseIf l(Accion).Es("CHECK") AndAlso Not Todos AndAlso S.ClaseRestriccion(Tabla, Nombre) = "" Then
+                Throw New ErrorSql(4917, "La restricción '" & Nombre & "' no existe.")
+            End If
+            Cambia(l, 0, l.Count - 1, Une("DO 0"))
+            Return
+        End If
+        Dim Ajena = Busca(l, Accion, "FOREIGN")
+        Dim Referencia = Busca(l, Accion, "REFERENCES")
+        If l(Accion).Es("ADD") AndAlso Ajena > 0 AndAlso Referencia > Ajena AndAlso Referencia + 2 < l.Count AndAlso l(Ajena + 2).EsSimbolo("(") Then
+            ' InnoDB wants the referenced columns in the order of one of their keys, SQL Server takes
+            ' them in any order: both lists go in that key's order
+            Dim Paren = Referencia + 2
+            Dim Hijas = Partes(l, Ajena + 3, Cierre(l, Ajena + 2)).Select(Function(p) p.Last.Texto).ToList()
+            Dim Padres = Partes(l, Paren + 1, Cierre(l, Paren)).Select(Function(p) p.Last.Texto).ToList()
+            Dim Orden = If(Hijas.Count = Padres.Count AndAlso Hijas.Count > 1, S.OrdenIndice(l(Referencia + 1).Texto, Padres), Nothing)
+            If Orden IsNot Nothing Then
+                Dim Pos = Orden.Select(Function(c) Padres.FindIndex(Function(x) x.Equals(c, StringComparison.OrdinalIgnoreCase))).ToList()
+                Cambia(l, Paren + 1, Cierre(l, Paren) - 1, Une(String.Join(", ", Pos.Select(Function(k) "`" & Padres(k) & "`"))))
+                Cambia(l, Ajena + 3, Cierre(l, Ajena + 2) - 1, Une(String.Join(", ", Pos.Select(Function(k) "`" & Hijas(k) & "`"))))
+            End If
         End If
         If l(Accion).Es("ADD") Then
             If Accion + 4 < l.Count AndAlso l(Accion + 1).Es("CONSTRAINT") AndAlso l(Accion + 3).Es("DEFAULT") Then

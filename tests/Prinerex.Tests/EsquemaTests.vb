@@ -1,0 +1,67 @@
+Imports System.Diagnostics
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Prinerex
+
+' The company schema (db/empresa.sql) under the program's own database routines: a company database
+' loaded anew from the file (ESQUEMA, by the MariaDB client as scripts/services.sh loads EMP1) is
+' checked by Comprobacion, then taken back to 7.1163 and upgraded by Check_Version, as the login does.
+' Every statement the program sends goes to its log (DEPURA.TXT), a failing one with "----->".
+Public Class EsquemaTests
+
+    Private Shared Sub Carga_Base(Nombre As String)
+        Dim Raiz As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until File.Exists(Path.Combine(Raiz, "db", "empresa.sql"))
+            Raiz = Path.GetDirectoryName(Raiz.TrimEnd(Path.DirectorySeparatorChar))
+        Loop
+        Dim Socket As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_DB"), "/var/tmp/prinerex-db"), "mysqld.sock")
+        Dim Info As New ProcessStartInfo("mariadb", "--no-defaults --socket=" & Socket & " -u " & Environment.UserName & " -e ""DROP DATABASE IF EXISTS " &
+            Nombre & "; CREATE DATABASE " & Nombre & "; USE " & Nombre & ";" & vbLf & "source " & Path.Combine(Raiz, "db", "empresa.sql") & """") With {
+            .UseShellExecute = False, .RedirectStandardError = True}
+        Using P As Process = Process.Start(Info)
+            Dim Errores As String = P.StandardError.ReadToEnd()
+            P.WaitForExit()
+            Assert.True(P.ExitCode = 0, Errores)
+        End Using
+    End Sub
+
+    ' Comprobacion (types, indexes, defaults, constraints, pending quantities) and the upgrade from
+    ' 7.1163 (the columns of its two steps and all the views of Version8.Views) run to their end with
+    ' no SQL error and no message box; the constraints that Main looks for are there.
+    <Fact>
+    Public Sub Comprobacion_Y_Actualizacion_Desde_7_1163_Acaban_Sin_Errores()
+        Carga_Base("ESQUEMA")
+        Conecta_Empresa()
+        Comun_Publico.SqlDatos = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433|ESQUEMA|sa|clave", "")
+        Datos.Conecta(Comun_Publico.SqlDatos)
+        Comun_Publico.Glo_Catalogo = "ESQUEMA"
+        Comun_Publico.Get_Par(True)
+        Comun_Publico.WsofysPath = Carpeta_Nueva("esquema")
+        Comun_Publico.Depura_Fic = True
+        Comun_Publico.Avisa_Error = True
+        Comun_Publico.Ejecutando_Tarea = False
+        Using Mensajes As New Mensajes_Del_Programa
+            Version7.Comprobacion("S", "N", "S", "N", "N", "", 0)
+
+            Datos.Sql("ALTER TABLE CFC DROP COLUMN VFQRCFC, VFHUECFC, VFHANTCFC, VFESTCFC")
+            Datos.Sql("ALTER TABLE DPK DROP COLUMN PR1SCRDPK, PR2SCRDPK, ARTSCRDPK")
+            Datos.Sql("DROP VIEW VI_CAC_DAC")
+            Datos.Sql("UPDATE VERSION SET VER = '7.1163'")
+            Using Inicio As New FR_INICIO
+                GetType(FR_INICIO).GetMethod("Check_Version", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Inicio, Nothing)
+            End Using
+            Application.DoEvents()
+            Assert.Empty(Mensajes.Textos)
+        End Using
+        Dim Log As String = File.ReadAllText(Path.Combine(Comun_Publico.WsofysPath, "DEPURA.TXT"))
+        Assert.DoesNotContain("----->", Log)
+
+        Assert.Equal("7.1165", Trim(Datos.Sel("SELECT VER FROM VERSION").Tables(0).Rows(0)(0)))
+        Assert.Equal(1, Datos.Sel("SELECT VFQRCFC, ARTSCRDPK FROM CFC, DPK WHERE 1 = 0").Tables.Count)
+        Assert.Equal(14, Datos.Sel("SELECT COUNT(*) FROM SYSOBJECTS WHERE TYPE = 'V' AND NAME IN ('VI_CRC_DRC', 'VI_CPC_DPC', 'VI_CAC_DAC', " &
+            "'VI_CFC_DFC', 'VI_CRP_DRP', 'VI_CPP_DPP', 'VI_CAP_DAP', 'VI_CFP_DFP', 'VI_CES_DES', 'VI_CPAR_DPAR', 'VI_CHO_DHO', 'VI_CAR_COB', " &
+            "'VI_CPR_PAG', 'VI_CAS_DAS')").Tables(0).Rows(0)(0))
+        Assert.NotEqual(Of Object)(1, Datos.Sel("SELECT ISNULL(OBJECT_ID('CAC_RESTRICCIONES','C'),1)").Tables(0).Rows(0)(0))
+    End Sub
+
+End Class
