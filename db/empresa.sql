@@ -593,6 +593,8 @@ CREATE TABLE CLI (
   FCPCCLI VARCHAR(10),
   FCACCLI VARCHAR(10),
   FCFCCLI VARCHAR(10),
+  CO1CLI INT,
+  CO2CLI INT,
   O_FNCLI DATETIME,
   TICPCLI CHAR(1),
   TIPICLI CHAR(1),
@@ -1929,6 +1931,34 @@ CREATE TABLE BAL (
   NUMTICBAL CHAR(1),
   PRIMARY KEY (CODBAL)
 );
+
+-- Documents being edited (the screens lock them here): printing warns of them (Previa_Documentos_Impresion).
+CREATE TABLE BLQ (
+  FICBLQ CHAR(5),
+  DOCBLQ CHAR(50) NOT NULL,
+  TIPBLQ CHAR(1),
+  NUMBLQ INT,
+  USUBLQ CHAR(10),
+  EMPBLQ CHAR(10),
+  CAJBLQ TINYINT,
+  SERBLQ CHAR(3)
+);
+
+-- The columns of each tab-separated export (FR_IMPRIMIR's Exportar_Tab, screen M-CFGEXP).
+CREATE TABLE CFGEXP (
+  CODCFGEXP CHAR(15) NOT NULL,
+  USUCFGEXP CHAR(10) NOT NULL,
+  LINCFGEXP INT NOT NULL,
+  NOMCFGEXP VARCHAR(35),
+  COLCFGEXP TEXT NOT NULL,
+  CAMCFGEXP TEXT NOT NULL,
+  PRIMARY KEY (CODCFGEXP, USUCFGEXP, LINCFGEXP)
+);
+
+-- A document's header with each of its lines, as the tab-separated export reads them (VI_xxx_yyy).
+CREATE VIEW VI_CAC_DAC AS SELECT * FROM CAC INNER JOIN DAC ON DOCCAC = DOCDAC AND TIPCAC = TIPDAC AND NUMCAC = CDCDAC;
+CREATE VIEW VI_CFC_DFC AS SELECT * FROM CFC INNER JOIN DFC ON DOCCFC = DOCDFC AND TIPCFC = TIPDFC AND NUMCFC = CDCDFC;
+CREATE VIEW VI_CPC_DPC AS SELECT * FROM CPC INNER JOIN DPC ON DOCCPC = DOCDPC AND TIPCPC = TIPDPC AND NUMCPC = CDCDPC;
 
 -- ---------------------------------------------------------------------------------------------------
 -- What the start reads, and a few rows to work with.

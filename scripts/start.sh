@@ -14,6 +14,8 @@ source scripts/services.sh
 bin=$raiz/src/bin/Debug/net48
 mkdir -p /C/WSOFYS-7 /C/SOFYSDAT/EMP1 /C/BRALETRO-10
 [ -e /C: ] || ln -s /C /C:
+# The listings the program looks for in <drive>\BRALETRO-S7: blank placeholders (the report stand-in reads no layout).
+mkdir -p /C/BRALETRO-S7 && cp -n install/BRALETRO-S7/*.RPT /C/BRALETRO-S7/
 cp "$bin"/*.dll /C/WSOFYS-7/
 cp "$bin/Zenvavik.exe" /C/WSOFYS-7/Zenvavik.EXE
 cp "$bin/Zenvavik.exe.config" /C/WSOFYS-7/Zenvavik.EXE.config

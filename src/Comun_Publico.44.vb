@@ -6,8 +6,12 @@ Partial Module Comun_Publico
     '-- FICHEROS, CARPETAS Y NOMBRES
     '------------------------------------------------------------------------------------------------------------
 
+    ''' <summary>
+    ''' True si existe el fichero que se nombra (un patrón con * o ? no nombra ninguno). La ruta se
+    ''' completa antes, para que una relativa como "C:\SOFYSDAT\EMP1\X.RPT" se busque como tal.
+    ''' </summary>
     Function Existe_fic(ByVal Fichero As String, Optional ByVal Avisa As Boolean = False) As Boolean
-        If Not Nada(Fichero, False) AndAlso Not Nada(Dir(Fichero), False) Then
+        If Not Nada(Fichero, False) AndAlso IO.File.Exists(IO.Path.GetFullPath(Fichero)) Then
             Existe_fic = True
         Else
             If Avisa Then
@@ -162,8 +166,10 @@ Partial Module Comun_Publico
             For Each Dir_Destino As String In Split(Replace(Destino, ",", ";"), ";")
                 If Trim(Dir_Destino) <> "" Then Correo.To.Add(Trim(Dir_Destino))
             Next
+            ' Sin destinatario no se envía, como hace SmtpClient en Windows.
+            If Correo.To.Count = 0 Then Throw New InvalidOperationException("Debe especificarse un destinatario.")
             Correo.Subject = Asunto
-            ' Replace gives Nothing for an empty text, and a mail with attachments needs a body.
+            ' Replace da Nothing con un texto vacío, y un correo con adjuntos necesita cuerpo.
             Correo.Body = Replace(Texto, "#NL#", vbCrLf) & ""
             Correo.IsBodyHtml = (Html = "S")
             For Each Adjunto As String In Split(Adjuntos, ";")

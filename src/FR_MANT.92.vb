@@ -274,6 +274,13 @@ Partial Module Comun_Publico
             Exit Sub
         End If
 
+        ' Un nombre sin carpeta se busca donde lo busca Imprimir: la empresa y las carpetas de listados.
+        If InStr(Listado, "\") = 0 Then
+            For Each Carpeta As String In {Glo_Path, AppDrive & If(SqlServer, "\BRALETRO-S7\", "\WSOFYS-7\"), AppDrive & If(SqlServer, "\BRALETRO-10\", "\WSOFYS-7\")}
+                If Existe_fic(Carpeta & Listado) Then Listado = Carpeta & Listado : Exit For
+            Next
+        End If
+
         If Ram AndAlso Rpts_Ram_Imprime(Listado, Condiciones_Crystal, Formulas, Ordenacion, Copias, Impresora, "", PagIni, PagFin) Then Exit Sub
 
         Añade_Cfglis(Nombre_Listado)

@@ -36,7 +36,7 @@ Namespace Global.CrystalDecisions.CrystalReports.Engine
         End Sub
 
         Public Sub Load(ByVal filename As String, ByVal openMethod As CrystalDecisions.Shared.OpenReportMethod)
-            If Not File.Exists(filename) Then Throw New FileNotFoundException("Load report failed: " & filename, filename)
+            If Not File.Exists(Path.GetFullPath(filename)) Then Throw New FileNotFoundException("Load report failed: " & filename, filename)
             _FilePath = filename
             Me.FileName = filename
         End Sub

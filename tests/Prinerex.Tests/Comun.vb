@@ -34,7 +34,8 @@ Friend Module Comun
     ''' <summary>
     ''' The company database EMP1 of scripts/services.sh through the SQL Server stand-in (or the
     ''' SOFYSSQL.TXT line in PRINEREX_EMPRESA), as the login leaves it: SqlDatos, the open connection,
-    ''' the listings' settings (CFGLIS) and the tables' keys (CONFIG's FIC, or PRINEREX_CONFIG_SQL).
+    ''' the listings' settings (CFGLIS), the tables' keys and the columns' captions (CONFIG's FIC and
+    ''' COL, or PRINEREX_CONFIG_SQL).
     ''' </summary>
     Friend Sub Conecta_Empresa()
         Comun_Publico.SqlServer = True
@@ -51,6 +52,7 @@ Friend Module Comun
             Next
             Comun_Publico.Clv.Tables.Add(Tabla)
         Next
+        Comun_Publico.DsCOL = Datos.Sel("SELECT FICCOL, NOMCOL, TXTCOL FROM COL", "", Config)
     End Sub
 
     ''' <summary>

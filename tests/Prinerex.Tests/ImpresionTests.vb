@@ -1,24 +1,35 @@
 Imports NPOI.SS.UserModel
 Imports Prinerex
 
-' Printing and exporting a listing, as FR_IMPRIMIR's buttons do it: Exportar_PDF, Exporta_Xls and
-' Enviar_ema export through Exportar_Listado (Comun_Publico.17.vb), Imprimir and Imprimir y salir print
-' through Imprime (FR_MANT.92.vb) and Sql_Imprime_RPT. The listing is the customer tariff L06, an XML
-' listing (its data in Ds_Comun, as Listado_Tarifa_Clientes leaves it); the layout file itself is not
-' read by the report stand-in, so an empty L06.RPT in the company folder stands for it.
+' Printing, exporting and mailing delivery note 1 of the shipped M-CAC screen, through the program's own
+' folder layout: the company folder as the login sets it (Glo_Path, Glo_PathSin) under the drive
+' (AppDrive), whose BRALETRO-S7 holds the shipped listings (install/BRALETRO-S7, as scripts/start.sh lays
+' them out). HER-IM1 prints CAC_010.RPT through Imprime; HER-IM2 opens FR_IMPRIMIR through Imprime with
+' CAC*.RPT, whose buttons preview, print, export and mail. The conditions are those HER-IM1 and HER-IM2
+' build from the screen's key (Condicion_Clave). The report stand-in reads no layout: its pages show the
+' listing's selection. Needs the services of scripts/services.sh and the print queue of scripts/cups.sh
+' (queue PRINEREX writing each job to PRINEREX_IMPRESION).
 Public Class ImpresionTests
     Implements IDisposable
 
+    Private Const Seleccion As String = "{CAC.DOCCAC} = ""ALB"" AND {CAC.TIPCAC} = ""0"" AND {CAC.NUMCAC} = 1"
+    Private Const Seleccion_Sql As String = "DOCCAC = ""ALB"" AND TIPCAC = ""0"" AND NUMCAC = 1"
     Private ReadOnly Mensajes As New Mensajes_Del_Programa
     Private ReadOnly Carpeta As String
+    Private ReadOnly Cola As String = If(Environment.GetEnvironmentVariable("PRINEREX_IMPRESORA"), "PRINEREX")
+    Private ReadOnly Salida As String = If(Environment.GetEnvironmentVariable("PRINEREX_IMPRESION"), "/var/tmp/prinerex-cups/salida/PRINEREX.ps")
 
     Public Sub New()
         Carpeta = Carpeta_Nueva("impresion")
-        File.WriteAllBytes(Path.Combine(Carpeta, "L06.RPT"), {})
-        ' The program joins its paths with "\" (MONO_IOMAP maps them), as in the company folder of CONFIG.TXT.
-        Comun_Publico.Glo_Path = Carpeta & "\"
-        Comun_Publico.AppDrive = "C:"
-        Comun_Publico.SqlServer = True
+        Directory.CreateDirectory(Path.Combine(Carpeta, "SOFYSDAT", "EMP1"))
+        Directory.CreateDirectory(Path.Combine(Carpeta, "BRALETRO-S7"))
+        For Each Fichero As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BRALETRO-S7"))
+            File.Copy(Fichero, Path.Combine(Carpeta, "BRALETRO-S7", Path.GetFileName(Fichero)))
+        Next
+        ' The program joins its paths with "\" (MONO_IOMAP maps them).
+        Comun_Publico.AppDrive = Carpeta
+        Comun_Publico.Glo_Path = Carpeta & "\SOFYSDAT\EMP1\"
+        Comun_Publico.Glo_PathSin = Carpeta & "\SOFYSDAT\EMP1"
         Comun_Publico.Ejecutando_Tarea = False
         Comun_Publico.Procesando_Bucle = False
         Comun_Publico.Glo_Desarrollo = False
@@ -26,70 +37,116 @@ Public Class ImpresionTests
         Comun_Publico.Glo_Usu = "ADMIN"
         Comun_Publico.Glo_Empresa = "EMPRESA 1"
         Comun_Publico.Listados_Si = "" : Comun_Publico.Listados_No = ""
+        Comun_Publico.CorrFuenteX = 1 : Comun_Publico.CorrFuenteY = 1 : Comun_Publico.ResolucionX = 1 : Comun_Publico.ResolucionY = 1
         ReDim Comun_Publico.Rpts(0) : ReDim Comun_Publico.RptsCondicionFija(0) : ReDim Comun_Publico.RptsCopias(0)
-
-        Dim Tarifa As New DataTable("L06")
-        Tarifa.Columns.Add("CLIL06", GetType(Integer))
-        Tarifa.Columns.Add("ARTL06", GetType(String))
-        Tarifa.Columns.Add("DESL06", GetType(String))
-        Tarifa.Columns.Add("PREL06", GetType(Double))
-        For I As Integer = 1 To 70
-            Tarifa.Rows.Add(7, "A" & I.ToString("000"), If(I = 1, "JAMON SERRANO", "ARTICULO " & I), I + 0.5)
-        Next
-        Comun_Publico.Ds_Comun = New DataSet()
-        Comun_Publico.Ds_Comun.Tables.Add(Tarifa)
+        Conecta_Empresa()
+        Parametros("EXPORTDIR", Carpeta & "\EXPORT", "EMAEMAIL", "tienda@ejemplo.test", "ENLIMPRIND", "S")
+        ' Not printed yet and not being edited by anyone.
+        Comun_Publico.Sql_Valores("", "UPDATE CAC SET IMSONCAC = @P1", "N")
+        Comun_Publico.Sql_Valores("", "DELETE FROM BLQ WHERE NUMBLQ = @P1", 1)
+        If File.Exists(Salida) Then File.Delete(Salida)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Mensajes.Dispose()
-        Comun_Publico.Ds_Comun = Nothing
     End Sub
 
-    ' Exporta_Xls: the .xls holds the report's selection (the screen's conditions, with the formula
-    ' pairs that name a table field added as conditions), its formulas, and the listing's data in
-    ' cells, without column headings.
+    ' HER-IM1: the delivery note's card goes to the printer, and the note is marked printed.
     <Fact>
-    Public Sub Exporta_A_Excel_Seleccion_Formulas_Y_Datos()
-        Dim Fichero As String = Carpeta & "\TARIFA.XLS"
-        Dim Hay_Error As Boolean
-        Comun_Publico.Exportar_Listado("XLS", "L06.RPT", Fichero, "N", "{L06.ARTL06} like ""A*""", "(TITULO|Tarifa de marzo|L06.CLIL06|7)",
-                                       "", "", "", Hay_Error)
-        Assert.False(Hay_Error)
+    Public Sub Ficha_Del_Albaran_A_La_Impresora()
+        Comun_Publico.Imprime("CAC_010.RPT", Seleccion, Seleccion_Sql, "", "", "", "1", False, "", "", "", False, -1)
         Assert.Empty(Mensajes.Textos)
+        Espera_Trabajo()
+        Assert.Equal("S", Impreso())
+    End Sub
 
-        Using Entrada As New FileStream(Path.Combine(Carpeta, "TARIFA.XLS"), FileMode.Open, FileAccess.Read)
-            Dim Libro As New NPOI.HSSF.UserModel.HSSFWorkbook(Entrada)
-            Dim Informe As ISheet = Libro.GetSheet("Informe")
-            Assert.Equal("L06.RPT", Informe.GetRow(0).GetCell(0).StringCellValue)
-            Assert.Equal("{L06.ARTL06} like ""A*"" AND {L06.CLIL06} = 7", Informe.GetRow(1).GetCell(1).StringCellValue)
-            Assert.Equal("TITULO", Informe.GetRow(2).GetCell(0).StringCellValue)
-            Assert.Equal("""Tarifa de marzo""", Informe.GetRow(2).GetCell(1).StringCellValue)
+    ' A delivery note that someone is editing (BLQ) is not printed, with the program's warning.
+    <Fact>
+    Public Sub Albaran_En_Edicion_No_Se_Imprime()
+        Comun_Publico.Sql_Valores("", "INSERT INTO BLQ (FICBLQ, DOCBLQ, TIPBLQ, NUMBLQ, USUBLQ) VALUES (@P1, @P2, @P3, @P4, @P5)", "CAC", "ALB", "0", 1, "OTRO")
+        Comun_Publico.Imprime("CAC_010.RPT", Seleccion, Seleccion_Sql, "", "", "", "1", False, "", "", "", False, -1)
+        Assert.Contains(Mensajes.Textos, Function(M) M.Contains("está siendo editado por el usuario OTRO"))
+        Assert.Contains("No pudo imprimir", Mensajes.Textos)
+        Assert.False(File.Exists(Salida))
+        Assert.Equal("N", Impreso())
+    End Sub
 
-            Dim Datos As ISheet = Libro.GetSheet("L06")
-            Assert.Equal(69, Datos.LastRowNum)
-            Assert.Equal(7.0, Datos.GetRow(0).GetCell(0).NumericCellValue)
-            Assert.Equal("JAMON SERRANO", Datos.GetRow(0).GetCell(2).StringCellValue)
-            Assert.Equal(70.5, Datos.GetRow(69).GetCell(3).NumericCellValue)
+    ' HER-IM2: the print screen lists the delivery note's listings, previews the chosen one and
+    ' prints the note on its own (ENLIMPRIND).
+    <Fact>
+    Public Sub Otros_Informes_Previa_E_Impresion_Uno_A_Uno()
+        Using Pantalla As FR_IMPRIMIR = Abre_Pantalla()
+            Pantalla.Tab1.SelectedIndex = 1
+            Dim Previa As CrystalDecisions.CrystalReports.Engine.ReportDocument = Pantalla.CrPanta.ReportSource
+            Assert.Equal(Pantalla.Listado.Text, Previa.FilePath)
+            Assert.Equal(Seleccion, Pantalla.CrPanta.SelectionFormula)
+
+            Pantalla.Tab1.SelectedIndex = 0
+            Espera(Function() Pantalla.Imprimir.Visible)
+            Pantalla.Impresora.Text = Cola
+            Pantalla.Imprimir.PerformClick()
+            Assert.DoesNotContain(Mensajes.Textos, Function(M) M.Contains("AVISO"))
+            Espera_Trabajo()
+            Assert.Equal("S", Impreso())
         End Using
     End Sub
 
-    ' Exportar_PDF (and Enviar_ema, which attaches the same file): a PDF whose pages show the
-    ' listing's formulas and rows.
+    ' Exportar PDF, Excel, Word and tab-separated text write their files in EXPORTDIR: the first three
+    ' hold the listing's selection; the text file, the note's lines (view VI_CAC_DAC).
     <Fact>
-    Public Sub Exporta_A_Pdf_Las_Paginas_Del_Listado()
-        Dim Fichero As String = Carpeta & "\TARIFA.PDF"
-        Dim Hay_Error As Boolean
-        Comun_Publico.Exportar_Listado("PDF", "L06.RPT", Fichero, "N", "", "(TITULO|Tarifa de marzo)", "", "", "", Hay_Error)
-        Assert.False(Hay_Error)
-
-        Assert.Equal("%PDF", Text.Encoding.ASCII.GetString(File.ReadAllBytes(Path.Combine(Carpeta, "TARIFA.PDF")), 0, 4))
-        Using Pdf As UglyToad.PdfPig.PdfDocument = UglyToad.PdfPig.PdfDocument.Open(Path.Combine(Carpeta, "TARIFA.PDF"))
-            Assert.Equal(2, Pdf.NumberOfPages)
-            Dim Texto As String = String.Join(" ", Pdf.GetPages().Select(Function(P) String.Join(" ", P.GetWords().Select(Function(W) W.Text))))
-            Assert.Contains("""Tarifa de marzo""", Texto)
-            Assert.Contains("JAMON SERRANO", Texto)
-            Assert.Contains("A070", Texto)
+    Public Sub Exporta_Pdf_Excel_Word_Y_Texto()
+        Using Pantalla As FR_IMPRIMIR = Abre_Pantalla()
+            Pantalla.Abre_Fic.Checked = False
+            Pantalla.Tab1.SelectedTab = Pestaña(Pantalla.Exportar_PDF)
+            Espera(Function() Pantalla.Fic_Exportar.Text <> "")
+            Pantalla.Exportar_PDF.PerformClick()
+            Pantalla.Exporta_Xls.PerformClick()
+            Pantalla.Exportar_Word.PerformClick()
+            Pantalla.Exportar_Tab.PerformClick()
         End Using
+        Dim Exportados As String = Path.Combine(Carpeta, "EXPORT")
+        Using Pdf As UglyToad.PdfPig.PdfDocument = UglyToad.PdfPig.PdfDocument.Open(Path.Combine(Exportados, "CAC_010.PDF"))
+            Assert.Contains("{CAC.NUMCAC}", String.Join(" ", Pdf.GetPage(1).GetWords().Select(Function(W) W.Text)))
+        End Using
+        Using Entrada As New FileStream(Path.Combine(Exportados, "CAC_010.XLS"), FileMode.Open, FileAccess.Read)
+            Assert.Equal(Seleccion, New NPOI.HSSF.UserModel.HSSFWorkbook(Entrada).GetSheet("Informe").GetRow(1).GetCell(1).StringCellValue)
+        End Using
+        Assert.Contains(Seleccion, File.ReadAllText(Path.Combine(Exportados, "CAC_010.DOC")))
+        Dim Lineas() As String = File.ReadAllLines(Path.Combine(Exportados, "CAC_010.TXT"))
+        Assert.Equal(4, Lineas.Length)
+        Assert.Contains("'MANZANA GOLDEN KG'", Lineas(1))
+    End Sub
+
+    ' Enviar email exports the PDF and mails it, attached, through the company's SMTP server (a
+    ' receiver in the test on 127.0.0.1); with no address nothing is sent and the program says so.
+    <Fact>
+    Public Sub Envia_Por_Correo_Y_Sin_Direccion_No()
+        Dim Correo As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        Correo.Start()
+        Parametros("EXPORTDIR", Carpeta & "\EXPORT", "EMAEMAIL", "tienda@ejemplo.test", "EMASMTP", "127.0.0.1:" & CType(Correo.LocalEndpoint, Net.IPEndPoint).Port)
+        ' The screen that opens the print screen, whose instructions send the mail.
+        ReDim Comun_Publico.Forms(1)
+        Comun_Publico.Forms(1).Panta = New FR_MANT
+        Try
+            Dim Recibido As Task(Of String) = Task.Run(Function() Recibe_Correo(Correo))
+            Using Pantalla As FR_IMPRIMIR = Abre_Pantalla()
+                Pantalla.Tab1.SelectedTab = Pestaña(Pantalla.Enviar_ema)
+                Espera(Function() Pantalla.Enviar_ema.Visible)
+                Pantalla.Email.Text = ""
+                Pantalla.Enviar_ema.PerformClick()
+                Assert.Contains("No se pudo enviar el email", Mensajes.Textos)
+                Assert.False(Recibido.IsCompleted)
+
+                Pantalla.Email.Text = "cliente@ejemplo.test"
+                Pantalla.Enviar_ema.PerformClick()
+                Assert.True(Recibido.Wait(10000))
+                Assert.Contains("RCPT TO:<cliente@ejemplo.test>", Recibido.Result)
+                Assert.Contains("content-disposition: attachment; filename=CAC_010.PDF", Recibido.Result)
+                Assert.Contains("Envío realizado", Mensajes.Textos)
+            End Using
+        Finally
+            Correo.Stop()
+        End Try
     End Sub
 
     ' A listing found in none of the folders is reported and nothing is written: a file left from
@@ -108,67 +165,25 @@ Public Class ImpresionTests
         Assert.False(File.Exists(Path.Combine(Carpeta, "VIEJO.PDF")))
     End Sub
 
-    ' The print screen from its buttons, as a screen's print option opens it (Imprimir with a pattern
-    ' of listings: FR_IMPRIMIR lists those of the company's source folder). Exportar PDF and Excel
-    ' write their files in EXPORTDIR; Enviar email exports the PDF and mails it, attached, through the
-    ' company's SMTP server (a receiver in the test on 127.0.0.1); Imprimir sends the listing's pages
-    ' to the printer queue named on the screen (scripts/cups.sh: queue PRINEREX writing each job to
-    ' PRINEREX_IMPRESION). Needs the company database of scripts/services.sh (CFGLIS).
-    <Fact>
-    Public Sub Botones_De_La_Pantalla_De_Impresion()
-        Dim Cola As String = If(Environment.GetEnvironmentVariable("PRINEREX_IMPRESORA"), "PRINEREX")
-        Dim Salida As String = If(Environment.GetEnvironmentVariable("PRINEREX_IMPRESION"), "/var/tmp/prinerex-cups/salida/PRINEREX.ps")
-        Dim Fuentes As String = Carpeta_Nueva("listados")
-        File.Move(Path.Combine(Carpeta, "L06.RPT"), Path.Combine(Fuentes, "L06.RPT"))
-        Comun_Publico.Glo_PathSin = Fuentes
-        Comun_Publico.AppDrive = Carpeta
-        Comun_Publico.CorrFuenteX = 1 : Comun_Publico.CorrFuenteY = 1 : Comun_Publico.ResolucionX = 1 : Comun_Publico.ResolucionY = 1
-        Conecta_Empresa()
-        Dim Correo As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        Correo.Start()
-        Dim Recibido As Task(Of String) = Task.Run(Function() Recibe_Correo(Correo))
-        Parametros("EXPORTDIR", Carpeta & "\EXPORT", "EMAEMAIL", "tienda@ejemplo.test", "EMASMTP", "127.0.0.1:" & CType(Correo.LocalEndpoint, Net.IPEndPoint).Port)
-        ' The screen that opens the print screen, whose instructions send the mail.
-        ReDim Comun_Publico.Forms(1)
-        Comun_Publico.Forms(1).Panta = New FR_MANT
-        If File.Exists(Salida) Then File.Delete(Salida)
-
-        Comun_Publico.Imprimir("L06*.RPT", "{L06.CLIL06} = 7", "", "", "(TITULO|Tarifa de marzo)", "1", False)
+    ''' <summary>FR_IMPRIMIR as HER-IM2 opens it on delivery note 1, with its listing chosen.</summary>
+    Private Function Abre_Pantalla() As FR_IMPRIMIR
+        Comun_Publico.Imprime("CAC*.RPT", Seleccion, Seleccion_Sql, "", "", "", "1", False, "", "", "", False, -1)
         Dim Pantalla As FR_IMPRIMIR = System.Windows.Forms.Application.OpenForms.OfType(Of FR_IMPRIMIR).Single()
-        Try
-            Espera(Function() Pantalla.Listado.Text <> "")
-            Assert.Equal(Fuentes & "\L06.RPT", Pantalla.Listado.Text)
-            Pantalla.Abre_Fic.Checked = False
+        Espera(Function() Pantalla.Listado.Text <> "")
+        Assert.Equal(Carpeta & "\BRALETRO-S7\CAC_010.RPT", Pantalla.Listado.Text)
+        Return Pantalla
+    End Function
 
-            Pantalla.Tab1.SelectedTab = Pestaña(Pantalla.Exportar_PDF)
-            Espera(Function() Pantalla.Fic_Exportar.Text <> "")
-            Pantalla.Exportar_PDF.PerformClick()
-            Pantalla.Exporta_Xls.PerformClick()
-            Assert.True(File.Exists(Path.Combine(Carpeta, "EXPORT", "L06.PDF")))
-            Assert.True(File.Exists(Path.Combine(Carpeta, "EXPORT", "L06.XLS")))
+    Private Shared Function Impreso() As String
+        Return Trim(Comun_Publico.Sel_Valores("", "SELECT IMSONCAC FROM CAC WHERE DOCCAC = @P1 AND NUMCAC = @P2", "ALB", 1).Tables(0).Rows(0)(0))
+    End Function
 
-            Pantalla.Tab1.SelectedTab = Pestaña(Pantalla.Enviar_ema)
-            Espera(Function() Pantalla.Enviar_ema.Visible)
-            Pantalla.Email.Text = "cliente@ejemplo.test"
-            Pantalla.Enviar_ema.PerformClick()
-            Assert.True(Recibido.Wait(10000))
-            Assert.Contains("RCPT TO:<cliente@ejemplo.test>", Recibido.Result)
-            Assert.Contains("content-disposition: attachment; filename=L06.PDF", Recibido.Result)
-            Assert.Contains("Envío realizado", Mensajes.Textos)
-
-            Pantalla.Tab1.SelectedIndex = 0
-            Espera(Function() Pantalla.Imprimir.Visible)
-            Pantalla.Impresora.Text = Cola
-            Pantalla.Imprimir.PerformClick()
-            Assert.DoesNotContain(Mensajes.Textos, Function(M) M.Contains("AVISO"))
-            Espera(Function() File.Exists(Salida) AndAlso New FileInfo(Salida).Length > 0)
-            Dim Trabajo As String = File.ReadAllText(Salida)
-            Assert.StartsWith("%!PS", Trabajo)
-            Assert.Equal(2, Text.RegularExpressions.Regex.Matches(Trabajo, "^%%Page: ", Text.RegularExpressions.RegexOptions.Multiline).Count)
-        Finally
-            Pantalla.Close()
-            Correo.Stop()
-        End Try
+    ''' <summary>The job of one page that the print queue wrote.</summary>
+    Private Sub Espera_Trabajo()
+        Espera(Function() File.Exists(Salida) AndAlso New FileInfo(Salida).Length > 0)
+        Dim Trabajo As String = File.ReadAllText(Salida)
+        Assert.StartsWith("%!PS", Trabajo)
+        Assert.Single(Text.RegularExpressions.Regex.Matches(Trabajo, "^%%Page: ", Text.RegularExpressions.RegexOptions.Multiline))
     End Sub
 
     Private Shared Function Pestaña(Boton As System.Windows.Forms.Control) As System.Windows.Forms.TabPage
