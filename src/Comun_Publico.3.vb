@@ -17,9 +17,8 @@ Partial Module Comun_Publico
         ' Obtén la ubicación de la carpeta de escritorio utilizando SpecialFolders
         Dim shortcutLocation As Object = wshShell.SpecialFolders("Desktop")
 
-        ' VersionEXE is part of the file name ("Prinerex.lnk"), so a new version adds a new
-        ' shortcut.
-        Dim shortcut As Object = wshShell.CreateShortcut(shortcutLocation & "\Jalmera" & VersionEXE & ".lnk")
+        ' El acceso directo lleva el nombre que Main busca al arrancar (Prinerex.lnk)
+        Dim shortcut As Object = wshShell.CreateShortcut(shortcutLocation & "\" & Nombre_Fichero(shortcutFilePath))
 
         ' Define las propiedades del acceso directo
         shortcut.Arguments = ""

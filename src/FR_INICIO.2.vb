@@ -1,4 +1,4 @@
-Imports System.Runtime.InteropServices
+﻿Imports System.Runtime.InteropServices
 Imports Microsoft.Win32
 Imports Gma.QrCodeNet.Encoding
 Imports Gma.QrCodeNet.Encoding.Windows.Forms
@@ -663,7 +663,10 @@ Partial Public Class FR_INICIO
             If Glo_MainEmpresa <> "" And Glo_MainUsuario <> "" And Glo_MainPassword <> "" Then
                 USUARIO.Text = Glo_MainUsuario
                 PASSWORD.Text = Glo_MainPassword
-                Boton1.PerformClick()
+                ' Entra en la empresa nombrada en la línea de órdenes
+                For Each Bot In Me.Controls.OfType(Of MiButton)()
+                    If UCase(Bot.Text) = UCase(Glo_MainEmpresa) Or UCase(Nombre_Fichero(Bot.Acc)) = UCase(Glo_MainEmpresa) Then Bot.PerformClick() : Exit For
+                Next
             End If
         End If
 

@@ -18,7 +18,7 @@ Partial Public Class FR_MANT
 
     ' Segundos desde las 00:00 de una hora escrita H.MMSS (14:05:30 es 14.053).
     Private Function Segundos(ByVal Hora_HMMSS As Object) As Double
-        Dim Total As Long = CLng(Math.Round(Valor_Str(Hora_HMMSS) * 10000))
+        Dim Total As Long = CLng(Math.Round(Valor(Hora_HMMSS) * 10000))
         Return (Total \ 10000) * 3600 + ((Total \ 100) Mod 100) * 60 + (Total Mod 100)
     End Function
 

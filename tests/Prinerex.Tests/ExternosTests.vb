@@ -92,9 +92,9 @@ Public Class ExternosTests
         Finally
             Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", Anterior)
         End Try
-        Dim Accesos() As String = Directory.GetFiles(Escritorio, "*.lnk")
-        Assert.Single(Accesos)
-        Dim Texto() As String = File.ReadAllLines(Accesos(0))
+        ' Written under the name Main looks for, so the next start does not make it again.
+        Assert.Equal({Path.Combine(Escritorio, "Prinerex.lnk")}, Directory.GetFiles(Escritorio, "*.lnk"))
+        Dim Texto() As String = File.ReadAllLines(Path.Combine(Escritorio, "Prinerex.lnk"))
         Assert.Contains("Exec=D:\WSOFYS-7\ZENVAVIK.EXE", Texto)
         Assert.Contains("Path=C:\WSOFYS-7", Texto)
         Assert.Contains("Comment=Acceso directo a Prinerex", Texto)
