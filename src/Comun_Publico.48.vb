@@ -172,15 +172,18 @@ Partial Module Comun_Publico
         If Nada(Patron, False) Then Patron = If(SqlServer, Glo_Catalogo & "_*.BAK", Glo_EmpDir & "_*.MDB")
         If Dias <= 0 Then Dias = Valor(Par("COP4"))
         If Dias <= 0 Or Not Existe_dir(Carpeta, False) Then Exit Sub
-        For Each Copia As String In IO.Directory.GetFiles(Carpeta, Patron)
-            If DateDiff(DateInterval.Day, IO.File.GetLastWriteTime(Copia), Date.Today) > Dias And UCase(Nombre_Fichero(Copia)) <> UCase(Nombre_Fichero(Par("BRALETRO-COP2"))) Then
-                Depura("Borra copia de seguridad " & Copia, False)
-                Try
+        ' Las copias se buscan con Dir, como las demás rutas de la empresa (C:\SOFYSDAT\...)
+        Dim Copias() As String = Lista_Ficheros(Carpeta & "\" & Patron)
+        For I As Integer = 1 To UBound(Copias)
+            Dim Copia As String = Carpeta & "\" & Copias(I)
+            Try
+                If DateDiff(DateInterval.Day, IO.File.GetLastWriteTime(Copia), Date.Today) > Dias And UCase(Copias(I)) <> UCase(Nombre_Fichero(Par("BRALETRO-COP2"))) Then
+                    Depura("Borra copia de seguridad " & Copia, False)
                     Kill(Copia)
-                Catch ex As Exception
-                    Depura("No se pudo borrar " & Copia & ": " & ex.Message, False)
-                End Try
-            End If
+                End If
+            Catch ex As Exception
+                Depura("No se pudo borrar " & Copia & ": " & ex.Message, False)
+            End Try
         Next
     End Sub
 

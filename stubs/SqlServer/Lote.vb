@@ -515,7 +515,7 @@ Friend Class Ejecutor
                 If l.Count > 1 AndAlso l(1).Es("DEFAULT", "RULE") Then
                     R.FinSentencia(0, 0, False)         ' bound defaults and rules: accepted, no effect here
                 ElseIf Primera = "ALTER" AndAlso l.Count > 1 AndAlso l(1).Es("DATABASE") Then
-                    Throw NoAdmitido("ALTER DATABASE")
+                    Copia(l)
                 Else
                     Ejecuta(Traduce(l), 0, True)
                 End If
@@ -554,7 +554,9 @@ Friend Class Ejecutor
                 R.FinSentencia(0, 0, False)             ' permissions: MariaDB accounts are set up apart
             Case "ELSE", "END"
                 Throw Sintaxis(t)
-            Case "GOTO", "WAITFOR", "OPEN", "CLOSE", "FETCH", "DEALLOCATE", "BACKUP", "RESTORE", "DBCC", "CHECKPOINT", "KILL", "MERGE"
+            Case "BACKUP", "RESTORE"
+                Copia(l)
+            Case "GOTO", "WAITFOR", "OPEN", "CLOSE", "FETCH", "DEALLOCATE", "DBCC", "CHECKPOINT", "KILL", "MERGE"
                 Throw NoAdmitido(Primera)
             Case Else
                 Filas = Ejecuta(Traduce(l), 0, True)

@@ -80,4 +80,54 @@ Public Class AdministracionTests
         End Try
     End Sub
 
+    ' COP1 (days between backups) with no backup yet: the start's Haz_Copia_Automatica backs the
+    ' company up into its folder (BACKUP DATABASE on the SQL Server stand-in) and notes the file and
+    ' the day (BRALETRO-COP2/-COP3). Restored as another database, the copy holds the company's data.
+    <Fact>
+    Public Sub Copia_Al_Arrancar_Se_Restaura()
+        Conecta_Empresa()
+        Comun_Publico.Glo_Catalogo = "EMP1"
+        Comun_Publico.Glo_PathSin = Carpeta
+        Parametros("COP1", "1", "BRALETRO-COP3", "")
+        Dim Ok As Boolean
+        Try
+            Comun_Publico.Haz_Copia_Automatica()
+            Dim Copia As String = Comun_Publico.Par("BRALETRO-COP2")
+            Assert.StartsWith(Carpeta & "\EMP1_" & Format(Now, "yyyyMMdd"), Copia)
+            Assert.Equal(Format(Date.Today, "dd/MM/yyyy"), Comun_Publico.Par("BRALETRO-COP3"))
+            Assert.True(Comun_Publico.Sql_Valores("", "RESTORE DATABASE COPIAEMP1 FROM DISK = @P1 WITH REPLACE", Copia))
+            Dim Articulos = Function(Base As String) Comun_Publico.Sel_Valores("", "SELECT COUNT(*) FROM " & Base & "..ART").Tables(0).Rows(0)(0)
+            Assert.NotEqual(0, Articulos("EMP1"))
+            Assert.Equal(Articulos("EMP1"), Articulos("COPIAEMP1"))
+            Assert.Empty(Mensajes.Textos)
+        Finally
+            Datos.Sql("DROP DATABASE IF EXISTS COPIAEMP1", "", Ok, False)
+            Datos.Sql("DELETE FROM PAR WHERE CODPAR IN ('BRALETRO-COP2', 'BRALETRO-COP3')", "", Ok, False)
+        End Try
+    End Sub
+
+    ' COP4 at the start: Borra_Copias_Seg deletes from the company's folder (named as CONFIG.TXT
+    ' names it, C:\SOFYSDAT\...) the company's copies older than COP4 days, but not the last one
+    ' (BRALETRO-COP2) nor the newer ones.
+    <Fact>
+    Public Sub Borra_Las_Copias_Antiguas()
+        Dim Empresa As String = "C:/SOFYSDAT/EMPCOPIAS"
+        Directory.CreateDirectory(Empresa)
+        For Each Copia In {"EMP1_20200101_0000.BAK", "EMP1_20200102_0000.BAK", "EMP1_20200103_0000.BAK", "OTRA_20200101_0000.BAK"}
+            File.WriteAllText(Empresa & "/" & Copia, "")
+            File.SetLastWriteTime(Empresa & "/" & Copia, Date.Today.AddDays(-10))
+        Next
+        File.SetLastWriteTime(Empresa & "/EMP1_20200103_0000.BAK", Date.Today.AddDays(-2))
+        Comun_Publico.SqlServer = True
+        Comun_Publico.Glo_Catalogo = "EMP1"
+        Comun_Publico.Glo_PathSin = "C:\SOFYSDAT\EMPCOPIAS"
+        Parametros("COP4", "5", "BRALETRO-COP2", "C:\SOFYSDAT\EMPCOPIAS\EMP1_20200102_0000.BAK")
+        Try
+            Comun_Publico.Borra_Copias_Seg("", "", 0)
+            Assert.Equal({"EMP1_20200102_0000.BAK", "EMP1_20200103_0000.BAK", "OTRA_20200101_0000.BAK"}, Directory.GetFiles(Empresa).Select(Function(F) Path.GetFileName(F)).OrderBy(Function(F) F).ToArray())
+        Finally
+            Directory.Delete(Empresa, True)
+        End Try
+    End Sub
+
 End Class
