@@ -1930,6 +1930,18 @@ CREATE TABLE BAL (
   PRIMARY KEY (CODBAL)
 );
 
+-- Documents a user is editing (the start frees those of the user who logs in: Documentos_Bloqueados).
+CREATE TABLE BLQ (
+  FICBLQ CHAR(5),
+  DOCBLQ CHAR(50) NOT NULL,
+  TIPBLQ CHAR(1),
+  NUMBLQ INT,
+  USUBLQ CHAR(10),
+  EMPBLQ CHAR(10),
+  CAJBLQ TINYINT,
+  SERBLQ CHAR(3)
+);
+
 -- ---------------------------------------------------------------------------------------------------
 -- What the start reads, and a few rows to work with.
 

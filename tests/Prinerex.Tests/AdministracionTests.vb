@@ -130,4 +130,20 @@ Public Class AdministracionTests
         End Try
     End Sub
 
+    ' At the start, the documents the user left locked (BLQ) in a session that did not end are freed:
+    ' Documentos_Bloqueados("0") says there were some and deletes the user's locks, not another's.
+    <Fact>
+    Public Sub Al_Entrar_Se_Liberan_Los_Documentos_Bloqueados()
+        Conecta_Empresa()
+        Dim Ok As Boolean
+        Comun_Publico.Sql_Valores("", "INSERT INTO BLQ (FICBLQ, DOCBLQ, TIPBLQ, NUMBLQ, USUBLQ, CAJBLQ) VALUES ('CAC', 'ALB', '0', 990001, 'ADMIN', 1), ('CAC', 'ALB', '0', 990002, 'OTRO', 1)")
+        Try
+            Comun_Publico.Documentos_Bloqueados("0", Ok)
+            Assert.True(Ok)
+            Assert.Equal({"OTRO"}, Comun_Publico.Sel_Valores("", "SELECT USUBLQ FROM BLQ WHERE NUMBLQ IN (990001, 990002)").Tables(0).Rows.Cast(Of DataRow).Select(Function(F) Trim(F(0))).ToArray())
+        Finally
+            Comun_Publico.Sql_Valores("", "DELETE FROM BLQ WHERE NUMBLQ IN (990001, 990002)")
+        End Try
+    End Sub
+
 End Class
