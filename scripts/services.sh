@@ -8,6 +8,8 @@
 #            don't exist yet, so a second start keeps the data. MariaDB account sa / clave: the login that
 #            install/CONFIG.TXT and install/SOFYSSQL.TXT give, which the stand-in passes on to MariaDB.
 #  Stand-in  stubs/SqlServer (SQL Server on TDS) on 127.0.0.1:1433, handing the statements to MariaDB.
+#  Licences  the same program with --licencias on 127.0.0.1:1434: the licence server's stand-in, which
+#            refuses every login (install/CONFIG.TXT points the program's licence server at it).
 # Each step is skipped when it is already done or already running.
 
 prinerex_servicios() {
@@ -72,6 +74,14 @@ EOF
       sleep 1
     done
     (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null || { echo "services.sh: el sustituto de SQL Server no escucha en 1433; ver $log" >&2; return 1; }
+  fi
+  # The licence server's stand-in (install/CONFIG.TXT: LICENCIAS|127.0.0.1,1434): it refuses every login.
+  if ! (exec 3<>/dev/tcp/127.0.0.1/1434) 2>/dev/null; then
+    (setsid dotnet "$raiz/stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll" 1434 --licencias >>"$log" 2>&1 &)
+    for i in $(seq 60); do
+      (exec 3<>/dev/tcp/127.0.0.1/1434) 2>/dev/null && break
+      sleep 1
+    done
   fi
 }
 

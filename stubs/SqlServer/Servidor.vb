@@ -3,7 +3,7 @@
 ' and .NET's), and hands every statement to MariaDB through MySqlConnector, rewritten from T-SQL into
 ' MariaDB's dialect (Traduce.vb, Lote.vb). What it can't run comes back as an SQL error.
 '
-' Start:   dotnet SqlServer.dll [port] [--mariadb host:port]
+' Start:   dotnet SqlServer.dll [port] [--mariadb host:port] [--licencias]
 '          port defaults to 1433; MariaDB to 127.0.0.1:3306 (or the environment variable PRINEREX_MARIADB).
 ' Logins:  SQL authentication only. The login (User ID / Password) is the MariaDB account, so MariaDB needs
 '          a user with the name and password in the program's connection settings, e.g. for sa / x:
@@ -25,6 +25,9 @@ Imports System.Threading
 Module Servidor
     Public MariaDbServidor As String = "127.0.0.1"
     Public MariaDbPuerto As Integer = 3306
+    ' --licencias: the stand-in of the program's licence server, which refuses every login (so no
+    ' licence and no daily key is ever granted, whatever the databases hold).
+    Public Licencias As Boolean
 
     Sub Main(args As String())
         Encoding.RegisterProvider(CodePagesEncodingProvider.Instance)
@@ -35,6 +38,8 @@ Module Servidor
             If args(i) = "--mariadb" AndAlso i + 1 < args.Length Then
                 i += 1
                 Destino = args(i)
+            ElseIf args(i) = "--licencias" Then
+                Licencias = True
             Else
                 Puerto = CInt(args(i))
             End If
@@ -273,7 +278,7 @@ Friend Class Sesion
             R.Done(Respuesta.DONE_ERROR, 0, 0)
             Return R.Bytes()
         End If
-        Dim Fallo = E.Conecta(Campo(40), Encoding.Unicode.GetString(ClaveCifrada), Base)
+        Dim Fallo = If(Licencias, New ErrorSql(18456, "Error de inicio de sesión del usuario '" & Campo(40) & "'.", 14), E.Conecta(Campo(40), Encoding.Unicode.GetString(ClaveCifrada), Base))
         If Fallo IsNot Nothing Then
             R.ErrorTds(Fallo.Numero, Fallo.Clase, Fallo.Message)
             R.Done(Respuesta.DONE_ERROR, 0, 0)

@@ -12,6 +12,18 @@ Public Class AdministracionTests
 
     Private ReadOnly Mensajes As New Mensajes_Del_Programa
     Private ReadOnly Carpeta As String
+    ' What the user types in each InputBox the program shows, in order (then its default is taken).
+    Private ReadOnly Respuestas As New Queue(Of String)
+    Private WithEvents Responde As New Timer With {.Interval = 100, .Enabled = True}
+
+    Private Sub Responde_Tick(sender As Object, e As EventArgs) Handles Responde.Tick
+        For Each F As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If F.GetType() Is GetType(Form) AndAlso F.AcceptButton IsNot Nothing AndAlso F.Controls.OfType(Of TextBox)().Any() Then
+                If Respuestas.Count > 0 Then F.Controls.OfType(Of TextBox)().First().Text = Respuestas.Dequeue()
+                F.AcceptButton.PerformClick()
+            End If
+        Next
+    End Sub
 
     Public Sub New()
         Carpeta = Carpeta_Nueva("administracion")
@@ -31,6 +43,7 @@ Public Class AdministracionTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Mensajes.Dispose()
+        Responde.Dispose()
         Comun_Publico.Glo_MainEmpresa = "" : Comun_Publico.Glo_MainUsuario = "" : Comun_Publico.Glo_MainPassword = ""
     End Sub
 
@@ -145,5 +158,37 @@ Public Class AdministracionTests
             Comun_Publico.Sql_Valores("", "DELETE FROM BLQ WHERE NUMBLQ IN (990001, 990002)")
         End Try
     End Sub
+
+    ' The licence server is the one CONFIG.TXT names (LICENCIAS|...), on this machine: with a licence
+    ' number and key stored, it grants neither the screen (Check_Licen) nor the technician's daily
+    ' key (Clave_Diaria, ALT+F1).
+    <Fact>
+    Public Sub El_Servidor_De_Licencias_No_Concede_Nada()
+        File.Copy(Path.Combine(Raiz(), "install", "CONFIG.TXT"), Carpeta & "/CONFIG.TXT")
+        Dim Servidor As String = Comun_Publico.Get_Campos(Comun_Publico.Config("LICENCIAS|"))(2)
+        Assert.StartsWith("127.0.0.1,", Servidor)
+        Comun_Publico.Licen_ConnSql = Datos.Genera_Cnn("SQLSERVER|" & Servidor & "|CONFIG|sa|<PASSWORD>|CONFIG SERVIDOR VIRTUAL", "")
+        Comun_Publico.Glo_Licencia = "123"
+        Dim Clave = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\ODBC\ODBC.INI\BRALETRO")
+        Clave.SetValue("ClaveBraletro", "12345678901234567890")
+        Try
+            Assert.False(Comun_Publico.Check_Licen("M-ART"))
+            Respuestas.Enqueue("12345678")
+            Assert.False(Comun_Publico.Clave_Diaria("Indique clave servicio técnico"))
+            Assert.Empty(Respuestas)
+        Finally
+            Clave.DeleteValue("ClaveBraletro", False)
+            Comun_Publico.Glo_Licencia = ""
+        End Try
+    End Sub
+
+    ' The checkout's root, where install/ is.
+    Private Shared Function Raiz() As String
+        Dim Carpeta As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until File.Exists(Path.Combine(Carpeta, "install", "CONFIG.TXT"))
+            Carpeta = Path.GetDirectoryName(Carpeta.TrimEnd(Path.DirectorySeparatorChar))
+        Loop
+        Return Carpeta
+    End Function
 
 End Class
