@@ -23,6 +23,13 @@ cp "$bin/EpelOcx.dll" /C/WSOFYS-7/AxInterop.EpelOcx.dll
 # The settings are the program's once laid out (it adds companies and rewrites passwords in them).
 [ -e /C/WSOFYS-7/CONFIG.TXT ] || cp install/CONFIG.TXT /C/WSOFYS-7/CONFIG.TXT
 [ -e /C/SOFYSDAT/EMP1/SOFYSSQL.TXT ] || cp install/SOFYSSQL.TXT /C/SOFYSDAT/EMP1/SOFYSSQL.TXT
+# "Crear Empresa" restores the empty company (the company of db/empresa.sql) with the script CREATE7.SQL
+# through osql; osql and Notepad (its report) are the stand-ins of stubs/, on the PATH from C:\WINDOWS.
+cp install/CREATE7.SQL install/VACIASQL.bak /C/WSOFYS-7/
+mkdir -p /C/WINDOWS
+install -m 755 "$bin/osql.exe" /C/WINDOWS/osql
+install -m 755 "$bin/NOTEPAD.exe" /C/WINDOWS/NOTEPAD
+export PATH=/C/WINDOWS:$PATH
 # Graba_Odbc writes its values into this key and can't create it on Mono (it clones an ODBC driver entry).
 mkdir -p ~/.mono/registry/CurrentUser/software/odbc/odbc.ini/braletro
 

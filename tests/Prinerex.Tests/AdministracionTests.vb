@@ -159,6 +159,56 @@ Public Class AdministracionTests
         End Try
     End Sub
 
+    ' "Crear Empresa" on the login form, past the choice of server: the company typed
+    ' (C:\SOFYSDAT\NUEVAEMP) gets its folder and its database, restored by osql from the empty
+    ' company that ships beside the program (CREATE7.SQL, VACIASQL.bak); its connection goes into its
+    ' SOFYSSQL.TXT and CONFIG.TXT lists it. Then its first login finds the mark of a new company.
+    <Fact>
+    Public Sub Crea_Una_Empresa_Nueva_Y_Entra_En_Ella()
+        Dim Servidor As String = "SQLSERVER|127.0.0.1,1433||sa|clave"
+        Dim Ok As Boolean
+        Directory.CreateDirectory(Carpeta & "/WSOFYS-7")
+        For Each Fichero In {"CREATE7.SQL", "VACIASQL.bak"}
+            File.Copy(Path.Combine(Raiz(), "install", Fichero), Carpeta & "/WSOFYS-7/" & Fichero)
+        Next
+        File.WriteAllLines(Carpeta & "/WSOFYS-7/CONFIG.TXT", {"SQLSERVER|127.0.0.1,1433|CONFIG|sa|clave|CONFIG", "SIN-INTERNET"})
+        Comun_Publico.AppDrive = Carpeta
+        Comun_Publico.WsofysPath = Carpeta & "\WSOFYS-7"
+        ' osql on the PATH, as the start lays it out; the report's Notepad shows nothing here.
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "osql.exe"), Carpeta & "/osql")
+        Diagnostics.Process.Start("chmod", "+x """ & Carpeta & "/osql""").WaitForExit()
+        Diagnostics.Process.Start("ln", "-s /bin/true """ & Carpeta & "/NOTEPAD""").WaitForExit()
+        Dim Ruta As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", Carpeta & ":" & Ruta)
+        Datos.Sql("DROP DATABASE IF EXISTS NUEVAEMP", Datos.Genera_Cnn(Servidor, ""), Ok, False)
+        If Directory.Exists("C:/SOFYSDAT/NUEVAEMP") Then Directory.Delete("C:/SOFYSDAT/NUEVAEMP", True)
+        Try
+            Respuestas.Enqueue("C:\SOFYSDAT\NUEVAEMP")
+            Using Inicio As New FR_INICIO
+                Inicio.Nueva_Empresa_SqlServer(Servidor)
+            End Using
+            Assert.Contains(Mensajes.Textos, Function(M) M.StartsWith("Empresa creada."))
+            Assert.Contains("*** EMPRESA CREADA CORRECTAMENTE ***", File.ReadAllText(Carpeta & "/WSOFYS-7/INFORME.TXT"))
+            Assert.Equal({"SQLSERVER|127.0.0.1,1433|NUEVAEMP|sa|clave"}, File.ReadAllLines("C:/SOFYSDAT/NUEVAEMP/SOFYSSQL.TXT"))
+            Assert.Contains("NUEVAEMP|C:\SOFYSDAT\NUEVAEMP", File.ReadAllLines(Carpeta & "/WSOFYS-7/CONFIG.TXT"))
+
+            Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\ODBC\ODBC.INI\BRALETRO").Close()
+            Comun_Publico.Config("*")
+            Comun_Publico.Pantalla_Inicial = "PRINCIPAL"
+            Using Inicio As New FR_INICIO
+                Inicio.Controls("USUARIO").Text = "ADMIN"
+                Inicio.Controls("PASSWORD").Text = "ADMIN"
+                Assert.True(Inicio.Path_Completo_Ok("C:\SOFYSDAT\NUEVAEMP"))
+            End Using
+            Assert.Equal("ADMIN", Comun_Publico.Glo_Usu)
+            Assert.Equal("NUEVAEMP", Comun_Publico.Par("NUEVAEMP"))
+        Finally
+            Environment.SetEnvironmentVariable("PATH", Ruta)
+            Datos.Sql("DROP DATABASE IF EXISTS NUEVAEMP", Datos.Genera_Cnn(Servidor, ""), Ok, False)
+            If Directory.Exists("C:/SOFYSDAT/NUEVAEMP") Then Directory.Delete("C:/SOFYSDAT/NUEVAEMP", True)
+        End Try
+    End Sub
+
     ' The licence server is the one CONFIG.TXT names (LICENCIAS|...), on this machine: with a licence
     ' number and key stored, it grants neither the screen (Check_Licen) nor the technician's daily
     ' key (Clave_Diaria, ALT+F1).

@@ -1,0 +1,16 @@
+' Stand-in for Windows' Notepad, which the program runs to show its reports (NOTEPAD <folder>\INFORME.TXT):
+' a window with the text of the file, which the user reads and closes. Paths may come with backslashes.
+Imports System.IO
+Imports System.Windows.Forms
+
+Module Notepad
+
+    Sub Main(Args As String())
+        Dim Fichero As String = String.Join(" ", Args).Replace("\", "/")
+        Dim Ventana As New Form With {.Text = Path.GetFileName(Fichero) & " - Bloc de notas", .Width = 800, .Height = 600}
+        Ventana.Controls.Add(New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both, .Dock = DockStyle.Fill,
+                                               .Font = New Drawing.Font(Drawing.FontFamily.GenericMonospace, 10), .Lines = File.ReadAllLines(Fichero)})
+        Application.Run(Ventana)
+    End Sub
+
+End Module
