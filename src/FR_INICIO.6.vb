@@ -36,7 +36,8 @@ Partial Public Class FR_INICIO
                     ' The folder is created so the recursive listing always has a root to walk.
                     MkDir("C:\SOFYSDAT")
                 End If
-                Lista_Ficheros_Recursiva("C:\SOFYSDAT", "SOFYSSQL.TXT", Ficheros, -1, "", False)
+                ' Con "/" la lista de carpetas (Directory.GetFiles) también vale en Mono
+                Lista_Ficheros_Recursiva("C:/SOFYSDAT", "SOFYSSQL.TXT", Ficheros, -1, "", False)
                 Dim Cadena_1 As String
                 Dim Cadena_2 As String
                 Cadena_1 = ""
