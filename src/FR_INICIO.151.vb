@@ -81,7 +81,8 @@ Partial Public Class FR_INICIO
             Conecta = InputBox("Datos conexión:", "Conexión SqlServer", Conecta)
         End If
 
-        MkDir(Dir)
+        ' Con "/" MkDir crea la carpeta en su sitio también en Mono (C:\SOFYSDAT\X es C:/SOFYSDAT/X)
+        MkDir(Replace(Dir, "\", "/"))
 
         If Not Existe_dir(Dir) Then
             MsgBox("AVISO: NO SE PUDO CREAR LA CARPETA " + Dir)

@@ -209,6 +209,26 @@ Public Class AdministracionTests
         End Try
     End Sub
 
+    ' "Crear Conexión SQL": the folder typed, C:\SOFYSDAT\CONNUEVA, is made where C: is (the current
+    ' folder here), with the connection given in its SOFYSSQL.TXT, and CONFIG.TXT lists the company.
+    <Fact>
+    Public Sub Crear_Conexion_Sql_Da_Carpeta_Y_Empresa()
+        File.WriteAllLines(Carpeta & "/CONFIG.TXT", {"SIN-INTERNET"})
+        If Directory.Exists("C:/SOFYSDAT/CONNUEVA") Then Directory.Delete("C:/SOFYSDAT/CONNUEVA", True)
+        Respuestas.Enqueue("C:\SOFYSDAT\CONNUEVA")
+        Respuestas.Enqueue("SQLSERVER|127.0.0.1,1433|EMP1|sa|clave")
+        Try
+            Using Inicio As New FR_INICIO
+                GetType(FR_INICIO).GetMethod("CreaConn_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Inicio, {Nothing, EventArgs.Empty})
+            End Using
+            Assert.Equal({"SQLSERVER|127.0.0.1,1433|EMP1|sa|clave"}, File.ReadAllLines("C:/SOFYSDAT/CONNUEVA/SOFYSSQL.TXT"))
+            Assert.Equal("CONNUEVA|C:\SOFYSDAT\CONNUEVA", File.ReadAllLines(Carpeta & "/CONFIG.TXT").Last())
+            Assert.Contains(Mensajes.Textos, Function(M) M.StartsWith("Conexión creada."))
+        Finally
+            If Directory.Exists("C:/SOFYSDAT/CONNUEVA") Then Directory.Delete("C:/SOFYSDAT/CONNUEVA", True)
+        End Try
+    End Sub
+
     ' The licence server is the one CONFIG.TXT names (LICENCIAS|...), on this machine: with a licence
     ' number and key stored, it grants neither the screen (Check_Licen) nor the technician's daily
     ' key (Clave_Diaria, ALT+F1).
