@@ -24,11 +24,14 @@ cp "$bin/EpelOcx.dll" /C/WSOFYS-7/AxInterop.EpelOcx.dll
 [ -e /C/WSOFYS-7/CONFIG.TXT ] || cp install/CONFIG.TXT /C/WSOFYS-7/CONFIG.TXT
 [ -e /C/SOFYSDAT/EMP1/SOFYSSQL.TXT ] || cp install/SOFYSSQL.TXT /C/SOFYSDAT/EMP1/SOFYSSQL.TXT
 # "Crear Empresa" restores the empty company (the company of db/empresa.sql) with the script CREATE7.SQL
-# through osql; osql and Notepad (its report) are the stand-ins of stubs/, on the PATH from C:\WINDOWS.
+# through osql. The programs the code runs by name are the stand-in of stubs/Programas: osql, NOTEPAD
+# and XCOPY on the PATH from C:\WINDOWS, ARJ (Debian's arj behind it) where the code runs it.
 cp install/CREATE7.SQL install/VACIASQL.bak /C/WSOFYS-7/
 mkdir -p /C/WINDOWS
-install -m 755 "$bin/osql.exe" /C/WINDOWS/osql
-install -m 755 "$bin/NOTEPAD.exe" /C/WINDOWS/NOTEPAD
+install -m 755 "$bin/Programas.exe" /C/WINDOWS/Programas.exe
+for programa in /C/WINDOWS/osql /C/WINDOWS/NOTEPAD /C/WINDOWS/XCOPY /C/WSOFYS-7/ARJ /C/WSOFYS-7/ARJ.EXE; do
+  ln -sf /C/WINDOWS/Programas.exe "$programa"
+done
 export PATH=/C/WINDOWS:$PATH
 # Graba_Odbc writes its values into this key and can't create it on Mono (it clones an ODBC driver entry).
 mkdir -p ~/.mono/registry/CurrentUser/software/odbc/odbc.ini/braletro

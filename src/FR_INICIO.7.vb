@@ -170,6 +170,11 @@ Partial Public Class FR_INICIO
         Carga_1_Funcion("(FUN-GRABA-FILA=)", "GRABA LA FILA DE UN BUCLE")
         Carga_1_Funcion("(FUN-REDONDEADO=@VALOR|@REDONDEO)", "REDONDEA UNA CIFRA")
         Carga_1_Funcion("(FUN-VARIACION%=@VALOR|@PORCENTAJE)", "VARIA EN UN PORCENTAJE UNA CIFRA")
+        Carga_1_Funcion("(FUN-RECIBE-BRA=N)", "DESCARGA LA ACTUALIZACION DEL PROGRAMA", "(FUN-RECIBE-BRA=S)", "DESCARGA LA ACTUALIZACION COMPLETA (CON LISTADOS)")
+        Carga_1_Funcion("(FUN-VERSIONANT=)", "INSTALA UNA VERSION ANTERIOR DEL PROGRAMA")
+        Carga_1_Funcion("(FUN-ENVIADATOS=*.*)", "ENVIA POR FTP LOS FICHEROS DE LA EMPRESA")
+        Carga_1_Funcion("(FUN-RECIBDATOS=)", "RECIBE POR FTP LOS FICHEROS DE LA EMPRESA")
+        Carga_1_Funcion("(FUN-DATOS-DEMO=)", "GENERA LOS DATOS DE DEMOSTRACION DE UNA EMPRESA DEMO")
     End Sub
     ''' <summary>
     ''' Adds one catalogue row. Only Ejemplo1 is parsed. The other examples and descriptions are

@@ -239,6 +239,31 @@ Partial Public Class FR_MANT
                 ReDim Preserve LCampos(2)
                 Version7.Recalcula_Precios(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), "", "", IdPantalla)
 
+            '   FUN-RECIBE-BRA=S   Descarga la actualización del programa (S: completa, con listados)
+            Case "RECIBE-BRA="
+
+                FtpBraletro.Recibe_Braletro(Procesa_Funcion(Parametros) = "S", IdPantalla)
+
+            '   FUN-VERSIONANT=   Instala una de las versiones anteriores guardadas (ZACT7.aammdd)
+            Case "VERSIONANT="
+
+                Instalar_Version_Anterior()
+
+            '   FUN-ENVIADATOS=*.*   Envía por FTP los ficheros de la empresa (comprimidos con ARJ)
+            Case "ENVIADATOS="
+
+                FtpBraletro.Envia_Datos7(Procesa_Funcion(Parametros))
+
+            '   FUN-RECIBDATOS=   Recibe por FTP los ficheros de la empresa y los descomprime en su carpeta
+            Case "RECIBDATOS="
+
+                FtpBraletro.Recibe_Datos7()
+
+            '   FUN-DATOS-DEMO=   Genera los datos de demostración de una empresa DEMO
+            Case "DATOS-DEMO="
+
+                Datos_Demo(IdPantalla)
+
             Case Else
 
                 Funcion_Procesada = False

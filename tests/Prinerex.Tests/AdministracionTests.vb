@@ -175,11 +175,8 @@ Public Class AdministracionTests
         Comun_Publico.AppDrive = Carpeta
         Comun_Publico.WsofysPath = Carpeta & "\WSOFYS-7"
         ' osql on the PATH, as the start lays it out; the report's Notepad shows nothing here.
-        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "osql.exe"), Carpeta & "/osql")
-        Diagnostics.Process.Start("chmod", "+x """ & Carpeta & "/osql""").WaitForExit()
+        Dim Ruta As String = Programas_En_El_Path("osql")
         Diagnostics.Process.Start("ln", "-s /bin/true """ & Carpeta & "/NOTEPAD""").WaitForExit()
-        Dim Ruta As String = Environment.GetEnvironmentVariable("PATH")
-        Environment.SetEnvironmentVariable("PATH", Carpeta & ":" & Ruta)
         Datos.Sql("DROP DATABASE IF EXISTS NUEVAEMP", Datos.Genera_Cnn(Servidor, ""), Ok, False)
         If Directory.Exists("C:/SOFYSDAT/NUEVAEMP") Then Directory.Delete("C:/SOFYSDAT/NUEVAEMP", True)
         Try
@@ -251,6 +248,19 @@ Public Class AdministracionTests
             Comun_Publico.Glo_Licencia = ""
         End Try
     End Sub
+
+    ' The stand-ins of stubs/Programas under these names in the test's folder, first on the PATH, as
+    ' the start lays them out; gives the PATH before.
+    Private Function Programas_En_El_Path(ParamArray Nombres() As String) As String
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Programas.exe"), Carpeta & "/Programas.exe")
+        Diagnostics.Process.Start("chmod", "+x """ & Carpeta & "/Programas.exe""").WaitForExit()
+        For Each Nombre In Nombres
+            Diagnostics.Process.Start("ln", "-s Programas.exe """ & Carpeta & "/" & Nombre & """").WaitForExit()
+        Next
+        Dim Ruta As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", Carpeta & ":" & Ruta)
+        Return Ruta
+    End Function
 
     ' The checkout's root, where install/ is.
     Private Shared Function Raiz() As String

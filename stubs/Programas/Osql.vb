@@ -1,15 +1,15 @@
-' Stand-in for osql, SQL Server's command-line client, which the program runs to create a company
-' (FR_INICIO.5.vb: osql -Sserver -Uuser -Ppassword -i script -o report). As osql does, it logs in to the
-' server, sends the script batch by batch (a batch ends at a line GO) and writes to the report (or the
-' console) each batch's result sets and the server's messages; an error does not stop the next batches.
-' Only SQL logins: -E (the Windows login) is refused. Paths may come with backslashes.
+' osql, SQL Server's command-line client, which the program runs to create a company (FR_INICIO.5.vb:
+' osql -Sserver -Uuser -Ppassword -i script -o report). As osql does, it logs in to the server, sends the
+' script batch by batch (a batch ends at a line GO) and writes to the report (or the console) each batch's
+' result sets and the server's messages; an error does not stop the next batches. Only SQL logins: -E
+' (the Windows login) is refused.
 Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Text.RegularExpressions
 
-Module Osql
+Partial Module Programas
 
-    Function Main(Args As String()) As Integer
+    Function Osql(Args As String()) As Integer
         Dim Opciones As New Dictionary(Of String, String)
         Dim I As Integer = 0
         While I < Args.Length
@@ -18,13 +18,13 @@ Module Osql
             Opciones(Letra) = Valor
             I += 1
         End While
-        Dim Salida As TextWriter = If(Opciones.ContainsKey("o"), New StreamWriter(Opciones("o").Replace("\", "/")), Console.Out)
+        Dim Salida As TextWriter = If(Opciones.ContainsKey("o"), New StreamWriter(Ruta(Opciones("o"))), Console.Out)
         Try
             If Opciones.ContainsKey("E") Then Throw New ArgumentException("Este servidor sólo admite inicios de sesión de SQL Server (-U, -P).")
             Using Cnn As New SqlConnection("Data Source=" & Opciones("S") & ";User ID=" & Opciones("U") & ";Password=" & If(Opciones.ContainsKey("P"), Opciones("P"), "") & ";Initial Catalog=" & If(Opciones.ContainsKey("d"), Opciones("d"), ""))
                 AddHandler Cnn.InfoMessage, Sub(s, e) Salida.WriteLine(e.Message)
                 Cnn.Open()
-                For Each Lote As String In Regex.Split(File.ReadAllText(Opciones("i").Replace("\", "/")), "^\s*GO\s*$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
+                For Each Lote As String In Regex.Split(File.ReadAllText(Ruta(Opciones("i"))), "^\s*GO\s*$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
                     If Lote.Trim() = "" Then Continue For
                     Try
                         Using Rd = New SqlCommand(Lote, Cnn) With {.CommandTimeout = 0}.ExecuteReader()
