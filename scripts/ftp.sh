@@ -27,6 +27,12 @@ prinerex_ftp() {
   # The chroot itself stays root's (vsftpd refuses a writable chroot unless told); its folders are the user's.
   chown root:root "$datos/raiz"
   chown -R "$usuario" "$datos/raiz/html" "$datos/raiz/datos"
+  # The account of the program's own FTP server (FtpBraletro.vb: updates in /wsofys-7 and /varios, the
+  # report of each update in /descargas, a company's data in /datos), with the password the code gives.
+  id jalmera@braletro.example >/dev/null 2>&1 || useradd --badname -M -d "$datos/raiz" -s /bin/sh jalmera@braletro.example
+  echo "jalmera@braletro.example:<FTP_PASSWORD>" | chpasswd
+  mkdir -p "$datos/raiz/wsofys-7" "$datos/raiz/varios" "$datos/raiz/descargas"
+  chown -R jalmera@braletro.example "$datos/raiz/datos" "$datos/raiz/wsofys-7" "$datos/raiz/varios" "$datos/raiz/descargas"
 
   if ! (exec 3<>/dev/tcp/127.0.0.1/"$puerto") 2>/dev/null; then
     cat >"$datos/vsftpd.conf" <<EOF

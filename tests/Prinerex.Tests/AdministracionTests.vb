@@ -226,6 +226,43 @@ Public Class AdministracionTests
         End Try
     End Sub
 
+    ' The company's data to the technical service and back (Envia_Datos7, Recibe_Datos7; FUN-ENVIADATOS
+    ' and FUN-RECIBDATOS on U-ACERCADE): the company's folder goes packed by ARJ to the FTP server's
+    ' /datos, and comes back from there unpacked into the folder, as it was sent.
+    <Fact>
+    Public Sub Datos_De_La_Empresa_Se_Envian_Y_Se_Reciben()
+        If Environment.GetEnvironmentVariable("PRINEREX_FTP") Is Nothing Then Environment.SetEnvironmentVariable("PRINEREX_FTP", "127.0.0.1:2121")
+        Dim Servidor As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_FTP_DIR"), "/var/tmp/prinerex-ftp"), "raiz", "datos", "empdatos.arj")
+        Dim Empresa As String = "C:/SOFYSDAT/EMPDATOS"
+        Directory.CreateDirectory(Empresa)
+        File.WriteAllText(Empresa & "/SOFYSSQL.TXT", "SQLSERVER|127.0.0.1,1433|EMP1|sa|clave")
+        File.WriteAllText(Empresa & "/EMPDATOS.TRA", "CODCLI;NOMCLI" & vbCrLf & "7;ACME ÑANDÚ")
+        Directory.CreateDirectory(Carpeta & "/WSOFYS-7")
+        Programas_En_El_Path("WSOFYS-7/ARJ", "WSOFYS-7/ARJ.EXE")
+        Comun_Publico.AppDrive = Carpeta
+        Comun_Publico.Glo_EmpDir = "EMPDATOS"
+        Comun_Publico.Glo_Path = "C:\SOFYSDAT\EMPDATOS\"
+        Comun_Publico.Glo_PathSin = "C:\SOFYSDAT\EMPDATOS"
+        Try
+            FtpBraletro.Envia_Datos7("*.*")
+            Assert.True(File.Exists(Servidor))
+            File.Delete(Empresa & "/EMPDATOS.TRA")
+            File.WriteAllText(Empresa & "/SOFYSSQL.TXT", "otra")
+
+            FtpBraletro.Recibe_Datos7()
+            For I As Integer = 1 To 100
+                If File.Exists(Empresa & "/EMPDATOS.TRA") AndAlso File.ReadAllText(Empresa & "/SOFYSSQL.TXT") <> "otra" Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+            Assert.Equal("CODCLI;NOMCLI" & vbCrLf & "7;ACME ÑANDÚ", File.ReadAllText(Empresa & "/EMPDATOS.TRA"))
+            Assert.Equal("SQLSERVER|127.0.0.1,1433|EMP1|sa|clave", File.ReadAllText(Empresa & "/SOFYSSQL.TXT"))
+            Assert.Equal(2, Mensajes.Textos.Where(Function(M) M = "Comunicación finalizada").Count())
+        Finally
+            Directory.Delete(Empresa, True)
+            File.Delete(Servidor)
+        End Try
+    End Sub
+
     ' The licence server is the one CONFIG.TXT names (LICENCIAS|...), on this machine: with a licence
     ' number and key stored, it grants neither the screen (Check_Licen) nor the technician's daily
     ' key (Clave_Diaria, ALT+F1).
@@ -255,7 +292,7 @@ Public Class AdministracionTests
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Programas.exe"), Carpeta & "/Programas.exe")
         Diagnostics.Process.Start("chmod", "+x """ & Carpeta & "/Programas.exe""").WaitForExit()
         For Each Nombre In Nombres
-            Diagnostics.Process.Start("ln", "-s Programas.exe """ & Carpeta & "/" & Nombre & """").WaitForExit()
+            Diagnostics.Process.Start("ln", "-s """ & Carpeta & "/Programas.exe"" """ & Carpeta & "/" & Nombre & """").WaitForExit()
         Next
         Dim Ruta As String = Environment.GetEnvironmentVariable("PATH")
         Environment.SetEnvironmentVariable("PATH", Carpeta & ":" & Ruta)
