@@ -30,6 +30,7 @@ prinerex_ftp() {
   # The account of the program's own FTP server (FtpBraletro.vb: updates in /wsofys-7 and /varios, the
   # report of each update in /descargas, a company's data in /datos), with the password the code gives.
   id jalmera@braletro.example >/dev/null 2>&1 || useradd --badname -M -d "$datos/raiz" -s /bin/sh jalmera@braletro.example
+  usermod -d "$datos/raiz" jalmera@braletro.example   # vsftpd enters the home before local_root: this run's
   echo "jalmera@braletro.example:<FTP_PASSWORD>" | chpasswd
   mkdir -p "$datos/raiz/wsofys-7" "$datos/raiz/varios" "$datos/raiz/descargas"
   chown -R jalmera@braletro.example "$datos/raiz/datos" "$datos/raiz/wsofys-7" "$datos/raiz/varios" "$datos/raiz/descargas"
