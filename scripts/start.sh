@@ -33,6 +33,9 @@ for programa in /C/WINDOWS/osql /C/WINDOWS/NOTEPAD /C/WINDOWS/XCOPY /C/WSOFYS-7/
   ln -sf /C/WINDOWS/Programas.exe "$programa"
 done
 export PATH=/C/WINDOWS:$PATH
+# The downloads' folder is ZACT7 and zact7 in the code, one folder on Windows.
+mkdir -p /C/SOFYSDAT/ZACT7
+[ -e /C/SOFYSDAT/zact7 ] || ln -s ZACT7 /C/SOFYSDAT/zact7
 # Graba_Odbc writes its values into this key and can't create it on Mono (it clones an ODBC driver entry).
 mkdir -p ~/.mono/registry/CurrentUser/software/odbc/odbc.ini/braletro
 

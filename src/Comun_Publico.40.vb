@@ -175,7 +175,8 @@ Partial Module Comun_Publico
             ' The bare ZACT7 folder is excluded, and only folders holding wsofys-7\zenvavik.exe
             ' are listed.
             If VectorActualizacion(i) <> Glo_PathSinEmp + "ZACT7" Then
-                If Existe_fic(LCase(VectorActualizacion(i)) & "\wsofys-7\zenvavik.exe", False) Then
+                ' La carpeta se busca con sus mayúsculas (en Mono los nombres las distinguen)
+                If Existe_fic(VectorActualizacion(i) & "\wsofys-7\zenvavik.exe", False) Then
                     ' The number shown is the array index, so the typed number indexes
                     ' VectorActualizacion directly.
                     Listado = Listado + "(" + CStr(i) + ") " + LCase(VectorActualizacion(i)) + vbNewLine
@@ -189,7 +190,7 @@ Partial Module Comun_Publico
 
         If Nada(UltimasActualizaciones, True) Then Exit Sub
 
-        If Existe_fic(LCase(VectorActualizacion(CInt(UltimasActualizaciones))) & "\wsofys-7\zenvavik.exe", False) Then
+        If Existe_fic(VectorActualizacion(CInt(UltimasActualizaciones)) & "\wsofys-7\zenvavik.exe", False) Then
             ' Uses file number 1, which must not be open elsewhere at this point.
             FileOpen(1, WsofysPath & "\ACTEXEOK.BAT", OpenMode.Output)
 

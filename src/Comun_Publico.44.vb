@@ -49,7 +49,7 @@ Partial Module Comun_Publico
         If Mid(Carpeta, Len(Carpeta), 1) <> "\" Then Carpeta = Carpeta & "\"
         If Not Existe_dir(Carpeta, False) Then Return Lista
 
-        Nombres = IO.Directory.GetDirectories(Carpeta, Patron)
+        Nombres = IO.Directory.GetDirectories(Replace(Carpeta, "\", "/"), Patron)
         Array.Sort(Nombres)
         For Each Dir_Hallado As String In Nombres
             ReDim Preserve Lista(UBound(Lista) + 1)

@@ -9,6 +9,12 @@ Module FtpBraletro
     Dim EnumItemNameBag As New Collection
     Dim EnumItemAttributeBag As New Collection
 
+    ' MkDir de las carpetas de las descargas con barras "/", que valen en Windows y en Mono (donde "\" no
+    ' separa carpetas)
+    Private Sub MkDir(ByVal Carpeta As String)
+        FileSystem.MkDir(Replace(Carpeta, "\", "/"))
+    End Sub
+
     Sub Envia_Braletro(ByVal Listados As Boolean, IdPanta As Short)
         Dim s As String
         Dim ok As Boolean

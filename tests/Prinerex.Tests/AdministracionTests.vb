@@ -263,6 +263,80 @@ Public Class AdministracionTests
         End Try
     End Sub
 
+    ' The program's update (Recibe_Braletro, FUN-RECIBE-BRA on U-ACERCADE), where the code fetches it as
+    ' ARJ archives (the configuration of screens from CONFIG.MDB): the archives published on the FTP
+    ' server's /wsofys-7 land in ZACT7\wsofys-7 and are unpacked there, the previous program is kept in
+    ' ZACT7.yymmdd, and the user is told to run servact7.bat (Windows' batch).
+    <Fact>
+    Public Sub Actualizacion_Se_Descarga_Y_Se_Descomprime()
+        If Environment.GetEnvironmentVariable("PRINEREX_FTP") Is Nothing Then Environment.SetEnvironmentVariable("PRINEREX_FTP", "127.0.0.1:2121")
+        Dim Ftp As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_FTP_DIR"), "/var/tmp/prinerex-ftp"), "raiz")
+        Dim Publicado As String = Carpeta & "/publicado"
+        Directory.CreateDirectory(Publicado)
+        File.WriteAllText(Publicado & "/ZENVAVIK.EXE", "nueva")
+        File.WriteAllText(Publicado & "/CONFIG.MDB", "config")
+        For Each Archivo In {"zenvavik.arj|ZENVAVIK.EXE", "config.arj|CONFIG.MDB", "wsofys-7.arj|CONFIG.MDB", "a7-rpt.arj|CONFIG.MDB"}
+            Dim Partes() As String = Archivo.Split("|"c)
+            Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("arj", "a " & Ftp & "/wsofys-7/" & Partes(0) & " " & Partes(1)) With {.WorkingDirectory = Publicado, .UseShellExecute = False, .RedirectStandardOutput = True}).WaitForExit()
+        Next
+        File.WriteAllText(Ftp & "/varios/servact7.bat", "copy zact7\wsofys-7\zenvavik.exe c:\wsofys-7")
+        File.WriteAllText(Ftp & "/varios/zenvavik.exe.config", "<configuration />")
+        ' The install: the program, and the previous update in the downloads' folder.
+        Directory.CreateDirectory(Carpeta & "/WSOFYS-7")
+        File.WriteAllText(Carpeta & "/WSOFYS-7/ZENVAVIK.EXE", "actual")
+        File.WriteAllText(Carpeta & "/WSOFYS-7/ROJO.GIF", "")
+        Programas_En_El_Path("WSOFYS-7/ARJ", "WSOFYS-7/ARJ.EXE", "XCOPY")
+        Dim Descargas As String = "C:/SOFYSDAT/ZACT7", Anterior As String = "C:/SOFYSDAT/ZACT7." & Format(Date.Today, "yyMMdd")
+        For Each Vieja In {Descargas, Anterior, "C:/SOFYSDAT/ZACT7.ANT", "C:/SOFYSDAT/zact7"}
+            If Directory.Exists(Vieja) Then Directory.Delete(Vieja, True)
+        Next
+        Directory.CreateDirectory(Descargas & "/wsofys-7")
+        File.WriteAllText(Descargas & "/wsofys-7/zenvavik.exe", "anterior")
+        Diagnostics.Process.Start("ln", "-s ZACT7 C:/SOFYSDAT/zact7").WaitForExit()
+        Comun_Publico.AppDrive = Carpeta
+        Comun_Publico.WsofysPath = Carpeta & "\WSOFYS-7"
+        Comun_Publico.Glo_PathSinEmp = "C:\SOFYSDAT\"
+        Comun_Publico.SqlServer = False
+        Comun_Publico.Config_Sql = False
+        Comun_Publico.Config_ConnSql = ""
+        Parametros("PORTA", "S", "SERVIDOR", "SQLSERVER|127.0.0.1,1433|EMP1|sa|clave", "BRALETRO-ACT", "", "BALPC", "")
+        Try
+            FtpBraletro.Recibe_Braletro(False, 0)
+            Assert.Equal("nueva", File.ReadAllText(Descargas & "/wsofys-7/ZENVAVIK.EXE"))
+            Assert.Equal("config", File.ReadAllText(Descargas & "/wsofys-7/CONFIG.MDB"))
+            Assert.Equal("anterior", File.ReadAllText(Anterior & "/wsofys-7/zenvavik.exe"))
+            Assert.True(File.Exists(Descargas & "/ULTDESC.TXT"))
+            Assert.Contains(Mensajes.Textos, Function(M) M.StartsWith("*** COMUNICACIÓN FINALIZADA ***") And M.Contains("C:\SOFYSDAT\ZACT7\SERVACT7.BAT"))
+        Finally
+            For Each Vieja In {"C:/SOFYSDAT/zact7", Descargas, Anterior, "C:/SOFYSDAT/ZACT7.ANT"}
+                If File.Exists(Vieja) Then File.Delete(Vieja) Else If Directory.Exists(Vieja) Then Directory.Delete(Vieja, True)
+            Next
+            Comun_Publico.SqlServer = True
+        End Try
+    End Sub
+
+    ' A previous version (Instalar_Version_Anterior, FUN-VERSIONANT on U-ACERCADE): of the updates kept in
+    ' ZACT7.yymmdd, the one chosen goes back as the program through the batch ACTEXEOK.BAT, which the
+    ' program starts before it ends; a Windows batch, which does not start here.
+    <Fact>
+    Public Sub Version_Anterior_Se_Instala_Con_Su_Lote()
+        Dim Guardada As String = "C:/SOFYSDAT/ZACT7.200102"
+        Directory.CreateDirectory(Guardada & "/wsofys-7")
+        File.WriteAllText(Guardada & "/wsofys-7/zenvavik.exe", "anterior")
+        Directory.CreateDirectory(Carpeta & "/WSOFYS-7")
+        Comun_Publico.WsofysPath = Carpeta & "\WSOFYS-7"
+        Comun_Publico.Glo_PathSinEmp = "C:\SOFYSDAT\"
+        Respuestas.Enqueue(CStr(Array.IndexOf(Comun_Publico.Directorios("C:\SOFYSDAT\ZACT7*", "C:\SOFYSDAT\"), "C:\SOFYSDAT\ZACT7.200102")))
+        Try
+            Dim Fallo As Exception = Record.Exception(Sub() Comun_Publico.Instalar_Version_Anterior())
+            Assert.Contains("copy c:\sofysdat\zact7.200102\wsofys-7\zenvavik.exe " & Carpeta & "\WSOFYS-7\zenvavik.exe", File.ReadAllLines(Carpeta & "/WSOFYS-7/ACTEXEOK.BAT"))
+            Assert.Contains(Mensajes.Textos, Function(M) M.StartsWith("*** COMUNICACIÓN FINALIZADA ***"))
+            Assert.IsType(Of FileNotFoundException)(Fallo)
+        Finally
+            Directory.Delete(Guardada, True)
+        End Try
+    End Sub
+
     ' The licence server is the one CONFIG.TXT names (LICENCIAS|...), on this machine: with a licence
     ' number and key stored, it grants neither the screen (Check_Licen) nor the technician's daily
     ' key (Clave_Diaria, ALT+F1).
