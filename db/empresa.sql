@@ -1930,6 +1930,15 @@ CREATE TABLE BAL (
   PRIMARY KEY (CODBAL)
 );
 
+-- Postcodes; the two-digit rows are the provinces, whose name the demo data's postcodes take (Datos_Demo_Cpo).
+CREATE TABLE CPO (
+  CODCPO CHAR(8) NOT NULL,
+  NOMCPO VARCHAR(50),
+  PROCPO VARCHAR(35),
+  PRIMARY KEY (CODCPO)
+);
+INSERT INTO CPO (CODCPO, NOMCPO, PROCPO) VALUES ('03', 'ALICANTE', 'ALICANTE'), ('12', 'CASTELLON', 'CASTELLON'), ('46', 'VALENCIA', 'VALENCIA');
+
 -- Documents a user is editing (the start frees those of the user who logs in: Documentos_Bloqueados).
 CREATE TABLE BLQ (
   FICBLQ CHAR(5),

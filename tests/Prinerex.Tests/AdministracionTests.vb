@@ -14,6 +14,9 @@ Public Class AdministracionTests
     Private ReadOnly Carpeta As String
     ' What the user types in each InputBox the program shows, in order (then its default is taken).
     Private ReadOnly Respuestas As New Queue(Of String)
+    ' With Mensajes stopped: the user answers Yes to this many questions, then No (or OK); the texts.
+    Private Preguntas_Si As Integer = -1
+    Private ReadOnly Contestados As New List(Of String)
     Private WithEvents Responde As New Timer With {.Interval = 100, .Enabled = True}
 
     Private Sub Responde_Tick(sender As Object, e As EventArgs) Handles Responde.Tick
@@ -21,6 +24,10 @@ Public Class AdministracionTests
             If F.GetType() Is GetType(Form) AndAlso F.AcceptButton IsNot Nothing AndAlso F.Controls.OfType(Of TextBox)().Any() Then
                 If Respuestas.Count > 0 Then F.Controls.OfType(Of TextBox)().First().Text = Respuestas.Dequeue()
                 F.AcceptButton.PerformClick()
+            ElseIf Preguntas_Si >= 0 AndAlso F.GetType().Name.Contains("MessageBox") Then
+                Contestados.Add(CStr(F.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F)))
+                Dim Si As Button = F.Controls.OfType(Of Button)().FirstOrDefault(Function(B) B.Text = "Yes")
+                If Si IsNot Nothing And Preguntas_Si > 0 Then Preguntas_Si -= 1 : Si.PerformClick() Else F.Controls.OfType(Of Button)().Last().PerformClick()
             End If
         Next
     End Sub
@@ -334,6 +341,35 @@ Public Class AdministracionTests
             Assert.IsType(Of FileNotFoundException)(Fallo)
         Finally
             Directory.Delete(Guardada, True)
+        End Try
+    End Sub
+
+    ' Demo data (Datos_Demo, FUN-DATOS-DEMO) in a company named DEMO..., here one restored from the
+    ' empty company: past the question, it adds the postcodes of Alicante, Castellón and Valencia with
+    ' their province and gives ADMIN the password DEMO. It ends with the database check (Comprobacion)
+    ' and the recalculations, which are not looked at here.
+    <Fact>
+    Public Sub Datos_De_Demostracion_En_Una_Empresa_Demo()
+        Dim Servidor As String = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433||sa|clave", "")
+        Dim Ok As Boolean
+        Assert.True(Comun_Publico.Sql_Valores(Servidor, "RESTORE DATABASE DEMOTEST FROM DISK = @P1 WITH REPLACE", Path.Combine(Raiz(), "install", "VACIASQL.bak")))
+        Environment.SetEnvironmentVariable("PRINEREX_EMPRESA", "SQLSERVER|127.0.0.1,1433|DEMOTEST|sa|clave")
+        Try
+            Conecta_Empresa()
+            Comun_Publico.Glo_EmpDir = "DEMOTEST"
+            Comun_Publico.Get_Par(True)
+            ReDim Comun_Publico.Forms(1)
+            Comun_Publico.Forms(1).Panta = New FR_MANT
+            Mensajes.Dispose()
+            Preguntas_Si = 1
+            Record.Exception(Sub() Comun_Publico.Forms(1).Panta.Procesa_Funcion("(FUN-DATOS-DEMO=)"))
+            Assert.StartsWith("AVISO: *** SE BORRARÁN TODOS LOS DATOS DE DEMOTEST", Contestados(0))
+            Dim Cpo = Comun_Publico.Sel_Valores("", "SELECT NOMCPO, PROCPO FROM CPO WHERE CODCPO IN ('03015', '12500', '46980') ORDER BY CODCPO").Tables(0).Rows.Cast(Of DataRow).Select(Function(F) Trim(F(0)) & "|" & Trim(F(1))).ToArray()
+            Assert.Equal({"ALICANTE (BARRIO JUAN XXIII)|ALICANTE", "VINAROZ|CASTELLON", "PATERNA|VALENCIA"}, Cpo)
+            Assert.Equal("DEMO", Trim(Comun_Publico.Sel_Valores("", "SELECT PASUSU FROM USU WHERE CODUSU = 'ADMIN'").Tables(0).Rows(0)(0)))
+        Finally
+            Environment.SetEnvironmentVariable("PRINEREX_EMPRESA", Nothing)
+            Datos.Sql("DROP DATABASE IF EXISTS DEMOTEST", Servidor, Ok, False)
         End Try
     End Sub
 
