@@ -51,6 +51,7 @@ Public Class AdministracionTests
     Public Sub Dispose() Implements IDisposable.Dispose
         Mensajes.Dispose()
         Responde.Dispose()
+        If Ruta_Antes IsNot Nothing Then Environment.SetEnvironmentVariable("PATH", Ruta_Antes)
         Comun_Publico.Glo_MainEmpresa = "" : Comun_Publico.Glo_MainUsuario = "" : Comun_Publico.Glo_MainPassword = ""
     End Sub
 
@@ -182,7 +183,7 @@ Public Class AdministracionTests
         Comun_Publico.AppDrive = Carpeta
         Comun_Publico.WsofysPath = Carpeta & "\WSOFYS-7"
         ' osql on the PATH, as the start lays it out; the report's Notepad shows nothing here.
-        Dim Ruta As String = Programas_En_El_Path("osql")
+        Programas_En_El_Path("osql")
         Diagnostics.Process.Start("ln", "-s /bin/true """ & Carpeta & "/NOTEPAD""").WaitForExit()
         Datos.Sql("DROP DATABASE IF EXISTS NUEVAEMP", Datos.Genera_Cnn(Servidor, ""), Ok, False)
         If Directory.Exists("C:/SOFYSDAT/NUEVAEMP") Then Directory.Delete("C:/SOFYSDAT/NUEVAEMP", True)
@@ -207,7 +208,9 @@ Public Class AdministracionTests
             Assert.Equal("ADMIN", Comun_Publico.Glo_Usu)
             Assert.Equal("NUEVAEMP", Comun_Publico.Par("NUEVAEMP"))
         Finally
-            Environment.SetEnvironmentVariable("PATH", Ruta)
+            ' Back to the shipped company, out of the session of the login (its mark in USU.ULTUSU).
+            Comun_Publico.Glo_UltUsu = ""
+            Conecta_Empresa()
             Datos.Sql("DROP DATABASE IF EXISTS NUEVAEMP", Datos.Genera_Cnn(Servidor, ""), Ok, False)
             If Directory.Exists("C:/SOFYSDAT/NUEVAEMP") Then Directory.Delete("C:/SOFYSDAT/NUEVAEMP", True)
         End Try
@@ -303,6 +306,7 @@ Public Class AdministracionTests
         Comun_Publico.AppDrive = Carpeta
         Comun_Publico.WsofysPath = Carpeta & "\WSOFYS-7"
         Comun_Publico.Glo_PathSinEmp = "C:\SOFYSDAT\"
+        Dim Config_Sql As Boolean = Comun_Publico.Config_Sql, Config_ConnSql As String = Comun_Publico.Config_ConnSql
         Comun_Publico.SqlServer = False
         Comun_Publico.Config_Sql = False
         Comun_Publico.Config_ConnSql = ""
@@ -319,6 +323,7 @@ Public Class AdministracionTests
                 If File.Exists(Vieja) Then File.Delete(Vieja) Else If Directory.Exists(Vieja) Then Directory.Delete(Vieja, True)
             Next
             Comun_Publico.SqlServer = True
+            Comun_Publico.Config_Sql = Config_Sql : Comun_Publico.Config_ConnSql = Config_ConnSql
         End Try
     End Sub
 
@@ -369,6 +374,8 @@ Public Class AdministracionTests
             Assert.Equal("DEMO", Trim(Comun_Publico.Sel_Valores("", "SELECT PASUSU FROM USU WHERE CODUSU = 'ADMIN'").Tables(0).Rows(0)(0)))
         Finally
             Environment.SetEnvironmentVariable("PRINEREX_EMPRESA", Nothing)
+            Conecta_Empresa()
+            Comun_Publico.Get_Par(True)
             Datos.Sql("DROP DATABASE IF EXISTS DEMOTEST", Servidor, Ok, False)
         End Try
     End Sub
@@ -396,18 +403,18 @@ Public Class AdministracionTests
         End Try
     End Sub
 
-    ' The stand-ins of stubs/Programas under these names in the test's folder, first on the PATH, as
-    ' the start lays them out; gives the PATH before.
-    Private Function Programas_En_El_Path(ParamArray Nombres() As String) As String
+    ' The stand-ins of stubs/Programas under these names in the test's folder, first on the PATH (until
+    ' the test ends), as the start lays them out.
+    Private Ruta_Antes As String
+    Private Sub Programas_En_El_Path(ParamArray Nombres() As String)
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Programas.exe"), Carpeta & "/Programas.exe")
         Diagnostics.Process.Start("chmod", "+x """ & Carpeta & "/Programas.exe""").WaitForExit()
         For Each Nombre In Nombres
             Diagnostics.Process.Start("ln", "-s """ & Carpeta & "/Programas.exe"" """ & Carpeta & "/" & Nombre & """").WaitForExit()
         Next
-        Dim Ruta As String = Environment.GetEnvironmentVariable("PATH")
-        Environment.SetEnvironmentVariable("PATH", Carpeta & ":" & Ruta)
-        Return Ruta
-    End Function
+        Ruta_Antes = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", Carpeta & ":" & Ruta_Antes)
+    End Sub
 
     ' The checkout's root, where install/ is.
     Private Shared Function Raiz() As String
