@@ -656,8 +656,8 @@ INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT,
 -- The downloads: the program's update (simple, or complete with the listings), a previous version kept
 -- in ZACT7.yymmdd, and the company's data sent to / received from the technical service.
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
-('U-ACERCADE', 'ACTUALIZA', 2, 30, 300, 120, 45, 'Actualizar', 'Descarga la actualización del programa', 'S', '(FUN-RECIBE-BRA=N)'),
-('U-ACERCADE', 'ACTCOMPLETA', 3, 160, 300, 120, 45, 'Actualización completa', 'Descarga la actualización con los listados', 'S', '(FUN-RECIBE-BRA=S)'),
-('U-ACERCADE', 'VERSIONANT', 4, 290, 300, 120, 45, 'Versión anterior', 'Instala una versión anterior del programa', 'S', '(FUN-VERSIONANT=)'),
-('U-ACERCADE', 'ENVIADATOS', 5, 30, 360, 120, 45, 'Enviar datos', 'Envía los datos de la empresa al servicio técnico', 'S', '(FUN-ENVIADATOS=*.*)'),
-('U-ACERCADE', 'RECIBDATOS', 6, 160, 360, 120, 45, 'Recibir datos', 'Recibe los datos de la empresa del servicio técnico', 'S', '(FUN-RECIBDATOS=)');
+('U-ACERCADE', 'ACTUALIZA', 2, 30, 265, 120, 45, 'Actualizar', 'Descarga la actualización del programa', 'S', '(FUN-RECIBE-BRA=N)'),
+('U-ACERCADE', 'ACTCOMPLETA', 3, 160, 265, 120, 45, 'Actualización completa', 'Descarga la actualización con los listados', 'S', '(FUN-RECIBE-BRA=S)'),
+('U-ACERCADE', 'VERSIONANT', 4, 290, 265, 120, 45, 'Versión anterior', 'Instala una versión anterior del programa', 'S', '(FUN-VERSIONANT=)'),
+('U-ACERCADE', 'ENVIADATOS', 5, 30, 320, 120, 45, 'Enviar datos', 'Envía los datos de la empresa al servicio técnico', 'S', '(FUN-ENVIADATOS=*.*)'),
+('U-ACERCADE', 'RECIBDATOS', 6, 160, 320, 120, 45, 'Recibir datos', 'Recibe los datos de la empresa del servicio técnico', 'S', '(FUN-RECIBDATOS=)');
