@@ -354,6 +354,7 @@ INSERT INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 ('PRO', 'Proveedores', 'CODPRO'),
 ('PTOS', 'Puestos', 'NPCPTOS,CLVPTOS'),
 ('USU', 'Usuarios', 'CODUSU');
+INSERT INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES ('MAE', 'Cuentas contables', 'CLVMAE');
 
 -- ---------------------------------------------------------------------------------------------------
 -- Screens. Positions and sizes are for a 1024 x 768 design (Resolu scales them to the screen).

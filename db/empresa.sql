@@ -927,9 +927,10 @@ CREATE TABLE CAC (
 );
 
 -- Main (Comun_Publico.2.vb) takes a missing CAC_RESTRICCIONES as switched-off database checks; this is
--- the rule its database check (Version8.2.vb) puts on the delivery notes.
+-- the rule its database check (Version8.2.vb) puts on the delivery notes, less agent and address above
+-- 0: the customer that the scale collections make (Crea_Cli) has neither, and its tickets take them.
 ALTER TABLE CAC ADD CONSTRAINT CAC_RESTRICCIONES CHECK (SUBSTRING(DOCCAC,1,2) IN ('AL','TI') AND TIPCAC > ''
-  AND NUMCAC > 0 AND NUMCAC < 9999999 AND CLICAC > 0 AND DIECAC > 0 AND FPACAC > 0 AND AGECAC > 0 AND ESTCAC NOT IN ('', ' '));
+  AND NUMCAC > 0 AND NUMCAC < 9999999 AND CLICAC > 0 AND FPACAC > 0 AND ESTCAC NOT IN ('', ' '));
 
 CREATE TABLE CFC (
   DOCCFC CHAR(3) NOT NULL,
@@ -1928,6 +1929,15 @@ CREATE TABLE BAL (
   PT05BAL VARCHAR(25),
   NUMTICBAL CHAR(1),
   PRIMARY KEY (CODBAL)
+);
+
+-- Ledger accounts: Crea_Cli (Version7.vb) opens the account of each customer it makes (Datos.Crea_Mae).
+CREATE TABLE MAE (
+  CLVMAE CHAR(10) NOT NULL,
+  NOMMAE VARCHAR(50),
+  CIFMAE CHAR(20),
+  CPOMAE CHAR(8),
+  PRIMARY KEY (CLVMAE)
 );
 
 -- ---------------------------------------------------------------------------------------------------

@@ -273,9 +273,8 @@ Partial Module Comun_Publico
             Msg = ex.Message
             Depura("Get_Peso: " & ex.Message, False)
         End Try
-        For Each C As Char In Linea
-            If Char.IsDigit(C) Or C = "."c Or C = ","c Or (C = "-"c And Numero = "") Then Numero = Numero & C
-        Next
+        ' El peso es el primer número de la línea ("ST,GS,+  1.250kg" da 1.250), con su signo.
+        Numero = Text.RegularExpressions.Regex.Match(Linea, "(-\s*)?\d+([.,]\d+)?").Value
         If Prueba = "PRUEBA" Then MsgBox("Línea báscula >" & Linea & "<  Peso: " & Numero)
         If Numero <> "" Then
             Peso = Val(Replace(Numero, ",", "."))

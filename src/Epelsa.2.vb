@@ -755,8 +755,8 @@ llega:
                                 Graba("DAC", RowDacMov, "A", "")
                                 Datos.Sql("UPDATE CAC SET ESTCAC = 'X' WHERE DOCCAC = '" & rowTot("DOCCAC") & "' AND TIPCAC = '" & rowTot("TIPCAC") & "' AND NUMCAC = " & rowTot("NUMCAC"))
 
-                                For Lin = 0 To Cab_Tick.nLines - 1
-                                    'Lin_Tick = Cab_Tick.Lines(Lin)
+                                For Lin = 1 To Cab_Tick.nLines
+                                    Lin_Tick = Cab_Tick.Lines(Lin)
                                     Rowmed = New_row("DMO")
                                     Rowmed("DOCDMO") = Rowdac("DOCCMO")
                                     Rowmed("TIPDMO") = Rowdac("TIPCMO")
