@@ -354,7 +354,8 @@ INSERT INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 ('PRO', 'Proveedores', 'CODPRO'),
 ('PTOS', 'Puestos', 'NPCPTOS,CLVPTOS'),
 ('USU', 'Usuarios', 'CODUSU');
-INSERT INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES ('MAE', 'Cuentas contables', 'CLVMAE');
+INSERT INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES ('MAE', 'Cuentas contables', 'CLVMAE'), ('DEN', 'Líneas de entregas', 'NUMDEN,LINDEN'),
+('DRR', 'Líneas de recepciones', 'NUMDRR,LINDRR');
 
 -- ---------------------------------------------------------------------------------------------------
 -- Screens. Positions and sizes are for a 1024 x 768 design (Resolu scales them to the screen).

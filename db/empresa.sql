@@ -1931,6 +1931,34 @@ CREATE TABLE BAL (
   PRIMARY KEY (CODBAL)
 );
 
+-- Lines of the deliveries (DEN) and receptions (DRR) that a ticket of the Epelsa scale fills
+-- (Epelsa_Recoger_Den_Drr, EpelsaRecoger.vb).
+CREATE TABLE DEN (
+  NUMDEN INT NOT NULL,
+  LINDEN INT NOT NULL,
+  ARTDEN CHAR(15),
+  DESDEN VARCHAR(50),
+  KOUDEN CHAR(1),
+  CANDEN DECIMAL(19,6),
+  PESDEN DECIMAL(19,6),
+  LOTDEN VARCHAR(20),
+  ALMDEN INT,
+  PRIMARY KEY (NUMDEN, LINDEN)
+);
+
+CREATE TABLE DRR (
+  NUMDRR INT NOT NULL,
+  LINDRR INT NOT NULL,
+  ARTDRR CHAR(15),
+  DESDRR VARCHAR(50),
+  KOUDRR CHAR(1),
+  CANDRR DECIMAL(19,6),
+  PESDRR DECIMAL(19,6),
+  LOTDRR VARCHAR(20),
+  ALMDRR INT,
+  PRIMARY KEY (NUMDRR, LINDRR)
+);
+
 -- Ledger accounts: Crea_Cli (Version7.vb) opens the account of each customer it makes (Datos.Crea_Mae).
 CREATE TABLE MAE (
   CLVMAE CHAR(10) NOT NULL,
@@ -1980,6 +2008,9 @@ INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 ('XTODOS', 'DEC', 'Decimales de los precios', '2', 'GEN'),
 ('XTODOS', 'BRALETRO-AME', 'Nivel de personalizaciones aplicadas', '1000', 'GEN'),
 ('XTODOS', 'TPVTACDOC', 'Documento del TPV', 'TIC', 'TPV');
+
+-- The cost the scale collections give each line (UPCDAC from ART's <TIPOCOS>ART).
+INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'TIPOCOS', 'Coste de las líneas (UPC: último precio de compra)', 'UPC', 'ART');
 
 -- Counters (ACU): DRNACU 2 numbers the customer delivery notes and tickets (CAC).
 INSERT INTO ACU (DRNACU, DESACU, NUMACU) VALUES

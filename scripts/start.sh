@@ -13,6 +13,8 @@ source scripts/services.sh
 
 bin=$raiz/src/bin/Debug/net48
 mkdir -p /C/WSOFYS-7 /C/SOFYSDAT/EMP1 /C/BRALETRO-10
+# The folders the scale jobs exchange their files in with the Dibal (DFS) and Bizerba programs.
+mkdir -p /C/DIBAL_DFS/BALANZAS "/C/BIZERBA/BALANZAS/TO BIZERBA" "/C/BIZERBA/BALANZAS/TO HOST" /C/BIZERBA/BALANZAS/TICKETS
 [ -e /C: ] || ln -s /C /C:
 cp "$bin"/*.dll /C/WSOFYS-7/
 cp "$bin/Zenvavik.exe" /C/WSOFYS-7/Zenvavik.EXE

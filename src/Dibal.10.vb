@@ -41,6 +41,14 @@ Partial Module Dibal
         Fuente.Dispose()
     End Sub
 
+    ''' <summary>
+    ''' Crea la carpeta y las que le falten. La MkDir de Microsoft.VisualBasic en Mono no traduce las
+    ''' "\" de la ruta y crea una sola carpeta con ellas en el nombre; ésta sirve a todo el programa.
+    ''' </summary>
+    Public Sub MkDir(ByVal Carpeta As String)
+        IO.Directory.CreateDirectory(Replace(Carpeta, "\", IO.Path.DirectorySeparatorChar))
+    End Sub
+
     Private Function Rellena_Plantilla(ByVal Texto As String, ByVal Fila As DataRow) As String
         For Each Col As DataColumn In Fila.Table.Columns
             If InStr(Texto, "#" & Col.ColumnName & "#", CompareMethod.Text) > 0 Then

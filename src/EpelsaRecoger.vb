@@ -56,7 +56,7 @@ Partial Class Epelsa
         If Estado = "7" Then
             MsgBox("AVISO Balanza Epelsa no encontrada en " & Dr_BAL("DESBAL"))
         Else
-            Ruta_Fich_Epel_Tickets = AppDrive & "\WSOFYS-7\TICKETS.TXT"
+            Ruta_Fich_Epel_Tickets = WsofysPath & "\TICKETS.TXT"
             ' Deletes the previous export so an old file is never read if the query writes
             ' nothing; a missing file is ignored.
             On Error Resume Next

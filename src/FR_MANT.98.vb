@@ -239,6 +239,96 @@ Partial Public Class FR_MANT
                 ReDim Preserve LCampos(2)
                 Version7.Recalcula_Precios(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), "", "", IdPantalla)
 
+            '   FUN-EPELSA-ENV=B|S|N|N|N|N|T1|T9|N   Envía a las balanzas Epelsa los artículos con ese
+            '   estado (borra estados, países, animales, clientes, vendedores, balanzas, borra artículos)
+            Case "EPELSA-ENV="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(9)
+                Using Balanzas As New Epelsa
+                    Balanzas.Epelsa_Enviar_Datos(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)), IdPantalla, Cadena(LCampos(7)), Cadena(LCampos(8)), Cadena(LCampos(9)))
+                End Using
+
+            '   FUN-EPELSA-REC=N|||T1|T9|N   Recoge los tickets de las balanzas Epelsa (borra totales,
+            '   fecha, hora, balanzas, comprueba ficheros ya recogidos); FUN-EPELSA-ALL= con el listado
+            '   de tickets de la balanza
+            Case "EPELSA-REC=", "EPELSA-ALL="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(6)
+                Using Balanzas As New Epelsa
+                    If Funcion = "EPELSA-REC=" Then
+                        Balanzas.Epelsa_Recoger_Tickets(IdPantalla, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)))
+                    Else
+                        Balanzas.Epelsa_Recoger_All_Tickets(IdPantalla, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)))
+                    End If
+                End Using
+
+            '   FUN-EPELSA-DEN=@TICKET|DEN   Recoge un ticket de la balanza Epelsa en la entrega (DEN)
+            '   o la recepción (DRR) de la pantalla
+            Case "EPELSA-DEN="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(2)
+                Using Balanzas As New Epelsa
+                    Balanzas.Epelsa_Recoger_Den_Drr(Cadena(LCampos(1)), Cadena(LCampos(2)), IdPantalla)
+                End Using
+
+            '   FUN-DIBAL-ENVI=B|S|D1|D9   Envía a las balanzas Dibal (DFS) los artículos con ese
+            '   estado (borra estados, balanzas); FUN-BIZERBA-EN= a las Bizerba
+            Case "DIBAL-ENVI=", "BIZERBA-EN="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(4)
+                If Funcion = "DIBAL-ENVI=" Then
+                    Dibal.Dibal_Enviar_Datos(IdPantalla, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
+                Else
+                    Bizerba.Bizerba_Enviar_Datos(IdPantalla, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
+                End If
+
+            '   FUN-DIBAL-DFS-=SERVIDOR   Envía los artículos a la base de datos DFS de Dibal
+            Case "DIBAL-DFS-="
+
+                Dibal.Enviar_Datos_DFS_MySQL(Traduce_Campos(Parametros, False))
+
+            '   FUN-DIBAL-RECO=D1|D9|E|ALB|0|123|45   Recoge los tickets de las balanzas Dibal (DFS); con
+            '   documento y ticket, ese ticket en ese documento. Devuelve SI si cogió alguno
+            Case "DIBAL-RECO="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(7)
+                Dibal.Dibal_Recoger_Tickets(IdPantalla, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)), Cadena(LCampos(7)), LOk)
+                LFuncion = If(LOk, "SI", "NO")
+
+            '   FUN-BIZERBA-PR=B1|B9   Recoge los artículos de las balanzas Bizerba;
+            '   FUN-BIZERBA-TI=B1|B9|N sus tickets (comprueba ficheros ya recogidos)
+            Case "BIZERBA-PR=", "BIZERBA-TI="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(3)
+                If Funcion = "BIZERBA-PR=" Then
+                    Bizerba.Bizerba_Recoger_Productos(IdPantalla, Cadena(LCampos(1)), Cadena(LCampos(2)))
+                Else
+                    Bizerba.Bizerba_Recoger_Tickets(IdPantalla, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)))
+                End If
+
+            '   FUN-EPELSABALP=51|0|0||N|127.0.0.1|5000   Manda una orden a la balanza PC Epelsa
+            '   (orden, cantidad, precio, descripción, avisos con mensaje; la primera vez, su dirección
+            '   y puerto). Devuelve lo que contesta la balanza
+            '   FUN-ENVIAVISOR=TEXTO|127.0.0.1|5000   Manda un texto al visor y devuelve su lectura
+            Case "EPELSABALP=", "ENVIAVISOR="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(7)
+                ' La conexión de ComTcpiP se abre la primera vez con la dirección de Comm_Par1 y Comm_Par2.
+                If Funcion = "EPELSABALP=" Then
+                    If Cadena(LCampos(6)) <> "" Then Comm_Par1 = LCampos(6) : Comm_Par2 = LCampos(7)
+                    LFuncion = EpelsaBalPC(Valor(LCampos(1)), Valor(LCampos(2)), Valor(LCampos(3)), Cadena(LCampos(4)), False, 0, 0, 0, 0, 0, "", IdPantalla, Cadena(LCampos(5)))
+                Else
+                    If Cadena(LCampos(2)) <> "" Then Comm_Par1 = LCampos(2) : Comm_Par2 = LCampos(3)
+                    LFuncion = Envia_Msg_Visor(Cadena(LCampos(1)))
+                End If
+
             Case Else
 
                 Funcion_Procesada = False
