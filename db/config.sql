@@ -288,7 +288,7 @@ CREATE TABLE GRA (
   FRMGRA VARCHAR(50) NOT NULL DEFAULT '',
   LINGRA INT NOT NULL DEFAULT 0,
   TABGRA INT NOT NULL DEFAULT 0,
-  GRAGRA VARCHAR(10) NOT NULL DEFAULT '',
+  GRAGRA VARCHAR(200) NOT NULL DEFAULT '',
   COLGRA VARCHAR(10) NOT NULL DEFAULT '',
   ANCGRA INT NOT NULL DEFAULT 0,
   CORGRA TEXT NOT NULL DEFAULT '',
@@ -655,3 +655,93 @@ INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT,
 ('U-ACERCADE', 'MODCONFIG', 5, 'Fecha de la configuración de pantallas', 250, 230, 200, 25, 30, 'A', '', 'S', '', 'N');
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
 ('U-ACERCADE', 'HER-SAL', 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S');
+
+-- Weighing and labels. The screens' timers (FR_MANT_Load) read the scale (Get_Peso: PESAJEPAR with
+-- an address, or PESAJECOM) while LEERPESO / LEEPESO is S: U-PESBAL shows the weight and stores it in
+-- BAL.PESBAL of the scale PESAJEBAL; U-PED-PES weighs an order line (PESDPC, less the tare);
+-- U-IMPETI weighs into PESO and prints the article's label (ETX, template ETIQUETA.TXT)
+-- (and draws its EAN-13 in image 1); U-ETI-CPC / U-ETI-DPC weigh into PESOBRU on their ETIQUETAS tab; M-ETI keeps the labels to print.
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES
+('U-PESBAL', 'Pesaje en balanza', 700, 400, 0, 'U', 'N', '1'),
+('U-PED-PES', 'Pesaje de pedidos', 700, 400, 0, 'U', 'N', '1'),
+('U-IMPETI', 'Impresión de etiquetas', 700, 400, 0, 'U', 'N', '1');
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM, TIPFRM, T00FRM, LISFRM, POSFRM) VALUES
+('U-ETI-CPC', 'Etiquetas de pedidos', 700, 400, 1, 1, 5, 5, 685, 300, 'U', 'ETIQUETAS', 'N', '1'),
+('U-ETI-DPC', 'Etiquetas de líneas de pedidos', 700, 400, 1, 1, 5, 5, 685, 300, 'U', 'ETIQUETAS', 'N', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, VISTXT) VALUES
+('U-PESBAL', 'LEERPESO', 0, 1, 'Leer el peso (S/N)', 250, 40, 40, 25, 1, 'A', 'M', 'S', 'S', ''),
+('U-PESBAL', 'PESBAL', 0, 2, 'Peso en la balanza', 250, 80, 150, 40, 12, 'N', '3', 'S', '', ''),
+('U-PED-PES', 'AUTOMATICO', 0, 1, 'Pesaje automático (S/N)', 250, 40, 40, 25, 1, 'A', 'M', 'S', 'N', ''),
+('U-PED-PES', 'KOUART', 0, 2, 'Kilos o unidades (K/U)', 250, 75, 40, 25, 1, 'A', 'M', 'S', 'K', ''),
+('U-PED-PES', 'TARA', 0, 3, 'Tara', 250, 110, 120, 25, 12, 'N', '3', 'S', '', ''),
+('U-PED-PES', 'PESDPC', 0, 4, 'Peso neto de la línea', 250, 145, 150, 40, 12, 'N', '3', 'S', '', ''),
+('U-IMPETI', 'LEEPESO', 0, 1, 'Leer el peso (S/N)', 250, 40, 40, 25, 1, 'A', 'M', 'S', 'S', ''),
+('U-IMPETI', 'CODART', 0, 2, 'Artículo', 250, 75, 150, 25, 15, 'A', 'M', 'S', '', ''),
+('U-IMPETI', 'PESO', 0, 3, 'Peso', 250, 110, 150, 40, 12, 'N', '3', 'S', '', ''),
+('U-IMPETI', 'PESOOK', 0, 4, 'Hay peso (S/N)', 250, 160, 40, 25, 1, 'A', 'M', 'S', 'N', ''),
+('U-ETI-CPC', 'LEERPESO', 1, 1, 'Leer el peso (S/N)', 250, 40, 40, 25, 1, 'A', 'M', 'S', 'S', ''),
+('U-ETI-CPC', 'PESOBRU', 1, 2, 'Peso bruto', 250, 80, 150, 40, 12, 'N', '3', 'S', '', ''),
+('U-ETI-DPC', 'LEERPESO', 1, 1, 'Leer el peso (S/N)', 250, 40, 40, 25, 1, 'A', 'M', 'S', 'S', ''),
+('U-ETI-DPC', 'PESOBRU', 1, 2, 'Peso bruto', 250, 80, 150, 40, 12, 'N', '3', 'S', '', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL)
+  SELECT FRMTXT, CONCAT('L_', NOMTXT), TABTXT, ORDTXT, 20, POYTXT, 220, 25, TXTTXT, 'S' FROM TXT
+  WHERE FRMTXT IN ('U-PESBAL', 'U-PED-PES', 'U-IMPETI', 'U-ETI-CPC', 'U-ETI-DPC') AND VISTXT <> 'N';
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('U-PESBAL', 'HER-SAL', 0, 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S', ''),
+('U-PED-PES', 'HER-SAL', 0, 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S', ''),
+('U-IMPETI', 'LEEPESO', 0, 1, 420, 110, 110, 40, 'Pesar', 'Lee el peso de la báscula', 'S', '(FUN-ASIGNACION=PESO|(FUN-LEE-PESO--=))'),
+('U-IMPETI', 'IMPRIMIR', 0, 2, 380, 300, 140, 45, 'Imprimir', 'Imprime la etiqueta del artículo con su peso', 'S',
+  '(FUN-CODE13PRIN=(FUN-SELECCIONA=SELECT EANART FROM ART WHERE CODART = ''@CODART'')|1|2|240|110)(FUN-GRAB-REGIS=ETX;CODETX|ARTETX|PESETX|USUETX;CODETX = 1;1|CODART|PESO|#USUARIO)(FUN-IMPRIMEEAN=ETIQUETA.TXT)'),
+('U-IMPETI', 'HER-SAL', 0, 3, 540, 300, 120, 45, 'Salir', 'Volver', 'S', ''),
+('U-ETI-CPC', 'IMPRIMIR', 0, 1, 380, 320, 140, 45, 'Imprimir', 'Imprime las etiquetas preparadas', 'S', '(FUN-IMPRIMEEAN=ETIQUETA.TXT)'),
+('U-ETI-CPC', 'HER-SAL', 0, 2, 540, 320, 120, 45, 'Salir', 'Volver', 'S', ''),
+('U-ETI-DPC', 'IMPRIMIR', 0, 1, 380, 320, 140, 45, 'Imprimir', 'Imprime las etiquetas preparadas', 'S', '(FUN-IMPRIMEEAN=ETIQUETA.TXT)'),
+('U-ETI-DPC', 'HER-SAL', 0, 2, 540, 320, 120, 45, 'Salir', 'Volver', 'S', '');
+
+-- M-ETI: the labels waiting to be printed (ETX), with the button that prints them.
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-ETI', 'Etiquetas', 'ETX', 'etiqueta', 'etiquetas', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Etiqueta', 'S', 1, 5, 5, 965, 520,
+  'CODETX|ARTETX|DESETX|CANETX|PESETX|USUETX', 'Número|Artículo|Descripción|Cantidad|Peso|Usuario', '80|120|350|90|90|100', 'CODETX', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT) VALUES
+('M-ETI', 'CODETX', 2, 1, 'Número de etiqueta', 200, 30, 100, 25, 6, 'N', '0', 'S'),
+('M-ETI', 'ARTETX', 2, 2, 'Artículo', 200, 65, 150, 25, 15, 'A', 'M', 'S'),
+('M-ETI', 'DESETX', 2, 3, 'Descripción', 200, 100, 500, 25, 65, 'A', 'M', 'S'),
+('M-ETI', 'CANETX', 2, 4, 'Cantidad', 200, 135, 120, 25, 12, 'N', '3', 'S'),
+('M-ETI', 'LOTETX', 2, 5, 'Lote', 200, 170, 200, 25, 20, 'A', 'M', 'S'),
+('M-ETI', 'PESETX', 2, 6, 'Peso', 200, 205, 120, 25, 12, 'N', '3', 'S'),
+('M-ETI', 'USUETX', 2, 7, 'Usuario', 200, 240, 120, 25, 10, 'A', 'M', 'S');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL)
+  SELECT 'M-ETI', CONCAT('L_', NOMTXT), 2, ORDTXT, 20, POYTXT, 170, 25, TXTTXT, 'S' FROM TXT WHERE FRMTXT = 'M-ETI';
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
+  SELECT 'M-ETI', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-ETI', 'IMPRIMIR', 0, 18, 870, 620, 110, 40, 'Imprimir', 'Imprime las etiquetas del usuario', 'S', '(FUN-IMPRIMEEAN=ETIQUETA.TXT)');
+INSERT INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES ('ETX', 'Etiquetas por imprimir', 'CODETX');
+
+-- U-BALPC: the customer's side of the PC scale. Its timer turns the adverts of the grids GEN and CRU
+-- (the view VI_BALPC of the company), each shown for its SEGUNDOS in the texts INFOGEN / INFOCRU and
+-- the images 1 and 2.
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES ('U-BALPC', 'Prinerex', 1000, 700, 0, 'U', 'N', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, VISTXT) VALUES
+('U-BALPC', 'INFOGEN', 0, 1, 'Anuncio', 20, 420, 460, 150, 9999, 'M', '', 'S', '', ''),
+('U-BALPC', 'INFOCRU', 0, 2, 'Anuncio', 520, 420, 460, 150, 9999, 'M', '', 'S', '', ''),
+('U-BALPC', 'IGEN', 0, 3, 'Anuncio general', 10, 10, 10, 10, 6, 'N', '0', 'S', '0', 'N'),
+('U-BALPC', 'ISEGGEN', 0, 4, 'Segundos', 10, 10, 10, 10, 6, 'N', '0', 'S', '0', 'N'),
+('U-BALPC', 'ICRU', 0, 5, 'Anuncio cruzado', 10, 10, 10, 10, 6, 'N', '0', 'S', '0', 'N'),
+('U-BALPC', 'ISEGCRU', 0, 6, 'Segundos', 10, 10, 10, 10, 6, 'N', '0', 'S', '0', 'N');
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, INSLIS) VALUES
+('U-BALPC', 'GEN', 'VI_BALPC', 1, 10, 10, 10, 10, 0, 'CODART|DESART|DTECART|ISNART|IMAART|OFERTAS|SEGUNDOS', 'Artículo|Descripción|Texto|Imagen|Foto|Ofertas|Segundos', '0|0|0|0|0|0|0', '', 'CODART', 'S', 'N'),
+('U-BALPC', 'CRU', 'VI_BALPC', 2, 10, 10, 10, 10, 0, 'CODART|DESART|DTECART|ISNART|IMAART|OFERTAS|SEGUNDOS', 'Artículo|Descripción|Texto|Imagen|Foto|Ofertas|Segundos', '0|0|0|0|0|0|0', '', 'CODART', 'S', 'N');
+INSERT INTO GRA (FRMGRA, LINGRA, TABGRA, GRAGRA, CARGRA) VALUES
+('U-BALPC', 1, 0, '03,1,20,20,460,380', 'S'),
+('U-BALPC', 2, 0, '03,2,520,20,460,380', 'S'),
+('U-IMPETI', 1, 0, '03,1,420,160,240,110', 'S');
+
+-- The main screen's buttons to the weighing and label screens.
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
+('PRINCIPAL', 'PESAJE', 20, 60, 410, 190, 60, 'Pesaje en balanza', 'Peso de la báscula', 'U-PESBAL', 'S'),
+('PRINCIPAL', 'PESAJEPED', 21, 270, 410, 190, 60, 'Pesaje de pedidos', 'Peso de las líneas de pedidos', 'U-PED-PES', 'S'),
+('PRINCIPAL', 'IMPETI', 22, 520, 410, 190, 60, 'Imprimir etiquetas', 'Etiqueta de un artículo pesado', 'U-IMPETI', 'S'),
+('PRINCIPAL', 'ETIQUETAS', 23, 730, 410, 190, 60, 'Etiquetas', 'Etiquetas por imprimir', 'M-ETI', 'S');

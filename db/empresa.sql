@@ -1959,6 +1959,23 @@ CREATE TABLE DRR (
   PRIMARY KEY (NUMDRR, LINDRR)
 );
 
+-- Labels waiting to be printed, by user (Genera_Etiquetas_Etx, screens M-ETI and U-IMPETI; printed
+-- by FUN-IMPRIMEEAN).
+CREATE TABLE ETX (
+  CODETX INT NOT NULL,
+  ARTETX VARCHAR(15),
+  DESETX VARCHAR(65),
+  CANETX DECIMAL(19,6),
+  LOTETX VARCHAR(20),
+  PESETX DECIMAL(19,6),
+  USUETX VARCHAR(10),
+  PRIMARY KEY (CODETX)
+);
+
+-- The adverts the customer's screen of the PC scale (U-BALPC) turns: the articles with a picture to
+-- show (ISNART), for SEGUNDOS each.
+CREATE VIEW VI_BALPC AS SELECT CODART, DESART, DTECART, ISNART, IMAART, '' AS OFERTAS, 5 AS SEGUNDOS FROM ART WHERE ISNART = 'S';
+
 -- Ledger accounts: Crea_Cli (Version7.vb) opens the account of each customer it makes (Datos.Crea_Mae).
 CREATE TABLE MAE (
   CLVMAE CHAR(10) NOT NULL,

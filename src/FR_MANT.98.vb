@@ -312,6 +312,12 @@ Partial Public Class FR_MANT
                     Bizerba.Bizerba_Recoger_Tickets(IdPantalla, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)))
                 End If
 
+            '   FUN-LEE-PESO--=      Devuelve el peso de la báscula de pesaje (PESAJECOM / PESAJEPAR)
+            Case "LEE-PESO--="
+
+                Get_Peso(LValor, LOk, LCadena, "N", IdPantalla)
+                If LOk Then LFuncion = LValor
+
             '   FUN-EPELSABALP=51|0|0||N|127.0.0.1|5000   Manda una orden a la balanza PC Epelsa
             '   (orden, cantidad, precio, descripción, avisos con mensaje; la primera vez, su dirección
             '   y puerto). Devuelve lo que contesta la balanza

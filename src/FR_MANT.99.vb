@@ -137,6 +137,26 @@ Partial Public Class FR_MANT
                 ReDim Preserve LCampos(5)
                 Carga_Co1_Pa1(If(Funcion = "HAZ-COBROS=", "E", "R"), Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)))
 
+            '   FUN-IMPRIMEEAN=ETIQUETA.TXT   Imprime con esa plantilla las etiquetas que el usuario
+            '   tiene preparadas en ETX, cada una con los datos de su artículo
+            Case "IMPRIMEEAN="
+
+                Ds_Comun = Sel_Valores("", "SELECT ETX.*, ART.*, '' AS IDIOMA, '' AS TXT1, 0 AS CLIETI FROM ETX INNER JOIN ART ON ARTETX = CODART WHERE USUETX = @P1 ORDER BY CODETX", Glo_Usu)
+                If Ds_Comun.Tables.Count > 0 Then Etiquetadora(Glo_Path & Traduce_Campos(Parametros, False), "", "", "")
+
+            '   FUN-CODE13PRIN=@EANART|1|2|300|100   Dibuja el código EAN-13 en la imagen 1 de la
+            '   pantalla (ancho de barra, ancho y alto); FUN-CODE128PRI= en código 128
+            Case "CODE13PRIN=", "CODE128PRI="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(5)
+                LCampos(1) = Procesa_Funcion(Cadena(LCampos(1)))
+                If Funcion = "CODE13PRIN=" Then
+                    Code13_Print(Cadena(LCampos(1)), MIma(Valor(LCampos(2))), Valor(LCampos(3)), Valor(LCampos(4)), Valor(LCampos(5)))
+                Else
+                    Code128_Print(Cadena(LCampos(1)), MIma(Valor(LCampos(2))), Valor(LCampos(3)), Valor(LCampos(4)), Valor(LCampos(5)))
+                End If
+
             Case Else
 
                 Funcion_Procesada = False

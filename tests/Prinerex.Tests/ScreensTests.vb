@@ -13,7 +13,7 @@ Public Class ScreensTests
 
     Private Shared Iniciado As Boolean
 
-    Private Shared Function Raiz() As String
+    Friend Shared Function Raiz() As String
         Dim Carpeta As String = AppDomain.CurrentDomain.BaseDirectory
         Do Until File.Exists(Path.Combine(Carpeta, "install", "CONFIG.TXT"))
             Carpeta = Path.GetDirectoryName(Carpeta.TrimEnd(Path.DirectorySeparatorChar))
@@ -52,7 +52,7 @@ Public Class ScreensTests
         Iniciado = True
     End Sub
 
-    Private Shared Function Abre(Pantalla As String) As FR_MANT
+    Friend Shared Function Abre(Pantalla As String) As FR_MANT
         Inicia()
         Comun_Publico.Comm_Pantalla = Pantalla
         Comun_Publico.Abre_Form(Pantalla, True)
