@@ -59,14 +59,15 @@ Partial Class Epelsa
             Ruta_Fich_Epel_Tickets = WsofysPath & "\TICKETS.TXT"
             ' Deletes the previous export so an old file is never read if the query writes
             ' nothing; a missing file is ignored.
-            On Error Resume Next
-            Kill(Ruta_Fich_Epel_Tickets)
-            On Error GoTo 0
+            If Existe_fic(Ruta_Fich_Epel_Tickets, False) Then Kill(Ruta_Fich_Epel_Tickets)
             EpelTest.Query_All_Tickets(0, 1, Ruta_Fich_Epel_Tickets)
             NumTickets_Recibidos = 0
             Ticket_Cargado = False
 
             FileOpen(1, Ruta_Fich_Epel_Tickets, OpenMode.Input)
+            ' El fichero se cierra aunque falle una línea: si no, el siguiente FileOpen(1) del programa
+            ' encontraría el número ocupado.
+            Try
             Do While (Not EOF(1))
                 LineaTXT = LineInput(1)
                 ' Lines starting with "C" are ticket headers and lines starting with "L" are item
@@ -233,7 +234,9 @@ Partial Class Epelsa
                     End If
                 End If
             Loop
-            FileClose(1)
+            Finally
+                FileClose(1)
+            End Try
 
             LogBalanza &= vbCrLf & "Recibidos " & NumTickets_Recibidos & " tickets"
             ' Resets the scale once the export has been read.
