@@ -192,13 +192,12 @@ Namespace Global.AxEpelOcx
 
         ''' <summary>
         ''' Line in fixed columns: 1 "L", 2-5 number, 6 positive, 7 cancelled, 8-13 item, 14-20 price,
-        ''' 21 weighed, 22-30 weight (a tenth of the structure's Item_Pes: the listing has one decimal
-        ''' less) or units, 31-39 amount, 40-44 animal card, 45-49 discount.
+        ''' 21 weighed, 22-30 weight or units, 31-39 amount, 40-44 animal card, 45-49 discount.
         ''' </summary>
         Private Function Linea_L(ByVal F() As String, ByVal Base As Integer) As String
             Return "L" & Cifras(Campo(F, Base + 1), 4) & Cifras(Campo(F, Base + 5), 1) & Cifras(Campo(F, Base + 7), 1) &
                    Cifras(Campo(F, Base + 2), 6) & Cifras(Campo(F, Base + 3), 7) & Cifras(Campo(F, Base + 6), 1) &
-                   Cifras(If(Campo(F, Base + 6) = "1", CStr(Val(Campo(F, Base + 4)) \ 10), Campo(F, Base + 4)), 9) & Cifras(Campo(F, Base), 9) & Cifras(Campo(F, Base + 8), 5) &
+                   Cifras(Campo(F, Base + 4), 9) & Cifras(Campo(F, Base), 9) & Cifras(Campo(F, Base + 8), 5) &
                    Cifras(Campo(F, Base + 9), 5)
         End Function
 
