@@ -141,6 +141,7 @@ Partial Public Class FR_MANT
             '   tiene preparadas en ETX, cada una con los datos de su artículo
             Case "IMPRIMEEAN="
 
+                ' Etiquetadora lee también el idioma, el formato (TXT1) y el cliente de cada etiqueta.
                 Ds_Comun = Sel_Valores("", "SELECT ETX.*, ART.*, '' AS IDIOMA, '' AS TXT1, 0 AS CLIETI FROM ETX INNER JOIN ART ON ARTETX = CODART WHERE USUETX = @P1 ORDER BY CODETX", Glo_Usu)
                 If Ds_Comun.Tables.Count > 0 Then Etiquetadora(Glo_Path & Traduce_Campos(Parametros, False), "", "", "")
 
