@@ -11,10 +11,13 @@ fi
 source scripts/services.sh
 source scripts/cups.sh
 source scripts/ftp.sh
+source scripts/servidores.sh
+source scripts/imap.sh
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 cd tests/Prinerex.Tests/bin/Debug/net48
 export LANG=es_ES.UTF-8 MONO_IOMAP=all
 resultado=0
+rm -f resultados.xml
 xvfb-run -a mono "$runner" Prinerex.Tests.dll -parallel none -xml resultados.xml "$@" || resultado=$?
 python3 - <<'EOF2'
 import xml.etree.ElementTree as ET
