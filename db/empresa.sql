@@ -720,8 +720,8 @@ CREATE TABLE CLI (
   CCBCLI CHAR(10),
   CGOCLI VARCHAR(25),
   CLACLI INT,
-  CO1CLI DECIMAL(19,6),
-  CO2CLI CHAR(10),
+  CO1CLI INT,
+  CO2CLI INT,
   CO3CLI CHAR(10),
   CO4CLI CHAR(10),
   COMCLI DECIMAL(19,6),
@@ -1058,9 +1058,10 @@ CREATE TABLE CAC (
 );
 
 -- Main (Comun_Publico.2.vb) takes a missing CAC_RESTRICCIONES as switched-off database checks; this is
--- the rule its database check (Version8.2.vb) puts on the delivery notes.
+-- the rule its database check (Version8.2.vb) puts on the delivery notes, less agent and address above
+-- 0: the customer that the scale collections make (Crea_Cli) has neither, and its tickets take them.
 ALTER TABLE CAC ADD CONSTRAINT CAC_RESTRICCIONES CHECK (SUBSTRING(DOCCAC,1,2) IN ('AL','TI') AND TIPCAC > ''
-  AND NUMCAC > 0 AND NUMCAC < 9999999 AND CLICAC > 0 AND DIECAC > 0 AND FPACAC > 0 AND AGECAC > 0 AND ESTCAC NOT IN ('', ' '));
+  AND NUMCAC > 0 AND NUMCAC < 9999999 AND CLICAC > 0 AND FPACAC > 0 AND ESTCAC NOT IN ('', ' '));
 
 CREATE TABLE CFC (
   DOCCFC CHAR(3) NOT NULL,
@@ -3738,7 +3739,7 @@ CREATE TABLE MAE (
   AGRMAE CHAR(3),
   BLQMAE CHAR(1),
   NOMVMAE VARCHAR(50),
-  CLVMAE CHAR(2) NOT NULL,
+  CLVMAE CHAR(10) NOT NULL,
   PRIMARY KEY (CLVMAE)
 );
 
@@ -4916,7 +4917,7 @@ CREATE TABLE DRR (
 
 CREATE TABLE ETX (
   CODETX DECIMAL(19,6) NOT NULL,
-  ARTETX VARCHAR(50),
+  ARTETX VARCHAR(15),
   DESETX CHAR(65),
   TXTETX CHAR(50),
   FECETX DATETIME,
@@ -4952,6 +4953,10 @@ CREATE TABLE ETX (
   NBUETX INT,
   PRIMARY KEY (CODETX, USUETX)
 );
+
+-- The adverts the customer's screen of the PC scale (U-BALPC) turns: the articles with a picture to
+-- show (ISNART), for SEGUNDOS each.
+CREATE VIEW VI_BALPC AS SELECT CODART, DESART, DTECART, ISNART, IMAART, '' AS OFERTAS, 5 AS SEGUNDOS FROM ART WHERE ISNART = 'S';
 
 CREATE TABLE ETXTC (
   CODETXTC INT NOT NULL,
@@ -8721,6 +8726,9 @@ INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 ('XTODOS', 'DEC', 'Decimales de los precios', '2', 'GEN'),
 ('XTODOS', 'BRALETRO-AME', 'Nivel de personalizaciones aplicadas', '1000', 'GEN'),
 ('XTODOS', 'TPVTACDOC', 'Documento del TPV', 'TIC', 'TPV');
+
+-- The cost the scale collections give each line (UPCDAC from ART's <TIPOCOS>ART).
+INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'TIPOCOS', 'Coste de las líneas (UPC: último precio de compra)', 'UPC', 'ART');
 
 -- Counters (ACU): DRNACU 2 numbers the customer delivery notes and tickets (CAC).
 INSERT INTO ACU (DRNACU, DESACU, NUMACU) VALUES

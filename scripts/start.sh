@@ -14,6 +14,8 @@ source scripts/servidores.sh
 
 bin=$raiz/src/bin/Debug/net48
 mkdir -p /C/WSOFYS-7 /C/SOFYSDAT/EMP1 /C/BRALETRO-10
+# The folders the scale jobs exchange their files in with the Dibal (DFS) and Bizerba programs.
+mkdir -p /C/DIBAL_DFS/BALANZAS "/C/BIZERBA/BALANZAS/TO BIZERBA" "/C/BIZERBA/BALANZAS/TO HOST" /C/BIZERBA/BALANZAS/TICKETS
 [ -e /C: ] || ln -s /C /C:
 # The listings the program looks for in <drive>\BRALETRO-S7: blank placeholders (the report stand-in reads no layout).
 mkdir -p /C/BRALETRO-S7 && cp -n install/BRALETRO-S7/*.RPT /C/BRALETRO-S7/
@@ -39,6 +41,9 @@ export PATH=/C/WINDOWS:$PATH
 # The downloads' folder is ZACT7 and zact7 in the code, one folder on Windows.
 mkdir -p /C/SOFYSDAT/ZACT7
 [ -e /C/SOFYSDAT/zact7 ] || ln -s ZACT7 /C/SOFYSDAT/zact7
+# The label template and the command that prints a label (Etiquetadora takes both from WSOFYS-7).
+cp install/ETIQUETA.TXT /C/WSOFYS-7/ETIQUETA.TXT
+install -m 755 install/IMPRIME.BAT /C/WSOFYS-7/IMPRIME.BAT
 # Graba_Odbc writes its values into this key and can't create it on Mono (it clones an ODBC driver entry).
 mkdir -p ~/.mono/registry/CurrentUser/software/odbc/odbc.ini/braletro
 
