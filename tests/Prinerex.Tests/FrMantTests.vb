@@ -12,11 +12,6 @@ Public Class FrMantTests
         Comun_Publico.SqlServer = True
     End Sub
 
-    Private Sub Conecta_Empresa()
-        Comun_Publico.SqlDatos = Datos.Genera_Cnn(If(Environment.GetEnvironmentVariable("PRINEREX_EMPRESA"), "SQLSERVER|127.0.0.1,1433|EMP1|sa|clave"), "")
-        Datos.Conecta(Comun_Publico.SqlDatos)
-    End Sub
-
     ' The patterns a user types in a search (Buscar, then Aceptar): value, operators, ranges, * and ?
     ' wildcards and | alternatives, for text (A), numbers (N) and dates (F).
     <Theory>

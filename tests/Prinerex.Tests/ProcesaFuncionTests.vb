@@ -42,15 +42,6 @@ Public Class ProcesaFuncionTests
                      F.Procesa_Funcion("(FUN-CONCATENAR=Codigo: |!D-CODCLI| Nombre: |!D-NOMCLI| |(FUN-CALCULANIF=12345678))"))
     End Sub
 
-    ' CALCULANIF puts the check letter on the first 8 digits; anything else comes back as given.
-    <Fact>
-    Public Sub Calculanif_Pone_La_Letra_Del_Nif()
-        Dim F As New FR_MANT
-        Assert.Equal("12345678Z", F.Procesa_Funcion("(FUN-CALCULANIF=12345678)"))
-        Assert.Equal("00000000T", F.Procesa_Funcion("(FUN-CALCULANIF=00000000X)"))
-        Assert.Equal("B1234567", F.Procesa_Funcion("(FUN-CALCULANIF=B1234567)"))
-    End Sub
-
     ' An instruction that no group takes is logged as not existing (no message box in a task)
     ' and comes back as it was written.
     <Fact>

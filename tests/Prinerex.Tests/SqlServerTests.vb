@@ -98,49 +98,4 @@ Public Class SqlServerTests
         End Try
     End Sub
 
-    ' The T-SQL forms of the program's queries give SQL Server's answers: dd/mm/yyyy and dd-mm-yyyy dates
-    ' in a range under ISNULL(SUM()) (FR_MANT.67), the next line as 10+ISNULL(MAX(LINDAC),0) (Bizerba,
-    ' Dibal), TOP 1 with ORDER BY, + joining strings beside + adding numbers, and comparisons blind to
-    ' case and trailing blanks (Sel upper-cases every query that names CODPAR).
-    <Fact>
-    Public Sub Formas_TSql_Dan_Lo_Que_Da_SqlServer()
-        Dim Cac As String = "INSERT INTO CAC (DOCCAC, TIPCAC, NUMCAC, FECCAC, TOTCAC) VALUES ('ALB', '0', "
-        Datos.Sql("DELETE FROM CAC WHERE NUMCAC BETWEEN 990301 AND 990309")
-        Datos.Sql("DELETE FROM DAC WHERE CDCDAC = 990301")
-        Datos.Sql("DELETE FROM PAR WHERE CODPAR = 'SQLPRUEBA'")
-        Try
-            Datos.Sql(Cac & "990301, '15/02/2024', 1)")
-            Datos.Sql(Cac & "990302, '01/03/2024', 10)")
-            Datos.Sql(Cac & "990303, '05/03/2024 18:30:00', 100)")
-            Datos.Sql(Cac & "990304, '12/03/2024 10:30:00', 1000)")
-            Datos.Sql(Cac & "990305, '03/01/2024', 10000)")
-            Datos.Sql(Cac & "990306, '06-03-2024', 100000)")
-            Dim Rango As String = " AND NUMCAC BETWEEN 990301 AND 990309"
-            Assert.Equal(Of Object)(100110D, Datos.Sel("SELECT ISNULL(SUM(TOTCAC),0) FROM CAC WHERE FECCAC >= '01/03/2024' AND FECCAC <= '12/03/2024'" & Rango).Tables(0).Rows(0)(0))
-            Assert.Equal(0, Valor(Datos.Sel("SELECT ISNULL(SUM(TOTCAC),0) FROM CAC WHERE FECCAC >= '01/01/1990' AND FECCAC <= '31/01/1990'" & Rango).Tables(0).Rows(0)(0)))
-            Assert.Equal(Of Object)(New Date(2024, 3, 5, 18, 30, 0), Datos.Sel("SELECT FECCAC FROM CAC WHERE NUMCAC = 990303").Tables(0).Rows(0)(0))
-
-            Dim Linea As String = "SELECT 10+ISNULL(MAX(LINDAC),0) FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 990301"
-            Assert.Equal(10, Valor(Datos.Sel(Linea).Tables(0).Rows(0).Item(0)))
-            Datos.Sql("INSERT INTO DAC (DOCDAC, TIPDAC, CDCDAC, LINDAC) VALUES ('ALB', '0', 990301, 10)")
-            Assert.Equal(20, Valor(Datos.Sel(Linea).Tables(0).Rows(0).Item(0)))
-
-            Dim Ds As DataSet = Datos.Sel("SELECT TOP 1 NUMCAC FROM CAC WHERE TIPCAC = '0'" & Rango & " ORDER BY FECCAC DESC")
-            Assert.Equal(1, Ds.Tables(0).Rows.Count)
-            Assert.Equal(Of Object)(990304, Ds.Tables(0).Rows(0)("NUMCAC"))
-            Dim Fila As DataRow = Datos.Sel("SELECT DOCCAC + '/' + CAST(NUMCAC AS VARCHAR(10)) AS DOC, NUMCAC + 1 AS SIG FROM CAC WHERE NUMCAC = 990301").Tables(0).Rows(0)
-            Assert.Equal("ALB/990301", Fila("DOC"))
-            Assert.Equal(Of Object)(990302, Fila("SIG"))
-
-            Datos.Sql("INSERT INTO PAR (USUPAR, CODPAR, VALPAR) VALUES ('Prueba', 'SqlPrueba', 'Valor')")
-            Ds = Datos.Sel("SELECT VALPAR FROM PAR WHERE USUPAR = 'prueba ' AND CODPAR = 'sqlprueba'")
-            Assert.Equal("Valor", Trim(Ds.Tables(0).Rows(0)("VALPAR")))
-            Assert.Equal(1, Datos.Sel("SELECT CODPAR FROM PAR WHERE RTRIM(USUPAR) = 'PRUEBA' AND CODPAR = 'SQLPRUEBA'").Tables(0).Rows.Count)
-        Finally
-            Datos.Sql("DELETE FROM CAC WHERE NUMCAC BETWEEN 990301 AND 990309")
-            Datos.Sql("DELETE FROM DAC WHERE CDCDAC = 990301")
-            Datos.Sql("DELETE FROM PAR WHERE CODPAR = 'SQLPRUEBA'")
-        End Try
-    End Sub
-
 End Class

@@ -11,20 +11,11 @@ Public Class StartTests
     Implements IDisposable
 
     ' Text of each message box the program shows; the box is closed at once.
-    Private Mensajes As New List(Of String)
-    Private WithEvents Cierra_Mensajes As New Timer With {.Interval = 100}
+    Private Mensajes As List(Of String)
+    Private Cierra_Mensajes As Mensajes_Del_Programa
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Cierra_Mensajes.Dispose()
-    End Sub
-
-    Private Sub Cierra_Mensajes_Tick(sender As Object, e As EventArgs) Handles Cierra_Mensajes.Tick
-        For Each F As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form)())
-            If F.GetType().Name.Contains("MessageBox") Then
-                Mensajes.Add(CStr(F.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F)))
-                F.Close()
-            End If
-        Next
+        If Cierra_Mensajes IsNot Nothing Then Cierra_Mensajes.Dispose()
     End Sub
 
     ' What Main sets before the login shows.
@@ -40,8 +31,9 @@ Public Class StartTests
         Comun_Publico.Glo_MainEmpresa = "" : Comun_Publico.Glo_MainUsuario = "" : Comun_Publico.Glo_MainPassword = ""
         Comun_Publico.Depura_Fic = False : Comun_Publico.Depura_Men = False
         ReDim Comun_Publico.Forms(0)
-        Mensajes.Clear()
-        Cierra_Mensajes.Start()
+        If Cierra_Mensajes IsNot Nothing Then Cierra_Mensajes.Dispose()
+        Cierra_Mensajes = New Mensajes_Del_Programa
+        Mensajes = Cierra_Mensajes.Textos
         Return Carpeta
     End Function
 
