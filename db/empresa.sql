@@ -1930,6 +1930,24 @@ CREATE TABLE BAL (
   PRIMARY KEY (CODBAL)
 );
 
+CREATE TABLE CFGTRA (
+  CODCFGTRA CHAR(15) NOT NULL,
+  DESCFGTRA TEXT,
+  TIPCFGTRA CHAR(1),
+  INICFGTRA TEXT,
+  EN1CFGTRA TEXT,
+  EN2CFGTRA TEXT,
+  EN3CFGTRA TEXT,
+  SA1CFGTRA TEXT,
+  SA2CFGTRA TEXT,
+  SA3CFGTRA TEXT,
+  GRACFGTRA CHAR(1),
+  AORCFGTRA TEXT,
+  ADECFGTRA TEXT,
+  OBSCFGTRA TEXT,
+  PRIMARY KEY (CODCFGTRA)
+);
+
 -- ---------------------------------------------------------------------------------------------------
 -- What the start reads, and a few rows to work with.
 
@@ -2017,6 +2035,15 @@ INSERT INTO CFGTAR (USUCFGTAR, NOMCFGTAR, DESCFGTAR, ACTCFGTAR, FEICFGTAR, FEFCF
   DIACFGTAR, ACCCFGTAR, FULCFGTAR, HULCFGTAR, CONCFGTAR) VALUES
 ('XTODOS', 'PURGA PUESTOS', 'Borra los puestos que no han entrado en un año', 'N', '2026-01-01', '2030-12-31', 2.00, 3.00, 1440, '',
   0, '(FUN-INSTRUCSQL=DELETE FROM PTOS WHERE FEUPTOS < GETDATE() - 365)', NULL, 0, 0);
+
+-- The store number of the transfers (Procesa_Traspaso, FR_MANT.45.vb); 0: the central office.
+INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'TIE', 'Número de tienda', '0', 'GEN');
+
+-- A transfer (FUN-PROCESATRA=CLI-PRO|condición): customers that are suppliers too, copied from CLI to
+-- PRO of the same company (no source or target database: the company's own).
+INSERT INTO CFGTRA (CODCFGTRA, DESCFGTRA, EN1CFGTRA, EN2CFGTRA, EN3CFGTRA, SA1CFGTRA, SA2CFGTRA, SA3CFGTRA, GRACFGTRA) VALUES
+('CLI-PRO', 'Clientes --------> proveedores', '', 'CLI', 'CODCLI,NOMCLI,RZSCLI,CIFCLI,DIRCLI,POBCLI,CPOCLI,PROCLI,TELCLI,FPACLI',
+  '', 'PRO', 'CODPRO,NOMPRO,RZSPRO,CIFPRO,DIRPRO,POBPRO,CPOPRO,PROPRO,TELPRO,FPAPRO', 'S');
 
 -- ---------------------------------------------------------------------------------------------------
 -- Stored procedures that module Datos calls by name (Datos.6.vb) and the functions the program's SQL
