@@ -997,157 +997,68 @@ Module Datos_Access
         Return Dataset
     End Function
 
+    ''' <summary>
+    ''' Lee una hoja de un libro de Excel (.xls, .xlsx) con el Excel del programa: la primera fila da los
+    ''' nombres de las columnas (el punto pasa a #, una columna sin nombre es F1, F2...) y cada fila
+    ''' siguiente es una fila de la tabla. Una columna sólo de números es numérica, sólo de fechas es de
+    ''' fechas, y si no es de texto. Si la hoja pedida no existe se lee la primera (Existia_Hoja = False).
+    ''' </summary>
     Public Function Excel_Ds(ByVal Fichero As String _
                             , Optional ByVal Hoja As String = "" _
                             , Optional ByRef Existia_Hoja As Boolean = True) As DataSet
 
-        Dim Str_Cnn As String
-        Dim Str_Ole As String
-        Dim Conex As OleDbConnection
-        Dim Da As OleDbDataAdapter
-        Dim Dataset As DataSet = Nothing
-        Dim Exi As Boolean
-        Dim w As Integer
-        Dim Qty_Tablas As Integer
-        Dim Hay_Extension_xlsx As Boolean = False
-        Dim Primer_Intento_2007 As Boolean = True
-        Dim Existe_Hoja_Srn As Boolean
-        Dim Listado_Tablas As String = ""
-        Dim Wcntrl As Boolean
+        Dim Libro As Microsoft.Office.Interop.Excel.Workbook
+        Dim Datos_Hoja As Microsoft.Office.Interop.Excel.Worksheet
+        Dim Tabla As New DataTable("Table")
+        Dim Fila As DataRow
+        Dim Valor As Object
+        Dim Tipo As Type
+        Dim Nombre As String
+        Dim F, C, Filas, Columnas As Integer
 
-        Existia_Hoja = True
-        Existe_Hoja_Srn = False
-
-        If Hoja = "" Then
-            Wcntrl = True
-            Hoja = "Hoja1"
-        Else
-            Wcntrl = False
-        End If
-
-        If InStr(UCase(Fichero), "XLSX") > 0 Then Hay_Extension_xlsx = True
-
-        Do
-
-            If Hay_Extension_xlsx Then
-                Conex = New OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;data Source=" & Fichero & ";Extended Properties=""Excel 12.0 Xml;HDR=YES;IMEX=1"";")
-            Else
-                Conex = New OleDbConnection("provider=Microsoft.Jet.OLEDB.4.0; data source=" & Fichero & "; Extended Properties=""Excel 8.0;HDR=Yes;IMEX=1"";")
-            End If
-
-            If Not Wcntrl Then
-                Exi = False
-                Conex.Open()
-                Listado_Tablas = Conex.GetSchema("Tables").Rows(0).Item("TABLE_NAME")
-                For w = 0 To Conex.GetSchema("Tables").Rows.Count - 1
-                    If Conex.GetSchema("Tables").Rows(w).Item("TABLE_NAME") = "'" & Hoja & "$'" _
-                    Or Conex.GetSchema("Tables").Rows(w).Item("TABLE_NAME") = Hoja & "$" Then
-                        Exi = True
-                    End If
-                Next
-                If Not Exi Then
-                    Existia_Hoja = False
-                    Hoja = Replace(Listado_Tablas, "$", "")
-                    Exi = True 'No se sale si no existe la Hoja1 o Sheet1, pq hay ficheros con varias hojas que no son Orders
-                End If
-                If Not Exi Then
-                    MsgBox("No existe la hoja " & Hoja & " en el fichero " & Fichero)
-                    For w = 0 To Conex.GetSchema("Tables").Rows.Count - 1
-                        MsgBox("Hoja " & w & " (" & Conex.GetSchema("Tables").Rows(w).Item("TABLE_NAME") & ")")
-                    Next
-                    Excel_Ds = Nothing
-                    Exit Function
-                End If
-                Conex.Close()
-            Else
-                If Exi Then Exit Do
-            End If
-
-            Try
-                Conex.Open()
-
-                Dim tablas As DataTable = Conex.GetSchema("Tables")
-                Qty_Tablas = tablas.Rows.Count
-
-            Catch ex As Exception
-                If Not Hay_Extension_xlsx Then
-                    Hay_Extension_xlsx = True
-                    Continue Do
-                Else
-                    MsgBox(ex.ToString)
-                    MsgBox("Se ha producido un error, " & vbCrLf & vbCrLf & "Es posible que el archivo esté abierto por otro programa o por Excel" & vbCrLf & vbCrLf & "Intente guardar el archivo como Libro de Excel 97-2003")
-                    Excel_Ds = Nothing
-                    Exit Function
-                End If
-            End Try
-
-            Exit Do
-
-        Loop
-
-        w = 0
-        For w = 0 To Conex.GetSchema("Tables").Rows.Count
-
-            Listado_Tablas = Conex.GetSchema("Tables").Rows(w).Item("TABLE_NAME")
-            If InStr(UCase(Listado_Tablas), "#PRINT") = 0 And InStr(UCase(Listado_Tablas), "_XLNM") = 0 And InStr(UCase(Listado_Tablas), "BASE DE DATOS") = 0 Then
-                Exit For
-            End If
-
-        Next
-
-        Conex.Close()
-
-        If Listado_Tablas <> "DATOS" Then
-            Hoja = Replace(Listado_Tablas, "$", "")
-            Hoja = Replace(Hoja, "'", "")
-            Exi = True
-        End If
-
-        Da = New OleDbDataAdapter("select * from [" & Hoja & "$]", Conex)
-        Dataset = New DataSet
-        Str_Ole = ""
-
-        Dim Hay_Error As Boolean = False
         Try
-            Da.Fill(Dataset)
-
+            Libro = New Microsoft.Office.Interop.Excel.Application().Workbooks.Open(Fichero)
         Catch ex As Exception
-
-            Hay_Error = True
-
-            If Hoja = "Hoja1" Then
-                Hoja = "Sheet1"
-            End If
-
-            Err.Clear()
-
+            MsgBox(ex.ToString)
+            MsgBox("Se ha producido un error, " & vbCrLf & vbCrLf & "Es posible que el archivo esté abierto por otro programa o por Excel" & vbCrLf & vbCrLf & "Intente guardar el archivo como Libro de Excel 97-2003")
+            Return Nothing
         End Try
 
-        If Hay_Error = True Then
+        Datos_Hoja = Libro.Worksheets(1)
+        Existia_Hoja = (Hoja = "")
+        For F = 1 To Libro.Worksheets.Count
+            If UCase(Libro.Worksheets(F).Name) = UCase(Hoja) Then
+                Datos_Hoja = Libro.Worksheets(F)
+                Existia_Hoja = True
+            End If
+        Next
 
-            Da = New OleDbDataAdapter("select * from [" & Hoja & "$]", Conex)
-            Dataset = New DataSet
+        Filas = Datos_Hoja.UsedRange.Rows.Count
+        Columnas = Datos_Hoja.UsedRange.Columns.Count
+        For C = 1 To Columnas
+            Tipo = Nothing
+            For F = 2 To Filas
+                Valor = Datos_Hoja.Cells(F, C)
+                If Valor Is Nothing Then Continue For
+                If Tipo Is Nothing Then Tipo = Valor.GetType()
+                If Tipo IsNot Valor.GetType() Then Tipo = GetType(String)
+            Next
+            If Tipo Is Nothing OrElse Tipo Is GetType(Boolean) Then Tipo = GetType(String)
+            Nombre = Replace(Cadena(Datos_Hoja.Cells(1, C)), ".", "#")
+            If Nombre = "" Or Tabla.Columns.Contains(Nombre) Then Nombre = "F" & C
+            Tabla.Columns.Add(Nombre, Tipo)
+        Next
+        For F = 2 To Filas
+            Fila = Tabla.NewRow
+            For C = 1 To Columnas
+                Valor = Datos_Hoja.Cells(F, C)
+                If Valor IsNot Nothing Then Fila(C - 1) = If(Tabla.Columns(C - 1).DataType Is GetType(String), CStr(Valor), Valor)
+            Next
+            Tabla.Rows.Add(Fila)
+        Next
 
-            Try
-                Da.Fill(Dataset)
-
-                If Err.Number <> 0 Then
-
-                    If Wcntrl Then
-                        MsgBox("ERROR DATOS: La hoja de datos debe llamarse Hoja1 o Sheet1" & vbCrLf & "Es posible que tenga abierto el archivo. Ciérrelo y vuelva a importar" & vbCr & Err.Description)
-                    Else
-                        MsgBox("ERROR DATOS leyendo la hoja " & Hoja & ": " & Err.Description)
-                    End If
-
-                End If
-
-            Catch ex As Exception
-                MsgBox(ex.ToString)
-            End Try
-
-        End If
-
-        Excel_Ds = Dataset
+        Excel_Ds = New DataSet
+        Excel_Ds.Tables.Add(Tabla)
     End Function
     Public Function Csv_Ds(ByVal Fichero As String, ByVal Nombres_Columna_SN As String, ByVal Separador As String _
                                                   , ByVal Cualificador As String) As DataSet

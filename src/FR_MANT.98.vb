@@ -239,6 +239,62 @@ Partial Public Class FR_MANT
                 ReDim Preserve LCampos(2)
                 Version7.Recalcula_Precios(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), "", "", IdPantalla)
 
+            '   FUN-RECOGE-XLS=C:\ART_NUEVOS.XLS|ART|HOJA1|NOAVISA   Carga en una tabla las filas de una hoja de Excel
+            Case "RECOGE-XLS="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(4)
+                Recoge_Fichero_Xls(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), Procesa_Funcion(LCampos(3)), Procesa_Funcion(LCampos(4)))
+
+            '   FUN-RECOGE-CLA=C:\CONDICIONES.XLS|S   Carga las condiciones (CLA) de una hoja de Excel; S actualiza las que existan
+            Case "RECOGE-CLA="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(2)
+                Recoge_Fichero_Xls_CLA(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)))
+
+            '   FUN-RECOGEDXLS=C:\LINEAS.XLS|DPC|@CLICPC   Carga en las líneas del documento las filas de una hoja de Excel
+            Case "RECOGEDXLS="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(3)
+                Recoge_Detalle_Xls(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), Procesa_Funcion(LCampos(3)))
+
+            '   FUN-CELDA-XLS-=B7|C:\LIBRO.XLS   Devuelve el valor de una celda de una hoja de Excel
+            Case "CELDA-XLS-="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(2)
+                LFuncion = Celda_Xls(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)))
+
+            '   FUN-RECOGE-DPL=PED|0|@NUMCPL|C:\PEDIDOS.XLS   Pone los bultos de la hoja PEDIDOS en las líneas del documento
+            Case "RECOGE-DPL="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(4)
+                Recoge_DPL_Xls(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), Procesa_Funcion(LCampos(3)), Procesa_Funcion(LCampos(4)))
+
+            '   FUN-NOMINAS-LC=C:\NOMINAS.XLS|@MES   Carga las nóminas del mes de una hoja de Logic Control
+            '   FUN-NOMINAS-A3=C:\NOMINAS.XLS|@MES   Carga las nóminas del mes de una hoja de A3 Asesor
+            Case "NOMINAS-LC=", "NOMINAS-A3="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(2)
+                If Funcion = "NOMINAS-LC=" Then
+                    Recoge_Nominas_Logic_Control(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)))
+                Else
+                    Recoge_Nominas_A3_Asesor(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)))
+                End If
+
+            '   FUN-RECOGE-IPA=   Carga las facturas de iPartner de un libro de Excel que se elige
+            '   FUN-RECOGE-WEB=   Carga las ventas web de un libro de Excel que se elige
+            '   FUN-REGULA-XLS=   Regulariza el stock del almacén 2 con un libro de Excel que se elige
+            Case "RECOGE-IPA=", "RECOGE-WEB=", "REGULA-XLS="
+
+                If Funcion = "RECOGE-IPA=" Then Recoge_Ipartner_Dorvarix()
+                If Funcion = "RECOGE-WEB=" Then Recoge_VentasWeb_Dorvarix()
+                If Funcion = "REGULA-XLS=" Then Dorvarix_Regulariza_Almacen()
+
             Case Else
 
                 Funcion_Procesada = False

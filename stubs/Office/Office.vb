@@ -1,8 +1,9 @@
 ' Stand-in for Microsoft Office Interop (Excel and Outlook), host programs that can't be had here. Only
-' the types and members that src/ calls (fr_mant.50.vb Capturador_Excel; Version11_Varios.vb
-' GENERALI_Encargos_Dialogos).
+' the types and members that src/ calls (fr_mant.50.vb Capturador_Excel; Datos_Access.vb Excel_Ds;
+' Version11_Varios.vb GENERALI_Encargos_Dialogos).
 ' - Excel: a workbook keeps the cells it is given; SaveAs writes them to the file it names (.xls through
-'   NPOI's HSSF, .xlsx through XSSF) and Workbooks.Open reads such a file back.
+'   NPOI's HSSF, .xlsx through XSSF) and Workbooks.Open reads such a file back, every sheet with its
+'   name (a cell's value as Excel gives it: number, date, text or boolean; a formula its last result).
 ' - Outlook: the inbox is a folder of mail files (.eml, or .txt in the same "Header: value", blank line,
 '   body form), named by the setting PRINEREX_OUTLOOK_INBOX (environment variable). A message marked
 '   read gets a "<file>.leido" file beside it, so it stays read for the next run.
@@ -38,22 +39,27 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Return Activo
         End Function
 
-        ''' <summary>Reads the first sheet of an .xls/.xlsx file into a workbook, which becomes the active one.</summary>
+        ''' <summary>Reads the sheets of an .xls/.xlsx file into a workbook, which becomes the active one.</summary>
         Public Function Open(ByVal fileName As String) As Workbook
             Dim Libro As New Workbook()
             Using Fichero As New FileStream(fileName, FileMode.Open, FileAccess.Read)
                 Dim Origen As IWorkbook = WorkbookFactory.Create(Fichero)
-                Dim Hoja As ISheet = Origen.GetSheetAt(0)
-                For Each Fila As IRow In Hoja
-                    For Each Celda As ICell In Fila
-                        Dim Valor As Object
-                        Select Case Celda.CellType
-                            Case CellType.Numeric : Valor = Celda.NumericCellValue
-                            Case CellType.Boolean : Valor = Celda.BooleanCellValue
-                            Case CellType.Blank : Continue For
-                            Case Else : Valor = Celda.ToString()
-                        End Select
-                        Libro.Hoja.Cells(Fila.RowNum + 1, Celda.ColumnIndex + 1) = Valor
+                Libro.Worksheets.Lista.Clear()
+                For Each Hoja As ISheet In Origen
+                    Dim Destino As New Worksheet With {.Name = Hoja.SheetName}
+                    Libro.Worksheets.Lista.Add(Destino)
+                    For Each Fila As IRow In Hoja
+                        For Each Celda As ICell In Fila
+                            Dim Valor As Object
+                            Select Case If(Celda.CellType = CellType.Formula, Celda.CachedFormulaResultType, Celda.CellType)
+                                Case CellType.Numeric : Valor = If(DateUtil.IsCellDateFormatted(Celda), CObj(Celda.DateCellValue), Celda.NumericCellValue)
+                                Case CellType.Boolean : Valor = Celda.BooleanCellValue
+                                Case CellType.String : Valor = Celda.StringCellValue
+                                Case CellType.Blank : Continue For
+                                Case Else : Valor = Celda.ToString()
+                            End Select
+                            Destino.Cells(Fila.RowNum + 1, Celda.ColumnIndex + 1) = Valor
+                        Next
                     Next
                 Next
             End Using
@@ -64,8 +70,15 @@ Namespace Global.Microsoft.Office.Interop.Excel
     End Class
 
     Public Class Workbook
-        Friend ReadOnly Hoja As New Worksheet()
+        ''' <summary>The sheets, counted from 1; a new workbook has one, Hoja1.</summary>
+        Public ReadOnly Property Worksheets As New Sheets()
         Friend Fichero As String
+
+        Friend ReadOnly Property Hoja As Worksheet
+            Get
+                Return Worksheets(1)
+            End Get
+        End Property
 
         Public ReadOnly Property ActiveSheet As Object
             Get
@@ -106,13 +119,58 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Sub
     End Class
 
+    Public Class Sheets
+        Friend ReadOnly Lista As New List(Of Worksheet) From {New Worksheet()}
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return Lista.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(ByVal index As Object) As Worksheet
+            Get
+                Return Lista(CInt(index) - 1)
+            End Get
+        End Property
+    End Class
+
     Public Class Worksheet
+        Public Property Name As String = "Hoja1"
         Public ReadOnly Property Cells As New Range()
+
+        ''' <summary>The cells from A1 to the last row and column that hold a value.</summary>
+        Public ReadOnly Property UsedRange As Range
+            Get
+                Return Cells
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>How many rows or columns a range spans.</summary>
+    Public Class Medida
+        Public ReadOnly Property Count As Integer
+
+        Friend Sub New(ByVal Count As Integer)
+            Me.Count = Count
+        End Sub
     End Class
 
     ''' <summary>The cells of a sheet, addressed (row, column) from 1 as in Excel.</summary>
     Public Class Range
         Friend ReadOnly Valores As New SortedDictionary(Of (Fila As Integer, Columna As Integer), Object)
+
+        Public ReadOnly Property Rows As Medida
+            Get
+                Return New Medida(If(Valores.Count = 0, 0, Valores.Keys.Max(Function(K) K.Fila)))
+            End Get
+        End Property
+
+        Public ReadOnly Property Columns As Medida
+            Get
+                Return New Medida(If(Valores.Count = 0, 0, Valores.Keys.Max(Function(K) K.Columna)))
+            End Get
+        End Property
 
         Default Public Property Item(ByVal row As Object, ByVal col As Object) As Object
             Get
