@@ -354,6 +354,18 @@ INSERT INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 ('PRO', 'Proveedores', 'CODPRO'),
 ('PTOS', 'Puestos', 'NPCPTOS,CLVPTOS'),
 ('USU', 'Usuarios', 'CODUSU');
+INSERT INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
+('CFGTRA', 'Traspasos de datos', 'CODCFGTRA'),
+('CFA', 'Órdenes de fabricación', 'DOCCFA,TIPCFA,NUMCFA'),
+('DF1', 'Lo que fabrica la orden', 'DOCDF1,TIPDF1,CFADF1,LINDF1'),
+('DF2', 'Lo que consume la orden', 'DOCDF2,TIPDF2,CFADF2,LINDF2'),
+('DF4', 'Pasos de las órdenes', 'DOCDF4,TIPDF4,CFADF4,LINDF4'),
+('WDF4', 'Pasos por cambiar', 'USUWDF4,LINWDF4'),
+('CES', 'Escandallos', 'ARTCES,CLICES,TIPCES'),
+('DES', 'Líneas de los escandallos', 'ARTDES,CLIDES,TIPDES,LINDES'),
+('NECFAB', 'Necesidades de fabricación', 'CODNECFAB'),
+('WCFADPC', 'Líneas de pedido para fabricar', 'USUWCFADPC,DOCWCFADPC,TIPWCFADPC,CDCWCFADPC,LINWCFADPC'),
+('WCFAMAT', 'Materiales para fabricar', 'USUWCFAMAT,CODWCFAMAT');
 
 -- ---------------------------------------------------------------------------------------------------
 -- Screens. Positions and sizes are for a 1024 x 768 design (Resolu scales them to the screen).

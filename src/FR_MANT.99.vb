@@ -137,6 +137,82 @@ Partial Public Class FR_MANT
                 ReDim Preserve LCampos(5)
                 Carga_Co1_Pa1(If(Funcion = "HAZ-COBROS=", "E", "R"), Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)))
 
+            '   FUN-GENORD-ESC=0004|0|0   Genera una orden de fabricación del artículo (con el escandallo
+            '   del cliente y tipo); pide la cantidad a fabricar
+            Case "GENORD-ESC="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(3)
+                Genera_Ordenes_Segun_Escandallo(Cadena(LCampos(1)), Valor(LCampos(2)), Cadena(LCampos(3)))
+
+            '   FUN-GENORD-CPC=FECINI|FECFIN|CLIINI|CLIFIN|DIEINI|DIEFIN|ARTINI|ARTFIN|PRICLI|FAMINI|FAMFIN|
+            '   FEEINI|FEEFIN|AGEINI|AGEFIN|TIPCLIINI|TIPCLIFIN|NUMINI|NUMFIN   Genera las órdenes de
+            '   fabricación de los artículos de los pedidos de clientes pendientes
+            Case "GENORD-CPC="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(19)
+                Genera_Ordenes_Segun_Cpc(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)), Cadena(LCampos(7)), Cadena(LCampos(8)), Cadena(LCampos(9)), Cadena(LCampos(10)), Cadena(LCampos(11)), Cadena(LCampos(12)), Cadena(LCampos(13)), Cadena(LCampos(14)), Cadena(LCampos(15)), Cadena(LCampos(16)), Cadena(LCampos(17)), Cadena(LCampos(18)), Cadena(LCampos(19)))
+
+            '   FUN-NECESIDFAB=ARTINI|ARTFIN|FAMINI|FAMFIN|MATINI|MATFIN   Calcula las necesidades de
+            '   fabricación del usuario (NECFAB): lo que está bajo mínimos y tiene escandallo
+            Case "NECESIDFAB="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(6)
+                Comprueba_Fabricacion_Necesidad(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)))
+
+            '   FUN-GENORD-NEC=   Genera las órdenes de fabricación de las necesidades del usuario (NECFAB)
+            Case "GENORD-NEC="
+
+                Genera_Ordenes_Segun_NecFab()
+
+            '   FUN-FAB-EXISTE=FECINI|FECFIN|CLIINI|CLIFIN|DIEINI|DIEFIN|ARTINI|ARTFIN|PRICLI|FAMINI|FAMFIN|
+            '   FEEINI|FEEFIN|AGEINI|AGEFIN|TIPCLIINI|TIPCLIFIN|N|NUMINI|NUMFIN   Elige las líneas de pedido
+            '   que se pueden fabricar con las existencias (WCFADPC, WCFAMAT); con N, todas
+            Case "FAB-EXISTE="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(20)
+                Comprueba_Fabricacion_Cpc_Existencias(New DataSet, New DataSet, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)), Cadena(LCampos(7)), Cadena(LCampos(8)), Cadena(LCampos(9)), Cadena(LCampos(10)), Cadena(LCampos(11)), Cadena(LCampos(12)), Cadena(LCampos(13)), Cadena(LCampos(14)), Cadena(LCampos(15)), Cadena(LCampos(16)), Cadena(LCampos(17)), Cadena(LCampos(18)), Cadena(LCampos(19)), Cadena(LCampos(20)))
+
+            '   FUN-FAB-MATERI=   Recalcula los materiales (WCFAMAT) de las líneas de pedido elegidas
+            Case "FAB-MATERI="
+
+                Comprueba_WCFADPC_WCFAMAT()
+
+            '   FUN-GENORD-WCF=   Genera las órdenes de fabricación de las líneas de pedido elegidas (WCFADPC)
+            Case "GENORD-WCF="
+
+                Genera_Ordenes_Segun_WCfaDpc()
+
+            '   FUN-CARGA-WDF4=ARTINI|ARTFIN|PASO|OBSERVACIONES|USUARIO   Carga los pasos en curso de las
+            '   órdenes para cambiarlos (WDF4)
+            Case "CARGA-WDF4="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(5)
+                Carga_Wdf4(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)))
+
+            '   FUN-GRABA-WDF4=!USUARIO   Cierra los pasos elegidos y empieza los siguientes (XXX: orden terminada)
+            Case "GRABA-WDF4="
+
+                Graba_Wdf4(Traduce_Campos(Parametros, False))
+
+            '   FUN-DESPIECE--=FAB|0|@NUMCFA|1|TIPO   Calcula lo obtenido (DF1) del despiece de lo consumido (DF2)
+            Case "DESPIECE--="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(5)
+                DF2_DF1_Carga_Despiece(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), IdPantalla)
+
+            '   FUN-RECALC-DF2=01/01/2024|31/01/2024   Rehace con los escandallos los consumos de las órdenes de esas fechas
+            Case "RECALC-DF2="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(2)
+                Recalcula_Df2(Cadena(LCampos(1)), Cadena(LCampos(2)))
+
             Case Else
 
                 Funcion_Procesada = False
