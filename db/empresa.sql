@@ -2260,10 +2260,12 @@ INSERT INTO CFGTRA (CODCFGTRA, DESCFGTRA, EN1CFGTRA, EN2CFGTRA, EN3CFGTRA, SA1CF
   '', 'PRO', 'CODPRO,NOMPRO,RZSPRO,CIFPRO,DIRPRO,POBPRO,CPOPRO,PROPRO,TELPRO,FPAPRO', 'S');
 
 -- Production orders: their document (FABTIPORD) and counter (ACU 96), the warehouse they take from
--- (CFAALMORI: the default one, WAL); a recipe: orange juice made from 2 kg of oranges a bottle.
+-- (CFAALMORI: the default one, WAL), the order of their steps (ORDWDF4); a recipe: orange juice
+-- made from 2 kg of oranges a bottle.
 INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 ('XTODOS', 'FABTIPORD', 'Documento de las órdenes de fabricación', 'FAB', 'FAB'),
-('XTODOS', 'CFAALMORI', 'Almacén origen de las órdenes de fabricación', '!P-WAL', 'FAB');
+('XTODOS', 'CFAALMORI', 'Almacén origen de las órdenes de fabricación', '!P-WAL', 'FAB'),
+('XTODOS', 'ORDWDF4', 'Orden de los pasos de fabricación por cambiar', 'CFADF4, LINDF4', 'FAB');
 INSERT INTO ACU (DRNACU, DESACU, NUMACU) VALUES (96, 'ORDENES DE FABRICACION', 0);
 INSERT INTO CES (ARTCES, CLICES, TIPCES, OBSCES) VALUES ('0004', 0, '0', 'Zumo recién exprimido');
 INSERT INTO DES (ARTDES, CLIDES, TIPDES, LINDES, MATDES, DESDES, CANDES) VALUES ('0004', 0, '0', 1, '0002', 'NARANJA VALENCIA KG', 2);
