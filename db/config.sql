@@ -354,8 +354,10 @@ INSERT INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 ('PRO', 'Proveedores', 'CODPRO'),
 ('PTOS', 'Puestos', 'NPCPTOS,CLVPTOS'),
 ('USU', 'Usuarios', 'CODUSU');
-INSERT INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 ('CFGTRA', 'Traspasos de datos', 'CODCFGTRA'),
+('CAP', 'Albaranes de proveedores', 'DOCCAP,TIPCAP,NUMCAP'),
+('DAP', 'Líneas de albaranes de proveedores', 'DOCDAP,TIPDAP,CDPDAP,LINDAP'),
 ('CFA', 'Órdenes de fabricación', 'DOCCFA,TIPCFA,NUMCFA'),
 ('DF1', 'Lo que fabrica la orden', 'DOCDF1,TIPDF1,CFADF1,LINDF1'),
 ('DF2', 'Lo que consume la orden', 'DOCDF2,TIPDF2,CFADF2,LINDF2'),
@@ -736,3 +738,46 @@ INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS,
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
 ('U-M_TAREAS', 'HER-SAL', 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S'),
 ('U-M_CRONO', 'HER-SAL', 1, 840, 620, 120, 45, 'Salir', 'Volver', 'S');
+
+-- M-STO: stock counts, supplier delivery notes of series STOCK (FR_MANT reads SRECAP: STOCK puts
+-- the counted quantities in CANDAP, any other series in CANACTDAP). Their lines (grid DAP) come from
+-- the hand-held terminal (the button TERMINAL: FUN-RECOGE-STO) or are typed.
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-STO', 'Recuentos de existencias', 'CAP', 'recuento', 'recuentos', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Recuento', 'S', 1, 5, 5, 965, 520,
+  'DOCCAP|TIPCAP|NUMCAP|FECCAP|SRECAP|ESTCAP', 'Doc.|Tipo|Número|Fecha|Serie|Estado', '60|50|90|110|120|60', 'DOCCAP,TIPCAP,NUMCAP', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT, MIVTXT) VALUES
+('M-STO', 'DOCCAP', 2, 1, 'Documento', 120, 20, 60, 25, 3, 'A', 'M', 'S', 'ALB', '', '', '0'),
+('M-STO', 'TIPCAP', 2, 2, 'Tipo', 250, 20, 40, 25, 1, 'A', 'M', 'S', '0', '', '', '0'),
+('M-STO', 'NUMCAP', 2, 3, 'Número', 380, 20, 100, 25, 7, 'N', '0', 'S', '', '', '', '1'),
+('M-STO', 'FECCAP', 2, 4, 'Fecha', 580, 20, 120, 25, 10, 'F', '', 'S', '!HOY', '', '', ''),
+('M-STO', 'SRECAP', 2, 5, 'Serie (STOCK: recuento)', 120, 55, 150, 25, 30, 'A', 'M', 'S', 'STOCK', '', '', ''),
+('M-STO', 'ESTCAP', 2, 6, 'Estado', 380, 55, 40, 25, 1, 'A', 'M', 'S', 'P', '', '', ''),
+('M-STO', 'DOCDAP', 2, 7, 'Documento de la línea', 10, 10, 10, 10, 3, 'A', 'M', 'S', '@DOCCAP', 'DAP', 'N', ''),
+('M-STO', 'TIPDAP', 2, 8, 'Tipo de la línea', 10, 10, 10, 10, 1, 'A', 'M', 'S', '@TIPCAP', 'DAP', 'N', ''),
+('M-STO', 'CDPDAP', 2, 9, 'Número de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '@NUMCAP', 'DAP', 'N', ''),
+('M-STO', 'ALMDAP', 2, 10, 'Almacén de la línea', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', 'DAP', 'N', ''),
+('M-STO', 'LINDAP', 2, 11, 'Línea', 20, 495, 50, 25, 4, 'N', '0', 'S', '(FUN-CALCOPERAC=(FUN-CALCMAXLIN=DAP|LINDAP)|+|1)', 'DAP', '', ''),
+('M-STO', 'CODDAP', 2, 12, 'Artículo', 80, 495, 120, 25, 15, 'A', 'M', 'S', '', 'DAP', '', ''),
+('M-STO', 'DESDAP', 2, 13, 'Descripción', 210, 495, 350, 25, 50, 'A', 'M', 'S', '', 'DAP', '', ''),
+('M-STO', 'CANDAP', 2, 14, 'Contado', 570, 495, 90, 25, 10, 'N', '3', 'S', '', 'DAP', '', ''),
+('M-STO', 'CA1DAP', 2, 15, 'Anterior', 670, 495, 90, 25, 10, 'N', '3', 'S', '', 'DAP', '', ''),
+('M-STO', 'CANACTDAP', 2, 16, 'Actual', 770, 495, 90, 25, 10, 'N', '3', 'S', '', 'DAP', '', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('M-STO', 'L_DOCCAP', 2, 1, 20, 20, 95, 25, 'Documento', 'S'),
+('M-STO', 'L_TIPCAP', 2, 2, 190, 20, 55, 25, 'Tipo', 'S'),
+('M-STO', 'L_NUMCAP', 2, 3, 300, 20, 75, 25, 'Número', 'S'),
+('M-STO', 'L_FECCAP', 2, 4, 500, 20, 75, 25, 'Fecha', 'S'),
+('M-STO', 'L_SRECAP', 2, 5, 20, 55, 95, 25, 'Serie', 'S'),
+('M-STO', 'L_ESTCAP', 2, 6, 300, 55, 75, 25, 'Estado', 'S');
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, ULTLIS) VALUES
+('M-STO', 'DAP', 'DAP', 1, 10, 125, 950, 360, 2,
+  'DOCDAP|TIPDAP|CDPDAP|ALMDAP|LINDAP|CODDAP|DESDAP|CANDAP|CA1DAP|CANACTDAP', 'Doc.|Tipo|Número|Alm.|Línea|Artículo|Descripción|Contado|Anterior|Actual',
+  '0|0|0|0|50|120|350|90|90|90', 'DOCDAP|''@DOCCAP''|TIPDAP|''@TIPCAP''|CDPDAP|@NUMCAP', 'LINDAP', 'S', 'CANACTDAP');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
+  SELECT 'M-STO', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-STO', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-STO=)');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
+('PRINCIPAL', 'RECUENTOS', 10, 60, 410, 400, 60, 'Recuentos de existencias', 'Recuentos del almacén, del terminal portátil', 'M-STO', 'S');

@@ -2173,6 +2173,63 @@ CREATE TABLE WDF4 (
   PRIMARY KEY (USUWDF4, LINWDF4)
 );
 
+-- Supplier delivery notes (CAP, lines DAP): the stock counts of screen M-STO are those of series
+-- STOCK, their lines the counted quantities (CANDAP; CANACTDAP the actual ones).
+CREATE TABLE CAP (
+  DOCCAP CHAR(3) NOT NULL,
+  TIPCAP CHAR(1) NOT NULL,
+  NUMCAP INT NOT NULL,
+  PROCAP INT DEFAULT 0,
+  FECCAP DATETIME,
+  ESTCAP CHAR(1) DEFAULT 'P',
+  SRECAP VARCHAR(30) DEFAULT '',
+  NRECAP VARCHAR(30) DEFAULT '',
+  ALMCAP INT,
+  FPACAP INT,
+  IVACAP CHAR(1),
+  REQCAP CHAR(1),
+  HORCAP DECIMAL(19,6) DEFAULT 0,
+  EMPCAP CHAR(10),
+  TXTCAP TEXT,
+  DCOCAP DECIMAL(19,6) DEFAULT 0,
+  DPPCAP DECIMAL(19,6) DEFAULT 0,
+  MONCAP INT DEFAULT 0,
+  BRUCAP DECIMAL(19,6) DEFAULT 0,
+  BAICAP DECIMAL(19,6) DEFAULT 0,
+  IIVCAP DECIMAL(19,6) DEFAULT 0,
+  TOTCAP DECIMAL(19,6) DEFAULT 0,
+  PRIMARY KEY (DOCCAP, TIPCAP, NUMCAP)
+);
+
+CREATE TABLE DAP (
+  DOCDAP CHAR(3) NOT NULL,
+  TIPDAP CHAR(1) NOT NULL,
+  CDPDAP INT NOT NULL,
+  LINDAP INT NOT NULL,
+  CODDAP VARCHAR(15),
+  DESDAP VARCHAR(50),
+  ALMDAP INT,
+  LOTDAP VARCHAR(20) DEFAULT '',
+  KOUDAP CHAR(1),
+  CANDAP DECIMAL(19,6) DEFAULT 0,
+  CA1DAP DECIMAL(19,6) DEFAULT 0,
+  CANACTDAP DECIMAL(19,6) DEFAULT 0,
+  PESDAP DECIMAL(19,6) DEFAULT 0,
+  PESACTDAP DECIMAL(19,6) DEFAULT 0,
+  PREDAP DECIMAL(19,6) DEFAULT 0,
+  DT1DAP DECIMAL(19,6) DEFAULT 0,
+  DT2DAP DECIMAL(19,6) DEFAULT 0,
+  DT3DAP DECIMAL(19,6) DEFAULT 0,
+  UNIDAP DECIMAL(19,6) DEFAULT 1,
+  CAJDAP INT,
+  UNICAJDAP DECIMAL(19,6) DEFAULT 1,
+  IVADAP CHAR(1),
+  TOTDAP DECIMAL(19,6) DEFAULT 0,
+  CA2DAP DECIMAL(19,6),
+  TEXDAP TEXT,
+  PRIMARY KEY (DOCDAP, TIPDAP, CDPDAP, LINDAP)
+);
+
 -- ---------------------------------------------------------------------------------------------------
 -- What the start reads, and a few rows to work with.
 
@@ -2262,7 +2319,7 @@ INSERT INTO CFGTAR (USUCFGTAR, NOMCFGTAR, DESCFGTAR, ACTCFGTAR, FEICFGTAR, FEFCF
   0, '(FUN-INSTRUCSQL=DELETE FROM PTOS WHERE FEUPTOS < GETDATE() - 365)', NULL, 0, 0);
 
 -- The store number of the transfers (Procesa_Traspaso, FR_MANT.45.vb); 0: the central office.
-INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'TIE', 'Número de tienda', '0', 'GEN');
+INSERT IGNORE INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'TIE', 'Número de tienda', '0', 'GEN');
 
 -- A transfer (FUN-PROCESATRA=CLI-PRO|condición): customers that are suppliers too, copied from CLI to
 -- PRO of the same company (no source or target database: the company's own).
@@ -2273,13 +2330,15 @@ INSERT INTO CFGTRA (CODCFGTRA, DESCFGTRA, EN1CFGTRA, EN2CFGTRA, EN3CFGTRA, SA1CF
 -- Production orders: their document (FABTIPORD) and counter (ACU 96), the warehouse they take from
 -- (CFAALMORI: the default one, WAL), the order of their steps (ORDWDF4); a recipe: orange juice
 -- made from 2 kg of oranges a bottle.
-INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
+INSERT IGNORE INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 ('XTODOS', 'FABTIPORD', 'Documento de las órdenes de fabricación', 'FAB', 'FAB'),
 ('XTODOS', 'CFAALMORI', 'Almacén origen de las órdenes de fabricación', '!P-WAL', 'FAB'),
 ('XTODOS', 'ORDWDF4', 'Orden de los pasos de fabricación por cambiar', 'CFADF4, LINDF4', 'FAB');
-INSERT INTO ACU (DRNACU, DESACU, NUMACU) VALUES (96, 'ORDENES DE FABRICACION', 0);
+INSERT IGNORE INTO ACU (DRNACU, DESACU, NUMACU) VALUES (96, 'ORDENES DE FABRICACION', 0);
 INSERT INTO CES (ARTCES, CLICES, TIPCES, OBSCES) VALUES ('0004', 0, '0', 'Zumo recién exprimido');
 INSERT INTO DES (ARTDES, CLIDES, TIPDES, LINDES, MATDES, DESDES, CANDES) VALUES ('0004', 0, '0', 1, '0002', 'NARANJA VALENCIA KG', 2);
+-- The hand-held terminal's transfer program is ptcomm3 (CAPTIP 1; stubs/PtComm3).
+INSERT IGNORE INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'CAPTIP', 'Programa del terminal portátil (1: ptcomm3)', '1', 'HARDW');
 -- Clock-in, race timing and the pharmacy wholesaler (issue 23). Supplier orders (CPP, lines DPP)
 -- as the order to the wholesaler reads and writes them (Pedido_Farmaceutico, JalmeraSockets.vb).
 CREATE TABLE CPP (

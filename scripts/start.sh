@@ -24,6 +24,12 @@ cp "$bin/EpelOcx.dll" /C/WSOFYS-7/AxInterop.EpelOcx.dll
 # The settings are the program's once laid out (it adds companies and rewrites passwords in them).
 [ -e /C/WSOFYS-7/CONFIG.TXT ] || cp install/CONFIG.TXT /C/WSOFYS-7/CONFIG.TXT
 [ -e /C/SOFYSDAT/EMP1/SOFYSSQL.TXT ] || cp install/SOFYSSQL.TXT /C/SOFYSDAT/EMP1/SOFYSSQL.TXT
+# The hand-held terminal's transfer program, the stand-in of stubs/PtComm3, under the name the program
+# checks (ptcomm3.exe) and the one it runs (ptcomm3, which Windows completes), and its batch files.
+mkdir -p /C/jgplus5
+cp "$bin/ptcomm3.exe" /C/jgplus5/ptcomm3.exe
+cp "$bin/ptcomm3.exe" /C/jgplus5/ptcomm3
+for f in install/PT600*.TXT; do [ -e "/C/WSOFYS-7/${f#install/}" ] || cp "$f" /C/WSOFYS-7/; done
 # Graba_Odbc writes its values into this key and can't create it on Mono (it clones an ODBC driver entry).
 mkdir -p ~/.mono/registry/CurrentUser/software/odbc/odbc.ini/braletro
 

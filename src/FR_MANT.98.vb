@@ -295,6 +295,30 @@ Partial Public Class FR_MANT
                 If Funcion = "RECOGE-WEB=" Then Recoge_VentasWeb_Dorvarix()
                 If Funcion = "REGULA-XLS=" Then Dorvarix_Regulariza_Almacen()
 
+            '   FUN-RECOGE-STO=   Recoge del terminal portátil el recuento en las líneas (DAP) del recuento
+            '   FUN-RECOGE-MOV=   Recoge del terminal portátil las líneas (DMO) del traspaso entre almacenes
+            '   FUN-RECOGE-EGA=   Recoge del terminal portátil las líneas (DEN) de la entrega
+            '   FUN-CAPTUR-XLS=   Vuelca lo recogido por el terminal portátil en CAPTURADOR.XLS
+            '   FUN-ENVIA-CAPT=   Envía al terminal portátil los clientes y los artículos
+            Case "RECOGE-STO=", "RECOGE-MOV=", "RECOGE-EGA=", "CAPTUR-XLS=", "ENVIA-CAPT="
+
+                If Funcion = "RECOGE-STO=" Then Recoge_Sto()
+                If Funcion = "RECOGE-MOV=" Then Recoge_Mov()
+                If Funcion = "RECOGE-EGA=" Then Recoge_Entrega()
+                If Funcion = "CAPTUR-XLS=" Then Capturador_Excel()
+                If Funcion = "ENVIA-CAPT=" Then Envia_Datos_Capturador()
+
+            '   FUN-RECOGE-DET=DAC   Recoge del terminal portátil líneas del documento (de la lista DAC)
+            '   FUN-RECOGE-ENT=DAP   Recoge del terminal portátil las entradas (código, descripción y
+            '   cantidad) en líneas del documento; crea los artículos que no existan
+            '   FUN-RECOGE-ENL=DAC   Recoge del terminal portátil las líneas y las enlaza a un documento nuevo
+            Case "RECOGE-DET=", "RECOGE-ENT=", "RECOGE-ENL="
+
+                LCadena = Traduce_Campos(Parametros, False)
+                If Funcion = "RECOGE-DET=" Then Recoge_Det(LCadena)
+                If Funcion = "RECOGE-ENT=" Then Recoge_Entradas(LCadena)
+                If Funcion = "RECOGE-ENL=" Then Recoge_Det_Enlace(LCadena)
+
             Case Else
 
                 Funcion_Procesada = False

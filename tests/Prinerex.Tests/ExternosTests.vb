@@ -1,9 +1,8 @@
-Imports System.Reflection
 Imports NPOI.SS.UserModel
 Imports Prinerex
 
 ' The outside code of issue 11 through the program's routines: the invoice QR of Datos.5.vb
-' (stubs/QrCodeNet), the hand-held terminal's dump to Excel (stubs/Office), the desktop shortcut of
+' (stubs/QrCodeNet), the hand-held terminal's dump to Excel (stubs/PtComm3, stubs/Office), the desktop shortcut of
 ' the first start (stubs/WScript) and the FTP transfer steps of FtpBraletro (stubs/WinInet, with the
 ' server of scripts/ftp.sh: PRINEREX_FTP, PRINEREX_FTP_DIR).
 Public Class ExternosTests
@@ -53,20 +52,19 @@ Public Class ExternosTests
         End Try
     End Sub
 
-    ' The hand-held terminal's dump: the codes and values it left in WSOFYS-7\CAP-STO.TXT go to
-    ' CAPTURADOR.XLS in the company folder (a heading row, then one row per record; a record split
-    ' over two lines is joined), and CAP-STO.TXT is removed for the next download. Capturador_Excel
-    ' is a Private routine of FR_MANT that nothing in src/ calls, so the test reaches it by reflection.
+    ' The hand-held terminal's dump (FUN-CAPTUR-XLS): the codes and values that the terminal's transfer
+    ' program (the stand-in of stubs/PtComm3) brings as WSOFYS-7\CAP-STO.TXT go to CAPTURADOR.XLS in
+    ' the company folder (a heading row, then one row per record; a record split over two lines is
+    ' joined), and CAP-STO.TXT is removed for the next download.
     <Fact>
     Public Sub Capturador_Vuelca_Los_Datos_A_Excel()
-        Comun_Publico.AppDrive = Carpeta
-        Directory.CreateDirectory(Path.Combine(Carpeta, "WSOFYS-7"))
-        File.WriteAllLines(Path.Combine(Carpeta, "WSOFYS-7", "CAP-STO.TXT"), {"8400000000017" & vbTab & "5", "8400000000024", vbTab & "2.5", "0003" & vbTab & "12"})
-        Parametros("CAPTIP", "PRUEBAS", "CAPCOM", "")
+        Dim Terminal As String = ProduccionTests.Terminal_Con_Captura(Carpeta, "8400000000017" & vbTab & "5", "8400000000024", vbTab & "2.5", "0003" & vbTab & "12")
+        Parametros("CAPTIP", "1", "CAPCOM", "")
         Comun_Publico.SqlServer = True
 
-        GetType(FR_MANT).GetMethod("Capturador_Excel", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(New FR_MANT, Nothing)
+        Call New FR_MANT().Procesa_Funcion("(FUN-CAPTUR-XLS=)")
 
+        Assert.False(File.Exists(Path.Combine(Terminal, "CAPTURA.TXT")))
         Assert.False(File.Exists(Path.Combine(Carpeta, "WSOFYS-7", "CAP-STO.TXT")))
         Using Entrada As New FileStream(Path.Combine(Carpeta, "CAPTURADOR.XLS"), FileMode.Open, FileAccess.Read)
             Dim Hoja As ISheet = New NPOI.HSSF.UserModel.HSSFWorkbook(Entrada).GetSheetAt(0)
