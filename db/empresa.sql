@@ -2337,8 +2337,11 @@ INSERT IGNORE INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 INSERT IGNORE INTO ACU (DRNACU, DESACU, NUMACU) VALUES (96, 'ORDENES DE FABRICACION', 0);
 INSERT INTO CES (ARTCES, CLICES, TIPCES, OBSCES) VALUES ('0004', 0, '0', 'Zumo recién exprimido');
 INSERT INTO DES (ARTDES, CLIDES, TIPDES, LINDES, MATDES, DESDES, CANDES) VALUES ('0004', 0, '0', 1, '0002', 'NARANJA VALENCIA KG', 2);
--- The hand-held terminal's transfer program is ptcomm3 (CAPTIP 1; stubs/PtComm3).
-INSERT IGNORE INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'CAPTIP', 'Programa del terminal portátil (1: ptcomm3)', '1', 'HARDW');
+-- The hand-held terminal's transfer program is ptcomm3 (CAPTIP 1; stubs/PtComm3); ST0, the stock
+-- warning that its imports of lines hold off while they run.
+INSERT IGNORE INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
+('XTODOS', 'CAPTIP', 'Programa del terminal portátil (1: ptcomm3)', '1', 'HARDW'),
+('XTODOS', 'ST0', 'Aviso de existencias a cero', 'N', 'STO');
 -- Clock-in, race timing and the pharmacy wholesaler (issue 23). Supplier orders (CPP, lines DPP)
 -- as the order to the wholesaler reads and writes them (Pedido_Farmaceutico, JalmeraSockets.vb).
 CREATE TABLE CPP (
