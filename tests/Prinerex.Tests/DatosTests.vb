@@ -40,6 +40,7 @@ Public Class DatosTests
     ' test it); CONFIG.MDB is the configuration database, on SQL Server when CONFIG.TXT names one.
     <Fact>
     Public Sub Mdb_Da_Cadena_Jet_Del_Fichero()
+        Dim Config_Sql As Boolean = Comun_Publico.Config_Sql
         Comun_Publico.SqlServer = True
         Comun_Publico.Glo_Path = "/C/SOFYSDAT/EMP1/"
         Comun_Publico.Config_Path = "/C/WSOFYS-7/"
@@ -53,7 +54,7 @@ Public Class DatosTests
         Comun_Publico.Config_Sql = True
         Comun_Publico.Config_ConnSql = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433|CONFIG|sa|clave", "")
         Assert.Equal(Comun_Publico.Config_ConnSql, Datos.Genera_Cnn("CONFIG.MDB"))
-        Comun_Publico.Config_Sql = False
+        Comun_Publico.Config_Sql = Config_Sql
     End Sub
 
     ' Against the company database (SQL Server stand-in): the row helpers read with the key as a parameter.

@@ -11,8 +11,6 @@ Imports Prinerex
 ' search condition and Copy_Dt_Mk reads the chosen row into the fields (and the lines into the grids).
 Public Class ScreensTests
 
-    Private Shared Iniciado As Boolean
-
     Private Shared Function Raiz() As String
         Dim Carpeta As String = AppDomain.CurrentDomain.BaseDirectory
         Do Until File.Exists(Path.Combine(Carpeta, "install", "CONFIG.TXT"))
@@ -24,7 +22,6 @@ Public Class ScreensTests
     ' The start up to the first screen: CONFIG.TXT names the configuration database, SOFYSSQL.TXT the
     ' company's; Carga_Cfg checks the user and loads the screens' tables, Get_Par the parameters.
     Private Shared Sub Inicia()
-        If Iniciado Then Exit Sub
         Dim Carpeta As String = Path.Combine(Path.GetTempPath(), "WSOFYS-7-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Carpeta)
         File.Copy(Path.Combine(Raiz(), "install", "CONFIG.TXT"), Path.Combine(Carpeta, "CONFIG.TXT"))
@@ -49,7 +46,6 @@ Public Class ScreensTests
         Comun_Publico.Carga_Cfg(True, Ok)
         Assert.True(Ok)
         Comun_Publico.Get_Par(True)
-        Iniciado = True
     End Sub
 
     Friend Shared Function Abre(Pantalla As String) As FR_MANT
