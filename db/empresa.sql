@@ -280,6 +280,7 @@ CREATE TABLE AGE (
 CREATE TABLE ART (
   CODART VARCHAR(15) NOT NULL,
   DESART VARCHAR(50) DEFAULT '',
+  LOTFABART VARCHAR(20) DEFAULT '',
   PV1ART DECIMAL(19,6),
   FAMART INT DEFAULT 1,
   IVAART CHAR(1) NOT NULL DEFAULT 1,
@@ -2723,6 +2724,7 @@ CREATE TABLE DAP (
   UNICAJDAP DECIMAL(19,6),
   DIECLIDAP INT,
   CANACTDAP DECIMAL(19,6),
+  CA1DAP DECIMAL(19,6) DEFAULT 0,
   PESACTDAP DECIMAL(19,6),
   ORDDIEDAP VARCHAR(15),
   TASADAP DECIMAL(19,6),
@@ -4333,12 +4335,16 @@ CREATE TABLE CFA (
   ORICFA DECIMAL(19,6),
   PROCFA INT,
   TIPCFA CHAR(1) NOT NULL,
+  SECCFA VARCHAR(20) DEFAULT '',
   PRIMARY KEY (NUMCFA, TIPCFA, DOCCFA)
 );
 
 CREATE TABLE CFGTRA (
   CODCFGTRA CHAR(15) NOT NULL,
   DESCFGTRA TEXT,
+  TIPCFGTRA CHAR(1),
+  INICFGTRA TEXT,
+  OBSCFGTRA TEXT,
   EN1CFGTRA TEXT,
   EN2CFGTRA TEXT,
   EN3CFGTRA TEXT,
@@ -4504,6 +4510,8 @@ CREATE TABLE DES (
   DESPORDES DECIMAL(19,6),
   CLIDES INT NOT NULL,
   TIPDES CHAR(1) NOT NULL,
+  LINDES INT NOT NULL DEFAULT 0,
+  HCANDES DECIMAL(19,6),
   FMUDES TEXT,
   MARGENDES DECIMAL(19,6),
   ALMDES INT,
@@ -8794,6 +8802,31 @@ INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 ('XTODOS', 'FOTOSSERV', 'Servidor IMAP de las fotos (servidor:puerto)', '127.0.0.1:1143', 'GEN'),
 ('XTODOS', 'FOTOSCTA', 'Cuenta de correo de las fotos', 'fotos', 'GEN'),
 ('XTODOS', 'FOTOSCLA', 'Clave de la cuenta de correo de las fotos', 'clave', 'GEN');
+
+-- The store number of the transfers (Procesa_Traspaso, FR_MANT.45.vb); 0: the central office.
+INSERT IGNORE INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'TIE', 'Número de tienda', '0', 'GEN');
+
+-- A transfer (FUN-PROCESATRA=CLI-PRO|condición): customers that are suppliers too, copied from CLI to
+-- PRO of the same company (no source or target database: the company's own).
+INSERT INTO CFGTRA (CODCFGTRA, DESCFGTRA, EN1CFGTRA, EN2CFGTRA, EN3CFGTRA, SA1CFGTRA, SA2CFGTRA, SA3CFGTRA, GRACFGTRA) VALUES
+('CLI-PRO', 'Clientes --------> proveedores', '', 'CLI', 'CODCLI,NOMCLI,RZSCLI,CIFCLI,DIRCLI,POBCLI,CPOCLI,PROCLI,TELCLI,FPACLI',
+  '', 'PRO', 'CODPRO,NOMPRO,RZSPRO,CIFPRO,DIRPRO,POBPRO,CPOPRO,PROPRO,TELPRO,FPAPRO', 'S');
+
+-- Production orders: their document (FABTIPORD) and counter (ACU 96), the warehouse they take from
+-- (CFAALMORI: the default one, WAL), the order of their steps (ORDWDF4); a recipe: orange juice
+-- made from 2 kg of oranges a bottle.
+INSERT IGNORE INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
+('XTODOS', 'FABTIPORD', 'Documento de las órdenes de fabricación', 'FAB', 'FAB'),
+('XTODOS', 'CFAALMORI', 'Almacén origen de las órdenes de fabricación', '!P-WAL', 'FAB'),
+('XTODOS', 'ORDWDF4', 'Orden de los pasos de fabricación por cambiar', 'CFADF4, LINDF4', 'FAB');
+INSERT IGNORE INTO ACU (DRNACU, DESACU, NUMACU) VALUES (96, 'ORDENES DE FABRICACION', 0);
+INSERT INTO CES (ARTCES, CLICES, TIPCES, OBSCES) VALUES ('0004', 0, '0', 'Zumo recién exprimido');
+INSERT INTO DES (ARTDES, CLIDES, TIPDES, LINDES, MATDES, DESDES, CANDES) VALUES ('0004', 0, '0', 1, '0002', 'NARANJA VALENCIA KG', 2);
+-- The hand-held terminal's transfer program is ptcomm3 (CAPTIP 1; stubs/PtComm3); ST0, the stock
+-- warning that its imports of lines hold off while they run.
+INSERT IGNORE INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
+('XTODOS', 'CAPTIP', 'Programa del terminal portátil (1: ptcomm3)', '1', 'HARDW'),
+('XTODOS', 'ST0', 'Aviso de existencias a cero', 'N', 'STO');
 
 -- ---------------------------------------------------------------------------------------------------
 -- Stored procedures that module Datos calls by name (Datos.6.vb) and the functions the program's SQL

@@ -28,6 +28,12 @@ cp "$bin/EpelOcx.dll" /C/WSOFYS-7/AxInterop.EpelOcx.dll
 # The settings are the program's once laid out (it adds companies and rewrites passwords in them).
 [ -e /C/WSOFYS-7/CONFIG.TXT ] || cp install/CONFIG.TXT /C/WSOFYS-7/CONFIG.TXT
 [ -e /C/SOFYSDAT/EMP1/SOFYSSQL.TXT ] || cp install/SOFYSSQL.TXT /C/SOFYSDAT/EMP1/SOFYSSQL.TXT
+# The hand-held terminal's transfer program, the stand-in of stubs/PtComm3, under the name the program
+# checks (ptcomm3.exe) and the one it runs (ptcomm3, which Windows completes), and its batch files.
+mkdir -p /C/jgplus5
+cp "$bin/ptcomm3.exe" /C/jgplus5/ptcomm3.exe
+cp "$bin/ptcomm3.exe" /C/jgplus5/ptcomm3
+for f in install/PT600*.TXT; do [ -e "/C/WSOFYS-7/${f#install/}" ] || cp "$f" /C/WSOFYS-7/; done
 # "Crear Empresa" restores the empty company (the company of db/empresa.sql) with the script CREATE7.SQL
 # through osql. The programs the code runs by name are the stand-in of stubs/Programas: osql, NOTEPAD
 # and XCOPY on the PATH from C:\WINDOWS, ARJ (Debian's arj behind it) where the code runs it.

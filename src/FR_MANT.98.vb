@@ -239,6 +239,86 @@ Partial Public Class FR_MANT
                 ReDim Preserve LCampos(2)
                 Version7.Recalcula_Precios(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), "", "", IdPantalla)
 
+            '   FUN-RECOGE-XLS=C:\ART_NUEVOS.XLS|ART|HOJA1|NOAVISA   Carga en una tabla las filas de una hoja de Excel
+            Case "RECOGE-XLS="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(4)
+                Recoge_Fichero_Xls(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), Procesa_Funcion(LCampos(3)), Procesa_Funcion(LCampos(4)))
+
+            '   FUN-RECOGE-CLA=C:\CONDICIONES.XLS|S   Carga las condiciones (CLA) de una hoja de Excel; S actualiza las que existan
+            Case "RECOGE-CLA="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(2)
+                Recoge_Fichero_Xls_CLA(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)))
+
+            '   FUN-RECOGEDXLS=C:\LINEAS.XLS|DPC|@CLICPC   Carga en las líneas del documento las filas de una hoja de Excel
+            Case "RECOGEDXLS="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(3)
+                Recoge_Detalle_Xls(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), Procesa_Funcion(LCampos(3)))
+
+            '   FUN-CELDA-XLS-=B7|C:\LIBRO.XLS   Devuelve el valor de una celda de una hoja de Excel
+            Case "CELDA-XLS-="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(2)
+                LFuncion = Celda_Xls(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)))
+
+            '   FUN-RECOGE-DPL=PED|0|@NUMCPL|C:\PEDIDOS.XLS   Pone los bultos de la hoja PEDIDOS en las líneas del documento
+            Case "RECOGE-DPL="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(4)
+                Recoge_DPL_Xls(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), Procesa_Funcion(LCampos(3)), Procesa_Funcion(LCampos(4)))
+
+            '   FUN-NOMINAS-LC=C:\NOMINAS.XLS|@MES   Carga las nóminas del mes de una hoja de Logic Control
+            '   FUN-NOMINAS-A3=C:\NOMINAS.XLS|@MES   Carga las nóminas del mes de una hoja de A3 Asesor
+            Case "NOMINAS-LC=", "NOMINAS-A3="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(2)
+                If Funcion = "NOMINAS-LC=" Then
+                    Recoge_Nominas_Logic_Control(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)))
+                Else
+                    Recoge_Nominas_A3_Asesor(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)))
+                End If
+
+            '   FUN-RECOGE-IPA=   Carga las facturas de iPartner de un libro de Excel que se elige
+            '   FUN-RECOGE-WEB=   Carga las ventas web de un libro de Excel que se elige
+            '   FUN-REGULA-XLS=   Regulariza el stock del almacén 2 con un libro de Excel que se elige
+            Case "RECOGE-IPA=", "RECOGE-WEB=", "REGULA-XLS="
+
+                If Funcion = "RECOGE-IPA=" Then Recoge_Ipartner_Dorvarix()
+                If Funcion = "RECOGE-WEB=" Then Recoge_VentasWeb_Dorvarix()
+                If Funcion = "REGULA-XLS=" Then Dorvarix_Regulariza_Almacen()
+
+            '   FUN-RECOGE-STO=   Recoge del terminal portátil el recuento en las líneas (DAP) del recuento
+            '   FUN-RECOGE-MOV=   Recoge del terminal portátil las líneas (DMO) del traspaso entre almacenes
+            '   FUN-RECOGE-EGA=   Recoge del terminal portátil las líneas (DEN) de la entrega
+            '   FUN-CAPTUR-XLS=   Vuelca lo recogido por el terminal portátil en CAPTURADOR.XLS
+            '   FUN-ENVIA-CAPT=   Envía al terminal portátil los clientes y los artículos
+            Case "RECOGE-STO=", "RECOGE-MOV=", "RECOGE-EGA=", "CAPTUR-XLS=", "ENVIA-CAPT="
+
+                If Funcion = "RECOGE-STO=" Then Recoge_Sto()
+                If Funcion = "RECOGE-MOV=" Then Recoge_Mov()
+                If Funcion = "RECOGE-EGA=" Then Recoge_Entrega()
+                If Funcion = "CAPTUR-XLS=" Then Capturador_Excel()
+                If Funcion = "ENVIA-CAPT=" Then Envia_Datos_Capturador()
+
+            '   FUN-RECOGE-DET=DAC   Recoge del terminal portátil líneas del documento (de la lista DAC)
+            '   FUN-RECOGE-ENT=DAP   Recoge del terminal portátil las entradas (código, descripción y
+            '   cantidad) en líneas del documento; crea los artículos que no existan
+            '   FUN-RECOGE-ENL=DAC   Recoge del terminal portátil las líneas y las enlaza a un documento nuevo
+            Case "RECOGE-DET=", "RECOGE-ENT=", "RECOGE-ENL="
+
+                LCadena = Traduce_Campos(Parametros, False)
+                If Funcion = "RECOGE-DET=" Then Recoge_Det(LCadena)
+                If Funcion = "RECOGE-ENT=" Then Recoge_Entradas(LCadena)
+                If Funcion = "RECOGE-ENL=" Then Recoge_Det_Enlace(LCadena)
+
             '   FUN-RECIBE-BRA=S   Descarga la actualización del programa (S: completa, con listados)
             Case "RECIBE-BRA="
 
