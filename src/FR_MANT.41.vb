@@ -14,6 +14,63 @@ Imports ICSharpCode.SharpZipLib.Core
 Partial Public Class FR_MANT
     Inherits System.Windows.Forms.Form
 
+    ''' <summary>
+    ''' Enlace de documentos (sin tallas y colores): cada documento elegido de DsIni (Enlace_Doc_Sel, de la
+    ''' cabecera Cdc_ini) pasa con sus líneas a un documento Doc_fin nuevo de la cabecera Cdc_fin, o al
+    ''' número Num_Destino si se da; con Tipo_Enlace "U" los del mismo cliente o proveedor van a uno
+    ''' solo. Con Parcial_Lin pasa sólo esa línea, con Parcial_Can unidades. El origen guarda su
+    ''' destino (VA0, VA1, VA2), lo servido de cada línea (CA1) y su estado (Graba_Docu en los pedidos,
+    ''' X en los demás); el destino, su origen (VD0, VD1, VD2) y sus totales (Fin_Creacion_Doc).
+    ''' Devuelve los números de los documentos destino, separados por comas.
+    ''' </summary>
+    Private Function Enlace_Doc(ByVal Cdc_ini As String, ByVal Cdc_fin As String, ByVal Doc_fin As String, ByVal Tip_fin As String, ByVal Eor As String,
+                                ByVal Tipo_Enlace As String, ByVal Fecha As String, ByVal DsIni As DataSet, ByVal Parcial_Lin As String,
+                                ByVal Parcial_Can As String, ByVal Num_Destino As String) As String
+        Dim Det_ini As String = Set_Fic_Det(Cdc_ini, Eor), Det_fin As String = Set_Fic_Det(Cdc_fin, Eor)
+        Dim Ter As String = If(Eor = "E", "CLI", "PRO")
+        Dim Enl_ini As String = Set_Cdc_Cdp(Eor) & Det_ini, Enl_fin As String = Set_Cdc_Cdp(Eor) & Det_fin
+        Dim Num As Double = Valor(Num_Destino), Lin As Double, Tercero As String = Nothing
+        Dim Creados As New List(Of String), No_Existe As Boolean
+        Dim Cab As DataRow, Nueva As DataRow, Dnum_I, Dnum_F As Integer
+
+        If DsIni Is Nothing OrElse DsIni.Tables.Count = 0 Then Return ""
+        For Each Origen As DataRow In DsIni.Tables(0).Rows
+            If Cadena(Origen("SEL")) = "N" Then Continue For
+            If Valor(Num_Destino) = 0 And Not (Tipo_Enlace = "U" And Tercero = Cadena(Origen(Ter & Cdc_ini))) Then
+                ' Un documento nuevo: la cabecera del origen con el número siguiente de ese documento.
+                Num = 1 + Valor(Sel_Valores("", "SELECT MAX(NUM" & Cdc_fin & ") FROM " & Cdc_fin & " WHERE DOC" & Cdc_fin & " = @P1 AND TIP" & Cdc_fin & " = @P2", Doc_fin, Tip_fin).Tables(0).Rows(0)(0))
+                Cab = Copy_Row(Origen, Cdc_ini, Cdc_fin)
+                Cab("DOC" & Cdc_fin) = Doc_fin : Cab("TIP" & Cdc_fin) = Tip_fin : Cab("NUM" & Cdc_fin) = Num
+                Cab("FEC" & Cdc_fin) = Fecha : Cab("EST" & Cdc_fin) = "P"
+                Cab("VD0" & Cdc_fin) = Origen("DOC" & Cdc_ini) : Cab("VD1" & Cdc_fin) = Origen("TIP" & Cdc_ini) : Cab("VD2" & Cdc_fin) = Origen("NUM" & Cdc_ini)
+                QuitarNulos(Cab)
+                Graba(Cdc_fin, Cab, "A")
+                Tercero = Cadena(Origen(Ter & Cdc_ini))
+            End If
+            If Not Creados.Contains(CStr(Num)) Then Creados.Add(CStr(Num))
+            Lin = Valor(Sel_Valores("", "SELECT MAX(LIN" & Det_fin & ") FROM " & Det_fin & " WHERE DOC" & Det_fin & " = @P1 AND TIP" & Det_fin & " = @P2 AND " & Enl_fin & " = @P3", Doc_fin, Tip_fin, Num).Tables(0).Rows(0)(0))
+            For Each Linea As DataRow In Get_Det_All(No_Existe, Origen("DOC" & Cdc_ini), Origen("TIP" & Cdc_ini), Origen("NUM" & Cdc_ini), Eor, "*", False).Tables(0).Rows
+                If Valor(Parcial_Lin) <> 0 And Valor(Linea("LIN" & Det_ini)) <> Valor(Parcial_Lin) Then Continue For
+                Nueva = Copy_Row(Linea, Det_ini, Det_fin)
+                Lin += 1
+                Nueva("DOC" & Det_fin) = Doc_fin : Nueva("TIP" & Det_fin) = Tip_fin : Nueva(Enl_fin) = Num : Nueva("LIN" & Det_fin) = Lin
+                If Valor(Parcial_Lin) <> 0 Then Nueva("CAN" & Det_fin) = Valor(Parcial_Can) : Nueva("TOT" & Det_fin) = Total_Linea(Nueva, Det_fin, 2)
+                QuitarNulos(Nueva)
+                Graba(Det_fin, Nueva, "A")
+                Sql_Valores("", "UPDATE " & Det_ini & " SET CA1" & Det_ini & " = ISNULL(CA1" & Det_ini & ", 0) + @P1 WHERE DOC" & Det_ini & " = @P2 AND TIP" & Det_ini & " = @P3 AND " & Enl_ini & " = @P4 AND LIN" & Det_ini & " = @P5",
+                            Nueva("CAN" & Det_fin), Linea("DOC" & Det_ini), Linea("TIP" & Det_ini), Linea(Enl_ini), Linea("LIN" & Det_ini))
+            Next
+            Sql_Valores("", "UPDATE " & Cdc_ini & " SET VA0" & Cdc_ini & " = @P1, VA1" & Cdc_ini & " = @P2, VA2" & Cdc_ini & " = @P3" & If(Cadena(Origen("DOC" & Cdc_ini)) = "PED", "", ", EST" & Cdc_ini & " = 'X'") &
+                        " WHERE DOC" & Cdc_ini & " = @P4 AND TIP" & Cdc_ini & " = @P5 AND NUM" & Cdc_ini & " = @P6", Doc_fin, Tip_fin, Num, Origen("DOC" & Cdc_ini), Origen("TIP" & Cdc_ini), Origen("NUM" & Cdc_ini))
+            Graba_Docu(Origen("DOC" & Cdc_ini), Origen("TIP" & Cdc_ini), Origen("NUM" & Cdc_ini), Cdc_ini)
+        Next
+        For Each Creado As String In Creados
+            Cab = Get_Cab(No_Existe, Doc_fin, Tip_fin, Creado, Eor, "*", False).Tables(0).Rows(0)
+            Fin_Creacion_Doc(Eor, Doc_fin, Tip_fin, Creado, 0, If(Eor = "E", Get_Cli(No_Existe, Cab(Ter & Cdc_fin), "*", False), Get_Pro(No_Existe, Cab(Ter & Cdc_fin), "*", False)), Dnum_I, Dnum_F, False, Cadena(Cab("FEC" & Cdc_fin)))
+        Next
+        Return String.Join(",", Creados)
+    End Function
+
     Function Fin_Creacion_Doc(ByVal Eor_Fac As String, ByVal Doc As String, ByVal Tip As String, ByVal Num As String, ByVal Vd2 As Double, ByVal DsCop As DataSet, ByRef Otro_Dnum_I As Integer, ByRef Otro_Dnum_F As Integer, ByVal Paso_Previo As Boolean, ByVal Fecha_Doc_Origen As String) As DataRow
 
         If Paso_Previo = True Then Return Nothing

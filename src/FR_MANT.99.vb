@@ -137,6 +137,40 @@ Partial Public Class FR_MANT
                 ReDim Preserve LCampos(5)
                 Carga_Co1_Pa1(If(Funcion = "HAZ-COBROS=", "E", "R"), Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)))
 
+            '   FUN-ENLACE-C-A=CPC|PED|0|CAC|ALB|0|desde|hasta|cliente, dirección, fecha, forma de pago,
+            '   agente y serie desde|hasta, estados de la forma de pago|E|tipo (U unificado)|forma|clave de
+            '   facturación|imprimir (S)|ruptura|fecha|línea|cantidad|número destino|M manual o A|descuentos
+            '   Pasa los documentos elegidos al siguiente (presupuesto, pedido, albarán, factura).
+            '   Devuelve los números creados
+            Case "ENLACE-C-A="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(33)
+                If Glo_Tallas Then
+                    Enlace_Doc_Sel_Tyc(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(7), LCampos(8), LCampos(9), LCampos(10), LCampos(11), LCampos(12), LCampos(13), LCampos(14),
+                                       LCampos(15), LCampos(16), LCampos(17), LCampos(18), LCampos(19), LCampos(20), LCampos(21), LCampos(23), LCampos(24), LCampos(32), LDs, LCond_Sql, "", LCampos(25))
+                    Enlace_Doc_Tyc(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(22), LCampos(23), LCampos(24), LCampos(25), LCampos(26), LCampos(27), LCampos(33), LCampos(28),
+                                   LDs, LCampos(29), LCampos(30), LCampos(31))
+                Else
+                    Enlace_Doc_Sel(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(7), LCampos(8), LCampos(9), LCampos(10), LCampos(11), LCampos(12), LCampos(13), LCampos(14),
+                                   LCampos(15), LCampos(16), LCampos(17), LCampos(18), "", "", LCampos(19), LCampos(20), LCampos(21), LCampos(23), LCampos(24), LCampos(32), LDs, LCond_Sql, "", "", "", "", "",
+                                   LCampos(25), True, "", "", "", "", "", "", "")
+                    LFuncion = Enlace_Doc(LCampos(1), LCampos(4), LCampos(5), LCampos(6), LCampos(22), LCampos(23), LCampos(28), LDs, LCampos(29), LCampos(30), LCampos(31))
+                    ' Con imprimir "S" salen los documentos creados, como los del enlace de tallas.
+                    If LFuncion <> "" And LCampos(26) = "S" Then
+                        Imprime_doc_Enlace(LCampos(4), Valor(Split(LFuncion, ",")(0)), Valor(Split(LFuncion, ",").Last), LCampos(6), "1", True, 0, 0, "", "")
+                    End If
+                End If
+
+            '   FUN-TOTALESDO1=E|ALB|0|11111   Recalcula los totales de un documento (E clientes, R
+            '   proveedores) desde sus líneas y devuelve su total
+            Case "TOTALESDO1="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(4)
+                LFila = Version7.Actualiza_Totales_Doc(LCampos(1), LCampos(2), LCampos(3), LCampos(4), -1, No_Hagas_Activated, True)
+                If LFila IsNot Nothing Then LFuncion = Cadena(LFila("TOT" & Set_Fic_Cab(LCampos(2), LCampos(1))))
+
             Case Else
 
                 Funcion_Procesada = False

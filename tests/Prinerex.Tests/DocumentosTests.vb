@@ -6,6 +6,18 @@ Imports Prinerex
 ' is the load's first read of the list, Buscar/Aceptar HER-BUS/HER-ACE, Altas HER-ALT,
 ' Inserta_Linea and Graba_Detalle a new line of a grid, Graba_Datos HER-GRA, Cancelar HER-CAN.
 Public Class DocumentosTests
+    Implements IDisposable
+
+    ' Other test classes leave the program's shared state (parameters, keys, connection, loaded
+    ' screens) their own way, and so do these: each test starts with the configuration loaded anew
+    ' and leaves it to be loaded anew.
+    Public Sub New()
+        ScreensTests.Iniciado = False
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ScreensTests.Iniciado = False
+    End Sub
 
     Private Shared Function Codigos(F As FR_MANT, Columna As String) As String
         Dim Lista As DataSet = GetType(FR_MANT).GetField("ListaDs", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F)
@@ -16,7 +28,7 @@ Public Class DocumentosTests
     ' condition; the first condition does not carry into the second.
     <Fact>
     Public Sub Busqueda_Repetida_Encuentra_Cada_Condicion()
-        Using F As FR_MANT = ScreensTests.Abre("M-ART")
+        Using F As FR_MANT = ScreensTests.Abre("M-ART"), M As New Mensajes_Del_Programa
             ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
             ScreensTests.Paso(F, "Buscar")
             F.Texto("DESART").Text = "*NARANJA*"
@@ -26,6 +38,7 @@ Public Class DocumentosTests
             F.Texto("CODART").Text = "0002:0004"
             ScreensTests.Paso(F, "Aceptar", "", "", "")
             Assert.Equal("0002,0003,0004", Codigos(F, "CODART"))
+            Assert.Empty(M.Textos)
         End Using
     End Sub
 
@@ -36,7 +49,7 @@ Public Class DocumentosTests
         Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
             ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
             ScreensTests.Paso(F, "Altas")
-            F.Texto("NUMCAC").Text = "2"
+            Dim Numero As String = F.Texto("NUMCAC").Text ' el siguiente, que la pantalla propone
             F.Texto("CLICAC").Text = "3"
             Dim G As Short = F.Gi("DAC")
             For Each Linea In {"1|0002|NARANJA VALENCIA KG|2|1,80|3,60", "2|0004|ZUMO DE NARANJA 1 L|1|1,95|1,95"}
@@ -49,13 +62,112 @@ Public Class DocumentosTests
             Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
             ScreensTests.Paso(F, "Cancelar")
             ScreensTests.Paso(F, "Buscar")
-            F.Texto("NUMCAC").Text = "2"
+            F.Texto("NUMCAC").Text = Numero
             ScreensTests.Paso(F, "Aceptar", "", "", "")
             F.Tab.SelectedIndex = 1
             Assert.Equal("3", Trim(F.Texto("CLICAC").Text))
             Assert.Equal("0002,0004", String.Join(",", ScreensTests.Lineas(F, "DAC").Rows.Cast(Of DataRow).Select(Function(R) Trim(R("CODDAC")))))
             Assert.Empty(M.Textos)
         End Using
+    End Sub
+
+    ' The shipped note ALB-0-1 (three lines, total 15,82) gets a line while it is modified: the
+    ' line takes number 4 and its amount, and the header totals are recomputed from the lines.
+    <Fact>
+    Public Sub Albaran_Existente_Suma_Una_Linea()
+        Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
+            ScreensTests.Paso(F, "Selecciona", False, "DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 1", "", "", "")
+            F.Tab.SelectedIndex = 1
+            ScreensTests.Paso(F, "Modifica")
+            Dim G As Short = F.Gi("DAC")
+            ScreensTests.Paso(F, "Inserta_Linea", G)
+            Assert.Equal("4", F.Texto("LINDAC").Text)
+            F.Texto("CODDAC").Text = "0004" : F.Texto("DESDAC").Text = "ZUMO DE NARANJA 1 L"
+            F.Texto("CANDAC").Text = "2" : F.Texto("PREDAC").Text = "1,95"
+            ScreensTests.Paso(F, "Graba_Detalle", G, True, True)
+            Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+            Dim Lineas As DataTable = Datos.Sel("SELECT LINDAC, TOTDAC FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 1 ORDER BY LINDAC", "", Comun_Publico.SqlDatos).Tables(0)
+            Assert.Equal("1,2,3,4", String.Join(",", Lineas.Rows.Cast(Of DataRow).Select(Function(R) CStr(R(0)))))
+            Assert.Equal(3.9D, CDec(Lineas.Rows(3)(1)))
+            ' Bases 6,50 (21 %), 7,15 (10 %) and 4,20 (4 %): 17,85 + 2,26.
+            Assert.Equal(20.11D, CDec(Datos.Sel("SELECT TOTCAC FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 1", "", Comun_Publico.SqlDatos).Tables(0).Rows(0)(0)))
+            Assert.Empty(M.Textos)
+            ' The note is left as shipped, for the other tests that read it.
+            Datos.Sql("DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 1 AND LINDAC = 4", Comun_Publico.SqlDatos)
+            Version7.Actualiza_Totales_Doc("E", "ALB", "0", "1")
+        End Using
+    End Sub
+
+    ' The customer of a new note is picked on M-CLI: the CLIENTE button opens it, F12 (Envia)
+    ' sends the chosen CODCLI back and the note takes it in CLICAC.
+    <Fact>
+    Public Sub Albaran_Toma_El_Cliente_Elegido_En_Clientes()
+        Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
+            ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+            ScreensTests.Paso(F, "Altas")
+            F.Boton("CLIENTE").Enabled = True ' la licencia lo deja apagado
+            ScreensTests.Paso(F, "Boton_Click", F.Boton("CLIENTE"), EventArgs.Empty)
+            Dim C As FR_MANT = Comun_Publico.Forms(Comun_Publico.IForm(F.Boton("CLIENTE").Enl)).Panta
+            ' The send the button asks for (Boton_Click's Comm_Envio, which M-CLI's licence gate
+            ' clears), taken as M-CLI takes it when it is painted.
+            C.Procesa_Funcion("(FUN-PREP-ENVIO=M-CAC|M-CLI|0|" & F.Boton("CLIENTE").Cam & ")")
+            ScreensTests.Paso(C, "Selecciona", False, "CODCLI = 3", "", "", "")
+            ScreensTests.Paso(C, "Envia")
+            ScreensTests.Paso(F, "Procesa_Envio")
+            Assert.Equal("3", F.Texto("CLICAC").Text)
+            Assert.Empty(M.Textos)
+        End Using
+    End Sub
+
+    ' The document on screen passes on to the next one with its button (FUN-ENLACE-C-A): the number
+    ' of the new document is the one the source keeps as its destination (VA2).
+    Private Shared Function Pasa_Al_Siguiente(F As FR_MANT, Cab As String, Doc As String, Numero As String) As String
+        ScreensTests.Paso(F, "Cancelar")
+        ScreensTests.Paso(F, "Buscar")
+        F.Texto("DOC" & Cab).Text = Doc
+        F.Texto("NUM" & Cab).Text = Numero
+        ScreensTests.Paso(F, "Aceptar", "", "", "")
+        F.Tab.SelectedIndex = 1
+        F.Boton("ENLACE").Enabled = True ' la licencia lo deja apagado
+        ScreensTests.Paso(F, "Boton_Click", F.Boton("ENLACE"), EventArgs.Empty)
+        Return CStr(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT VA2" & Cab & " FROM " & Cab & " WHERE DOC" & Cab & " = @P1 AND NUM" & Cab & " = @P2", Doc, Numero).Tables(0).Rows(0)(0)).Trim
+    End Function
+
+    ' A customer order with two lines, made on M-CPC, becomes a delivery note with its button and the
+    ' note an invoice with M-CAC's: each with the lines 1 and 2, their amounts and the totals; the
+    ' order is left served and the note invoiced (state X).
+    <Fact>
+    Public Sub Pedido_Pasa_A_Albaran_Y_El_Albaran_A_Factura()
+        Dim Pedido, Albaran, Factura As String
+        Using M As New Mensajes_Del_Programa
+            Using F As FR_MANT = ScreensTests.Abre("M-CPC")
+                ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+                ScreensTests.Paso(F, "Altas")
+                Pedido = F.Texto("NUMCPC").Text
+                F.Texto("CLICPC").Text = "2"
+                For Each Linea In {"0002|NARANJA VALENCIA KG|2|1,80", "0004|ZUMO DE NARANJA 1 L|1|1,95"}
+                    Dim V() As String = Linea.Split("|"c)
+                    ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DPC"))
+                    F.Texto("CODDPC").Text = V(0) : F.Texto("DESDPC").Text = V(1) : F.Texto("CANDPC").Text = V(2) : F.Texto("PREDPC").Text = V(3)
+                    ScreensTests.Paso(F, "Graba_Detalle", F.Gi("DPC"), True, True)
+                Next
+                Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+                Albaran = Pasa_Al_Siguiente(F, "CPC", "PED", Pedido)
+            End Using
+            Using F As FR_MANT = ScreensTests.Abre("M-CAC")
+                ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+                Factura = Pasa_Al_Siguiente(F, "CAC", "ALB", Albaran)
+            End Using
+            Assert.Empty(M.Textos)
+        End Using
+        ' Bases 3,60 (4 %) and 1,95 (10 %): 5,55 + 0,34.
+        For Each Documento In {"CPC|DPC|PED|X|" & Pedido, "CAC|DAC|ALB|X|" & Albaran, "CFC|DFC|FAC|P|" & Factura}
+            Dim D() As String = Documento.Split("|"c)
+            Dim C As DataRow = Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT EST" & D(0) & ", BAI" & D(0) & ", IIV" & D(0) & ", TOT" & D(0) & " FROM " & D(0) & " WHERE DOC" & D(0) & " = @P1 AND NUM" & D(0) & " = @P2", D(2), D(4)).Tables(0).Rows(0)
+            Dim L As DataTable = Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT LIN" & D(1) & ", COD" & D(1) & ", TOT" & D(1) & " FROM " & D(1) & " WHERE DOC" & D(1) & " = @P1 AND CDC" & D(1) & " = @P2 ORDER BY 1", D(2), D(4)).Tables(0)
+            Assert.Equal(D(3) & " 5,55 0,34 5,89", String.Join(" ", C(0), CDbl(C(1)), CDbl(C(2)), CDbl(C(3))))
+            Assert.Equal("1 0002 3,6|2 0004 1,95", String.Join("|", L.Rows.Cast(Of DataRow).Select(Function(R) String.Join(" ", R(0), Trim(R(1)), CDbl(R(2))))))
+        Next
     End Sub
 
 End Class

@@ -11,7 +11,7 @@ Imports Prinerex
 ' search condition and Copy_Dt_Mk reads the chosen row into the fields (and the lines into the grids).
 Public Class ScreensTests
 
-    Private Shared Iniciado As Boolean
+    Friend Shared Iniciado As Boolean
 
     Private Shared Function Raiz() As String
         Dim Carpeta As String = AppDomain.CurrentDomain.BaseDirectory
