@@ -170,4 +170,36 @@ Public Class DocumentosTests
         Next
     End Sub
 
+    ' Each of the other document screens saves a new document of its own with a line, numbered and
+    ' priced by its scripts, and totals it (10 x 0,50 at 10 %); its button passes it on to the next.
+    <Theory>
+    <InlineData("M-CRC", "CRC", "DRC", "CLI", "PRE", "CPC|DPC|PED")>
+    <InlineData("M-CFC", "CFC", "DFC", "CLI", "FAC", "")>
+    <InlineData("M-CRP", "CRP", "DRP", "PRO", "PRE", "CPP|DPP|PED")>
+    <InlineData("M-CPP", "CPP", "DPP", "PRO", "PED", "CAP|DAP|ALB")>
+    <InlineData("M-CAP", "CAP", "DAP", "PRO", "ALB", "CFP|DFP|FAC")>
+    <InlineData("M-CFP", "CFP", "DFP", "PRO", "FAC", "")>
+    Public Sub Pantalla_De_Documento_Graba_Uno_Y_Lo_Pasa_Al_Siguiente(Pantalla As String, Cab As String, Det As String, Tercero As String, Doc As String, Siguiente As String)
+        Dim Documentos As New List(Of String)
+        Using F As FR_MANT = ScreensTests.Abre(Pantalla), M As New Mensajes_Del_Programa
+            ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+            ScreensTests.Paso(F, "Altas")
+            Documentos.Add(Cab & "|" & Det & "|" & Doc & "|" & F.Texto("NUM" & Cab).Text)
+            F.Texto(Tercero & Cab).Text = "2"
+            ScreensTests.Paso(F, "Inserta_Linea", F.Gi(Det))
+            F.Texto("COD" & Det).Text = "0003" : F.Texto("DES" & Det).Text = "AGUA MINERAL 1,5 L" : F.Texto("CAN" & Det).Text = "10" : F.Texto("PRE" & Det).Text = "0,50"
+            ScreensTests.Paso(F, "Graba_Detalle", F.Gi(Det), True, True)
+            Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+            If Siguiente <> "" Then Documentos.Add(Siguiente & "|" & Pasa_Al_Siguiente(F, Cab, Doc, Split(Documentos(0), "|")(3)))
+            Assert.Empty(M.Textos)
+        End Using
+        For Each Documento In Documentos
+            Dim D() As String = Documento.Split("|"c)
+            Dim C As DataRow = Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT " & Tercero & D(0) & ", TOT" & D(0) & ", LIN" & D(1) & ", TOT" & D(1) & " FROM " & D(0) &
+                " INNER JOIN " & D(1) & " ON DOC" & D(1) & " = DOC" & D(0) & " AND TIP" & D(1) & " = TIP" & D(0) & " AND " & If(Tercero = "CLI", "CDC", "CDP") & D(1) & " = NUM" & D(0) &
+                " WHERE DOC" & D(0) & " = @P1 AND NUM" & D(0) & " = @P2", D(2), D(3)).Tables(0).Rows(0)
+            Assert.Equal("2 5,5 1 5", String.Join(" ", C(0), CDbl(C(1)), C(2), CDbl(C(3))))
+        Next
+    End Sub
+
 End Class
