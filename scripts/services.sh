@@ -4,10 +4,15 @@
 #            checkout), created on first use with lower_case_table_names=1 (the code writes table names in
 #            any case) and the collation utf8mb4_uca1400_spanish_as_ci (compares as SQL Server's
 #            Modern_Spanish_CI_AS: case-insensitive, trailing blanks ignored).
+#            innodb_strict_mode=0: a table whose widest row passes InnoDB's page takes it with a warning,
+#            as SQL Server creates one past its 8060 bytes (the company's ART, CLI... are that wide).
+#            tmpdir in the data folder: servers in other namespaces name their temporary files alike.
 #  Databases CONFIG (screens: db/config.sql) and EMP1 (the company: db/empresa.sql), loaded only when they
 #            don't exist yet, so a second start keeps the data. MariaDB account sa / clave: the login that
 #            install/CONFIG.TXT and install/SOFYSSQL.TXT give, which the stand-in passes on to MariaDB.
 #  Stand-in  stubs/SqlServer (SQL Server on TDS) on 127.0.0.1:1433, handing the statements to MariaDB.
+#  Licences  the same program with --licencias on 127.0.0.1:1434: the licence server's stand-in, which
+#            refuses every login (install/CONFIG.TXT points the program's licence server at it).
 # Each step is skipped when it is already done or already running.
 
 prinerex_servicios() {
@@ -29,6 +34,8 @@ bind-address=127.0.0.1
 lower_case_table_names=1
 character_set_server=utf8mb4
 collation_server=utf8mb4_uca1400_spanish_as_ci
+innodb_strict_mode=0
+tmpdir=$datos
 skip-name-resolve
 log-error=$datos/mariadb.err
 EOF
@@ -72,6 +79,14 @@ EOF
       sleep 1
     done
     (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null || { echo "services.sh: el sustituto de SQL Server no escucha en 1433; ver $log" >&2; return 1; }
+  fi
+  # The licence server's stand-in (install/CONFIG.TXT: LICENCIAS|127.0.0.1,1434): it refuses every login.
+  if ! (exec 3<>/dev/tcp/127.0.0.1/1434) 2>/dev/null; then
+    (setsid dotnet "$raiz/stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll" 1434 --licencias >>"$log" 2>&1 &)
+    for i in $(seq 60); do
+      (exec 3<>/dev/tcp/127.0.0.1/1434) 2>/dev/null && break
+      sleep 1
+    done
   fi
 }
 

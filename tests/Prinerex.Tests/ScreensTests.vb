@@ -13,7 +13,7 @@ Public Class ScreensTests
 
     Friend Shared Iniciado As Boolean
 
-    Private Shared Function Raiz() As String
+    Friend Shared Function Raiz() As String
         Dim Carpeta As String = AppDomain.CurrentDomain.BaseDirectory
         Do Until File.Exists(Path.Combine(Carpeta, "install", "CONFIG.TXT"))
             Carpeta = Path.GetDirectoryName(Carpeta.TrimEnd(Path.DirectorySeparatorChar))
