@@ -909,4 +909,8 @@ INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 ('CAP', 'Albaranes de proveedores', 'DOCCAP,TIPCAP,NUMCAP'),
 ('DAP', 'Líneas de albaranes de proveedores', 'DOCDAP,TIPDAP,CDPDAP,LINDAP'),
 ('CFP', 'Facturas de proveedores', 'DOCCFP,TIPCFP,NUMCFP'),
-('DFP', 'Líneas de facturas de proveedores', 'DOCDFP,TIPDFP,CDPDFP,LINDFP');
+('DFP', 'Líneas de facturas de proveedores', 'DOCDFP,TIPDFP,CDPDFP,LINDFP'),
+('CDCTC', 'Documentos de clientes de tallas y colores', 'DOCCDCTC,TIPCDCTC,SERCDCTC,NUMCDCTC'),
+('DDCTC', 'Líneas de documentos de clientes de tallas y colores', 'DOCDDCTC,TIPDDCTC,SERDDCTC,NUMDDCTC,LINDDCTC'),
+('CDPTC', 'Documentos de proveedores de tallas y colores', 'DOCCDPTC,TIPCDPTC,SERCDPTC,NUMCDPTC'),
+('DDPTC', 'Líneas de documentos de proveedores de tallas y colores', 'DOCDDPTC,TIPDDPTC,SERDDPTC,NUMDDPTC,LINDDPTC');

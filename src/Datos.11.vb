@@ -369,7 +369,8 @@ Partial Module Datos
     ''' el mismo prefijo (CLICPC a CLICAC).
     ''' </summary>
     Public Function Copy_Row(ByVal Fila As DataRow, ByVal Fic_Ori As String, ByVal Fic_Des As String) As DataRow
-        Dim Nueva As DataRow = New_row(Fic_Des)
+        ' La fila va sola en una copia de la tabla: su Table.Rows(0) es ella (Enlace_Doc_Tyc la lee así).
+        Dim Nueva As DataRow = New_row(Fic_Des).Table.Clone().NewRow()
         Dim Col As DataColumn
         Dim Nombre As String
 
@@ -380,6 +381,7 @@ Partial Module Datos
             End If
             If Nueva.Table.Columns.IndexOf(Nombre) <> -1 Then Nueva(Nombre) = Fila(Col)
         Next
+        Nueva.Table.Rows.Add(Nueva)
 
         Return Nueva
 

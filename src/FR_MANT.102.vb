@@ -404,6 +404,7 @@ Partial Public Class FR_MANT
         Linea("CAN" & Det) = Cantidad_Linea_Tyc(Linea, Det)
         QuitarNulos(Linea, True, False, "")
         Graba(Det, Linea, "A")
+        Actualiza_Totales_Doc_Tyc(Eor, "ALB", Cadena(Tip_Destino), Serie, CStr(Numero))
 
         If Suma_Servido Then
             For Talla As Integer = 1 To 20

@@ -19,8 +19,9 @@ Partial Public Class FR_MANT
     ''' cabecera Cdc_ini) pasa con sus líneas a un documento Doc_fin nuevo de la cabecera Cdc_fin, o al
     ''' número Num_Destino si se da; con Tipo_Enlace "U" los del mismo cliente o proveedor van a uno
     ''' solo. Con Parcial_Lin pasa sólo esa línea, con Parcial_Can unidades. El origen guarda su
-    ''' destino (VA0, VA1, VA2), lo servido de cada línea (CA1) y su estado (Graba_Docu en los pedidos,
-    ''' X en los demás); el destino, su origen (VD0, VD1, VD2) y sus totales (Fin_Creacion_Doc).
+    ''' destino (VA0 documento, VA1 tipo, VA3 número, como el enlace de tallas), lo servido de cada
+    ''' línea (CA1) y su estado (Graba_Docu en los pedidos, X en los demás); el destino, su origen
+    ''' (VD0, VD1, VD2 serie, VD3 número) y sus totales (Fin_Creacion_Doc).
     ''' Devuelve los números de los documentos destino, separados por comas.
     ''' </summary>
     Private Function Enlace_Doc(ByVal Cdc_ini As String, ByVal Cdc_fin As String, ByVal Doc_fin As String, ByVal Tip_fin As String, ByVal Eor As String,
@@ -42,7 +43,8 @@ Partial Public Class FR_MANT
                 Cab = Copy_Row(Origen, Cdc_ini, Cdc_fin)
                 Cab("DOC" & Cdc_fin) = Doc_fin : Cab("TIP" & Cdc_fin) = Tip_fin : Cab("NUM" & Cdc_fin) = Num
                 Cab("FEC" & Cdc_fin) = Fecha : Cab("EST" & Cdc_fin) = "P"
-                Cab("VD0" & Cdc_fin) = Origen("DOC" & Cdc_ini) : Cab("VD1" & Cdc_fin) = Origen("TIP" & Cdc_ini) : Cab("VD2" & Cdc_fin) = Origen("NUM" & Cdc_ini)
+                Cab("VD0" & Cdc_fin) = Origen("DOC" & Cdc_ini) : Cab("VD1" & Cdc_fin) = Origen("TIP" & Cdc_ini)
+                Cab("VD2" & Cdc_fin) = Origen("SER" & Cdc_ini) : Cab("VD3" & Cdc_fin) = Origen("NUM" & Cdc_ini)
                 QuitarNulos(Cab)
                 Graba(Cdc_fin, Cab, "A")
                 Tercero = Cadena(Origen(Ter & Cdc_ini))
@@ -60,7 +62,7 @@ Partial Public Class FR_MANT
                 Sql_Valores("", "UPDATE " & Det_ini & " SET CA1" & Det_ini & " = ISNULL(CA1" & Det_ini & ", 0) + @P1 WHERE DOC" & Det_ini & " = @P2 AND TIP" & Det_ini & " = @P3 AND " & Enl_ini & " = @P4 AND LIN" & Det_ini & " = @P5",
                             Nueva("CAN" & Det_fin), Linea("DOC" & Det_ini), Linea("TIP" & Det_ini), Linea(Enl_ini), Linea("LIN" & Det_ini))
             Next
-            Sql_Valores("", "UPDATE " & Cdc_ini & " SET VA0" & Cdc_ini & " = @P1, VA1" & Cdc_ini & " = @P2, VA2" & Cdc_ini & " = @P3" & If(Cadena(Origen("DOC" & Cdc_ini)) = "PED", "", ", EST" & Cdc_ini & " = 'X'") &
+            Sql_Valores("", "UPDATE " & Cdc_ini & " SET VA0" & Cdc_ini & " = @P1, VA1" & Cdc_ini & " = @P2, VA3" & Cdc_ini & " = @P3" & If(Cadena(Origen("DOC" & Cdc_ini)) = "PED", "", ", EST" & Cdc_ini & " = 'X'") &
                         " WHERE DOC" & Cdc_ini & " = @P4 AND TIP" & Cdc_ini & " = @P5 AND NUM" & Cdc_ini & " = @P6", Doc_fin, Tip_fin, Num, Origen("DOC" & Cdc_ini), Origen("TIP" & Cdc_ini), Origen("NUM" & Cdc_ini))
             Graba_Docu(Origen("DOC" & Cdc_ini), Origen("TIP" & Cdc_ini), Origen("NUM" & Cdc_ini), Cdc_ini)
         Next

@@ -162,6 +162,15 @@ Partial Public Class FR_MANT
                     End If
                 End If
 
+            '   FUN-GENALB-TYC=cliente desde|hasta|dirección desde|hasta|entrega desde|hasta|modelo
+            '   desde|hasta|series|agentes|ruptura|M o P   Albaranes de tallas y colores de lo que hay
+            '   por servir de los pedidos
+            Case "GENALB-TYC="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(12)
+                Genera_Albaranes_Tyc(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(7), LCampos(8), LCampos(9), LCampos(10), LCampos(11), LCampos(12))
+
             '   FUN-TOTALESDO1=E|ALB|0|11111   Recalcula los totales de un documento (E clientes, R
             '   proveedores) desde sus líneas y devuelve su total
             Case "TOTALESDO1="

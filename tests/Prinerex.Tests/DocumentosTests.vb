@@ -17,6 +17,7 @@ Public Class DocumentosTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         ScreensTests.Iniciado = False
+        Comun_Publico.Glo_Tallas = False
     End Sub
 
     Private Shared Function Codigos(F As FR_MANT, Columna As String) As String
@@ -120,7 +121,7 @@ Public Class DocumentosTests
     End Sub
 
     ' The document on screen passes on to the next one with its button (FUN-ENLACE-C-A): the number
-    ' of the new document is the one the source keeps as its destination (VA2).
+    ' of the new document is the one the source keeps as its destination (VA3).
     Private Shared Function Pasa_Al_Siguiente(F As FR_MANT, Cab As String, Doc As String, Numero As String) As String
         ScreensTests.Paso(F, "Cancelar")
         ScreensTests.Paso(F, "Buscar")
@@ -130,7 +131,7 @@ Public Class DocumentosTests
         F.Tab.SelectedIndex = 1
         F.Boton("ENLACE").Enabled = True ' la licencia lo deja apagado
         ScreensTests.Paso(F, "Boton_Click", F.Boton("ENLACE"), EventArgs.Empty)
-        Return CStr(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT VA2" & Cab & " FROM " & Cab & " WHERE DOC" & Cab & " = @P1 AND NUM" & Cab & " = @P2", Doc, Numero).Tables(0).Rows(0)(0)).Trim
+        Return CStr(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT VA3" & Cab & " FROM " & Cab & " WHERE DOC" & Cab & " = @P1 AND NUM" & Cab & " = @P2", Doc, Numero).Tables(0).Rows(0)(0)).Trim
     End Function
 
     ' A customer order with two lines, made on M-CPC, becomes a delivery note with its button and the
@@ -200,6 +201,89 @@ Public Class DocumentosTests
                 " WHERE DOC" & D(0) & " = @P1 AND NUM" & D(0) & " = @P2", D(2), D(3)).Tables(0).Rows(0)
             Assert.Equal("2 5,5 1 5", String.Join(" ", C(0), CDbl(C(1)), C(2), CDbl(C(3))))
         Next
+    End Sub
+
+    ' A size and colour company (Glo_Tallas, Max_Tallas and the listings' settings as the login sets
+    ' them) with an order of the customer: a shirt, 2 of size 1 and 3 of size 2 at 20 (total 100).
+    Private Shared Function Pedido_De_Tallas(Numero As Integer, Cliente As Integer) As FR_MANT
+        Dim F As FR_MANT = ScreensTests.Abre("M-CAC")
+        Datos.Sql("INSERT INTO MODE (CODMODE, DESMODE, PV1MODE, INVMODE) VALUES ('CAMISA" & Numero & "', 'CAMISA DE ALGODON', 20, 'N')", Comun_Publico.SqlDatos)
+        Datos.Sql("INSERT INTO CDCTC (DOCCDCTC, TIPCDCTC, SERCDCTC, NUMCDCTC, CLICDCTC, FECCDCTC, FEECDCTC, ESTCDCTC, FPACDCTC, AGECDCTC, DIECDCTC) " &
+                  "VALUES ('PED', '0', '', " & Numero & ", " & Cliente & ", '2026-12-01', '2026-12-02', 'P', 1, 1, 1)", Comun_Publico.SqlDatos)
+        Datos.Sql("INSERT INTO DDCTC (DOCDDCTC, TIPDDCTC, SERDDCTC, NUMDDCTC, LINDDCTC, MODDDCTC, COLDDCTC, PREDDCTC, TOTDDCTC, DESDDCTC, " &
+                  String.Join(", ", Enumerable.Range(1, 20).Select(Function(T) "C" & T.ToString("00") & "DDCTC, S" & T.ToString("00") & "DDCTC")) & ") " &
+                  "VALUES ('PED', '0', '', " & Numero & ", 1, 'CAMISA" & Numero & "', '01', 20, 100, 'CAMISA', 2, 0, 3, 0" & String.Concat(Enumerable.Repeat(", 0, 0", 18)) & ")", Comun_Publico.SqlDatos)
+        Comun_Publico.Glo_Tallas = True : Comun_Publico.Max_Tallas = 20
+        Comun_Publico.Carga_Lis()
+        Return F
+    End Function
+
+    ' The delivery note of the customer made from the order: its size line and total (100 + 21 %),
+    ' and the order left served (X).
+    Private Shared Sub Albaran_De_Tallas_Del_Pedido(Numero As Integer, Cliente As Integer)
+        Comun_Publico.Glo_Tallas = False
+        Assert.Equal("121", CStr(CDbl(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT TOTCDCTC FROM CDCTC WHERE DOCCDCTC = 'ALB' AND CLICDCTC = @P1", Cliente).Tables(0).Rows(0)(0))))
+        Assert.Equal("CAMISA" & Numero & " 2 3", String.Join(" ", Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT MODDDCTC, C01DDCTC, C02DDCTC FROM DDCTC INNER JOIN CDCTC ON " &
+            "DOCDDCTC = DOCCDCTC AND TIPDDCTC = TIPCDCTC AND SERDDCTC = SERCDCTC AND NUMDDCTC = NUMCDCTC WHERE DOCCDCTC = 'ALB' AND CLICDCTC = @P1 AND MODDDCTC <> '-'", Cliente).Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(CStr(V)))))
+        Assert.Equal("X", CStr(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT ESTCDCTC FROM CDCTC WHERE DOCCDCTC = 'PED' AND NUMCDCTC = @P1", Numero).Tables(0).Rows(0)(0)))
+    End Sub
+
+    ' On a size and colour company FUN-ENLACE-C-A passes the order on to a delivery note through
+    ' the size and colour link (Enlace_Doc_Sel_Tyc, Enlace_Doc_Tyc).
+    <Fact>
+    Public Sub Pedido_De_Tallas_Pasa_A_Albaran()
+        Using F As FR_MANT = Pedido_De_Tallas(7, 2), M As New Mensajes_Del_Programa
+            F.Procesa_Funcion("(FUN-ENLACE-C-A=CPC|PED|0|CAC|ALB|0|7|7||||||||||||||E||||N||!HOY|0|0|0|A|0||)")
+            Albaran_De_Tallas_Del_Pedido(7, 2)
+            Assert.Equal("Proceso finalizado", String.Join(" ## ", M.Textos))
+        End Using
+    End Sub
+
+    ' The user closes each print screen that a job opens (Abierta: one was opened).
+    Private Class Impresion_Cerrada
+        Implements IDisposable
+        Public Abierta As Boolean
+        Private WithEvents Reloj As New System.Windows.Forms.Timer With {.Interval = 100}
+
+        Public Sub New()
+            Reloj.Start()
+        End Sub
+
+        Private Sub Reloj_Tick(sender As Object, e As EventArgs) Handles Reloj.Tick
+            For Each F In System.Windows.Forms.Application.OpenForms.OfType(Of FR_IMPRIMIR)().ToList()
+                Abierta = True : F.Close()
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Reloj.Dispose()
+        End Sub
+    End Class
+
+    ' FUN-GENALB-TYC serves what the customers' size and colour orders have pending (the models
+    ' kept without stock) in delivery notes, and offers them to print.
+    <Fact>
+    Public Sub Pedidos_De_Tallas_Pendientes_Pasan_A_Albaranes()
+        Using F As FR_MANT = Pedido_De_Tallas(8, 3), M As New Mensajes_Del_Programa, I As New Impresion_Cerrada
+            F.Procesa_Funcion("(FUN-GENALB-TYC=3|3|0|9999|01/01/2000|31/12/2099||ZZZZZZZZZZ||||M)")
+            Albaran_De_Tallas_Del_Pedido(8, 3)
+            Assert.True(I.Abierta)
+            Assert.Equal("Se ha generado 1 líneas de albarán", String.Join(" ## ", M.Textos))
+        End Using
+    End Sub
+
+    ' A link with printing (S) offers the documents it made to print (Imprime_doc_Enlace): a note
+    ' of customer 2 becomes an invoice of the customer.
+    <Fact>
+    Public Sub Enlace_Con_Impresion_Ofrece_Imprimir_Lo_Creado()
+        Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa, I As New Impresion_Cerrada
+            Comun_Publico.Sql_Valores("", "INSERT INTO CAC (DOCCAC, TIPCAC, NUMCAC, CLICAC, FECCAC, ESTCAC, FPACAC, AGECAC, DIECAC) VALUES ('ALB', '0', 990101, 2, @P1, 'P', 1, 1, 1)", Date.Today)
+            Comun_Publico.Sql_Valores("", "INSERT INTO DAC (DOCDAC, TIPDAC, CDCDAC, LINDAC, CODDAC, DESDAC, CANDAC, PREDAC, TOTDAC) VALUES ('ALB', '0', 990101, 1, '0003', 'AGUA MINERAL 1,5 L', 2, 0.65, 1.30)")
+            Dim Factura As String = F.Procesa_Funcion("(FUN-ENLACE-C-A=CAC|ALB|0|CFC|FAC|0|990101|990101||||||||||||||E||||S||!HOY|0|0|0|A|0||)")
+            Assert.True(I.Abierta)
+            Assert.Equal("2", CStr(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT CLICFC FROM CFC WHERE DOCCFC = 'FAC' AND NUMCFC = @P1", Factura).Tables(0).Rows(0)(0)))
+            Assert.Empty(M.Textos)
+        End Using
     End Sub
 
 End Class
