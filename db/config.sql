@@ -513,14 +513,15 @@ INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT,
 -- M-CAC: customer delivery notes, with their lines (grid DAC on the record's tab: CONLIS pairs each
 -- line column with the header field it takes its value from; the LISTXT DAC texts edit a line).
 INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
-  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM, ADGFRM) VALUES
 ('M-CAC', 'Albaranes de clientes', 'CAC', 'albarán', 'albaranes', 1000, 700, 2, 1, 5, 5, 985, 560,
   'M', 'Lista', 'Albarán', 'S', 1, 5, 5, 965, 520,
-  'DOCCAC|TIPCAC|NUMCAC|FECCAC|CLICAC|ESTCAC|TOTCAC', 'Doc.|Tipo|Número|Fecha|Cliente|Estado|Total', '60|50|90|110|80|60|110', 'DOCCAC,TIPCAC,NUMCAC', '1');
+  'DOCCAC|TIPCAC|NUMCAC|FECCAC|CLICAC|ESTCAC|TOTCAC', 'Doc.|Tipo|Número|Fecha|Cliente|Estado|Total', '60|50|90|110|80|60|110', 'DOCCAC,TIPCAC,NUMCAC', '1',
+  '(FUN-ASIGNACION=TOTCAC|(FUN-TOTALESDO1=E|@DOCCAC|@TIPCAC|@NUMCAC))');
 INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT) VALUES
 ('M-CAC', 'DOCCAC', 2, 1, 'Documento (ALB albarán, TIC ticket)', 120, 20, 60, 25, 3, 'A', 'M', 'S', 'ALB', '', ''),
 ('M-CAC', 'TIPCAC', 2, 2, 'Tipo', 250, 20, 40, 25, 1, 'A', 'M', 'S', '0', '', ''),
-('M-CAC', 'NUMCAC', 2, 3, 'Número', 380, 20, 100, 25, 7, 'N', '0', 'S', '', '', ''),
+('M-CAC', 'NUMCAC', 2, 3, 'Número', 380, 20, 100, 25, 7, 'N', '0', 'S', '(FUN-CALCOPERAC=(FUN-CALCULAMAX=CAC|NUMCAC|DOCCAC = ''@DOCCAC'' AND TIPCAC = ''@TIPCAC'')|+|1)', '', ''),
 ('M-CAC', 'FECCAC', 2, 4, 'Fecha', 580, 20, 120, 25, 10, 'F', '', 'S', '!HOY', '', ''),
 ('M-CAC', 'CLICAC', 2, 5, 'Cliente', 120, 55, 80, 25, 6, 'N', '0', 'S', '', '', ''),
 ('M-CAC', 'FPACAC', 2, 6, 'Forma de pago', 380, 55, 60, 25, 4, 'N', '0', 'S', '1', '', ''),
@@ -548,12 +549,20 @@ INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL,
 ('M-CAC', 'L_DIECAC', 2, 8, 660, 55, 115, 25, 'Dir. entrega', 'S'),
 ('M-CAC', 'L_ESTCAC', 2, 9, 20, 90, 95, 25, 'Estado', 'S'),
 ('M-CAC', 'L_TOTCAC', 2, 10, 660, 90, 115, 25, 'Total', 'S');
-INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, ULTLIS) VALUES
+-- A new line takes the next line number (AANLIS), a line is saved with its amount (AAGLIS) and after
+-- it the header totals are recomputed from the lines (ACMLIS; ADGFRM after the header is saved).
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, ULTLIS,
+  AANLIS, AAGLIS, ACMLIS) VALUES
 ('M-CAC', 'DAC', 'DAC', 1, 10, 125, 950, 360, 2,
   'DOCDAC|TIPDAC|CDCDAC|LINDAC|CODDAC|DESDAC|CANDAC|PREDAC|TOTDAC', 'Doc.|Tipo|Número|Línea|Artículo|Descripción|Cantidad|Precio|Importe',
-  '0|0|0|50|120|350|90|100|120', 'DOCDAC|''@DOCCAC''|TIPDAC|''@TIPCAC''|CDCDAC|@NUMCAC', 'LINDAC', 'S', 'TOTDAC');
+  '0|0|0|50|120|350|90|100|120', 'DOCDAC|''@DOCCAC''|TIPDAC|''@TIPCAC''|CDCDAC|@NUMCAC', 'LINDAC', 'S', 'TOTDAC',
+  '(FUN-ASIGNACION=LINDAC|(FUN-CALCOPERAC=(FUN-CALCMAXLIN=DAC|LINDAC)|+|1))', '(FUN-ASIGNACION=TOTDAC|(FUN-CALCOPERAC=@CANDAC|*|@PREDAC))',
+  '(FUN-ASIGNACION=TOTCAC|(FUN-TOTALESDO1=E|@DOCCAC|@TIPCAC|@NUMCAC))');
 INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
   SELECT 'M-CAC', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
+-- The customer is looked up on M-CLI, which sends its CODCLI back into CLICAC (HER-ENV, F12).
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ENLBOT, CAMBOT) VALUES
+('M-CAC', 'CLIENTE', 2, 18, 205, 55, 90, 25, 'Clientes', 'Elegir el cliente en la lista de clientes (F12 lo devuelve)', 'S', 'M-CLI', 'CLICAC|CODCLI');
 
 -- TPV-TAC: the point of sale. Tab 1 the tickets (CAC, document TIC); tab 2 the sale: the families
 -- (grid FAM) and articles (grid ART) to pick from, the ticket's lines (grid DAC), the quantity to sell
@@ -836,6 +845,90 @@ INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS,
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
 ('U-M_TAREAS', 'HER-SAL', 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S'),
 ('U-M_CRONO', 'HER-SAL', 1, 840, 620, 120, 45, 'Salir', 'Volver', 'S');
+
+-- Required key fields: Campos_Ok refuses to save a record whose field is below its minimum value
+-- (MIVTXT; text fields compare as text, so an empty one is below '0').
+UPDATE TXT SET MIVTXT = '0' WHERE (FRMTXT, NOMTXT) IN (('M-ART', 'CODART'), ('M-PAR', 'USUPAR'), ('M-PAR', 'CODPAR'), ('M-CAC', 'DOCCAC'), ('M-CAC', 'TIPCAC'), ('M-CFGTAR', 'USUCFGTAR'), ('M-CFGTAR', 'NOMCFGTAR'));
+UPDATE TXT SET MIVTXT = '1' WHERE (FRMTXT, NOMTXT) IN (('M-CLI', 'CODCLI'), ('M-PRO', 'CODPRO'), ('M-CAC', 'NUMCAC'), ('M-CAC', 'CLICAC'));
+
+-- M-CAC passes a delivery note on to an invoice (FUN-ENLACE-C-A: document, type and number of the note,
+-- customer side E, dated today) and shows the note again, now invoiced.
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-CAC', 'ENLACE', 2, 19, 250, 88, 180, 30, 'A factura', 'Pasar el documento al siguiente (todas sus líneas)', 'S',
+  '(FUN-ENLACE-C-A=CAC|@DOCCAC|@TIPCAC|CFC|FAC|@TIPCAC|@NUMCAC|@NUMCAC||||||||||||||E||||N||!HOY|0|0|0|A|0||)(FUN-REFRES-DAT=)');
+
+-- The other documents are M-CAC's screen on their own tables: customer quotes, orders and invoices
+-- (M-CRC, M-CPC, M-CFC) and the supplier's (M-CRP, M-CPP, M-CAP, M-CFP: PRO for CLI, CDP for CDC,
+-- side R). Each but the invoices has the button that passes it on to the next document.
+CREATE TEMPORARY TABLE DOCUMENTOS (PANTALLA VARCHAR(10), CAB CHAR(3), DET CHAR(3), TER CHAR(3), ENL CHAR(3), EOR CHAR(1),
+  DOC CHAR(3), TITULO VARCHAR(50), FI1 VARCHAR(20), FI2 VARCHAR(20), SIGCAB CHAR(3), SIGDOC CHAR(3), SIGTXT VARCHAR(20));
+INSERT INTO DOCUMENTOS VALUES
+('M-CRC', 'CRC', 'DRC', 'CLI', 'CDC', 'E', 'PRE', 'Presupuestos de clientes', 'presupuesto', 'presupuestos', 'CPC', 'PED', 'A pedido'),
+('M-CPC', 'CPC', 'DPC', 'CLI', 'CDC', 'E', 'PED', 'Pedidos de clientes', 'pedido', 'pedidos', 'CAC', 'ALB', 'A albarán'),
+('M-CFC', 'CFC', 'DFC', 'CLI', 'CDC', 'E', 'FAC', 'Facturas de clientes', 'factura', 'facturas', '', '', ''),
+('M-CRP', 'CRP', 'DRP', 'PRO', 'CDP', 'R', 'PRE', 'Presupuestos de proveedores', 'presupuesto', 'presupuestos', 'CPP', 'PED', 'A pedido'),
+('M-CPP', 'CPP', 'DPP', 'PRO', 'CDP', 'R', 'PED', 'Pedidos a proveedores', 'pedido', 'pedidos', 'CAP', 'ALB', 'A albarán'),
+('M-CAP', 'CAP', 'DAP', 'PRO', 'CDP', 'R', 'ALB', 'Albaranes de proveedores', 'albarán', 'albaranes', 'CFP', 'FAC', 'A factura'),
+('M-CFP', 'CFP', 'DFP', 'PRO', 'CDP', 'R', 'FAC', 'Facturas de proveedores', 'factura', 'facturas', '', '', '');
+DELIMITER //
+CREATE FUNCTION DOC_TEXTO(X TEXT, D_CAB CHAR(3), D_DET CHAR(3), D_TER CHAR(3), D_ENL CHAR(3), D_EOR CHAR(1)) RETURNS TEXT DETERMINISTIC
+  RETURN REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(X,
+    'CLICAC', CONCAT(D_TER, D_CAB)), 'CDCDAC', CONCAT(D_ENL, D_DET)), 'CODCLI', CONCAT('COD', D_TER)), 'M-CLI', CONCAT('M-', D_TER)),
+    'CAC', D_CAB), 'DAC', D_DET), 'E|@', CONCAT(D_EOR, '|@')), '||E||', CONCAT('||', D_EOR, '||')),
+    'Clientes', IF(D_TER = 'CLI', 'Clientes', 'Proveedores')), 'Cliente', IF(D_TER = 'CLI', 'Cliente', 'Proveedor'))//
+DELIMITER ;
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM, ADGFRM)
+  SELECT D.PANTALLA, D.TITULO, D.CAB, D.FI1, D.FI2, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+    TIPFRM, T00FRM, CONCAT(UPPER(LEFT(D.FI1, 1)), SUBSTRING(D.FI1, 2)), LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM,
+    DOC_TEXTO(SELFRM, D.CAB, D.DET, D.TER, D.ENL, D.EOR), DOC_TEXTO(NSEFRM, D.CAB, D.DET, D.TER, D.ENL, D.EOR), TSEFRM,
+    DOC_TEXTO(CORFRM, D.CAB, D.DET, D.TER, D.ENL, D.EOR), POSFRM, DOC_TEXTO(ADGFRM, D.CAB, D.DET, D.TER, D.ENL, D.EOR)
+  FROM FRM, DOCUMENTOS D WHERE NOMFRM = 'M-CAC';
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT, MIVTXT)
+  SELECT D.PANTALLA, DOC_TEXTO(NOMTXT, D.CAB, D.DET, D.TER, D.ENL, D.EOR), TABTXT, ORDTXT,
+    IF(NOMTXT = 'DOCCAC', CONCAT('Documento (', D.DOC, ')'), DOC_TEXTO(TXTTXT, D.CAB, D.DET, D.TER, D.ENL, D.EOR)),
+    POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT,
+    IF(NOMTXT = 'DOCCAC', D.DOC, DOC_TEXTO(DEFTXT, D.CAB, D.DET, D.TER, D.ENL, D.EOR)), DOC_TEXTO(LISTXT, D.CAB, D.DET, D.TER, D.ENL, D.EOR), VISTXT, MIVTXT
+  FROM TXT, DOCUMENTOS D WHERE FRMTXT = 'M-CAC';
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL)
+  SELECT D.PANTALLA, DOC_TEXTO(NOMLBL, D.CAB, D.DET, D.TER, D.ENL, D.EOR), TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL,
+    DOC_TEXTO(TXTLBL, D.CAB, D.DET, D.TER, D.ENL, D.EOR), CARLBL
+  FROM LBL, DOCUMENTOS D WHERE FRMLBL = 'M-CAC';
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, ULTLIS,
+  AANLIS, AAGLIS, ACMLIS)
+  SELECT D.PANTALLA, D.DET, D.DET, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, DOC_TEXTO(SELLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR),
+    NSELIS, TSELIS, DOC_TEXTO(CONLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR), DOC_TEXTO(CORLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR), CARLIS,
+    DOC_TEXTO(ULTLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR), DOC_TEXTO(AANLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR),
+    DOC_TEXTO(AAGLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR), DOC_TEXTO(ACMLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR)
+  FROM LIS, DOCUMENTOS D WHERE FRMLIS = 'M-CAC';
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT, ENLBOT, CAMBOT, ACCBOT)
+  SELECT D.PANTALLA, IF(NOMBOT = 'CLIENTE' AND D.TER = 'PRO', 'PROVEEDOR', NOMBOT), TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT,
+    IF(NOMBOT = 'ENLACE', D.SIGTXT, DOC_TEXTO(TXTBOT, D.CAB, D.DET, D.TER, D.ENL, D.EOR)), DOC_TEXTO(DEFBOT, D.CAB, D.DET, D.TER, D.ENL, D.EOR),
+    CARBOT, FNOBOT, FTABOT, DOC_TEXTO(ENLBOT, D.CAB, D.DET, D.TER, D.ENL, D.EOR), DOC_TEXTO(CAMBOT, D.CAB, D.DET, D.TER, D.ENL, D.EOR),
+    REPLACE(DOC_TEXTO(ACCBOT, D.CAB, D.DET, D.TER, D.ENL, D.EOR), 'CFC|FAC', CONCAT(D.SIGCAB, '|', D.SIGDOC))
+  FROM BOT, DOCUMENTOS D WHERE FRMBOT = 'M-CAC' AND (NOMBOT <> 'ENLACE' OR D.SIGCAB <> '');
+DROP FUNCTION DOC_TEXTO;
+
+-- The main screen opens them.
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT)
+  SELECT 'PRINCIPAL', CONCAT('DOC-', CAB), 30 + FIND_IN_SET(CAB, 'CRC,CPC,CFC,CRP,CPP,CAP,CFP'),
+    ELT(IF(TER = 'CLI', FIND_IN_SET(CAB, 'CRC,CPC,CFC'), FIND_IN_SET(CAB, 'CRP,CPP,CAP,CFP')), 60, 270, 520, 730), IF(TER = 'CLI', 485, 545),
+    190, 45, TITULO, TITULO, PANTALLA, 'S'
+  FROM DOCUMENTOS;
+
+-- The key columns of the documents' tables.
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
+('DRC', 'Líneas de presupuestos de clientes', 'DOCDRC,TIPDRC,CDCDRC,LINDRC'),
+('CRP', 'Presupuestos de proveedores', 'DOCCRP,TIPCRP,NUMCRP'),
+('DRP', 'Líneas de presupuestos de proveedores', 'DOCDRP,TIPDRP,CDPDRP,LINDRP'),
+('CAP', 'Albaranes de proveedores', 'DOCCAP,TIPCAP,NUMCAP'),
+('DAP', 'Líneas de albaranes de proveedores', 'DOCDAP,TIPDAP,CDPDAP,LINDAP'),
+('CFP', 'Facturas de proveedores', 'DOCCFP,TIPCFP,NUMCFP'),
+('DFP', 'Líneas de facturas de proveedores', 'DOCDFP,TIPDFP,CDPDFP,LINDFP'),
+('CDCTC', 'Documentos de clientes de tallas y colores', 'DOCCDCTC,TIPCDCTC,SERCDCTC,NUMCDCTC'),
+('DDCTC', 'Líneas de documentos de clientes de tallas y colores', 'DOCDDCTC,TIPDDCTC,SERDDCTC,NUMDDCTC,LINDDCTC'),
+('CDPTC', 'Documentos de proveedores de tallas y colores', 'DOCCDPTC,TIPCDPTC,SERCDPTC,NUMCDPTC'),
+('DDPTC', 'Líneas de documentos de proveedores de tallas y colores', 'DOCDDPTC,TIPDDPTC,SERDDPTC,NUMDDPTC,LINDDPTC');
 
 -- M-STO: stock counts, supplier delivery notes of series STOCK (FR_MANT reads SRECAP: STOCK puts
 -- the counted quantities in CANDAP, any other series in CANACTDAP). Their lines (grid DAP) come from
