@@ -1,6 +1,6 @@
 ''' <summary>
-''' Data of FormattableTextBoxColumn.SetCellFormat: the cell being painted and what the handler
-''' asks for it (brushes, font, whether base drawing runs and which of them to dispose).
+''' Datos de FormattableTextBoxColumn.SetCellFormat: la celda que se pinta y lo que el manejador
+''' pide para ella (brochas, fuente, si se hace el dibujo base y cuáles de ellas se liberan).
 ''' </summary>
 Public Delegate Sub FormatCellEventHandler(ByVal sender As Object, ByVal e As DataGridFormatCellEventArgs)
 

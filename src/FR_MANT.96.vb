@@ -2,10 +2,10 @@ Partial Public Class FR_MANT
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Second group of scripted FUN- instructions: secondary lists and their lines, the main
-    ''' list, tabs, texts and the screens a script opens. Same contract as Procesa_Funcion_01:
-    ''' Funcion is the 11-character name with its "=", Parametros the text after it, and an
-    ''' unknown name only clears Funcion_Procesada.
+    ''' Segundo grupo de instrucciones FUN- de los guiones: listas secundarias y sus líneas, la lista
+    ''' principal, pestañas, textos y las pantallas que abre un guion. Igual que Procesa_Funcion_01:
+    ''' Funcion es el nombre de 11 caracteres con su "=", Parametros el texto que le sigue, y un
+    ''' nombre desconocido sólo pone a False Funcion_Procesada.
     ''' </summary>
     Private Function Procesa_Funcion_02(ByVal LParametros_Llamada As String, ByVal Parametros As String, ByVal Funcion As String, ByRef Funcion_Procesada As Boolean) As String
 
@@ -16,7 +16,7 @@ Partial Public Class FR_MANT
         Dim LTexto1 As MiTextbox
         Dim LValor As Object
 
-        ' Every matched Case counts as handled; only Case Else clears it.
+        ' Todo Case que coincide cuenta como procesado; sólo Case Else lo pone a False.
         Funcion_Procesada = True
 
         LFuncion = ""
@@ -56,7 +56,7 @@ Partial Public Class FR_MANT
             '   FUN-GRABALINEA=DAC   Graba la línea actual de una lista secundaria
             Case "GRABALINEA="
 
-                ' Saved the way Graba_Grids saves a pending line: only a valid line is written.
+                ' Se graba como Graba_Grids graba una línea pendiente: sólo se escribe una línea válida.
                 LPos_Grid = Gi(Traduce_Campos(Parametros, False))
                 If Linea_ok(LPos_Grid) Then Graba_Detalle(LPos_Grid, True, True)
 
@@ -85,9 +85,9 @@ Partial Public Class FR_MANT
             '   FUN-ACTU-LIS-C=CAC|ESTCAC = 'P' AND ...   Actualiza la lista con esas condiciones
             Case "ACTU-LIS-C="
 
-                ' The first field names the list. A secondary list is refreshed with the
-                ' condition in place of its own, any other name is the main list, whose search
-                ' is replaced by the condition.
+                ' El primer campo nombra la lista. Una lista secundaria se actualiza con la
+                ' condición en lugar de la suya; cualquier otro nombre es la lista principal, cuya búsqueda
+                ' pasa a ser la condición.
                 LCampos = Get_Campos(Traduce_Campos(Parametros, False))
 
                 If Gi.Contains(LCampos(1)) Then
@@ -104,7 +104,7 @@ Partial Public Class FR_MANT
             '   FUN-REFRES-DAT=      Refresca los datos de la pantalla (NO-LISTAS: sin las listas)
             Case "REFRES-DAT="
 
-                ' Nothing is reread while a record is being added or changed.
+                ' No se vuelve a leer nada mientras se da de alta o se modifica un registro.
                 If Es_Alta Or Es_Modi Then GoTo Salir_Funcion
 
                 If Hay_Lista Then Aceptar("", "", "")
@@ -124,8 +124,8 @@ Partial Public Class FR_MANT
             '   proveedores por las palabras de su descripción o nombre
             Case "BUSCAR-PAL=", "BUSCAR-PCL=", "BUSCAR-PPL="
 
-                ' The words go into the description (articles) or the name (customers,
-                ' suppliers) as a pattern, and the screen's own search runs with it.
+                ' Las palabras van a la descripción (artículos) o al nombre (clientes,
+                ' proveedores) como patrón, y la búsqueda de la propia pantalla se hace con él.
                 If Funcion = "BUSCAR-PAL=" Then LCadena = "DES" & Fic Else LCadena = "NOM" & Fic
 
                 Buscar()
@@ -155,7 +155,7 @@ Partial Public Class FR_MANT
                 LPos_Grid = Val(LCampos(1))
 
                 If Tabs > 0 AndAlso LPos_Grid >= 1 AndAlso LPos_Grid <= Tab.TabPages.Count Then
-                    ' TabOcultos keeps the hidden tabs as "|n|", which the tab painting reads.
+                    ' TabOcultos guarda las pestañas ocultas como "|n|", que lee el pintado de las pestañas.
                     TabOcultos = Replace(TabOcultos, "|" & LPos_Grid & "|", "")
                     If LCampos(2) = "NO" Then
                         TabOcultos = TabOcultos & "|" & LPos_Grid & "|"
@@ -173,14 +173,14 @@ Partial Public Class FR_MANT
 
                 If Existe_Texto(LCadena) Then
                     LTexto1 = Texto(LCadena)
-                    ' A text on another tab can only take the focus once its tab is shown.
+                    ' Un texto de otra pestaña sólo puede tomar el foco cuando se muestra su pestaña.
                     If Tabs > 0 AndAlso (Tab_Act() <> Campos_Tab(LTexto1.Caption) - 1 And Campos_Tab(LTexto1.Caption) <> 0) Then
                         Tab.SelectedIndex = Campos_Tab(LTexto1.Caption) - 1
                     End If
                     LTexto1.Focus()
                     Ultimo_Txt_Clickeado = LTexto1.Nombre
-                    ' The focus set here is kept: the screen's default focus and the move to the
-                    ' next text after Enter both leave it alone.
+                    ' El foco que se pone aquí se mantiene: ni el foco por defecto de la pantalla ni el paso al
+                    ' texto siguiente tras Intro lo cambian.
                     Ha_Enfocado_Txt_En_Acciones = True
                     Ha_Enfocado_Txt_En_Txt_Acd = True
                 End If
@@ -210,7 +210,7 @@ Partial Public Class FR_MANT
             '   FUN-COMACT-CUA=@TEXTODELCUADRO   Activa el cuadro del texto según lo esté el texto
             Case "COMACT-CUA="
 
-                ' The argument names the text, so its @ or # is dropped rather than translated.
+                ' El argumento nombra el texto, así que su @ o # se quita en lugar de traducirse.
                 LCadena = Replace(Replace(Parametros, "@", ""), "#", "")
                 If Existe_Texto(LCadena) Then Enable_Cuadro(Texto(LCadena))
 
@@ -223,9 +223,9 @@ Partial Public Class FR_MANT
             '   FUN-ABRE-PANTA=M-ART|(ACCIONES)|SI|MODAL   Abre una pantalla y le pasa las acciones
             Case "ABRE-PANTA="
 
-                ' Field 3 SI loads the screen again even if it is kept in memory; field 4 MODAL
-                ' waits until it is closed. As with a button link, the actions are translated
-                ' here, so @ and ! name this screen's data, and run in the opened screen.
+                ' El campo 3 SI vuelve a cargar la pantalla aunque esté guardada en memoria; el campo 4 MODAL
+                ' espera a que se cierre. Como en el enlace de un botón, las acciones se traducen
+                ' aquí, así que @ y ! nombran los datos de esta pantalla, y se ejecutan en la pantalla abierta.
                 LCampos = Get_Campos(Parametros)
                 ReDim Preserve LCampos(4)
 
@@ -239,8 +239,8 @@ Partial Public Class FR_MANT
             '   pantalla que abrió ésta (la que se está ejecutando)
             Case "PREP-ENVIO="
 
-                ' The same set-up the screen makes when it is opened with Comm_Envio: it can
-                ' send once there are at least five fields.
+                ' La misma preparación que hace la pantalla cuando se abre con Comm_Envio: puede
+                ' enviar cuando hay al menos cinco campos.
                 Loc_Envio = Traduce_Campos(Parametros, False)
                 Enviable = UBound(Get_Campos(Loc_Envio)) >= 5
                 If Existe_Boton("HER-ENV") Then Boton("HER-ENV").Enabled = Enviable

@@ -2,10 +2,10 @@ Partial Public Class FR_MANT
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Third group of scripted FUN- instructions: messages and questions, conditions that pick
-    ''' which actions run, and the functions that compute a value (numbers, dates, texts). Same
-    ''' contract as Procesa_Funcion_01. Each argument is evaluated with Procesa_Funcion, so it may
-    ''' be a literal, a screen text (@), a variable (!) or another FUN- instruction.
+    ''' Tercer grupo de instrucciones FUN- de los guiones: mensajes y preguntas, condiciones que eligen
+    ''' qué acciones se ejecutan, y las funciones que calculan un valor (números, fechas, textos). Igual
+    ''' que Procesa_Funcion_01. Cada argumento se evalúa con Procesa_Funcion, así que puede
+    ''' ser un literal, un texto de la pantalla (@), una variable (!) u otra instrucción FUN-.
     ''' </summary>
     Private Function Procesa_Funcion_03(ByVal LParametros_Llamada As String, ByVal Parametros As String, ByVal Funcion As String, ByRef Funcion_Procesada As Boolean) As String
 
@@ -22,7 +22,7 @@ Partial Public Class FR_MANT
         Dim LTabla As String
         Dim LTitulo As String
 
-        ' Every matched Case counts as handled; only Case Else clears it.
+        ' Todo Case que coincide cuenta como procesado; sólo Case Else lo pone a False.
         Funcion_Procesada = True
 
         LFuncion = ""
@@ -41,7 +41,7 @@ Partial Public Class FR_MANT
                 LCampos = Get_Campos(Parametros)
                 ReDim Preserve LCampos(3)
 
-                ' While a task runs nobody can answer, so the default answer is taken.
+                ' Mientras se ejecuta una tarea nadie puede contestar, así que se toma la respuesta por defecto.
                 LSi = (Funcion = "MENSAJE-NS=")
                 If Not Ejecutando_Tarea Then
                     LCadena = Procesa_Funcion(LCampos(1))
@@ -87,8 +87,8 @@ Partial Public Class FR_MANT
             '   FUN-SIMODIFLIN=(ACCIONES)   Si la línea que se graba es una modificación
             Case "SINUEVALIN=", "SIMODIFLIN="
 
-                ' Graba_Detalle sets Nueva_Linea from the grid's insert state before its AAG
-                ' actions run, which is where these are written.
+                ' Graba_Detalle pone Nueva_Linea según el estado de alta de la lista antes de ejecutar sus
+                ' acciones AAG, que es donde se escriben éstas.
                 If Nueva_Linea = (Funcion = "SINUEVALIN=") Then LFuncion = Procesa_Acciones(Parametros)
 
             '   FUN-FECHA-ESOK=@FECHA|01/01/2002|31/12/2008   SI si la fecha está entre las dos
@@ -114,7 +114,7 @@ Partial Public Class FR_MANT
                 LCadena = Trim(Procesa_Funcion(Parametros))
                 If Nada(LCadena, True) Then GoTo Salir_Funcion
 
-                ' The warning is the file's AVI column, shown as for a blocked customer.
+                ' El aviso es la columna AVI del fichero, y se muestra como el de un cliente bloqueado.
                 If Funcion = "AVISOS-CLI=" Then
                     LDs = Datos.Get_Cli(LExiste, LCadena, "*", False)
                     LTabla = "CLI"
@@ -175,8 +175,8 @@ Partial Public Class FR_MANT
                 ReDim Preserve LCampos(3)
                 If Nada(LCampos(3), False) Then LCampos(3) = "DATO"
 
-                ' The prompt is opened modally with a send back to this screen into
-                ' Comm_UCFGACC, the way the actions console returns its text.
+                ' La pantalla de petición se abre modal con un envío de vuelta a esta pantalla en
+                ' Comm_UCFGACC, como devuelve su texto la consola de acciones.
                 LFecha = Comm_UCFGACC
                 Comm_UCFGACC = ""
                 Comm_Pantalla = LCampos(1)
@@ -185,7 +185,7 @@ Partial Public Class FR_MANT
 
                 Abre_Form(LCampos(1), True, True)
 
-                ' A send that this screen has not taken yet is read here.
+                ' Un envío que esta pantalla aún no ha recogido se lee aquí.
                 LCampos = Get_Campos(Cadena(Comm_Envio))
                 If UBound(LCampos) >= 5 AndAlso LCampos(1) = Pantalla AndAlso LCampos(3) = "1" Then
                     Comm_UCFGACC = Replace(LCampos(5), "\|", "|")
@@ -220,7 +220,7 @@ Partial Public Class FR_MANT
                         Case "*"
                             LNumero = LNumero * LOperando
                         Case "/"
-                            ' As in Calcula_Simple, dividing by zero gives 0.
+                            ' Como en Calcula_Simple, dividir entre cero da 0.
                             If LOperando = 0 Then LNumero = 0 Else LNumero = LNumero / LOperando
                     End Select
                 Next
@@ -316,8 +316,8 @@ Salir_Funcion:
     End Function
 
     ''' <summary>
-    ''' Shows a script message. "#" symbols are translated as in FUN-ASIGNACION. While a task is
-    ''' running the message goes to the debug log only, so no box stops the run.
+    ''' Muestra un mensaje de un guion. Los símbolos "#" se traducen como en FUN-ASIGNACION. Mientras
+    ''' se ejecuta una tarea el mensaje sólo va a la depuración, para que ninguna ventana la pare.
     ''' </summary>
     Private Sub Mensaje_Funcion(ByVal Mensaje As String)
 

@@ -2,10 +2,10 @@ Partial Public Class FR_MANT
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Fourth group of scripted FUN- instructions: SQL and data. The SQL an instruction carries is
-    ''' the screen designer's and is run as written, after its @ and ! references are translated.
-    ''' Also loops over data, reading and writing records, filters, configuration, files,
-    ''' external programs and transfers. Same contract as Procesa_Funcion_01.
+    ''' Cuarto grupo de instrucciones FUN- de los guiones: SQL y datos. La SQL que lleva una instrucción es
+    ''' la del diseñador de la pantalla y se ejecuta tal cual, tras traducir sus referencias @ y !.
+    ''' También los bucles sobre datos, la lectura y escritura de registros, filtros, configuración, ficheros,
+    ''' programas externos y trasvases. Igual que Procesa_Funcion_01.
     ''' </summary>
     Private Function Procesa_Funcion_04(ByVal LParametros_Llamada As String, ByVal Parametros As String, ByVal Funcion As String, ByRef Funcion_Procesada As Boolean) As String
 
@@ -20,7 +20,7 @@ Partial Public Class FR_MANT
         Dim LOk As Boolean
         Dim LValor As Object
 
-        ' Every matched Case counts as handled; only Case Else clears it.
+        ' Todo Case que coincide cuenta como procesado; sólo Case Else lo pone a False.
         Funcion_Procesada = True
 
         LFuncion = ""
@@ -71,8 +71,8 @@ Partial Public Class FR_MANT
             '   Escribe en esos campos del fichero lo que tienen esos textos, en orden
             Case "LEER-REGIS=", "GRAB-REGIS="
 
-                ' Parts are file;fields;condition;texts. Fields may be split by | or by commas,
-                ' and with only three parts the condition is the last field of the second part.
+                ' Las partes son fichero;campos;condición;textos. Los campos pueden ir separados por | o por comas,
+                ' y con sólo tres partes la condición es el último campo de la segunda parte.
                 LPartes = Split(Parametros, ";")
                 If UBound(LPartes) < 2 Then
                     MsgBox("Error en la instrucción: " & LParametros_Llamada, MsgBoxStyle.SystemModal + MsgBoxStyle.Critical)
@@ -97,14 +97,14 @@ Partial Public Class FR_MANT
                         If Existe_Texto(LDestinos(LPos_Grid)) Then
                             Asigna_y_Edita(Texto(LDestinos(LPos_Grid)), LValor)
                         Else
-                            ' Variables (#T-01, #N-01, #D-...) go through the assignment itself.
+                            ' Las variables (#T-01, #N-01, #D-...) pasan por la propia asignación.
                             Procesa_Funcion("(FUN-ASIGNACION=" & LDestinos(LPos_Grid) & "|" & Cadena(LValor) & ")")
                         End If
                     Next
 
                 Else
 
-                    ' An existing record is changed; otherwise a new one is added.
+                    ' Un registro que existe se modifica; si no, se da de alta uno nuevo.
                     If LDs.Tables(0).Rows.Count > 0 Then
                         LFila = LDs.Tables(0).Rows(0)
                         LCadena = "M"
@@ -114,7 +114,7 @@ Partial Public Class FR_MANT
                     End If
 
                     For LPos_Grid = 1 To Math.Min(UBound(LCampos), UBound(LDestinos))
-                        ' A screen text gives its text; #T-01 and the like give the variable.
+                        ' Un texto de la pantalla da su texto; #T-01 y los demás dan la variable.
                         If Existe_Texto(LDestinos(LPos_Grid)) Then
                             LValor = Texto(LDestinos(LPos_Grid)).Text
                         Else
@@ -136,16 +136,16 @@ Partial Public Class FR_MANT
             '   FUN-GRABA-FILA=      Graba la fila de un bucle (FUN-BUCLEDATOS)
             Case "GRABA-FILA="
 
-                ' In a loop inside another loop the current row is the inner one.
+                ' En un bucle dentro de otro, la fila actual es la del bucle de dentro.
                 If Fila_Comu2 IsNot Nothing Then LFila = Fila_Comu2 Else LFila = Fila_Comun
                 If LFila IsNot Nothing Then Graba(LFila.Table.TableName, LFila, "M", Cnn)
 
             '   FUN-BUCLEDATOS=SELECT * FROM CLI|(ACCIONES)   Ejecuta las acciones para cada fila
             Case "BUCLEDATOS="
 
-                ' The selection may be a query, LISTA (the common data) or a table of the common
-                ' data; the actions read each row through !D-. A loop started inside another
-                ' one keeps its row apart, so both rows can be read.
+                ' La selección puede ser una consulta, LISTA (los datos comunes) o una tabla de los datos
+                ' comunes; las acciones leen cada fila con !D-. Un bucle que empieza dentro de otro
+                ' guarda su fila aparte, así que se pueden leer las dos filas.
                 LCampos = Get_Campos(Parametros)
                 ReDim Preserve LCampos(2)
                 LCadena = Traduce_Campos(Cadena(LCampos(1)), False)
@@ -167,8 +167,8 @@ Partial Public Class FR_MANT
 
                 For LPos_Grid = 2 To UBound(LCampos) - 2 Step 3
                     LCadena = LCampos(LPos_Grid)
-                    ' A listing names the field as {TABLE.FIELD}, the table being the code that
-                    ' ends the field name (CODCLI is {CLI.CODCLI}).
+                    ' Un listado nombra el campo como {TABLA.CAMPO}, y la tabla es el código con el que
+                    ' acaba el nombre del campo (CODCLI es {CLI.CODCLI}).
                     If LCampos(1) = "S" And InStr(LCadena, "{") = 0 Then LCadena = "{" & Mid(LCadena, 4) & "." & LCadena & "}"
                     LFuncion = LFuncion & Construct(Procesa_Funcion(LCampos(LPos_Grid + 1)), LCadena, LCampos(LPos_Grid + 2), LCampos(1) = "S")
                 Next
@@ -234,7 +234,7 @@ Partial Public Class FR_MANT
             '   FUN-RECALC-PRE=FECHAINI|FECHAFIN|...   Recalcula los precios de esas fechas
             Case "RECALC-PRE="
 
-                ' All articles, as the demo data load recalculates them.
+                ' Todos los artículos, como los recalcula la carga de los datos de demostración.
                 LCampos = Get_Campos(Parametros)
                 ReDim Preserve LCampos(2)
                 Version7.Recalcula_Precios(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), "", "", IdPantalla)
@@ -457,8 +457,8 @@ Salir_Funcion:
     End Function
 
     ''' <summary>
-    ''' The SQL of an instruction with its @ and ! references and any FUN- inside it replaced by
-    ''' their values.
+    ''' La SQL de una instrucción con sus referencias @ y ! y las FUN- que lleve dentro cambiadas por
+    ''' sus valores.
     ''' </summary>
     Private Function Sql_Funcion(ByVal Instruccion As String) As String
 

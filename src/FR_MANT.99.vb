@@ -2,8 +2,8 @@ Partial Public Class FR_MANT
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Fifth group of scripted FUN- instructions: documents, printing, e-mail and collections or
-    ''' payments. Same contract as Procesa_Funcion_01.
+    ''' Quinto grupo de instrucciones FUN- de los guiones: documentos, impresión, correo y cobros o
+    ''' pagos. Igual que Procesa_Funcion_01.
     ''' </summary>
     Private Function Procesa_Funcion_05(ByVal LParametros_Llamada As String, ByVal Parametros As String, ByVal Funcion As String, ByRef Funcion_Procesada As Boolean) As String
 
@@ -21,7 +21,7 @@ Partial Public Class FR_MANT
         Dim LFila As DataRow
         Dim LOk As Boolean
 
-        ' Every matched Case counts as handled; only Case Else clears it.
+        ' Todo Case que coincide cuenta como procesado; sólo Case Else lo pone a False.
         Funcion_Procesada = True
 
         LFuncion = ""
@@ -36,15 +36,15 @@ Partial Public Class FR_MANT
                 LCampos = Get_Campos(Parametros)
                 ReDim Preserve LCampos(4)
                 If Funcion = "IMPRIMIR--=" Then
-                    ' The record's own listing, as the print button HER-IM1 prints it.
+                    ' El listado propio del registro, como lo imprime el botón de imprimir HER-IM1.
                     LListado = Fic & "_010.RPT"
                 Else
                     LListado = Traduce_Campos(Cadena(LCampos(1)), False)
                     LCampos(1) = LCampos(2)
                 End If
 
-                ' REGACT is the record on screen. Any other condition (a FUN-CONSTRUYE- for a
-                ' listing, say) is in the listing's form and is also turned into SQL.
+                ' REGACT es el registro de la pantalla. Cualquier otra condición (una FUN-CONSTRUYE- para un
+                ' listado, por ejemplo) viene en la forma del listado y también se pasa a SQL.
                 If Cadena(LCampos(1)) = "REGACT" Then
                     Condicion_Clave(True, LCond_Crystal, LCond_Sql, LNada, False)
                     If Nada(LCond_Sql, False) Then GoTo Salir_Funcion
@@ -77,8 +77,8 @@ Partial Public Class FR_MANT
                 LIni = Set_Fic_Det(LCampos(2), LCampos(1))
                 LFin = Set_Fic_Det(LCampos(6), LCampos(5))
 
-                ' The copied lines go after the lines the target document already has. The
-                ' header number is CDC… in customer files and CDP… in supplier files.
+                ' Las líneas copiadas van tras las que ya tiene el documento de destino. El
+                ' número de cabecera es CDC… en los ficheros de clientes y CDP… en los de proveedores.
                 LCampo_Num = If(LCampos(5) = "R", "CDP", "CDC") & LFin
                 LDs = Sel_Valores("", "SELECT MAX(LIN" & LFin & ") FROM " & LFin & " WHERE DOC" & LFin & " = @P1 AND TIP" & LFin & " = @P2 AND " & LCampo_Num & " = @P3", LCampos(6), LCampos(7), Valor(LCampos(8)))
                 If LDs.Tables.Count = 0 Then GoTo Salir_Funcion
@@ -118,8 +118,8 @@ Partial Public Class FR_MANT
                 LCampos = Get_Campos(Parametros)
                 ReDim Preserve LCampos(8)
 
-                ' The copy address (EMACOPIA) receives it too. The company's mail address
-                ' and SMTP server send it, as the other mails of the program.
+                ' La dirección de copia (EMACOPIA) también lo recibe. Lo envían la dirección de correo
+                ' y el servidor SMTP de la empresa, como los demás correos del programa.
                 LListado = Cadena(LCampos(3))
                 If Not Nada(LCampos(5), False) Then LListado = LListado & ";" & Cadena(LCampos(5))
 

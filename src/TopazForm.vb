@@ -219,8 +219,8 @@ Public Class TopazForm
     End Sub
 
     Private Sub TopazForm_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
-        ' Joined for this system: the picture is read and written by System.Drawing, which takes the
-        ' path as it is (a "\" is no separator on Linux).
+        ' Unido para este sistema: la imagen se lee y se escribe con System.Drawing, que toma la
+        ' ruta tal cual ("\" no separa en Linux).
         Fichero_Firma = IO.Path.Combine(WsofysPath, "FIRMA.JPG")
         ' Deletes any earlier file so the existence checks in FormClosing reflect only this
         ' session. A missing file raises no error here.
