@@ -23,8 +23,10 @@ Partial Public Class FR_INICIO
         Application.DoEvents()
     End Sub
 
+    ' VEI.A_RUTVEI (ASOVEX): la versión 453 la quita y pone en su lugar A_RULVEI...A_RUDVEI, CHAR(2).
+    ' Ningún paso entre la 139, que crea VEI, y la 453 la añade; de ellos faltaban los de 408 a 415.
     Public Sub Version_408_409()
-        Paso_Version(3)
+        If Empresa("ASOVEX") Then Paso_Version(3, "ALTER TABLE VEI ADD A_RUTVEI CHAR(2)") Else Paso_Version(3)
     End Sub
 
     Public Sub Version_409_410()
@@ -133,8 +135,15 @@ Partial Public Class FR_INICIO
         Paso_Version(3)
     End Sub
 
+    ' Columnas que usa el programa y que ningún otro paso añade: BAL, WCFADPC y DPCPREP se crean en las
+    ' versiones 764, 779 y 978 sin ellas, y después sólo faltaba este paso. PESBAL (pesaje U-PESBAL) y
+    ' ULTTICBAL (tickets de Dibal), las de WCFADPC (fabricación de pedidos) y CA1DPCPREP y PE1DPCPREP
+    ' (índice I_DPCPREP_ART de Tipos_Datos_Indices).
     Public Sub Version_1149_1150()
-        Paso_Version(4)
+        Paso_Version(4, "ALTER TABLE BAL ADD PESBAL DECIMAL", "ALTER TABLE BAL ADD ULTTICBAL VARCHAR(50)",
+                     "ALTER TABLE WCFADPC ADD PESWCFADPC DECIMAL", "ALTER TABLE WCFADPC ADD VOLWCFADPC DECIMAL",
+                     "ALTER TABLE WCFADPC ADD TOTWCFADPC DECIMAL", "ALTER TABLE WCFADPC ADD SELWCFADPC CHAR(1)",
+                     "ALTER TABLE DPCPREP ADD CA1DPCPREP DECIMAL", "ALTER TABLE DPCPREP ADD PE1DPCPREP DECIMAL")
     End Sub
 
 End Class
