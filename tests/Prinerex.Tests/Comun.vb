@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports Prinerex
 
-' Shared by the tests that run the program's jobs (ImpresionTests, DispositivosTests, ExternosTests).
+' Shared by the tests that run the program's jobs.
 
 ''' <summary>The text of each message box the program shows while it lives; each box is closed at once.</summary>
 Friend Class Mensajes_Del_Programa
@@ -21,6 +21,37 @@ Friend Class Mensajes_Del_Programa
                 Textos.Add(CStr(F.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F)))
                 F.Close()
             End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Reloj.Dispose()
+    End Sub
+End Class
+
+''' <summary>
+''' Answers the program's input boxes while it lives: Pares are question and answer, a box whose
+''' question holds one gets its answer and is accepted.
+''' </summary>
+Friend Class Respuestas_Al_Programa
+    Implements IDisposable
+
+    Private ReadOnly Pares() As String
+    Private WithEvents Reloj As New Timer With {.Interval = 100}
+
+    Public Sub New(ParamArray Pares() As String)
+        Me.Pares = Pares
+        Reloj.Start()
+    End Sub
+
+    Private Sub Reloj_Tick(sender As Object, e As EventArgs) Handles Reloj.Tick
+        For Each F As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            For I As Integer = 0 To Pares.Length - 1 Step 2
+                If F.Controls.OfType(Of Label)().Any(Function(L) L.Text.Contains(Pares(I))) AndAlso F.Controls.OfType(Of TextBox)().Any() Then
+                    F.Controls.OfType(Of TextBox)().First().Text = Pares(I + 1)
+                    F.DialogResult = DialogResult.OK
+                End If
+            Next
         Next
     End Sub
 
@@ -64,6 +95,22 @@ Friend Module Comun
             T.Columns.Add(Pares(I)).Caption = Pares(I + 1)
         Next
         Comun_Publico.Par_Tab = T
+    End Sub
+
+    ''' <summary>One tick of the screen's timer (Reloj_Tick), as the clock gives it.</summary>
+    Friend Sub Reloj(Pantalla As FR_MANT)
+        GetType(FR_MANT).GetMethod("Reloj_Tick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Pantalla, {Nothing, EventArgs.Empty})
+    End Sub
+
+    ''' <summary>A screen closed as by its exit button (Saliendo), so that its timer stops.</summary>
+    Friend Sub Cierra_Pantalla(Pantalla As FR_MANT)
+        GetType(FR_MANT).GetField("Saliendo", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Pantalla, True)
+        Pantalla.Close()
+    End Sub
+
+    ''' <summary>The mouse's Evento (OnMouseDown, OnMouseMove, OnMouseUp) with the left button at X, Y of Control.</summary>
+    Friend Sub Raton(Control As Control, Evento As String, X As Integer, Y As Integer)
+        GetType(Control).GetMethod(Evento, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Control, {New MouseEventArgs(MouseButtons.Left, 1, X, Y, 0)})
     End Sub
 
     ''' <summary>A new empty folder for one test.</summary>

@@ -10,10 +10,7 @@ Imports Prinerex
 Public Class EsquemaTests
 
     Private Shared Sub Carga_Base(Nombre As String)
-        Dim Raiz As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until File.Exists(Path.Combine(Raiz, "db", "empresa.sql"))
-            Raiz = Path.GetDirectoryName(Raiz.TrimEnd(Path.DirectorySeparatorChar))
-        Loop
+        Dim Raiz As String = ScreensTests.Raiz()
         Dim Socket As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_DB"), "/var/tmp/prinerex-db"), "mysqld.sock")
         Dim Info As New ProcessStartInfo("mariadb", "--no-defaults --socket=" & Socket & " -u " & Environment.UserName & " -e ""DROP DATABASE IF EXISTS " &
             Nombre & "; CREATE DATABASE " & Nombre & "; USE " & Nombre & ";" & vbLf & "source " & Path.Combine(Raiz, "db", "empresa.sql") & """") With {

@@ -33,8 +33,7 @@ Public Class FichajeTests
     Public Sub Dispose() Implements IDisposable.Dispose
         ' The screens close as by their exit button (Saliendo), and their timers stop with them.
         For Each Abierta In If(Comun_Publico.Forms, {}).Where(Function(P) P.Panta IsNot Nothing AndAlso Not P.Panta.IsDisposed)
-            GetType(FR_MANT).GetField("Saliendo", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Abierta.Panta, True)
-            Abierta.Panta.Close()
+            Cierra_Pantalla(Abierta.Panta)
         Next
         Mensajes.Dispose()
         For Each Orden As String In Enumerable.Reverse(Deshacer)
@@ -57,24 +56,8 @@ Public Class FichajeTests
 
     ' The start with the screens' configuration loaded (CONFIG.TXT of install/), as Empresa_Ok leaves it.
     Private Shared Sub Carga_Configuracion()
-        Dim Raiz As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until File.Exists(Path.Combine(Raiz, "install", "CONFIG.TXT"))
-            Raiz = Path.GetDirectoryName(Raiz.TrimEnd(Path.DirectorySeparatorChar))
-        Loop
-        File.Copy(Path.Combine(Raiz, "install", "CONFIG.TXT"), Path.Combine(Comun_Publico.WsofysPath, "CONFIG.TXT"))
-        Comun_Publico.Abrira_Config = True
-        Comun_Publico.Config("*")
-        Comun_Publico.Glo_Pass = "ADMIN"
-        Comun_Publico.Siempre_Abierta = False
-        Comun_Publico.Pantalla_Inicial = "PRINCIPAL"
-        Comun_Publico.CorrFuenteX = 1 : Comun_Publico.CorrFuenteY = 1
-        Comun_Publico.ResolucionX = 1 : Comun_Publico.ResolucionY = 1
-        Comun_Publico.Ancho_Pantalla = 1024 : Comun_Publico.Alto_Pantalla = 768
-        ReDim Comun_Publico.Forms(0)
-        Dim Ok As Boolean
-        Comun_Publico.Carga_Cfg(True, Ok)
-        Assert.True(Ok)
-        Comun_Publico.Get_Par(True)
+        ScreensTests.Iniciado = False
+        ScreensTests.Inicia()
         ' The scheduled tasks load later in the start (Carga_Tareas), after the clock-in of FICHAUT.
         Comun_Publico.DsTAR = Nothing
     End Sub
@@ -82,10 +65,6 @@ Public Class FichajeTests
     Private Shared Function Pantalla(Nombre As String) As FR_MANT
         Return Comun_Publico.Forms(Comun_Publico.IForm(Nombre)).Panta
     End Function
-
-    Private Shared Sub Reloj(F As FR_MANT)
-        GetType(FR_MANT).GetMethod("Reloj_Tick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(F, {Nothing, EventArgs.Empty})
-    End Sub
 
     ' Clock-in: the start (FICHAUT S) opens U-PIST-CLU, whose timer shows the time and date, locked,
     ' and the user's clock-ins of the day; FICHAR records the entry once. The touch screen U-TAC-CLU
@@ -168,14 +147,11 @@ Public Class FichajeTests
         Dim F As New FR_MANT
         F.Procesa_Funcion("(FUN-FIRMAR-BOR=ALBARAN 1|CLIENTE ACME|)")
         Dim Recuadro As PictureBox = F.Controls.OfType(Of PictureBox)().Single(Function(P) P.Name = "FirmaPicture")
-        Dim Raton = Sub(Evento As String, X As Integer, Y As Integer)
-                        GetType(Control).GetMethod(Evento, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Recuadro, {New MouseEventArgs(MouseButtons.Left, 1, X, Y, 0)})
-                    End Sub
-        Raton("OnMouseDown", 100, 150)
+        Raton(Recuadro, "OnMouseDown", 100, 150)
         For X As Integer = 110 To 500 Step 10
-            Raton("OnMouseMove", X, If(X Mod 20 = 0, 130, 180))
+            Raton(Recuadro, "OnMouseMove", X, If(X Mod 20 = 0, 130, 180))
         Next
-        Raton("OnMouseUp", 500, 150)
+        Raton(Recuadro, "OnMouseUp", 500, 150)
         F.Procesa_Funcion("(FUN-FIRMAR-GUA=)")
 
         Using Imagen As New Drawing.Bitmap(Path.Combine(Carpeta, "FIRMA.jpg"))
@@ -242,17 +218,11 @@ Public Class FichajeTests
         Dim Telefono As String = Environment.GetEnvironmentVariable("PRINEREX_TELEFONO")
         Dim Sms As String = Path.Combine(Environment.GetEnvironmentVariable("PRINEREX_SERVIDORES"), "sms", "SMS.TXT")
         Dim Antes As Integer = If(File.Exists(Sms), File.ReadAllLines(Sms).Length, 0)
-        Dim Pregunta As New Timer With {.Interval = 200}
-        AddHandler Pregunta.Tick, Sub()
-                                      For Each Caja As Form In Application.OpenForms.Cast(Of Form).Where(Function(C) C.Text = "SERVIDOR" Or C.Text = "PUERTO").ToList()
-                                          Caja.AcceptButton.PerformClick()
-                                      Next
-                                  End Sub
-        Pregunta.Start()
-        Dim F As New FR_MANT
-        F.Procesa_Funcion("(FUN-TELEFONO-L=600111222)")
-        F.Procesa_Funcion("(FUN-TELEFONO-M=600111222|Su pedido está listo)")
-        Pregunta.Stop()
+        Using New Respuestas_Al_Programa("Servidor:", "192.168.0.88", "Puerto:", "65005")
+            Dim F As New FR_MANT
+            F.Procesa_Funcion("(FUN-TELEFONO-L=600111222)")
+            F.Procesa_Funcion("(FUN-TELEFONO-M=600111222|Su pedido está listo)")
+        End Using
 
         Assert.EndsWith(";600111222", File.ReadAllLines(Path.Combine(Telefono, "LLAMADAS.TXT")).Last())
         Dim Lineas() As String = File.ReadAllLines(Sms)

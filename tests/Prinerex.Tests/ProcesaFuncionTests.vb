@@ -46,8 +46,7 @@ Public Class ProcesaFuncionTests
     ' and comes back as it was written.
     <Fact>
     Public Sub Instruccion_Desconocida_Se_Informa()
-        Dim Dir As String = Path.Combine(Path.GetTempPath(), "pf-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Dir)
+        Dim Dir As String = Carpeta_Nueva("pf")
         Comun_Publico.WsofysPath = Dir
         Comun_Publico.Depura_Fic = True
         Try
@@ -66,8 +65,7 @@ Public Class ProcesaFuncionTests
     <Fact>
     Public Sub Instrucsql_Y_Selecciona_Contra_La_Base_De_Datos()
         Dim Ok As Boolean
-        Comun_Publico.SqlServer = True
-        Datos.Conecta(Datos.Genera_Cnn(If(Environment.GetEnvironmentVariable("PRINEREX_EMPRESA"), "SQLSERVER|127.0.0.1,1433|EMP1|sa|clave"), ""))
+        Conecta_Empresa()
         Datos.Sql("DROP TABLE PFTEST", "", Ok, False)
         Try
             Dim F As New FR_MANT

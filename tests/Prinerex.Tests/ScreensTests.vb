@@ -23,10 +23,9 @@ Public Class ScreensTests
 
     ' The start up to the first screen: CONFIG.TXT names the configuration database, SOFYSSQL.TXT the
     ' company's; Carga_Cfg checks the user and loads the screens' tables, Get_Par the parameters.
-    Private Shared Sub Inicia()
+    Friend Shared Sub Inicia()
         If Iniciado Then Exit Sub
-        Dim Carpeta As String = Path.Combine(Path.GetTempPath(), "WSOFYS-7-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Carpeta)
+        Dim Carpeta As String = Carpeta_Nueva("WSOFYS-7")
         File.Copy(Path.Combine(Raiz(), "install", "CONFIG.TXT"), Path.Combine(Carpeta, "CONFIG.TXT"))
         Comun_Publico.WsofysPath = Carpeta
         Comun_Publico.Abrira_Config = True

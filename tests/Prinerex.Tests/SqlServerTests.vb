@@ -9,14 +9,8 @@ Public Class SqlServerTests
         Comun_Publico.Ejecutando_Tarea = True
         Comun_Publico.Avisa_Error = False
         Comun_Publico.Depura_Men = False
-        Comun_Publico.SqlServer = True
-        Datos.Conecta(Datos.Genera_Cnn(If(Environment.GetEnvironmentVariable("PRINEREX_EMPRESA"), "SQLSERVER|127.0.0.1,1433|EMP1|sa|clave"), ""))
         ' Graba takes the key columns from Clv, as the start loads it from CONFIG's FIC (CLI: CODCLI).
-        If Comun_Publico.Clv Is Nothing Then Comun_Publico.Clv = New DataSet
-        If Comun_Publico.Clv.Tables.IndexOf("CLI") = -1 Then
-            Comun_Publico.Clv.Tables.Add(New DataTable("CLI"))
-            Comun_Publico.Clv.Tables("CLI").Columns.Add("CODCLI", GetType(String))
-        End If
+        Conecta_Empresa()
     End Sub
 
     ' A customer saved as the screens save one: a row from New_row (SELECT * ... WHERE 1=0) given to
@@ -65,8 +59,7 @@ Public Class SqlServerTests
     <Fact>
     Public Sub Sentencia_Erronea_Llega_Como_SqlException()
         Dim Ok As Boolean = True, Grabado As Boolean = True
-        Dim Dir As String = Path.Combine(Path.GetTempPath(), "sqt-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Dir)
+        Dim Dir As String = Carpeta_Nueva("sqt")
         Comun_Publico.WsofysPath = Dir
         Comun_Publico.Depura_Fic = True
         Datos.Sql("DELETE FROM CLI WHERE CODCLI = 990201")

@@ -20,8 +20,7 @@ Public Class StartTests
 
     ' What Main sets before the login shows.
     Private Function Prepara_Inicio() As String
-        Dim Carpeta As String = IO.Path.Combine(IO.Path.GetTempPath(), "WSOFYS-7-" & Guid.NewGuid().ToString("N"))
-        IO.Directory.CreateDirectory(Carpeta)
+        Dim Carpeta As String = Carpeta_Nueva("WSOFYS-7")
         Comun_Publico.WsofysPath = Carpeta
         Comun_Publico.AppDrive = "C:"
         Comun_Publico.Abrira_Config = True
