@@ -9162,6 +9162,16 @@ INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 -- The cost the scale collections give each line (UPCDAC from ART's <TIPOCOS>ART).
 INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'TIPOCOS', 'Coste de las líneas (UPC: último precio de compra)', 'UPC', 'ART');
 
+-- The weighing scale on TCP (PESAJE T) that the weighing screens read: the stand-in of stubs/Bascula on
+-- this machine (scripts/servidores.sh); U-PESBAL keeps its weight in BAL.PESBAL of the scale P1 (not
+-- active: the jobs of the scales that sell and print tickets take the active ones).
+INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
+('XTODOS', 'PESAJE', 'Báscula de pesaje (T: por TCP/IP)', 'T', 'BAL'),
+('XTODOS', 'PESAJEPAR', 'Dirección de la báscula de pesaje', '127.0.0.1', 'BAL'),
+('XTODOS', 'PESAJECOM', 'Puerto de la báscula de pesaje', '5010', 'BAL'),
+('XTODOS', 'PESAJEBAL', 'Balanza que guarda el peso', 'P1', 'BAL');
+INSERT INTO BAL (CODBAL, DESBAL, ACTBAL) VALUES ('P1', 'BASCULA DE PESAJE', 'N');
+
 -- Counters (ACU): DRNACU 2 numbers the customer delivery notes and tickets (CAC).
 INSERT INTO ACU (DRNACU, DESACU, NUMACU) VALUES
 (1, 'PRESUPUESTOS DE CLIENTES', 0),

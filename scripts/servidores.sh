@@ -5,6 +5,9 @@
 #            parameter SERVFARMA of db/empresa.sql points the orders here); its stock and the orders it
 #            received in $PRINEREX_SERVIDORES/pedidos (EXISTENCIAS.TXT, PEDIDOS.TXT).
 #  SMS       stubs/ServidorSms, the SMS server, on 127.0.0.1:65005; the messages in $PRINEREX_SERVIDORES/sms/SMS.TXT.
+#  Báscula   stubs/Bascula, the weighing scale, on 127.0.0.1:5010 (the company parameters PESAJEPAR and
+#            PESAJECOM of db/empresa.sql point the weighing screens here); the weight on its plate in
+#            $PRINEREX_SERVIDORES/bascula/PESO.TXT (kilos).
 #  Exported  PRINEREX_SMS=127.0.0.1:65005 (read by the stand-in of SMSServerAPI.dll, stubs/Centralita),
 #            PRINEREX_TELEFONO (the folder that stands for the phone, stubs/Centralita) and PRINEREX_SERVIDORES
 #            (default: the folder of the databases, $PRINEREX_DB, with ".servidores" after it).
@@ -16,7 +19,7 @@ prinerex_servidores() {
   datos=${PRINEREX_SERVIDORES:-${PRINEREX_DB:-/var/tmp/prinerex-db}.servidores}
   log=$datos/servidores.log
   mkdir -p "$datos/telefono"
-  for nombre in ServidorPedidos:5000:pedidos ServidorSms:65005:sms; do
+  for nombre in ServidorPedidos:5000:pedidos ServidorSms:65005:sms Bascula:5010:bascula; do
     carpeta=${nombre##*:}; puerto=${nombre#*:}; puerto=${puerto%%:*}; nombre=${nombre%%:*}
     (exec 3<>/dev/tcp/127.0.0.1/"$puerto") 2>/dev/null && continue
     dotnet build "$raiz/stubs/$nombre/$nombre.vbproj" -nologo -v q -clp:ErrorsOnly >>"$log" 2>&1 || {

@@ -5,7 +5,8 @@ Imports System.Net.Sockets
 Module ComTcpiP
     ' *************** definir un objeto socket tcp/ip global ****************************
 
-    Dim serverListener As New TcpClient(Comm_Par1, Comm_Par2)
+    ' Conexión de la balanza PC y el visor: se abre (Comm_Par1, Comm_Par2) al usarla cuando no está abierta
+    Dim serverListener As TcpClient
 
     Public Function EpelsaBalPC(ByVal MsgBal As Short, ByVal Cantidad As Integer, ByVal Precio As Double, ByVal Descripcion As String,
                                 ByRef DatosDevueltos As Boolean, ByRef DevPeso As Double, ByRef DevCant As Double, ByRef DevPrecio As Double,
@@ -409,6 +410,7 @@ Module ComTcpiP
     End Function
 
     Function Envia_Msg_BalanzaPC(ByVal Msg As String) As String
+        If serverListener Is Nothing OrElse Not serverListener.Connected Then serverListener = New TcpClient(Comm_Par1, Comm_Par2)
         Dim Visor As Stream = serverListener.GetStream()
         Dim bytesToSend As Byte()
         Dim DataSent As String = ""
@@ -440,6 +442,7 @@ Module ComTcpiP
     End Function
 
     Function Envia_Msg_Visor(ByVal Msg As String) As String
+        If serverListener Is Nothing OrElse Not serverListener.Connected Then serverListener = New TcpClient(Comm_Par1, Comm_Par2)
         Dim Visor As Stream = serverListener.GetStream()
         Dim bytesToSend As Byte()
         Dim DataSent As String = ""
@@ -480,6 +483,8 @@ Module ComTcpiP
     End Function
 
     Function Lee_Peso_TCPIP(ByVal Msg As String) As String
+        ' La lectura del peso usa su propia conexión; la de la balanza PC y el visor sigue abierta
+        Dim BalanzaPC As TcpClient = serverListener
         serverListener = New TcpClient(Comm_Par1, Comm_Par2)
         Dim Visor As Stream = serverListener.GetStream()
         Dim bytesToSend As Byte()
@@ -494,6 +499,7 @@ Module ComTcpiP
         End Try
         DataSent = Cadena(DataSent).Trim
         Lee_Peso_TCPIP = DataSent
+        serverListener = BalanzaPC
     End Function
 
     Function Escucha_TCPIP() As String
