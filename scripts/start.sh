@@ -16,6 +16,13 @@ bin=$raiz/src/bin/Debug/net48
 mkdir -p /C/WSOFYS-7 /C/SOFYSDAT/EMP1 /C/BRALETRO-10
 # The folders the scale jobs exchange their files in with the Dibal (DFS) and Bizerba programs.
 mkdir -p /C/DIBAL_DFS/BALANZAS "/C/BIZERBA/BALANZAS/TO BIZERBA" "/C/BIZERBA/BALANZAS/TO HOST" /C/BIZERBA/BALANZAS/TICKETS
+# The Bizerba scales' program, the stand-in of stubs/Bizerba, under its name and the batch file's the
+# program runs it by (BIZERBASOFYS.BAT, written by the program only when missing), and its configuration.
+for programa in bizerba.exe BIZERBASOFYS.BAT; do install -m 755 "$bin/bizerba.exe" "/C/BIZERBA/BALANZAS/$programa"; done
+cp install/BIZERBA_BRALETRO.XML /C/BIZERBA/BALANZAS/
+# Mono starts a program named C:\BIZERBA\... as /BIZERBA/... (it drops the drive): the link takes it to
+# C:\BIZERBA of the folder the program runs in, where its files are.
+ln -sfn /proc/self/cwd/C:/BIZERBA /BIZERBA
 [ -e /C: ] || ln -s /C /C:
 # The listings the program looks for in <drive>\BRALETRO-S7: blank placeholders (the report stand-in reads no layout).
 mkdir -p /C/BRALETRO-S7 && cp -n install/BRALETRO-S7/*.RPT /C/BRALETRO-S7/

@@ -174,7 +174,8 @@ Module Bizerba
 
             Dim P As New System.Diagnostics.Process()
             P.StartInfo.FileName = "C:\BIZERBA\BALANZAS\BIZERBASOFYS.BAT"
-            P.StartInfo.Arguments = "C:\BIZERBA\BALANZAS\BIZERBA" & R_Bal("CODBAL") & ".XML"
+            ' La ruta va entre comillas: sin ellas el arranque por el shell de Mono le quita las barras
+            P.StartInfo.Arguments = """C:\BIZERBA\BALANZAS\BIZERBA" & R_Bal("CODBAL") & ".XML"""
             P.StartInfo.WindowStyle = ProcessWindowStyle.Normal
             P.Start()
 
@@ -278,7 +279,7 @@ Module Bizerba
 
                 Dim P As New System.Diagnostics.Process()
                 P.StartInfo.FileName = "C:\BIZERBA\BALANZAS\BIZERBASOFYS.BAT"
-                P.StartInfo.Arguments = "C:\BIZERBA\BALANZAS\BIZERBA" & R_Bal("CODBAL") & ".XML"
+                P.StartInfo.Arguments = """C:\BIZERBA\BALANZAS\BIZERBA" & R_Bal("CODBAL") & ".XML"""
                 P.StartInfo.WindowStyle = ProcessWindowStyle.Normal
                 P.Start()
 
@@ -525,7 +526,7 @@ Module Bizerba
 
                     Dim R As New System.Diagnostics.Process()
                     R.StartInfo.FileName = "C:\BIZERBA\BALANZAS\BIZERBASOFYS.BAT"
-                    R.StartInfo.Arguments = "C:\BIZERBA\BALANZAS\BIZERBA" & R_Bal("CODBAL") & ".XML"
+                    R.StartInfo.Arguments = """C:\BIZERBA\BALANZAS\BIZERBA" & R_Bal("CODBAL") & ".XML"""
                     R.StartInfo.WindowStyle = ProcessWindowStyle.Normal
                     R.Start()
                     P = 1
