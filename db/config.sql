@@ -724,3 +724,58 @@ INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS,
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
 ('U-M_TAREAS', 'HER-SAL', 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S'),
 ('U-M_CRONO', 'HER-SAL', 1, 840, 620, 120, 45, 'Salir', 'Volver', 'S');
+
+-- U-PASSWORD: the password a button with PASBOT asks for (FUN-PIDE-DATOS=U-PASSWORD: HER-ENV sends DATO
+-- back to the button's screen). U-CAL: the calendar of the date fields (their C_ buttons open it modally;
+-- a day picked in it goes to FECHA, which HER-ENV or Enter sends back to the field).
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES
+('U-PASSWORD', 'Contraseña', 420, 220, 0, 'U', 'N', '1'),
+('U-CAL', 'Calendario', 300, 330, 0, 'U', 'N', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('U-PASSWORD', 'L_DATO', 1, 30, 40, 120, 25, 'Contraseña', 'S'),
+('U-CAL', 'L_FECHA', 1, 20, 215, 70, 25, 'Fecha', 'S');
+INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT) VALUES
+('U-PASSWORD', 'DATO', 1, 'Contraseña del botón', 160, 40, 200, 25, 20, 'A', 'P', 'S'),
+('U-CAL', 'FECHA', 1, 'Fecha elegida en el calendario', 100, 215, 120, 25, 10, 'A', '', 'S');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
+('U-PASSWORD', 'HER-ENV', 1, 140, 110, 120, 45, 'Aceptar', 'Aceptar la contraseña (Intro)', 'S'),
+('U-PASSWORD', 'HER-SAL', 2, 270, 110, 120, 45, 'Salir', 'Volver sin contraseña', 'S'),
+('U-CAL', 'HER-ENV', 1, 20, 255, 120, 45, 'Aceptar', 'Poner la fecha en el campo (Intro)', 'S'),
+('U-CAL', 'HER-SAL', 2, 150, 255, 120, 45, 'Salir', 'Volver sin fecha', 'S');
+
+-- U-CFG-ACC: the technician's console (ALT+F1 with the day's key): the instructions typed in ACCIONES
+-- go back to the screen (HER-ENV), which runs them; ISQL opens the SQL console (iSql).
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES
+('U-CFG-ACC', 'Consola del servicio técnico', 800, 420, 0, 'U', 'N', '1');
+INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('U-CFG-ACC', 'L_ACCIONES', 1, 20, 20, 700, 25, 'Instrucciones (FUN-) que se ejecutan en la pantalla', 'S');
+INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT) VALUES
+('U-CFG-ACC', 'ACCIONES', 1, 'Instrucciones', 20, 50, 750, 250, 9999, 'M', '', 'S');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('U-CFG-ACC', 'HER-ENV', 1, 20, 320, 150, 45, 'Ejecutar', 'Ejecutar las instrucciones (F12)', 'S', ''),
+('U-CFG-ACC', 'ISQL', 2, 190, 320, 150, 45, 'Consola SQL', 'Consultas y cambios en la base de datos', 'S', '(FUN-ISQL------=)'),
+('U-CFG-ACC', 'HER-SAL', 3, 630, 320, 140, 45, 'Salir', 'Volver', 'S', '');
+
+-- U-CONFIG: the configuration menu (the CONFIG button of the first screen in design mode). COPIARPANT
+-- (FUN-COPIARPANT) copies a screen; it asks for the administrator's password.
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES
+('U-CONFIG', 'Configuración de pantallas', 700, 400, 0, 'U', 'N', '1');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ENLBOT, ACCBOT, PASBOT) VALUES
+('U-CONFIG', 'TAREAS', 1, 40, 40, 300, 60, 'Tareas programadas', 'Mantenimiento de las tareas', 'S', 'M-CFGTAR', '', ''),
+('U-CONFIG', 'COPIARPANT', 2, 40, 120, 300, 60, 'Copiar una pantalla', 'Copia una pantalla en otra nueva', 'S', '', '(FUN-COPIARPANT=)', 'ADMIN'),
+('U-CONFIG', 'HER-SAL', 3, 540, 300, 120, 45, 'Salir', 'Volver', 'S', '', '', '');
+
+-- The dashboard lights of PRINCIPAL: SEMnn shows the query of CFGSEM that the parameter SEMnn names
+-- (green, amber or red by its value), runs its actions when pressed; ACTUASEM reads them again.
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
+('PRINCIPAL', 'SEM01', 10, 60, 420, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM02', 11, 235, 420, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM03', 12, 410, 420, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM04', 13, 585, 420, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM05', 14, 760, 420, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM06', 15, 60, 480, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM07', 16, 235, 480, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM08', 17, 410, 480, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM09', 18, 585, 480, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM10', 19, 760, 480, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'ACTUASEM', 20, 60, 600, 200, 50, 'Actualizar semáforos', 'Vuelve a calcular los semáforos', 'S');

@@ -8786,6 +8786,26 @@ INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 ('XTODOS', 'FOTOSCTA', 'Cuenta de correo de las fotos', 'fotos', 'GEN'),
 ('XTODOS', 'FOTOSCLA', 'Clave de la cuenta de correo de las fotos', 'clave', 'GEN');
 
+-- NAVEGADOR: the program that opens addresses and documents (help, FUN-ABRE-EXPLO): this machine's
+-- xdg-open. SEM01 to SEM10: the CFGSEM lights of PRINCIPAL (empty: no light).
+INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
+('XTODOS', 'NAVEGADOR', 'Programa que abre las direcciones y los documentos', 'xdg-open', 'GEN'),
+('XTODOS', 'SEM01', 'Semáforo 1 del menú principal (código de CFGSEM)', 'ALBPEND', 'SEM'),
+('XTODOS', 'SEM02', 'Semáforo 2 del menú principal (código de CFGSEM)', 'STOCKBAJO', 'SEM'),
+('XTODOS', 'SEM03', 'Semáforo 3 del menú principal (código de CFGSEM)', '', 'SEM'),
+('XTODOS', 'SEM04', 'Semáforo 4 del menú principal (código de CFGSEM)', '', 'SEM'),
+('XTODOS', 'SEM05', 'Semáforo 5 del menú principal (código de CFGSEM)', '', 'SEM'),
+('XTODOS', 'SEM06', 'Semáforo 6 del menú principal (código de CFGSEM)', '', 'SEM'),
+('XTODOS', 'SEM07', 'Semáforo 7 del menú principal (código de CFGSEM)', '', 'SEM'),
+('XTODOS', 'SEM08', 'Semáforo 8 del menú principal (código de CFGSEM)', '', 'SEM'),
+('XTODOS', 'SEM09', 'Semáforo 9 del menú principal (código de CFGSEM)', '', 'SEM'),
+('XTODOS', 'SEM10', 'Semáforo 10 del menú principal (código de CFGSEM)', '', 'SEM');
+
+-- Two lights: green below AMACFGSEM, amber up to ROJCFGSEM, red from there (the value of CONCFGSEM).
+INSERT INTO CFGSEM (CODCFGSEM, DESCFGSEM, CONCFGSEM, AMACFGSEM, ROJCFGSEM, ACCCFGSEM, MENCFGSEM) VALUES
+('ALBPEND', 'Albaranes de clientes pendientes de facturar', 'SELECT COUNT(*) FROM CAC WHERE DOCCAC = ''ALB'' AND ESTCAC = ''P''', 5, 10, '(FUN-ABRE-PANTA=M-CAC)', 'Albaranes pendientes'),
+('STOCKBAJO', 'Artículos con menos de 20 unidades en almacén', 'SELECT COUNT(*) FROM ARA WHERE ENTARA - SALARA < 20', 1, 1, '(FUN-ABRE-PANTA=M-ART)', 'Existencias bajas');
+
 -- ---------------------------------------------------------------------------------------------------
 -- Stored procedures that module Datos calls by name (Datos.6.vb) and the functions the program's SQL
 -- calls (DBO.FN_x). The stand-in runs an RPC by name as CALL with the parameters matched by name

@@ -182,6 +182,7 @@ Partial Public Class FR_INICIO
         Carga_1_Funcion("(FUN-TELEFONO-M=600000000|MENSAJE)", "ENVIA UN SMS A UN TELEFONO")
         Carga_1_Funcion("(FUN-FOTOSTECNI=)", "GUARDA EN SUS PEDIDOS LAS FOTOS QUE LLEGAN POR CORREO")
         Carga_1_Funcion("(FUN-GENERALIED=)", "CREA LOS PEDIDOS DE LOS CORREOS DE ENCARGOS DE LA BANDEJA DE ENTRADA")
+        Carga_1_Funcion("(FUN-ISQL------=SELECT * FROM ART)", "ABRE LA CONSOLA SQL CON UNA CONSULTA", "(FUN-ISQL------=)")
     End Sub
     ''' <summary>
     ''' Adds one catalogue row. Only Ejemplo1 is parsed. The other examples and descriptions are

@@ -310,7 +310,9 @@ Partial Public Class FR_MANT
                 End If
 
             Case "HER-AYU"
-                Ayuda(Funciones)
+                Ayuda_Pantalla(Funciones)
+            Case "ACTUASEM"
+                Actua_Sema()
             Case "HER-SAL"
                 ' Leaving while editing or adding is refused: the buttons to press are animated, a
                 ' message names them, focus returns to the last text box and Cancela_Bot is set.
@@ -466,6 +468,17 @@ Partial Public Class FR_MANT
         End If
 ' Every GoTo Sigue lands here and skips the linking step.
 Sigue:
+    End Sub
+
+    ''' <summary>
+    ''' Ayuda de la pantalla (HER-AYU, F1): con un tema (vídeo o página) la de Ayuda; sin él, la de
+    ''' FR_AYUDA para esta pantalla y su último campo.
+    ''' </summary>
+    Private Sub Ayuda_Pantalla(ByVal Tema As String)
+        If Tema <> "" Then Ayuda(Tema) : Exit Sub
+        Comm_Par1 = Pantalla : Comm_Par2 = Ultimo_Txt
+        Dim Ventana As New FR_AYUDA
+        Ventana.Show()
     End Sub
 
     Private Sub TabPage_Click(sender As Object, e As EventArgs)

@@ -329,9 +329,7 @@ NO_PRUEBAS:
 					Case Keys.F1
 						AccionF1 = ""
 						If Existe_Boton("HER-AYU") Then AccionF1 = Boton("HER-AYU").Acc
-						If AccionF1 <> "" Then
-							Ayuda(AccionF1)
-						End If
+						Ayuda_Pantalla(AccionF1)
 					Case Keys.F4
 						' Alt+F4 skips the F4 search handling.
 						If e.Alt Then GoTo SIGO_TECLAS

@@ -219,6 +219,13 @@ Partial Public Class FR_MANT
 
                 Process.Start(Par("NAVEGADOR"), Procesa_Funcion(Parametros))
 
+            '   FUN-ISQL------=SELECT * FROM ART   Abre la consola SQL (iSql), con la consulta si se indica
+            Case "ISQL------="
+
+                Comm_Par1 = Parametros : Comm_Par2 = "SELECT"
+                Dim LConsola As New iSql
+                LConsola.Show()
+
             '   FUN-PROCESATRA=ENVIODATOS|CONDICION   Procesa una configuración CFGTRA
             Case "PROCESATRA="
 
