@@ -24,6 +24,8 @@ cp "$bin/EpelOcx.dll" /C/WSOFYS-7/AxInterop.EpelOcx.dll
 # The settings are the program's once laid out (it adds companies and rewrites passwords in them).
 [ -e /C/WSOFYS-7/CONFIG.TXT ] || cp install/CONFIG.TXT /C/WSOFYS-7/CONFIG.TXT
 [ -e /C/SOFYSDAT/EMP1/SOFYSSQL.TXT ] || cp install/SOFYSSQL.TXT /C/SOFYSDAT/EMP1/SOFYSSQL.TXT
+# The help of the screens (FR_AYUDA, F1): <drive>\AYUDA-7\A-<screen>.RTF.
+mkdir -p /C/AYUDA-7 && cp install/AYUDA-7/*.RTF /C/AYUDA-7/
 # Graba_Odbc writes its values into this key and can't create it on Mono (it clones an ODBC driver entry).
 mkdir -p ~/.mono/registry/CurrentUser/software/odbc/odbc.ini/braletro
 

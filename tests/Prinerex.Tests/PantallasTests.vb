@@ -11,10 +11,27 @@ Imports Prinerex
 Public Class PantallasTests
     Implements IDisposable
 
-    Private ReadOnly Mensajes As New Mensajes_Del_Programa
+    ' The answers to the program's questions: Yes to each message box that asks, and in turn the texts
+    ' of Respuestas to its input boxes (the other boxes are closed).
+    Private ReadOnly Respuestas As New Queue(Of String)
+    Private WithEvents Reloj As New Timer With {.Interval = 100, .Enabled = True}
+
+    Private Sub Reloj_Tick(sender As Object, e As EventArgs) Handles Reloj.Tick
+        For Each F As Form In Application.OpenForms.Cast(Of Form)().Where(Function(X) Not TypeOf X Is FR_MANT AndAlso X.Visible).ToList()
+            Dim Botones = F.Controls.OfType(Of Button)()
+            Dim Texto As TextBox = F.Controls.OfType(Of TextBox)().FirstOrDefault()
+            If F.GetType().Name.Contains("MessageBox") Then
+                Dim Si As Button = Botones.FirstOrDefault(Function(B) {"Yes", "Sí"}.Contains(B.Text.Replace("&", "")))
+                If Si IsNot Nothing Then Si.PerformClick() Else F.Close()
+            ElseIf Texto IsNot Nothing AndAlso F.AcceptButton IsNot Nothing AndAlso Respuestas.Count > 0 Then
+                Texto.Text = Respuestas.Dequeue()
+                F.AcceptButton.PerformClick()
+            End If
+        Next
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Mensajes.Dispose()
+        Reloj.Dispose()
     End Sub
 
     Private Shared Function Paso(F As Object, Nombre As String, ParamArray Argumentos() As Object) As Object
@@ -105,6 +122,64 @@ Public Class PantallasTests
                 Paso(F, "Boton_Click", Boton, EventArgs.Empty)
                 Assert.Equal(Clave = "ADMIN", Comun_Publico.IForm("M-CFGTAR") <> -1)
             Next
+        End Using
+    End Sub
+
+    ' In design mode (CONFIG.TXT without NODISEÑO) a right click on a label takes it to the designer;
+    ' its text changed there and saved (Graba) is the configuration's, and the screen shows it when it
+    ' is opened again with the configuration read anew.
+    <Fact>
+    Public Sub Disenador_Graba_El_Texto_De_Una_Etiqueta()
+        ScreensTests.Abre("PRINCIPAL").Close()
+        Comun_Publico.Glo_Diseño = True
+        Comun_Publico.DiseñoFrm = New Diseny
+        Comun_Publico.DiseñoFrm.Show()
+        Try
+            Using F As FR_MANT = ScreensTests.Abre("M-ART")
+                Dim Etiqueta As Control = F.Controls.Find("LBLL_CODART", True).Single()
+                Paso(F, "Label_MouseUp", Etiqueta, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))
+                Comun_Publico.DiseñoFrm.LblTexto.Text = "Referencia"
+                Comun_Publico.DiseñoFrm.Graba.PerformClick()
+                Assert.Equal("Referencia", Trim(Dato("SELECT TXTLBL FROM LBL WHERE FRMLBL = 'M-ART' AND NOMLBL = 'L_CODART'", Comun_Publico.Config_ConnSql)))
+                Comun_Publico.DiseñoFrm.AmedidaS.Checked = True
+                Comun_Publico.DiseñoFrm.Graba.PerformClick()
+                Assert.Equal(CStr(Etiqueta.Left), Trim(Dato("SELECT VALCFGPRE FROM CFGPRE WHERE CLACFGPRE = 'LBL.M-ART.L_CODART.POXLBL'")))
+            End Using
+            Using F As FR_MANT = ScreensTests.Abre("M-ART")
+                Assert.Equal("Referencia", F.Controls.Find("LBLL_CODART", True).Single().Text)
+            End Using
+        Finally
+            Datos.Sql("UPDATE LBL SET TXTLBL = 'Código' WHERE FRMLBL = 'M-ART' AND NOMLBL = 'L_CODART'", Comun_Publico.Config_ConnSql, False, True)
+            Datos.Sql("DELETE FROM CFGPRE WHERE CLACFGPRE LIKE 'LBL.M-ART.%'", "", False, True)
+            Comun_Publico.DiseñoFrm.Close()
+            Comun_Publico.Glo_Diseño = False
+        End Try
+    End Sub
+
+    ' The SQL console from the technician's console (its ISQL button): a SELECT fills the grid; a DELETE
+    ' shows the rows it will delete, and deletes them when confirmed (DELUPD); the export writes the
+    ' rows to RESULT.TXT.
+    <Fact>
+    Public Sub Consola_Sql_Selecciona_Borra_Y_Exporta()
+        Using F As FR_MANT = ScreensTests.Abre("U-CFG-ACC")
+            Datos.Sql("INSERT INTO FAM (CODFAM, NOMFAM) VALUES (98, 'PRUEBA 1'), (99, 'PRUEBA 2')", "", False, True)
+            Comun_Publico.WsofysPath = Carpeta_Nueva("isql")
+            F.Procesa_Acciones(F.Boton("ISQL").Acc)
+            Using Consola As iSql = Application.OpenForms.OfType(Of iSql)().Single()
+                Consola.SqlTxt.Text = "SELECT * FROM FAM WHERE CODFAM > 97"
+                Consola.Ejecutar.PerformClick()
+                Assert.Equal("Registros: 2", Consola.Registros.Text)
+                Consola.SqlTxt.Text = "DELETE FROM FAM WHERE CODFAM = 99"
+                Consola.Ejecutar.PerformClick()
+                Assert.Equal("Registros: 1", Consola.Registros.Text)
+                Assert.Equal(2, CInt(Dato("SELECT COUNT(*) FROM FAM WHERE CODFAM > 97")))
+                Consola.DELUPD.PerformClick()
+                Assert.Equal(1, CInt(Dato("SELECT COUNT(*) FROM FAM WHERE CODFAM > 97")))
+                Consola.SqlTxt.Text = "SELECT CODFAM, NOMFAM FROM FAM WHERE CODFAM > 97"
+                Consola.Ejecutar.PerformClick()
+                Paso(Consola, "Exportar_Click", Consola, EventArgs.Empty)
+                Assert.Contains("98" & vbTab & "'PRUEBA 1'", File.ReadAllText(Path.Combine(Comun_Publico.WsofysPath, "RESULT.TXT")))
+            End Using
         End Using
     End Sub
 
