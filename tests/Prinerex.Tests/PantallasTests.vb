@@ -32,6 +32,8 @@ Public Class PantallasTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Reloj.Dispose()
+        ' The families of the SQL console's test go, for the other classes' tests.
+        If Comun_Publico.SqlServer Then Datos.Sql("DELETE FROM FAM WHERE CODFAM > 97", "", False, True)
     End Sub
 
     Private Shared Function Paso(F As Object, Nombre As String, ParamArray Argumentos() As Object) As Object
