@@ -231,6 +231,7 @@ Partial Public Class FR_INICIO
         Carga_1_Funcion("(FUN-ENVIADATOS=*.*)", "ENVIA POR FTP LOS FICHEROS DE LA EMPRESA")
         Carga_1_Funcion("(FUN-RECIBDATOS=)", "RECIBE POR FTP LOS FICHEROS DE LA EMPRESA")
         Carga_1_Funcion("(FUN-DATOS-DEMO=)", "GENERA LOS DATOS DE DEMOSTRACION DE UNA EMPRESA DEMO")
+        Carga_1_Funcion("(FUN-ISQL------=SELECT * FROM ART)", "ABRE LA CONSOLA SQL CON UNA CONSULTA", "(FUN-ISQL------=)")
     End Sub
     ''' <summary>
     ''' Adds one catalogue row. Only Ejemplo1 is parsed. The other examples and descriptions are

@@ -1,0 +1,188 @@
+Imports System.Drawing
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Prinerex
+
+' The screens that the program's own handlers open (U-PASSWORD, U-CFG-ACC, U-CAL, U-CONFIG), the help,
+' the screen designer, the SQL console and the lights of PRINCIPAL, from the shipped databases and
+' settings (db/, install/), opened as the program opens them (ScreensTests.Abre). Without a licence
+' the screens stop loading at Check_Licen with their buttons off: past that gate the tests call the
+' steps that the buttons and keys take. Needs the services of scripts/test.sh.
+Public Class PantallasTests
+    Implements IDisposable
+
+    ' The answers to the program's questions: Yes to each message box that asks, and in turn the texts
+    ' of Respuestas to its input boxes (the other boxes are closed).
+    Private ReadOnly Respuestas As New Queue(Of String)
+    Private WithEvents Reloj As New Timer With {.Interval = 100, .Enabled = True}
+
+    Private Sub Reloj_Tick(sender As Object, e As EventArgs) Handles Reloj.Tick
+        For Each F As Form In Application.OpenForms.Cast(Of Form)().Where(Function(X) Not TypeOf X Is FR_MANT AndAlso X.Visible).ToList()
+            Dim Botones = F.Controls.OfType(Of Button)()
+            Dim Texto As TextBox = F.Controls.OfType(Of TextBox)().FirstOrDefault()
+            If F.GetType().Name.Contains("MessageBox") Then
+                Dim Si As Button = Botones.FirstOrDefault(Function(B) {"Yes", "Sí"}.Contains(B.Text.Replace("&", "")))
+                If Si IsNot Nothing Then Si.PerformClick() Else F.Close()
+            ElseIf Texto IsNot Nothing AndAlso F.AcceptButton IsNot Nothing AndAlso Respuestas.Count > 0 Then
+                Texto.Text = Respuestas.Dequeue()
+                F.AcceptButton.PerformClick()
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Reloj.Dispose()
+        ' The families of the SQL console's test go, for the other classes' tests.
+        If Comun_Publico.SqlServer Then Datos.Sql("DELETE FROM FAM WHERE CODFAM > 97", "", False, True)
+    End Sub
+
+    Private Shared Function Paso(F As Object, Nombre As String, ParamArray Argumentos() As Object) As Object
+        Return F.GetType().GetMethod(Nombre, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public).Invoke(F, Argumentos)
+    End Function
+
+    ' Runs Accion on the screen once it shows (the modal ones wait for it).
+    Private Shared Sub Cuando_Abra(Nombre As String, Accion As Action(Of FR_MANT))
+        Dim Espera As New Timer With {.Interval = 200}
+        AddHandler Espera.Tick, Sub()
+                                    Dim Abierta = Comun_Publico.Forms.LastOrDefault(Function(P) P.Nombre = Nombre AndAlso P.Panta IsNot Nothing AndAlso P.Panta.Visible)
+                                    If Abierta.Panta Is Nothing Then Exit Sub
+                                    Espera.Stop()
+                                    Accion(Abierta.Panta)
+                                End Sub
+        Espera.Start()
+    End Sub
+
+    Private Shared Function Dato(Consulta As String, Optional Cnn As String = "") As Object
+        Return Datos.Sel(Consulta, "", Cnn).Tables(0).Rows(0)(0)
+    End Function
+
+    ' The colour that most of a light's picture shows.
+    Private Shared Function Color_Luz(Imagen As Image) As String
+        Dim Rojo, Verde As Long
+        Dim Mapa As New Bitmap(Imagen)
+        For X As Integer = 0 To Mapa.Width - 1
+            For Y As Integer = 0 To Mapa.Height - 1
+                Dim Punto As Color = Mapa.GetPixel(X, Y)
+                If Punto.A > 128 Then Rojo += Punto.R : Verde += Punto.G
+            Next
+        Next
+        Return If(Verde > 1.5 * Rojo, "verde", If(Rojo > 1.5 * Verde, "rojo", "ámbar"))
+    End Function
+
+    ' The lights of PRINCIPAL (ACTUASEM): each SEMnn parameter names a CFGSEM row, whose query gives the
+    ' value and whose limits the colour: one pending delivery note is green, one article short of stock
+    ' red; SEM03 to SEM10 have no row and hide.
+    <Fact>
+    Public Sub Semaforos_De_Principal_Toman_Su_Color_De_Cfgsem()
+        Using F As FR_MANT = ScreensTests.Abre("PRINCIPAL")
+            Paso(F, "Actua_Sema")
+            Assert.Equal("Albaranes pendientes", Trim(F.Boton("SEM01").Text))
+            Assert.Equal("(FUN-ABRE-PANTA=M-CAC)", F.Boton("SEM01").Acc)
+            Assert.Equal("verde", Color_Luz(F.Boton("SEM01").Image))
+            Assert.Equal("rojo", Color_Luz(F.Boton("SEM02").Image))
+            Assert.False(F.Boton("SEM03").Visible)
+            Assert.True(F.Boton("ACTUASEM").Visible)
+        End Using
+    End Sub
+
+    ' F1 opens the help of the screen (FR_AYUDA): the RTF of install/AYUDA-7 on the program's drive C:
+    ' (the folder C: of the working folder, as scripts/start.sh runs the program).
+    <Fact>
+    Public Sub F1_Abre_La_Ayuda_De_La_Pantalla()
+        Dim Anterior As String = Directory.GetCurrentDirectory()
+        Dim Unidad As String = Carpeta_Nueva("ayuda")
+        Directory.CreateDirectory(Path.Combine(Unidad, "C:", "AYUDA-7"))
+        File.Copy(Path.Combine(Anterior, "..", "..", "..", "..", "..", "install", "AYUDA-7", "A-M-ART.RTF"), Path.Combine(Unidad, "C:", "AYUDA-7", "A-M-ART.RTF"))
+        Directory.SetCurrentDirectory(Unidad)
+        Try
+            Using F As FR_MANT = ScreensTests.Abre("M-ART")
+                Comun_Publico.Config_Path = "C:\WSOFYS-7\"
+                Paso(F, "FR_MANT_KeyDown", F, New KeyEventArgs(Keys.F1))
+                Dim Ayuda As FR_AYUDA = Application.OpenForms.OfType(Of FR_AYUDA)().Single()
+                Ayuda.Refresh()
+                Assert.Contains("Artículos (M-ART)", Ayuda.PantallaTxt.Text)
+                Ayuda.Close()
+            End Using
+        Finally
+            Directory.SetCurrentDirectory(Anterior)
+        End Try
+    End Sub
+
+    ' A button with a password asks for it in U-PASSWORD: the wrong one stops the button, the right
+    ' one lets it open its screen.
+    <Fact>
+    Public Sub Boton_Con_Clave_Pide_La_Clave()
+        Using F As FR_MANT = ScreensTests.Abre("U-CONFIG")
+            Dim Boton As MiButton = F.Boton("TAREAS")
+            Boton.Pas = "ADMIN" : Boton.Enabled = True
+            For Each Clave In {"OTRA", "ADMIN"}
+                Cuando_Abra("U-PASSWORD", Sub(P)
+                                            P.Procesa_Funcion("(FUN-PREP-ENVIO=U-CONFIG|U-PASSWORD|0|Comm_UCFGACC|DATO)")
+                                            P.Texto("DATO").Text = Clave
+                                            Paso(P, "Envia")
+                                        End Sub)
+                Paso(F, "Boton_Click", Boton, EventArgs.Empty)
+                Assert.Equal(Clave = "ADMIN", Comun_Publico.IForm("M-CFGTAR") <> -1)
+            Next
+        End Using
+    End Sub
+
+    ' In design mode (CONFIG.TXT without NODISEÑO) a right click on a label takes it to the designer;
+    ' its text changed there and saved (Graba) is the configuration's, and the screen shows it when it
+    ' is opened again with the configuration read anew.
+    <Fact>
+    Public Sub Disenador_Graba_El_Texto_De_Una_Etiqueta()
+        ScreensTests.Abre("PRINCIPAL").Close()
+        Comun_Publico.Glo_Diseño = True
+        Comun_Publico.DiseñoFrm = New Diseny
+        Comun_Publico.DiseñoFrm.Show()
+        Try
+            Using F As FR_MANT = ScreensTests.Abre("M-ART")
+                Dim Etiqueta As Control = F.Controls.Find("LBLL_CODART", True).Single()
+                Paso(F, "Label_MouseUp", Etiqueta, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))
+                Comun_Publico.DiseñoFrm.LblTexto.Text = "Referencia"
+                Comun_Publico.DiseñoFrm.Graba.PerformClick()
+                Assert.Equal("Referencia", Trim(Dato("SELECT TXTLBL FROM LBL WHERE FRMLBL = 'M-ART' AND NOMLBL = 'L_CODART'", Comun_Publico.Config_ConnSql)))
+                Comun_Publico.DiseñoFrm.AmedidaS.Checked = True
+                Comun_Publico.DiseñoFrm.Graba.PerformClick()
+                Assert.Equal(CStr(Etiqueta.Left), Trim(Dato("SELECT VALCFGPRE FROM CFGPRE WHERE CLACFGPRE = 'LBL.M-ART.L_CODART.POXLBL'")))
+            End Using
+            Using F As FR_MANT = ScreensTests.Abre("M-ART")
+                Assert.Equal("Referencia", F.Controls.Find("LBLL_CODART", True).Single().Text)
+            End Using
+        Finally
+            Datos.Sql("UPDATE LBL SET TXTLBL = 'Código' WHERE FRMLBL = 'M-ART' AND NOMLBL = 'L_CODART'", Comun_Publico.Config_ConnSql, False, True)
+            Datos.Sql("DELETE FROM CFGPRE WHERE CLACFGPRE LIKE 'LBL.M-ART.%'", "", False, True)
+            Comun_Publico.DiseñoFrm.Close()
+            Comun_Publico.Glo_Diseño = False
+        End Try
+    End Sub
+
+    ' The SQL console from the technician's console (its ISQL button): a SELECT fills the grid; a DELETE
+    ' shows the rows it will delete, and deletes them when confirmed (DELUPD); the export writes the
+    ' rows to RESULT.TXT.
+    <Fact>
+    Public Sub Consola_Sql_Selecciona_Borra_Y_Exporta()
+        Using F As FR_MANT = ScreensTests.Abre("U-CFG-ACC")
+            Datos.Sql("INSERT INTO FAM (CODFAM, NOMFAM) VALUES (98, 'PRUEBA 1'), (99, 'PRUEBA 2')", "", False, True)
+            Comun_Publico.WsofysPath = Carpeta_Nueva("isql")
+            F.Procesa_Acciones(F.Boton("ISQL").Acc)
+            Using Consola As iSql = Application.OpenForms.OfType(Of iSql)().Single()
+                Consola.SqlTxt.Text = "SELECT * FROM FAM WHERE CODFAM > 97"
+                Consola.Ejecutar.PerformClick()
+                Assert.Equal("Registros: 2", Consola.Registros.Text)
+                Consola.SqlTxt.Text = "DELETE FROM FAM WHERE CODFAM = 99"
+                Consola.Ejecutar.PerformClick()
+                Assert.Equal("Registros: 1", Consola.Registros.Text)
+                Assert.Equal(2, CInt(Dato("SELECT COUNT(*) FROM FAM WHERE CODFAM > 97")))
+                Consola.DELUPD.PerformClick()
+                Assert.Equal(1, CInt(Dato("SELECT COUNT(*) FROM FAM WHERE CODFAM > 97")))
+                Consola.SqlTxt.Text = "SELECT CODFAM, NOMFAM FROM FAM WHERE CODFAM > 97"
+                Consola.Ejecutar.PerformClick()
+                Paso(Consola, "Exportar_Click", Consola, EventArgs.Empty)
+                Assert.Contains("98" & vbTab & "'PRUEBA 1'", File.ReadAllText(Path.Combine(Comun_Publico.WsofysPath, "RESULT.TXT")))
+            End Using
+        End Using
+    End Sub
+
+End Class
