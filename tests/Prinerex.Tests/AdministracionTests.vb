@@ -170,7 +170,8 @@ Public Class AdministracionTests
     ' "Crear Empresa" on the login form, past the choice of server: the company typed
     ' (C:\SOFYSDAT\NUEVAEMP) gets its folder and its database, restored by osql from the empty
     ' company that ships beside the program (CREATE7.SQL, VACIASQL.bak); its connection goes into its
-    ' SOFYSSQL.TXT and CONFIG.TXT lists it. Then its first login finds the mark of a new company.
+    ' SOFYSSQL.TXT and CONFIG.TXT lists it. Then its first login finds the mark of a new company and,
+    ' as Main does then, runs the database check (Comprobacion) to its end with no message.
     <Fact>
     Public Sub Crea_Una_Empresa_Nueva_Y_Entra_En_Ella()
         Dim Servidor As String = "SQLSERVER|127.0.0.1,1433||sa|clave"
@@ -207,6 +208,8 @@ Public Class AdministracionTests
             End Using
             Assert.Equal("ADMIN", Comun_Publico.Glo_Usu)
             Assert.Equal("NUEVAEMP", Comun_Publico.Par("NUEVAEMP"))
+            Version7.Comprobacion("S", "N", "S", "N", "N", "", 0)
+            Assert.Empty(Mensajes.Textos.Skip(1))
         Finally
             ' Back to the shipped company, out of the session of the login (its mark in USU.ULTUSU).
             Comun_Publico.Glo_UltUsu = ""
@@ -352,7 +355,7 @@ Public Class AdministracionTests
     ' Demo data (Datos_Demo, FUN-DATOS-DEMO) in a company named DEMO..., here one restored from the
     ' empty company: past the question, it adds the postcodes of Alicante, Castellón and Valencia with
     ' their province and gives ADMIN the password DEMO. It ends with the database check (Comprobacion)
-    ' and the recalculations, which are not looked at here.
+    ' and the recalculations, and says so with no error on the way.
     <Fact>
     Public Sub Datos_De_Demostracion_En_Una_Empresa_Demo()
         Dim Servidor As String = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433||sa|clave", "")
@@ -367,8 +370,9 @@ Public Class AdministracionTests
             Comun_Publico.Forms(1).Panta = New FR_MANT
             Mensajes.Dispose()
             Preguntas_Si = 1
-            Record.Exception(Sub() Comun_Publico.Forms(1).Panta.Procesa_Funcion("(FUN-DATOS-DEMO=)"))
+            Comun_Publico.Forms(1).Panta.Procesa_Funcion("(FUN-DATOS-DEMO=)")
             Assert.StartsWith("AVISO: *** SE BORRARÁN TODOS LOS DATOS DE DEMOTEST", Contestados(0))
+            Assert.Equal({"Datos de demostración generados"}, Contestados.Skip(1))
             Dim Cpo = Comun_Publico.Sel_Valores("", "SELECT NOMCPO, PROCPO FROM CPO WHERE CODCPO IN ('03015', '12500', '46980') ORDER BY CODCPO").Tables(0).Rows.Cast(Of DataRow).Select(Function(F) Trim(F(0)) & "|" & Trim(F(1))).ToArray()
             Assert.Equal({"ALICANTE (BARRIO JUAN XXIII)|ALICANTE", "VINAROZ|CASTELLON", "PATERNA|VALENCIA"}, Cpo)
             Assert.Equal("DEMO", Trim(Comun_Publico.Sel_Valores("", "SELECT PASUSU FROM USU WHERE CODUSU = 'ADMIN'").Tables(0).Rows(0)(0)))
