@@ -320,6 +320,19 @@ CREATE TABLE COL (
   PRIMARY KEY (FICCOL, NOMCOL)
 );
 
+-- The files the vendor publishes with its screens (CONFIGCLI, the same script; Datos.10.vb): the program's
+-- executable (CARFICH ZACT7) and the listings' folders, which the update (Recibe_Braletro) writes on disk;
+-- OBSFICH the file's date, yyyyMMddHHmmss. The update also copies GRA's remarks.
+CREATE TABLE FICH (
+  NOMFICH VARCHAR(100) NOT NULL,
+  CLIFICH VARCHAR(20) NOT NULL DEFAULT '',
+  CARFICH VARCHAR(100) NOT NULL DEFAULT '',
+  DATFICH LONGBLOB,
+  OBSFICH VARCHAR(14) NOT NULL DEFAULT '',
+  PRIMARY KEY (NOMFICH, CLIFICH)
+);
+ALTER TABLE GRA ADD OBSGRA VARCHAR(200) NOT NULL DEFAULT '';
+
 -- ---------------------------------------------------------------------------------------------------
 -- Tables and their key columns (Clv tables; Graba and each screen's key fields come from here)
 

@@ -10,6 +10,8 @@
 #  Databases CONFIG (screens: db/config.sql) and EMP1 (the company: db/empresa.sql), loaded only when they
 #            don't exist yet, so a second start keeps the data. MariaDB account sa / clave: the login that
 #            install/CONFIG.TXT and install/SOFYSSQL.TXT give, which the stand-in passes on to MariaDB.
+#            CONFIGCLI (db/config.sql too): the vendor's screens and published files, which the program's
+#            update reads on its own server and through the linked server it names (stubs/SqlServer/Vinculados.vb).
 #  Stand-in  stubs/SqlServer (SQL Server on TDS) on 127.0.0.1:1433, handing the statements to MariaDB.
 #  Licences  the same program with --licencias on 127.0.0.1:1434: the licence server's stand-in, which
 #            refuses every login (install/CONFIG.TXT points the program's licence server at it).
@@ -57,7 +59,7 @@ EOF
   local sql="mariadb --no-defaults --socket=$sock -u $(id -un)"
   $sql -e "CREATE USER IF NOT EXISTS 'sa'@'127.0.0.1' IDENTIFIED BY 'clave'; GRANT ALL PRIVILEGES ON *.* TO 'sa'@'127.0.0.1';"
   local base fichero
-  for base in CONFIG:config EMP1:empresa; do
+  for base in CONFIG:config EMP1:empresa CONFIGCLI:config; do
     fichero=$raiz/db/${base#*:}.sql
     base=${base%%:*}
     if [ -z "$($sql -N -e "SELECT SCHEMA_NAME FROM information_schema.SCHEMATA WHERE SCHEMA_NAME = '$base'")" ]; then

@@ -746,7 +746,7 @@ Friend Class Ejecutor
                 Args.Add(New KeyValuePair(Of String, String)(NombreArg, Expr))
             Next
         End If
-        LlamaProcedimiento(BaseProc, Nombre, Args)
+        If Not Vinculado(Nombre, Args) Then LlamaProcedimiento(BaseProc, Nombre, Args)
     End Sub
 
     ' CALL proc(...) on MariaDB, its parameters matched by name (T-SQL @NAME to MariaDB NAME) or position.

@@ -290,9 +290,7 @@ Friend Class Traductor
                 End While
                 Dim Esquema = Function(t As Tok) t Is Nothing OrElse String.Equals(t.Texto, "dbo", StringComparison.OrdinalIgnoreCase)
                 If Piezas.Count = 4 AndAlso i > 0 AndAlso (l(i - 1).Es("FROM", "JOIN", "INTO", "UPDATE", "TABLE") OrElse l(i - 1).EsSimbolo(",")) Then
-                    ' srv.db.dbo.t: a linked server, and this server has none
-                    Throw New ErrorSql(7202, "No se encontró el servidor '" & l(i).Texto & "' en sys.servers. Compruebe que se especificó el nombre de servidor " &
-                        "correcto. Si es necesario, ejecute el procedimiento almacenado sp_addlinkedserver para agregar el servidor a sys.servers.")
+                    Cambia(l, i, k - 1, Ejecutor.TablaVinculada(Piezas))     ' srv.db.dbo.t: a linked server (Vinculados.vb)
                 ElseIf Piezas.Count = 3 AndAlso Esquema(Piezas(1)) AndAlso Piezas(2) IsNot Nothing Then
                     Cambia(l, i, k - 1, Une(Piezas(0), New Tok(TipoTok.Simbolo, "."), Piezas(2)))
                 ElseIf Piezas.Count = 2 AndAlso Piezas(1) IsNot Nothing AndAlso Esquema(Piezas(0)) Then
@@ -373,9 +371,7 @@ Friend Class Traductor
                 Return "SELECT " & Nombre("UPPER(SCHEMA_NAME)") & " AS NAME, " & Id("SCHEMA_NAME", "D") & " AS DBID, " &
                     Id("SCHEMA_NAME", "D") & " AS DATABASE_ID, NULL AS CRDATE FROM information_schema.SCHEMATA " &
                     "WHERE SCHEMA_NAME NOT IN ('information_schema','mysql','performance_schema','sys')"
-            Case "SYSSERVERS"   ' linked servers: this server has none
-                Return "SELECT CAST(NULL AS CHAR(128)) AS SRVNAME, 0 AS SRVID, CAST(NULL AS CHAR(128)) AS SRVPRODUCT, " &
-                    "CAST(NULL AS CHAR(128)) AS PROVIDERNAME, CAST(NULL AS CHAR(128)) AS DATASOURCE FROM DUAL WHERE 1 = 0"
+            Case "SYSSERVERS" : Return Ejecutor.Servidores()     ' linked servers (Vinculados.vb)
             Case "SYSLANGUAGES" ' the one language it speaks: Spanish, day-month-year, weeks from Monday
                 Return "SELECT 5 AS LANGID, 'dmy' AS DATEFORMAT, 1 AS DATEFIRST, 'Spanish' AS NAME, 'Español' AS ALIAS"
         End Select

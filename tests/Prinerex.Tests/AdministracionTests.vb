@@ -276,29 +276,21 @@ Public Class AdministracionTests
         End Try
     End Sub
 
-    ' The program's update (Recibe_Braletro, FUN-RECIBE-BRA on U-ACERCADE), where the code fetches it as
-    ' ARJ archives (the configuration of screens from CONFIG.MDB): the archives published on the FTP
-    ' server's /wsofys-7 land in ZACT7\wsofys-7 and are unpacked there, the previous program is kept in
-    ' ZACT7.yymmdd, and the user is told to run servact7.bat (Windows' batch).
+    ' The program's update ("Actualizar" on U-ACERCADE: FUN-RECIBE-BRA, Recibe_Braletro) with the shipped
+    ' settings, the screens on SQL Server: the vendor's CONFIGCLI is reached through the linked server the
+    ' code adds (the SQL Server stand-in, this same server), and the program it publishes in CONFIGCLI's
+    ' FICH lands as WSOFYS-7\ZENVAVIK.EXEOK, which ACTEXEOK.BAT (Windows' batch, which does not start
+    ' here) copies over the program; the previous program is kept in ZACT7.yymmdd, the update is noted
+    ' in ZACT7\ULTDESC.TXT and reported to the FTP server's /descargas.
     <Fact>
     Public Sub Actualizacion_Se_Descarga_Y_Se_Descomprime()
         If Environment.GetEnvironmentVariable("PRINEREX_FTP") Is Nothing Then Environment.SetEnvironmentVariable("PRINEREX_FTP", "127.0.0.1:2121")
         Dim Ftp As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_FTP_DIR"), "/var/tmp/prinerex-ftp"), "raiz")
-        Dim Publicado As String = Carpeta & "/publicado"
-        Directory.CreateDirectory(Publicado)
-        File.WriteAllText(Publicado & "/ZENVAVIK.EXE", "nueva")
-        File.WriteAllText(Publicado & "/CONFIG.MDB", "config")
-        For Each Archivo In {"zenvavik.arj|ZENVAVIK.EXE", "config.arj|CONFIG.MDB", "wsofys-7.arj|CONFIG.MDB", "a7-rpt.arj|CONFIG.MDB"}
-            Dim Partes() As String = Archivo.Split("|"c)
-            Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("arj", "a " & Ftp & "/wsofys-7/" & Partes(0) & " " & Partes(1)) With {.WorkingDirectory = Publicado, .UseShellExecute = False, .RedirectStandardOutput = True}).WaitForExit()
-        Next
+        Dim Configcli As String = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433|CONFIGCLI|sa|clave", "")
+        Comun_Publico.Sql_Valores(Configcli, "INSERT INTO FICH (NOMFICH, CLIFICH, CARFICH, DATFICH, OBSFICH) VALUES ('zenvavik.exe', 'XTODOS', 'ZACT7', @P1, '20240102030405')",
+                                  Text.Encoding.ASCII.GetBytes("nueva"))
         File.WriteAllText(Ftp & "/varios/servact7.bat", "copy zact7\wsofys-7\zenvavik.exe c:\wsofys-7")
         File.WriteAllText(Ftp & "/varios/zenvavik.exe.config", "<configuration />")
-        ' The install: the program, and the previous update in the downloads' folder.
-        Directory.CreateDirectory(Carpeta & "/WSOFYS-7")
-        File.WriteAllText(Carpeta & "/WSOFYS-7/ZENVAVIK.EXE", "actual")
-        File.WriteAllText(Carpeta & "/WSOFYS-7/ROJO.GIF", "")
-        Programas_En_El_Path("WSOFYS-7/ARJ", "WSOFYS-7/ARJ.EXE", "XCOPY")
         Dim Descargas As String = "C:/SOFYSDAT/ZACT7", Anterior As String = "C:/SOFYSDAT/ZACT7." & Format(Date.Today, "yyMMdd")
         For Each Vieja In {Descargas, Anterior, "C:/SOFYSDAT/ZACT7.ANT", "C:/SOFYSDAT/zact7"}
             If Directory.Exists(Vieja) Then Directory.Delete(Vieja, True)
@@ -306,27 +298,31 @@ Public Class AdministracionTests
         Directory.CreateDirectory(Descargas & "/wsofys-7")
         File.WriteAllText(Descargas & "/wsofys-7/zenvavik.exe", "anterior")
         Diagnostics.Process.Start("ln", "-s ZACT7 C:/SOFYSDAT/zact7").WaitForExit()
-        Comun_Publico.AppDrive = Carpeta
-        Comun_Publico.WsofysPath = Carpeta & "\WSOFYS-7"
-        Comun_Publico.Glo_PathSinEmp = "C:\SOFYSDAT\"
-        Dim Config_Sql As Boolean = Comun_Publico.Config_Sql, Config_ConnSql As String = Comun_Publico.Config_ConnSql
-        Comun_Publico.SqlServer = False
-        Comun_Publico.Config_Sql = False
-        Comun_Publico.Config_ConnSql = ""
-        Parametros("PORTA", "S", "SERVIDOR", "SQLSERVER|127.0.0.1,1433|EMP1|sa|clave", "BRALETRO-ACT", "", "BALPC", "")
+        Dim Informes As Integer = Directory.GetFiles(Ftp & "/descargas").Length
         Try
-            FtpBraletro.Recibe_Braletro(False, 0)
-            Assert.Equal("nueva", File.ReadAllText(Descargas & "/wsofys-7/ZENVAVIK.EXE"))
-            Assert.Equal("config", File.ReadAllText(Descargas & "/wsofys-7/CONFIG.MDB"))
+            Using F As FR_MANT = ScreensTests.Abre("U-ACERCADE")
+                ' The install as the start lays it out, and the login's SQL user (install/SOFYSSQL.TXT).
+                Directory.CreateDirectory(Carpeta & "/WSOFYS-7")
+                File.WriteAllText(Carpeta & "/WSOFYS-7/ROJO.GIF", "")
+                Programas_En_El_Path("WSOFYS-7/ARJ", "WSOFYS-7/ARJ.EXE", "XCOPY")
+                Comun_Publico.AppDrive = Carpeta
+                Comun_Publico.WsofysPath = Carpeta & "\WSOFYS-7"
+                Comun_Publico.Glo_PathSinEmp = "C:\SOFYSDAT\"
+                Comun_Publico.Glo_SqlUser = "sa"
+                Dim Fallo As Exception = Record.Exception(Sub() F.Procesa_Funcion("(FUN-RECIBE-BRA=N)"))
+                Assert.IsType(Of FileNotFoundException)(Fallo)
+            End Using
+            Assert.Equal("nueva", File.ReadAllText(Carpeta & "/WSOFYS-7/ZENVAVIK.EXEOK"))
+            Assert.Contains("copy " & Carpeta & "\WSOFYS-7\zenvavik.exeok " & Carpeta & "\WSOFYS-7\zenvavik.exe", File.ReadAllLines(Carpeta & "/WSOFYS-7/ACTEXEOK.BAT"))
             Assert.Equal("anterior", File.ReadAllText(Anterior & "/wsofys-7/zenvavik.exe"))
             Assert.True(File.Exists(Descargas & "/ULTDESC.TXT"))
-            Assert.Contains(Mensajes.Textos, Function(M) M.StartsWith("*** COMUNICACIÓN FINALIZADA ***") And M.Contains("C:\SOFYSDAT\ZACT7\SERVACT7.BAT"))
+            Assert.Equal(Informes + 1, Directory.GetFiles(Ftp & "/descargas").Length)
+            Assert.Equal({"*** COMUNICACIÓN FINALIZADA ***"}, Mensajes.Textos.Select(Function(M) M.Split(ChrW(13), ChrW(10))(0)))
         Finally
+            Comun_Publico.Sql_Valores(Configcli, "DELETE FROM FICH WHERE NOMFICH = 'zenvavik.exe'")
             For Each Vieja In {"C:/SOFYSDAT/zact7", Descargas, Anterior, "C:/SOFYSDAT/ZACT7.ANT"}
                 If File.Exists(Vieja) Then File.Delete(Vieja) Else If Directory.Exists(Vieja) Then Directory.Delete(Vieja, True)
             Next
-            Comun_Publico.SqlServer = True
-            Comun_Publico.Config_Sql = Config_Sql : Comun_Publico.Config_ConnSql = Config_ConnSql
         End Try
     End Sub
 
