@@ -14,6 +14,8 @@ source scripts/servidores.sh
 
 bin=$raiz/src/bin/Debug/net48
 mkdir -p /C/WSOFYS-7 /C/SOFYSDAT/EMP1 /C/BRALETRO-10
+# The folders the scale jobs exchange their files in with the Dibal (DFS) and Bizerba programs.
+mkdir -p /C/DIBAL_DFS/BALANZAS "/C/BIZERBA/BALANZAS/TO BIZERBA" "/C/BIZERBA/BALANZAS/TO HOST" /C/BIZERBA/BALANZAS/TICKETS
 [ -e /C: ] || ln -s /C /C:
 # The listings the program looks for in <drive>\BRALETRO-S7: blank placeholders (the report stand-in reads no layout).
 mkdir -p /C/BRALETRO-S7 && cp -n install/BRALETRO-S7/*.RPT /C/BRALETRO-S7/
@@ -26,6 +28,12 @@ cp "$bin/EpelOcx.dll" /C/WSOFYS-7/AxInterop.EpelOcx.dll
 # The settings are the program's once laid out (it adds companies and rewrites passwords in them).
 [ -e /C/WSOFYS-7/CONFIG.TXT ] || cp install/CONFIG.TXT /C/WSOFYS-7/CONFIG.TXT
 [ -e /C/SOFYSDAT/EMP1/SOFYSSQL.TXT ] || cp install/SOFYSSQL.TXT /C/SOFYSDAT/EMP1/SOFYSSQL.TXT
+# The hand-held terminal's transfer program, the stand-in of stubs/PtComm3, under the name the program
+# checks (ptcomm3.exe) and the one it runs (ptcomm3, which Windows completes), and its batch files.
+mkdir -p /C/jgplus5
+cp "$bin/ptcomm3.exe" /C/jgplus5/ptcomm3.exe
+cp "$bin/ptcomm3.exe" /C/jgplus5/ptcomm3
+for f in install/PT600*.TXT; do [ -e "/C/WSOFYS-7/${f#install/}" ] || cp "$f" /C/WSOFYS-7/; done
 # "Crear Empresa" restores the empty company (the company of db/empresa.sql) with the script CREATE7.SQL
 # through osql. The programs the code runs by name are the stand-in of stubs/Programas: osql, NOTEPAD
 # and XCOPY on the PATH from C:\WINDOWS, ARJ (Debian's arj behind it) where the code runs it.
@@ -39,6 +47,9 @@ export PATH=/C/WINDOWS:$PATH
 # The downloads' folder is ZACT7 and zact7 in the code, one folder on Windows.
 mkdir -p /C/SOFYSDAT/ZACT7
 [ -e /C/SOFYSDAT/zact7 ] || ln -s ZACT7 /C/SOFYSDAT/zact7
+# The label template and the command that prints a label (Etiquetadora takes both from WSOFYS-7).
+cp install/ETIQUETA.TXT /C/WSOFYS-7/ETIQUETA.TXT
+install -m 755 install/IMPRIME.BAT /C/WSOFYS-7/IMPRIME.BAT
 # Graba_Odbc writes its values into this key and can't create it on Mono (it clones an ODBC driver entry).
 mkdir -p ~/.mono/registry/CurrentUser/software/odbc/odbc.ini/braletro
 

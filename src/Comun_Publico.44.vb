@@ -7,6 +7,14 @@ Partial Module Comun_Publico
     '------------------------------------------------------------------------------------------------------------
 
     ''' <summary>
+    ''' MkDir con barras "/", que valen en Windows y en Mono (la MkDir de Microsoft.VisualBasic en Mono
+    ''' no traduce las "\" y crea una sola carpeta con ellas en el nombre); sirve a todo el programa.
+    ''' </summary>
+    Public Sub MkDir(ByVal Carpeta As String)
+        FileSystem.MkDir(Replace(Carpeta, "\", "/"))
+    End Sub
+
+    ''' <summary>
     ''' True si existe el fichero que se nombra (un patrón con * o ? no nombra ninguno). La ruta se
     ''' completa antes, para que una relativa como "C:\SOFYSDAT\EMP1\X.RPT" se busque como tal.
     ''' </summary>

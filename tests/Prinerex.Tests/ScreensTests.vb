@@ -11,9 +11,9 @@ Imports Prinerex
 ' search condition and Copy_Dt_Mk reads the chosen row into the fields (and the lines into the grids).
 Public Class ScreensTests
 
-    Private Shared Iniciado As Boolean
+    Friend Shared Iniciado As Boolean
 
-    Private Shared Function Raiz() As String
+    Friend Shared Function Raiz() As String
         Dim Carpeta As String = AppDomain.CurrentDomain.BaseDirectory
         Do Until File.Exists(Path.Combine(Carpeta, "install", "CONFIG.TXT"))
             Carpeta = Path.GetDirectoryName(Carpeta.TrimEnd(Path.DirectorySeparatorChar))
