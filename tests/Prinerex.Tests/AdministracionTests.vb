@@ -298,7 +298,7 @@ Public Class AdministracionTests
         Directory.CreateDirectory(Descargas & "/wsofys-7")
         File.WriteAllText(Descargas & "/wsofys-7/zenvavik.exe", "anterior")
         Diagnostics.Process.Start("ln", "-s ZACT7 C:/SOFYSDAT/zact7").WaitForExit()
-        Dim Informes As Integer = Directory.GetFiles(Ftp & "/descargas").Length
+        Dim Desde As Date = Date.Now.AddSeconds(-1)
         Try
             Using F As FR_MANT = ScreensTests.Abre("U-ACERCADE")
                 ' The install as the start lays it out, and the login's SQL user (install/SOFYSSQL.TXT).
@@ -316,7 +316,8 @@ Public Class AdministracionTests
             Assert.Contains("copy " & Carpeta & "\WSOFYS-7\zenvavik.exeok " & Carpeta & "\WSOFYS-7\zenvavik.exe", File.ReadAllLines(Carpeta & "/WSOFYS-7/ACTEXEOK.BAT"))
             Assert.Equal("anterior", File.ReadAllText(Anterior & "/wsofys-7/zenvavik.exe"))
             Assert.True(File.Exists(Descargas & "/ULTDESC.TXT"))
-            Assert.Equal(Informes + 1, Directory.GetFiles(Ftp & "/descargas").Length)
+            ' The report goes up under a name by the minute: another download of the same minute writes it again.
+            Assert.Contains(Directory.GetFiles(Ftp & "/descargas"), Function(Informe) File.GetLastWriteTime(Informe) >= Desde)
             Assert.Equal({"*** COMUNICACIÓN FINALIZADA ***"}, Mensajes.Textos.Select(Function(M) M.Split(ChrW(13), ChrW(10))(0)))
         Finally
             Comun_Publico.Sql_Valores(Configcli, "DELETE FROM FICH WHERE NOMFICH = 'zenvavik.exe'")
