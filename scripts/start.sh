@@ -57,6 +57,8 @@ mkdir -p /C/SOFYSDAT/ZACT7
 # The label template and the command that prints a label (Etiquetadora takes both from WSOFYS-7).
 cp install/ETIQUETA.TXT /C/WSOFYS-7/ETIQUETA.TXT
 install -m 755 install/IMPRIME.BAT /C/WSOFYS-7/IMPRIME.BAT
+# The help of the screens (FR_AYUDA, F1): <drive>\AYUDA-7\A-<screen>.RTF.
+mkdir -p /C/AYUDA-7 && cp install/AYUDA-7/*.RTF /C/AYUDA-7/
 # Graba_Odbc writes its values into this key and can't create it on Mono (it clones an ODBC driver entry).
 mkdir -p ~/.mono/registry/CurrentUser/software/odbc/odbc.ini/braletro
 
