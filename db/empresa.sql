@@ -9192,6 +9192,8 @@ INSERT INTO ART (CODART, DESART, FAMART, PV1ART, IVAART, EANART, UPCART, PROART,
 ('0003', 'AGUA MINERAL 1,5 L', 2, 0.65, '2', '8400000000031', 0.30, 1, 'S', 'N'),
 ('0004', 'ZUMO DE NARANJA 1 L', 2, 1.95, '2', '8400000000048', 1.05, 1, 'S', 'N'),
 ('0005', 'DETERGENTE 3 L', 3, 6.50, '1', '8400000000055', 3.80, 1, 'S', 'N');
+-- The sample articles' sale unit (KOUART: U units, K kilos), which the scale sends read for each article.
+UPDATE ART SET KOUART = 'U' WHERE KOUART IS NULL;
 INSERT INTO ARA (ARTARA, ALMARA, LOTARA, ENTARA, SALARA) VALUES
 ('0001', 1, '', 100, 10), ('0002', 1, '', 80, 5), ('0003', 1, '', 240, 24), ('0004', 1, '', 60, 6), ('0005', 1, '', 20, 2);
 

@@ -244,6 +244,7 @@ Friend Class Traductor
 
     ' limite: SET ROWCOUNT, for a SELECT or a one-table UPDATE / DELETE.
     Function Traduce(l As List(Of Tok), Optional limite As Long = 0) As String
+        Ejecutor.ConsultaVinculada(l)
         Nombres(l)
         If l.Count > 0 AndAlso l(0).Es("CREATE", "ALTER") Then Defectos(l)
         Catalogo(l)
