@@ -932,7 +932,9 @@ INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 
 -- M-STO: stock counts, supplier delivery notes of series STOCK (FR_MANT reads SRECAP: STOCK puts
 -- the counted quantities in CANDAP, any other series in CANACTDAP). Their lines (grid DAP) come from
--- the hand-held terminal (the button TERMINAL: FUN-RECOGE-STO) or are typed.
+-- the hand-held terminal (the button TERMINAL: FUN-RECOGE-STO) or are typed (a line without article, '-'
+-- at least, is dropped); REGULARIZA puts the stock of each line's article, warehouse and lot at what
+-- was counted (FUN-REGULA-STO).
 INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
   TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
 ('M-STO', 'Recuentos de existencias', 'CAP', 'recuento', 'recuentos', 1000, 700, 2, 1, 5, 5, 985, 560,
@@ -950,7 +952,7 @@ INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT,
 ('M-STO', 'CDPDAP', 2, 9, 'Número de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '@NUMCAP', 'DAP', 'N', ''),
 ('M-STO', 'ALMDAP', 2, 10, 'Almacén de la línea', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', 'DAP', 'N', ''),
 ('M-STO', 'LINDAP', 2, 11, 'Línea', 20, 495, 50, 25, 4, 'N', '0', 'S', '(FUN-CALCOPERAC=(FUN-CALCMAXLIN=DAP|LINDAP)|+|1)', 'DAP', '', ''),
-('M-STO', 'CODDAP', 2, 12, 'Artículo', 80, 495, 120, 25, 15, 'A', 'M', 'S', '', 'DAP', '', ''),
+('M-STO', 'CODDAP', 2, 12, 'Artículo', 80, 495, 120, 25, 15, 'A', 'M', 'S', '', 'DAP', '', '-'),
 ('M-STO', 'DESDAP', 2, 13, 'Descripción', 210, 495, 350, 25, 50, 'A', 'M', 'S', '', 'DAP', '', ''),
 ('M-STO', 'CANDAP', 2, 14, 'Contado', 570, 495, 90, 25, 10, 'N', '3', 'S', '', 'DAP', '', ''),
 ('M-STO', 'CA1DAP', 2, 15, 'Anterior', 670, 495, 90, 25, 10, 'N', '3', 'S', '', 'DAP', '', ''),
@@ -969,6 +971,116 @@ INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS,
 INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
   SELECT 'M-STO', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
 INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
-('M-STO', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-STO=)');
+('M-STO', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-STO=)'),
+('M-STO', 'REGULARIZA', 2, 21, 620, 50, 150, 40, 'Regularizar', 'Deja las existencias en lo contado (el recuento grabado)', 'S', '(FUN-REGULA-STO=)');
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
-('PRINCIPAL', 'RECUENTOS', 10, 60, 490, 400, 60, 'Recuentos de existencias', 'Recuentos del almacén, del terminal portátil', 'M-STO', 'S');
+('PRINCIPAL', 'RECUENTOS', 10, 60, 600, 190, 45, 'Recuentos de existencias', 'Recuentos del almacén, del terminal portátil', 'M-STO', 'S');
+
+-- The hand-held terminal on the documents (button TERMINAL): the customer delivery notes take its lines
+-- (FUN-RECOGE-DET) and the supplier delivery notes its goods in (FUN-RECOGE-ENT), each line priced as
+-- Recoge_Det prices it: with the line's discounts and the customer's or supplier's tariff, tariff
+-- customer and delivery postcode, held on the screen but not shown; the customer orders pass what it
+-- read to a delivery note (FUN-RECOGE-ENL; VA2CPC holds that note's number while the lines go on it).
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT) VALUES
+('M-CAC', 'CPEDIE', 2, 20, 'Código postal de la dirección de entrega', 10, 10, 10, 10, 8, 'A', 'M', 'S', '', '', 'N'),
+('M-CAC', 'TARCLI', 2, 21, 'Tarifa del cliente', 10, 10, 10, 10, 1, 'A', 'M', 'S', '', '', 'N'),
+('M-CAC', 'TTACLI', 2, 22, 'Cliente de tarifa', 10, 10, 10, 10, 6, 'N', '0', 'S', '', '', 'N'),
+('M-CAC', 'DT1DAC', 2, 23, 'Descuento 1', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAC', 'N'),
+('M-CAC', 'DT2DAC', 2, 24, 'Descuento 2', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAC', 'N'),
+('M-CAC', 'DT3DAC', 2, 25, 'Descuento 3', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAC', 'N'),
+('M-CAP', 'CPEDIP', 2, 20, 'Código postal de la dirección', 10, 10, 10, 10, 8, 'A', 'M', 'S', '', '', 'N'),
+('M-CAP', 'TARPRO', 2, 21, 'Tarifa del proveedor', 10, 10, 10, 10, 1, 'A', 'M', 'S', '', '', 'N'),
+('M-CAP', 'TTAPRO', 2, 22, 'Proveedor de tarifa', 10, 10, 10, 10, 6, 'N', '0', 'S', '', '', 'N'),
+('M-CAP', 'DT1DAP', 2, 23, 'Descuento 1', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAP', 'N'),
+('M-CAP', 'DT2DAP', 2, 24, 'Descuento 2', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAP', 'N'),
+('M-CAP', 'DT3DAP', 2, 25, 'Descuento 3', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAP', 'N'),
+('M-CPC', 'VA2CPC', 2, 20, 'Albarán al que pasan las líneas', 10, 10, 10, 10, 7, 'N', '0', 'S', '', '', 'N');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-CAC', 'TERMINAL', 2, 20, 760, 15, 140, 30, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-DET=DAC)'),
+('M-CAP', 'TERMINAL', 2, 20, 760, 15, 140, 30, 'Terminal', 'Recoge las entradas del terminal portátil', 'S', '(FUN-RECOGE-ENT=DAP)'),
+('M-CPC', 'TERMINAL', 2, 20, 760, 15, 140, 30, 'Terminal', 'Pasa a un albarán lo servido según el terminal portátil', 'S', '(FUN-RECOGE-ENL=DPC)');
+-- A line without article is no line (a new one left empty is dropped when the document is saved).
+UPDATE TXT SET MIVTXT = '-' WHERE (FRMTXT, NOMTXT) IN (('M-CAC', 'CODDAC'), ('M-CAP', 'CODDAP'), ('M-CPC', 'CODDPC'));
+
+-- M-CMO: moves between warehouses (CMO), their lines (grid DMO) from the warehouse of origin to the
+-- destination one; the button TERMINAL reads them from the hand-held terminal (FUN-RECOGE-MOV).
+-- M-CEN: deliveries (CEN), their lines (grid DEN) from the terminal too (FUN-RECOGE-EGA).
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-CMO', 'Movimientos entre almacenes', 'CMO', 'movimiento', 'movimientos', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Movimiento', 'S', 1, 5, 5, 965, 520,
+  'DOCCMO|TIPCMO|NUMCMO|FECCMO|AORCMO|ADECMO', 'Doc.|Tipo|Número|Fecha|Origen|Destino', '60|50|90|110|70|70', 'DOCCMO,TIPCMO,NUMCMO', '1'),
+('M-CEN', 'Entregas', 'CEN', 'entrega', 'entregas', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Entrega', 'S', 1, 5, 5, 965, 520,
+  'NUMCEN|FECCEN|CLICEN', 'Número|Fecha|Cliente', '90|110|80', 'NUMCEN', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT, MIVTXT) VALUES
+('M-CMO', 'DOCCMO', 2, 1, 'Documento', 120, 20, 60, 25, 3, 'A', 'M', 'S', 'MOV', '', '', '0'),
+('M-CMO', 'TIPCMO', 2, 2, 'Tipo', 250, 20, 40, 25, 1, 'A', 'M', 'S', '0', '', '', '0'),
+('M-CMO', 'NUMCMO', 2, 3, 'Número', 380, 20, 100, 25, 7, 'N', '0', 'S', '', '', '', '1'),
+('M-CMO', 'FECCMO', 2, 4, 'Fecha', 580, 20, 120, 25, 10, 'F', '', 'S', '!HOY', '', '', ''),
+('M-CMO', 'AORCMO', 2, 5, 'Almacén de origen', 120, 55, 60, 25, 4, 'N', '0', 'S', '1', '', '', ''),
+('M-CMO', 'ADECMO', 2, 6, 'Almacén de destino', 380, 55, 60, 25, 4, 'N', '0', 'S', '', '', '', ''),
+('M-CMO', 'DOCDMO', 2, 7, 'Documento de la línea', 10, 10, 10, 10, 3, 'A', 'M', 'S', '@DOCCMO', 'DMO', 'N', ''),
+('M-CMO', 'TIPDMO', 2, 8, 'Tipo de la línea', 10, 10, 10, 10, 1, 'A', 'M', 'S', '@TIPCMO', 'DMO', 'N', ''),
+('M-CMO', 'NUMDMO', 2, 9, 'Número de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '@NUMCMO', 'DMO', 'N', ''),
+('M-CMO', 'LINDMO', 2, 10, 'Línea', 20, 495, 50, 25, 4, 'N', '0', 'S', '(FUN-CALCOPERAC=(FUN-CALCMAXLIN=DMO|LINDMO)|+|1)', 'DMO', '', ''),
+('M-CMO', 'CODDMO', 2, 11, 'Artículo', 80, 495, 120, 25, 15, 'A', 'M', 'S', '', 'DMO', '', '-'),
+('M-CMO', 'AORDMO', 2, 12, 'Origen', 210, 495, 70, 25, 4, 'N', '0', 'S', '@AORCMO', 'DMO', '', ''),
+('M-CMO', 'ADEDMO', 2, 13, 'Destino', 290, 495, 70, 25, 4, 'N', '0', 'S', '@ADECMO', 'DMO', '', ''),
+('M-CMO', 'CANDMO', 2, 14, 'Cantidad', 370, 495, 90, 25, 10, 'N', '3', 'S', '', 'DMO', '', ''),
+('M-CEN', 'NUMCEN', 2, 1, 'Número', 120, 20, 100, 25, 7, 'N', '0', 'S', '', '', '', '1'),
+('M-CEN', 'FECCEN', 2, 2, 'Fecha', 380, 20, 120, 25, 10, 'F', '', 'S', '!HOY', '', '', ''),
+('M-CEN', 'CLICEN', 2, 3, 'Cliente', 580, 20, 80, 25, 6, 'N', '0', 'S', '', '', '', ''),
+('M-CEN', 'NUMDEN', 2, 4, 'Número de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '@NUMCEN', 'DEN', 'N', ''),
+('M-CEN', 'LINDEN', 2, 5, 'Línea', 20, 495, 50, 25, 4, 'N', '0', 'S', '(FUN-CALCOPERAC=(FUN-CALCMAXLIN=DEN|LINDEN)|+|1)', 'DEN', '', ''),
+('M-CEN', 'ARTDEN', 2, 6, 'Artículo', 80, 495, 120, 25, 15, 'A', 'M', 'S', '', 'DEN', '', '-'),
+('M-CEN', 'DESDEN', 2, 7, 'Descripción', 210, 495, 350, 25, 50, 'A', 'M', 'S', '', 'DEN', '', ''),
+('M-CEN', 'CANDEN', 2, 8, 'Cantidad', 570, 495, 90, 25, 10, 'N', '3', 'S', '', 'DEN', '', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('M-CMO', 'L_DOCCMO', 2, 1, 20, 20, 95, 25, 'Documento', 'S'),
+('M-CMO', 'L_TIPCMO', 2, 2, 190, 20, 55, 25, 'Tipo', 'S'),
+('M-CMO', 'L_NUMCMO', 2, 3, 300, 20, 75, 25, 'Número', 'S'),
+('M-CMO', 'L_FECCMO', 2, 4, 500, 20, 75, 25, 'Fecha', 'S'),
+('M-CMO', 'L_AORCMO', 2, 5, 20, 55, 95, 25, 'Origen', 'S'),
+('M-CMO', 'L_ADECMO', 2, 6, 300, 55, 75, 25, 'Destino', 'S'),
+('M-CEN', 'L_NUMCEN', 2, 1, 20, 20, 95, 25, 'Número', 'S'),
+('M-CEN', 'L_FECCEN', 2, 2, 300, 20, 75, 25, 'Fecha', 'S'),
+('M-CEN', 'L_CLICEN', 2, 3, 500, 20, 75, 25, 'Cliente', 'S');
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, ULTLIS) VALUES
+('M-CMO', 'DMO', 'DMO', 1, 10, 125, 950, 360, 2,
+  'DOCDMO|TIPDMO|NUMDMO|LINDMO|CODDMO|AORDMO|ADEDMO|CANDMO', 'Doc.|Tipo|Número|Línea|Artículo|Origen|Destino|Cantidad',
+  '0|0|0|50|120|70|70|90', 'DOCDMO|''@DOCCMO''|TIPDMO|''@TIPCMO''|NUMDMO|@NUMCMO', 'LINDMO', 'S', 'CANDMO'),
+('M-CEN', 'DEN', 'DEN', 1, 10, 125, 950, 360, 2,
+  'NUMDEN|LINDEN|ARTDEN|DESDEN|CANDEN', 'Número|Línea|Artículo|Descripción|Cantidad', '0|50|120|350|90', 'NUMDEN|@NUMCEN', 'LINDEN', 'S', 'CANDEN');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
+  SELECT P.NOMFRM, NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA, FRM P WHERE P.NOMFRM IN ('M-CMO', 'M-CEN');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-CMO', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-MOV=)'),
+('M-CEN', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-EGA=)');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
+('PRINCIPAL', 'MOVIMIENTOS', 11, 270, 600, 190, 45, 'Movimientos entre almacenes', 'Traspasos de un almacén a otro', 'M-CMO', 'S'),
+('PRINCIPAL', 'ENTREGAS', 12, 520, 600, 190, 45, 'Entregas', 'Entregas a clientes', 'M-CEN', 'S');
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
+('CMO', 'Movimientos entre almacenes', 'DOCCMO,TIPCMO,NUMCMO'),
+('DMO', 'Líneas de movimientos entre almacenes', 'DOCDMO,TIPDMO,NUMDMO,LINDMO'),
+('CEN', 'Entregas', 'NUMCEN');
+
+-- M-POB: the users' messages (POB; ESTPOB P while pending). FUN-MUESTRAMEN opens it on the list of the
+-- user's pending ones, of one day if given (Muestra_Mensajes).
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-POB', 'Mensajes', 'POB', 'mensaje', 'mensajes', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Mensaje', 'S', 1, 5, 5, 965, 520,
+  'FEEPOB|USUPOB|CPTPOB|ESTPOB', 'Fecha|Usuario|Mensaje|Estado', '110|90|600|60', 'FEEPOB', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT) VALUES
+('M-POB', 'USUPOB', 2, 1, 'Usuario', 120, 20, 100, 25, 10, 'A', 'M', 'S', '!USUARIO', '', ''),
+('M-POB', 'FEEPOB', 2, 2, 'Fecha', 380, 20, 120, 25, 10, 'F', '', 'S', '!HOY', '', ''),
+('M-POB', 'ESTPOB', 2, 3, 'Estado (P pendiente)', 640, 20, 40, 25, 1, 'A', 'M', 'S', 'P', '', ''),
+('M-POB', 'CPTPOB', 2, 4, 'Mensaje', 120, 55, 800, 25, 200, 'A', '', 'S', '', '', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('M-POB', 'L_USUPOB', 2, 1, 20, 20, 95, 25, 'Usuario', 'S'),
+('M-POB', 'L_FEEPOB', 2, 2, 300, 20, 75, 25, 'Fecha', 'S'),
+('M-POB', 'L_ESTPOB', 2, 3, 560, 20, 75, 25, 'Estado', 'S'),
+('M-POB', 'L_CPTPOB', 2, 4, 20, 55, 95, 25, 'Mensaje', 'S');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
+  SELECT 'M-POB', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;

@@ -387,7 +387,12 @@ Partial Public Class FR_MANT
             If NlineasViejo > 1 Then
                 If Wopcion <> "NO-EDITA" Then Edita_linea(GridNum)
                 Texto("LISCTR_" & Grid(GridNum).Nombre).Focus()
-                If Grid(GridNum).CurrentRowIndex <> -1 Then Grid(GridNum).Select(Grid(GridNum).CurrentRowIndex)
+                ' Con Mono la selección falla si la rejilla quedó a medio editar al añadir filas (una
+                ' columna oculta delante); como en Grid_CurrentCellChanged, se sigue sin ella.
+                Try
+                    If Grid(GridNum).CurrentRowIndex <> -1 Then Grid(GridNum).Select(Grid(GridNum).CurrentRowIndex)
+                Catch ex As IndexOutOfRangeException
+                End Try
             Else
                 Campos_Grid_Disable(GridNum, False, False)
                 Vacia_linea(GridNum)

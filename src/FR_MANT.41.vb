@@ -27,6 +27,8 @@ Partial Public Class FR_MANT
     Private Function Enlace_Doc(ByVal Cdc_ini As String, ByVal Cdc_fin As String, ByVal Doc_fin As String, ByVal Tip_fin As String, ByVal Eor As String,
                                 ByVal Tipo_Enlace As String, ByVal Fecha As String, ByVal DsIni As DataSet, ByVal Parcial_Lin As String,
                                 ByVal Parcial_Can As String, ByVal Num_Destino As String) As String
+        ' Un destino ??? es la cabecera del documento destino (así lo pide Recoge_Det_Enlace).
+        If Cdc_fin = "???" Then Cdc_fin = Set_Fic_Cab(Doc_fin, Eor)
         Dim Det_ini As String = Set_Fic_Det(Cdc_ini, Eor), Det_fin As String = Set_Fic_Det(Cdc_fin, Eor)
         Dim Ter As String = If(Eor = "E", "CLI", "PRO")
         Dim Enl_ini As String = Set_Cdc_Cdp(Eor) & Det_ini, Enl_fin As String = Set_Cdc_Cdp(Eor) & Det_fin
@@ -65,6 +67,8 @@ Partial Public Class FR_MANT
             Sql_Valores("", "UPDATE " & Cdc_ini & " SET VA0" & Cdc_ini & " = @P1, VA1" & Cdc_ini & " = @P2, VA3" & Cdc_ini & " = @P3" & If(Cadena(Origen("DOC" & Cdc_ini)) = "PED", "", ", EST" & Cdc_ini & " = 'X'") &
                         " WHERE DOC" & Cdc_ini & " = @P4 AND TIP" & Cdc_ini & " = @P5 AND NUM" & Cdc_ini & " = @P6", Doc_fin, Tip_fin, Num, Origen("DOC" & Cdc_ini), Origen("TIP" & Cdc_ini), Origen("NUM" & Cdc_ini))
             Graba_Docu(Origen("DOC" & Cdc_ini), Origen("TIP" & Cdc_ini), Origen("NUM" & Cdc_ini), Cdc_ini)
+            ' En pantalla, el número destino queda en VA2, donde lo leen quienes siguen pasando líneas.
+            If Existe_Texto("VA2" & Cdc_ini) Then Texto("VA2" & Cdc_ini).Text = Num
         Next
         For Each Creado As String In Creados
             Cab = Get_Cab(No_Existe, Doc_fin, Tip_fin, Creado, Eor, "*", False).Tables(0).Rows(0)

@@ -139,6 +139,21 @@ Final:
         Ds_Art = Nothing
     End Sub
 
+    ''' <summary>
+    ''' Aplica a las existencias el recuento grabado de la pantalla (M-STO): cada línea deja las del
+    ''' artículo en su almacén y lote en lo contado (CANDAP y PESDAP en la serie STOCK, si no lo actual,
+    ''' CANACTDAP y PESACTDAP), y las del artículo (ENTART, SALART, PESART) en la suma de sus almacenes.
+    ''' </summary>
+    Private Sub Regulariza_Recuento()
+        Dim Act As String = If(Texto("SRECAP").Text = "STOCK", "", "ACT")
+        For Each Linea As DataRow In Sel_Valores("", "SELECT * FROM DAP WHERE DOCDAP = @P1 AND TIPDAP = @P2 AND CDPDAP = @P3 AND CODDAP <> '-'",
+                                                 Texto("DOCCAP").Text, Texto("TIPCAP").Text, Valor(Texto("NUMCAP").Text)).Tables(0).Rows
+            Regulariza_Stock(Linea("CODDAP"), Linea("ALMDAP"), Cadena(Linea("LOTDAP")), "RECUENTO", Valor(Linea("CAN" & Act & "DAP")), Valor(Linea("PES" & Act & "DAP")))
+            Sql_Valores("", "UPDATE ART SET ENTART = (SELECT SUM(ENTARA) FROM ARA WHERE ARTARA = CODART), SALART = (SELECT SUM(SALARA) FROM ARA WHERE ARTARA = CODART), " &
+                        "PESART = (SELECT SUM(PESARA) FROM ARA WHERE ARTARA = CODART) WHERE CODART = @P1", Linea("CODDAP"))
+        Next
+    End Sub
+
     Private Sub Recoge_Det_Enlace(Ddc As String)
         Dim Prodoc As String, Lin As String, Fic As String, Lot As String, Arr() As String
         Dim W_Art As String, W_Pun2 As Short

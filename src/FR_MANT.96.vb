@@ -235,6 +235,12 @@ Partial Public Class FR_MANT
 
                 Abre_Form(LCadena, LCampos(3) = "SI", LCampos(4) = "MODAL")
 
+            '   FUN-MUESTRAMEN=01/01/2024   Abre los mensajes pendientes del usuario (M-POB); con una
+            '   fecha, sólo los de ese día
+            Case "MUESTRAMEN="
+
+                Muestra_Mensajes(Traduce_Campos(Parametros, False))
+
             '   FUN-PREP-ENVIO=ORIGEN|DESTINO|0|CAMPO|CAMPO...   Prepara el envío de datos a la
             '   pantalla que abrió ésta (la que se está ejecutando)
             Case "PREP-ENVIO="

@@ -308,6 +308,11 @@ Partial Public Class FR_MANT
                 If Funcion = "CAPTUR-XLS=" Then Capturador_Excel()
                 If Funcion = "ENVIA-CAPT=" Then Envia_Datos_Capturador()
 
+            '   FUN-REGULA-STO=   Aplica a las existencias el recuento de la pantalla (M-STO)
+            Case "REGULA-STO="
+
+                Regulariza_Recuento()
+
             '   FUN-RECOGE-DET=DAC   Recoge del terminal portátil líneas del documento (de la lista DAC)
             '   FUN-RECOGE-ENT=DAP   Recoge del terminal portátil las entradas (código, descripción y
             '   cantidad) en líneas del documento; crea los artículos que no existan

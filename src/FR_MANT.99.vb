@@ -264,6 +264,15 @@ Partial Public Class FR_MANT
                 Ds_Comun = Sel_Valores("", "SELECT ETX.*, ART.*, '' AS IDIOMA, '' AS TXT1, 0 AS CLIETI FROM ETX INNER JOIN ART ON ARTETX = CODART WHERE USUETX = @P1 ORDER BY CODETX", Glo_Usu)
                 If Ds_Comun.Tables.Count > 0 Then Etiquetadora(Glo_Path & Traduce_Campos(Parametros, False), "", "", "")
 
+            '   FUN-ETIQUET-TC=ETCAR1MODE|ETIQUETA.TXT|cliente|dirección   Imprime las etiquetas de tallas y
+            '   colores preparadas en ETXTC, una por talla con cantidad, con la plantilla de ETIQUETAS que
+            '   nombra ese campo del modelo (o la fija) y el precio del cliente
+            Case "ETIQUET-TC="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(4)
+                Etiquetadora_EtxTC(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
+
             '   FUN-CODE13PRIN=@EANART|1|2|300|100   Dibuja el código EAN-13 en la imagen 1 de la
             '   pantalla (ancho de barra, ancho y alto); FUN-CODE128PRI= en código 128
             Case "CODE13PRIN=", "CODE128PRI="
