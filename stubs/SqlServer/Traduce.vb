@@ -907,6 +907,20 @@ Friend Class Traductor
                     i += 2
                 End If
             End If
+            If l(i).EsSimbolo("*") AndAlso i > 0 AndAlso l(i - 1).EsSimbolo(",") AndAlso (i + 1 = l.Count OrElse l(i + 1).EsSimbolo(",") OrElse l(i + 1).Es("FROM")) Then
+                ' SELECT a, * ...: MariaDB takes a bare * only first in the list
+                Dim k = i - 2, Nivel = 0
+                While k >= 0 AndAlso Not (Nivel = 0 AndAlso l(k).Es("SELECT")) AndAlso Nivel >= 0
+                    If l(k).EsSimbolo(")") Then Nivel += 1
+                    If l(k).EsSimbolo("(") Then Nivel -= 1
+                    k -= 1
+                End While
+                If k >= 0 AndAlso l(k).Es("SELECT") Then
+                    l.RemoveRange(i - 1, 2)
+                    If l(k + 1).Es("DISTINCT") Then k += 1
+                    l.InsertRange(k + 1, {Tok.C("*"), Tok.C(",")})
+                End If
+            End If
             If l(i).Tipo = TipoTok.Variable Then
                 Select Case l(i).Texto.ToUpperInvariant()
                     Case "@@SPID" : l(i) = Tok.C("CONNECTION_ID()")
