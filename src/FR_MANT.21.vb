@@ -387,8 +387,8 @@ Partial Public Class FR_MANT
             If NlineasViejo > 1 Then
                 If Wopcion <> "NO-EDITA" Then Edita_linea(GridNum)
                 Texto("LISCTR_" & Grid(GridNum).Nombre).Focus()
-                ' Con Mono la selección falla si la rejilla quedó a medio editar al añadir filas (una
-                ' columna oculta delante); como en Grid_CurrentCellChanged, se sigue sin ella.
+                ' Con Mono, una rejilla que se quedó editando al añadirle filas falla al seleccionar
+                ' tras quitar la última; como en Grid_CurrentCellChanged, se sigue sin seleccionar.
                 Try
                     If Grid(GridNum).CurrentRowIndex <> -1 Then Grid(GridNum).Select(Grid(GridNum).CurrentRowIndex)
                 Catch ex As IndexOutOfRangeException
