@@ -491,7 +491,7 @@ Module Datos_Access
                         ByVal Tel As String,
                         ByVal ConnStr As String)
 
-        Dim ComandOledb As New OleDbCommand
+        Dim ComandOledb As OleDbCommand
         Dim Dato As String = ""
         Dim Palabra As String
         Dim i, j, Letra As Short
