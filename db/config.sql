@@ -540,55 +540,119 @@ INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS,
 INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
   SELECT 'M-CAC', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
 
--- TPV-TAC: the point of sale. Tab 1 the tickets (CAC, document TIC); tab 2 the sale: the families
--- (grid FAM) and articles (grid ART) to pick from, the ticket's lines (grid DAC), the quantity to sell
--- (CANTIDAD) and the total. A new ticket starts with Altas.
+-- TPV-TAC: the point of sale, by touch (TpvTac_Inicio builds its buttons from the grids FAM, ART and USU
+-- and the TPVTACnnn parameters: families, their articles and the employees). An article's button
+-- fills the line texts and adds the line (FUN-TAC-LINDAC); a code typed in CODDAC does the same on
+-- Enter, and must be an article (EN1TXT). The first line opens the ticket (TIC, counter 2); Cobrar
+-- collects it (FUN-TAC-COBCAC). The hidden texts are those the buttons' scripts fill.
 INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
-  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, CONFRM, POSFRM) VALUES
-('TPV-TAC', 'Punto de venta', 'CAC', 'ticket', 'tickets', 1000, 700, 2, 1, 5, 5, 985, 560,
-  'M', 'Tickets', 'Venta', 'S', 1, 5, 5, 965, 520,
-  'DOCCAC|TIPCAC|NUMCAC|FECCAC|CLICAC|TOTCAC', 'Doc.|Tipo|Ticket|Fecha|Cliente|Total', '60|50|90|110|80|110', 'NUMCAC', 'DOCCAC = ''TIC''', '1');
+  TIPFRM, T00FRM, T01FRM, LISFRM, POSFRM) VALUES
+('TPV-TAC', 'Punto de venta', '', 'ticket', 'tickets', 1000, 700, 1, 1, 5, 5, 985, 560, 'U', 'Venta', '', 'N', '1');
 INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT) VALUES
-('TPV-TAC', 'DOCCAC', 2, 1, 'Documento', 90, 10, 60, 25, 3, 'A', 'M', 'S', 'TIC', '', ''),
-('TPV-TAC', 'TIPCAC', 2, 2, 'Tipo', 160, 10, 40, 25, 1, 'A', 'M', 'S', '0', '', ''),
-('TPV-TAC', 'NUMCAC', 2, 3, 'Número de ticket', 320, 10, 100, 25, 7, 'N', '0', 'S', '', '', ''),
-('TPV-TAC', 'FECCAC', 2, 4, 'Fecha', 500, 10, 120, 25, 10, 'F', '', 'S', '!HOY', '', ''),
-('TPV-TAC', 'CLICAC', 2, 5, 'Cliente', 720, 10, 80, 25, 6, 'N', '0', 'S', '1', '', ''),
-('TPV-TAC', 'FPACAC', 2, 6, 'Forma de pago', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', '', 'N'),
-('TPV-TAC', 'AGECAC', 2, 7, 'Agente', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', '', 'N'),
-('TPV-TAC', 'DIECAC', 2, 8, 'Dirección de entrega', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', '', 'N'),
-('TPV-TAC', 'ESTCAC', 2, 9, 'Estado', 10, 10, 10, 10, 1, 'A', 'M', 'S', 'P', '', 'N'),
-('TPV-TAC', 'TOTCAC', 2, 10, 'Total del ticket', 800, 480, 150, 40, 12, 'N', '2', 'S', '', '', ''),
-('TPV-TAC', 'CANTIDAD', 2, 11, 'Cantidad a vender', 610, 480, 120, 40, 10, 'N', '3', 'S', '1', '', ''),
-('TPV-TAC', 'CODFAM', 2, 12, 'Familia', 10, 10, 10, 10, 4, 'N', '0', 'S', '', 'FAM', 'N'),
-('TPV-TAC', 'NOMFAM', 2, 13, 'Nombre de la familia', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', 'FAM', 'N'),
-('TPV-TAC', 'CODART', 2, 14, 'Artículo', 10, 10, 10, 10, 15, 'A', 'M', 'S', '', 'ART', 'N'),
-('TPV-TAC', 'DESART', 2, 15, 'Descripción del artículo', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', 'ART', 'N'),
-('TPV-TAC', 'PV1ART', 2, 16, 'Precio del artículo', 10, 10, 10, 10, 12, 'N', '2', 'S', '', 'ART', 'N'),
-('TPV-TAC', 'DOCDAC', 2, 17, 'Documento de la línea', 10, 10, 10, 10, 3, 'A', 'M', 'S', '', 'DAC', 'N'),
-('TPV-TAC', 'TIPDAC', 2, 18, 'Tipo de la línea', 10, 10, 10, 10, 1, 'A', 'M', 'S', '', 'DAC', 'N'),
-('TPV-TAC', 'CDCDAC', 2, 19, 'Ticket de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '', 'DAC', 'N'),
-('TPV-TAC', 'LINDAC', 2, 20, 'Línea', 10, 10, 10, 10, 4, 'N', '0', 'S', '', 'DAC', 'N'),
-('TPV-TAC', 'CODDAC', 2, 21, 'Artículo de la línea', 10, 10, 10, 10, 15, 'A', 'M', 'S', '', 'DAC', 'N'),
-('TPV-TAC', 'DESDAC', 2, 22, 'Descripción de la línea', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', 'DAC', 'N'),
-('TPV-TAC', 'CANDAC', 2, 23, 'Cantidad de la línea', 10, 10, 10, 10, 10, 'N', '3', 'S', '', 'DAC', 'N'),
-('TPV-TAC', 'PREDAC', 2, 24, 'Precio de la línea', 10, 10, 10, 10, 12, 'N', '2', 'S', '', 'DAC', 'N'),
-('TPV-TAC', 'TOTDAC', 2, 25, 'Importe de la línea', 10, 10, 10, 10, 12, 'N', '2', 'S', '', 'DAC', 'N');
+('TPV-TAC', 'NUMCAC', 1, 1, 'Número de ticket', 10, 380, 100, 40, 7, 'N', '0', 'S', '', '', ''),
+('TPV-TAC', 'CANTIDAD', 1, 3, 'Cantidad a vender', 400, 380, 100, 40, 10, 'N', '3', 'S', '1', '', ''),
+('TPV-TAC', 'TOTCAC', 1, 4, 'Total del ticket', 520, 380, 150, 40, 12, 'N', '2', 'S', '', '', ''),
+('TPV-TAC', 'DOCCAC', 1, 5, 'Documento', 10, 10, 10, 10, 3, 'A', 'M', 'S', 'TIC', '', 'N'),
+('TPV-TAC', 'TIPCAC', 1, 6, 'Tipo', 10, 10, 10, 10, 1, 'A', 'M', 'S', '0', '', 'N'),
+('TPV-TAC', 'FECCAC', 1, 7, 'Fecha', 10, 10, 10, 10, 10, 'F', '', 'S', '!HOY', '', 'N'),
+('TPV-TAC', 'CLICAC', 1, 8, 'Cliente', 10, 10, 10, 10, 6, 'N', '0', 'S', '1', '', 'N'),
+('TPV-TAC', 'FPACAC', 1, 9, 'Forma de pago', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', '', 'N'),
+('TPV-TAC', 'AGECAC', 1, 10, 'Agente', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', '', 'N'),
+('TPV-TAC', 'ESTCAC', 1, 11, 'Estado', 10, 10, 10, 10, 1, 'A', 'M', 'S', 'P', '', 'N'),
+('TPV-TAC', 'IVACAC', 1, 12, 'Precios con IVA', 10, 10, 10, 10, 1, 'A', 'M', 'S', 'I', '', 'N'),
+('TPV-TAC', 'EMPCAC', 1, 13, 'Empleado', 10, 10, 10, 10, 8, 'A', 'M', 'S', '', '', 'N'),
+('TPV-TAC', 'CAJCAC', 1, 14, 'Caja', 10, 10, 10, 10, 4, 'N', '0', 'S', '', '', 'N'),
+('TPV-TAC', 'NOMUSU', 1, 15, 'Nombre del empleado', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', '', 'N'),
+('TPV-TAC', 'OPERACION', 1, 16, 'Operación', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', '', 'N'),
+('TPV-TAC', 'WFAM', 1, 17, 'Familia elegida', 10, 10, 10, 10, 7, 'N', '0', 'S', '', '', 'N'),
+('TPV-TAC', 'TARMESA', 1, 18, 'Tarifa', 10, 10, 10, 10, 1, 'N', '0', 'S', '1', '', 'N'),
+('TPV-TAC', 'FAMART', 1, 19, 'Familia del artículo', 10, 10, 10, 10, 7, 'N', '0', 'S', '', '', 'N'),
+('TPV-TAC', 'PV1ART', 1, 20, 'Precio 1', 10, 10, 10, 10, 12, 'N', '2', 'S', '', '', 'N'),
+('TPV-TAC', 'PV2ART', 1, 21, 'Precio 2', 10, 10, 10, 10, 12, 'N', '2', 'S', '', '', 'N'),
+('TPV-TAC', 'PV3ART', 1, 22, 'Precio 3', 10, 10, 10, 10, 12, 'N', '2', 'S', '', '', 'N'),
+('TPV-TAC', 'PV4ART', 1, 23, 'Precio 4', 10, 10, 10, 10, 12, 'N', '2', 'S', '', '', 'N'),
+('TPV-TAC', 'PV5ART', 1, 24, 'Precio 5', 10, 10, 10, 10, 12, 'N', '2', 'S', '', '', 'N'),
+('TPV-TAC', 'PV6ART', 1, 25, 'Precio 6', 10, 10, 10, 10, 12, 'N', '2', 'S', '', '', 'N'),
+('TPV-TAC', 'PESART', 1, 26, 'Peso del artículo', 10, 10, 10, 10, 12, 'N', '3', 'S', '', '', 'N'),
+('TPV-TAC', 'PE1ART', 1, 27, 'Peso 1 del artículo', 10, 10, 10, 10, 12, 'N', '3', 'S', '', '', 'N'),
+('TPV-TAC', 'GLOART', 1, 28, 'Lotes', 10, 10, 10, 10, 1, 'A', 'M', 'S', '', '', 'N'),
+('TPV-TAC', 'TE1ART', 1, 29, 'Texto del artículo', 10, 10, 10, 10, 65, 'A', 'M', 'S', '', '', 'N'),
+('TPV-TAC', 'AGRSNART', 1, 30, 'Agrupa artículos', 10, 10, 10, 10, 1, 'A', 'M', 'S', '', '', 'N'),
+('TPV-TAC', 'BOTINIFAM', 1, 31, 'Primer botón de familia', 10, 10, 10, 10, 5, 'N', '0', 'S', '', '', 'N'),
+('TPV-TAC', 'BOTFINFAM', 1, 32, 'Último botón de familia', 10, 10, 10, 10, 5, 'N', '0', 'S', '', '', 'N'),
+('TPV-TAC', 'BOTINIUSU', 1, 33, 'Primer botón de empleado', 10, 10, 10, 10, 5, 'N', '0', 'S', '', '', 'N'),
+('TPV-TAC', 'BOTFINUSU', 1, 34, 'Último botón de empleado', 10, 10, 10, 10, 5, 'N', '0', 'S', '', '', 'N'),
+('TPV-TAC', 'DOCDAC', 1, 35, 'Documento de la línea', 10, 10, 10, 10, 3, 'A', 'M', 'S', '@DOCCAC', 'DAC', 'N'),
+('TPV-TAC', 'TIPDAC', 1, 36, 'Tipo de la línea', 10, 10, 10, 10, 1, 'A', 'M', 'S', '@TIPCAC', 'DAC', 'N'),
+('TPV-TAC', 'CDCDAC', 1, 37, 'Ticket de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '@NUMCAC', 'DAC', 'N'),
+('TPV-TAC', 'LINDAC', 1, 38, 'Línea', 10, 10, 10, 10, 4, 'N', '0', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'DESDAC', 1, 40, 'Descripción de la línea', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'KOUDAC', 1, 41, 'Venta por kilos (K) o unidades', 10, 10, 10, 10, 1, 'A', 'M', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'CANDAC', 1, 42, 'Cantidad de la línea', 10, 10, 10, 10, 10, 'N', '3', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'PESDAC', 1, 43, 'Peso de la línea', 10, 10, 10, 10, 10, 'N', '3', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'PREDAC', 1, 44, 'Precio de la línea', 10, 10, 10, 10, 12, 'N', '2', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'TOTDAC', 1, 45, 'Importe de la línea', 10, 10, 10, 10, 12, 'N', '2', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'CODFAM', 1, 46, 'Familia', 10, 10, 10, 10, 7, 'N', '0', 'S', '', 'FAM', 'N'),
+('TPV-TAC', 'NOMFAM', 1, 47, 'Nombre de la familia', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', 'FAM', 'N'),
+('TPV-TAC', 'CODART', 1, 48, 'Artículo', 10, 10, 10, 10, 15, 'A', 'M', 'S', '', 'ART', 'N'),
+('TPV-TAC', 'DESART', 1, 49, 'Descripción del artículo', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', 'ART', 'N');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, LISTXT, EN1TXT, EN2TXT, ACDTXT) VALUES
+('TPV-TAC', 'CODDAC', 1, 2, 'Código de artículo', 240, 380, 150, 40, 15, 'A', 'M', 'S', 'DAC', '(CODART)', '(DESDAC=DESART|PREDAC=PV1ART|KOUDAC=KOUART)', '(FUN-TAC-LINDAC=)');
 INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
-('TPV-TAC', 'L_DOCCAC', 2, 1, 10, 10, 75, 25, 'Ticket', 'S'),
-('TPV-TAC', 'L_NUMCAC', 2, 2, 240, 10, 75, 25, 'Número', 'S'),
-('TPV-TAC', 'L_FECCAC', 2, 3, 430, 10, 65, 25, 'Fecha', 'S'),
-('TPV-TAC', 'L_CLICAC', 2, 4, 640, 10, 75, 25, 'Cliente', 'S'),
-('TPV-TAC', 'L_CANTIDAD', 2, 5, 610, 450, 120, 25, 'Cantidad', 'S'),
-('TPV-TAC', 'L_TOTCAC', 2, 6, 800, 450, 150, 25, 'Total', 'S');
+('TPV-TAC', 'L_NUMCAC', 1, 1, 10, 355, 100, 25, 'Ticket', 'S'),
+('TPV-TAC', 'L_CODDAC', 1, 2, 240, 355, 150, 25, 'Código', 'S'),
+('TPV-TAC', 'L_CANTIDAD', 1, 3, 400, 355, 100, 25, 'Cantidad', 'S'),
+('TPV-TAC', 'L_TOTCAC', 1, 4, 520, 355, 150, 25, 'Total', 'S');
 INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, INSLIS) VALUES
-('TPV-TAC', 'FAM', 'FAM', 1, 10, 50, 200, 390, 2, 'CODFAM|NOMFAM', 'Fam.|Familia', '40|140', '', 'CODFAM', 'S', 'N'),
-('TPV-TAC', 'ART', 'ART', 2, 220, 50, 380, 390, 2, 'CODART|DESART|PV1ART|FAMART', 'Código|Artículo|Precio|Fam.', '70|200|70|0', '', 'FAMART,CODART', 'S', 'N'),
-('TPV-TAC', 'DAC', 'DAC', 3, 610, 50, 360, 390, 2,
-  'DOCDAC|TIPDAC|CDCDAC|LINDAC|CODDAC|DESDAC|CANDAC|PREDAC|TOTDAC', 'Doc.|Tipo|Número|Lín.|Art.|Descripción|Cant.|Precio|Importe',
-  '0|0|0|30|50|120|50|50|55', 'DOCDAC|''@DOCCAC''|TIPDAC|''@TIPCAC''|CDCDAC|@NUMCAC', 'LINDAC', 'S', '');
-INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
-  SELECT 'TPV-TAC', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
+('TPV-TAC', 'DAC', 'DAC', 1, 710, 10, 265, 330, 1,
+  'DOCDAC|TIPDAC|CDCDAC|LINDAC|CODDAC|DESDAC|KOUDAC|CANDAC|PESDAC|PREDAC|TOTDAC', 'Doc.|Tipo|Número|Lín.|Art.|Descripción|K/U|Cant.|Peso|Precio|Importe',
+  '0|0|0|0|0|100|0|40|45|0|50', 'DOCDAC|''@DOCCAC''|TIPDAC|''@TIPCAC''|CDCDAC|@NUMCAC', 'LINDAC', 'S', 'N'),
+('TPV-TAC', 'FAM', 'FAM', 2, 10, 430, 220, 125, 1,
+  'CODFAM|NOMFAM|ISNFAM|IMAFAM|0 AS NUMBOTONES|0 AS BOTARTINI|0 AS BOTARTFIN|0 AS IBOT', 'Fam.|Familia|Img.|Imagen|Botones|Primero|Último|Botón',
+  '40|140|0|0|0|0|0|0', '', 'CODFAM', 'S', 'N'),
+('TPV-TAC', 'ART', 'ART', 3, 240, 430, 460, 125, 1,
+  'CODART|DESART|FAMART|PV1ART|PV2ART|PV3ART|PV4ART|PV5ART|PV6ART|KOUART|PESART|PE1ART|GLOART|TE1ART|AGRSNART|ISNART|IMAART|0 AS IBOT',
+  'Código|Artículo|Fam.|Precio|P2|P3|P4|P5|P6|K/U|Peso|Peso 1|Lotes|Texto|Agrupa|Img.|Imagen|Botón', '70|200|40|70|0|0|0|0|0|40|0|0|0|0|0|0|0|0', '', 'FAMART,CODART', 'S', 'N'),
+('TPV-TAC', 'USU', 'USU', 4, 710, 430, 265, 125, 1, 'CODUSU|NOMUSU|0 AS IBOT', 'Empleado|Nombre|Botón', '60|180|0', '', 'CODUSU', 'S', 'N');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, VISBOT, ACCBOT) VALUES
+('TPV-TAC', 'IMPYCOB', 1, 21, 850, 375, 125, 45, 'Cobrar', 'Cobrar el ticket y empezar otro', 'S', '', '(FUN-TAC-COBCAC=)'),
+('TPV-TAC', 'DATOS', 1, 22, 10, 10, 10, 10, '', 'Tras los datos de un artículo', 'S', 'N', ''),
+('TPV-TAC', 'VISOR', 1, 23, 10, 10, 10, 10, '', 'Visor del cliente', 'S', 'N', ''),
+('TPV-TAC', 'SELEMP', 1, 24, 10, 10, 10, 10, '', 'Tras elegir el empleado', 'S', 'N', ''),
+('TPV-TAC', 'HER-SAL', 0, 25, 850, 580, 125, 45, 'Salir', 'Salir del punto de venta', 'S', '', '');
+
+-- TAC-TEC: the touch keypad, opened by a double click on a text when TECTAC is S (FUN-TECLADOTAC). TEXTO
+-- shows the text being typed in; each key goes to the last text of the screen it was opened from
+-- (FUN-MANT-TECLA, FR_Mant_Tecla).
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM) VALUES ('TAC-TEC', 'Teclado', 230, 390, 0, 'U', 'N');
+INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT) VALUES
+('TAC-TEC', 'TEXTO', 1, 'Texto que se teclea', 10, 10, 200, 30, 50, 'A', '', 'S');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('TAC-TEC', 'T7', 1, 10, 50, 60, 55, '7', 'Tecla 7', 'S', '(FUN-MANT-TECLA=7)'),
+('TAC-TEC', 'T8', 2, 80, 50, 60, 55, '8', 'Tecla 8', 'S', '(FUN-MANT-TECLA=8)'),
+('TAC-TEC', 'T9', 3, 150, 50, 60, 55, '9', 'Tecla 9', 'S', '(FUN-MANT-TECLA=9)'),
+('TAC-TEC', 'T4', 4, 10, 110, 60, 55, '4', 'Tecla 4', 'S', '(FUN-MANT-TECLA=4)'),
+('TAC-TEC', 'T5', 5, 80, 110, 60, 55, '5', 'Tecla 5', 'S', '(FUN-MANT-TECLA=5)'),
+('TAC-TEC', 'T6', 6, 150, 110, 60, 55, '6', 'Tecla 6', 'S', '(FUN-MANT-TECLA=6)'),
+('TAC-TEC', 'T1', 7, 10, 170, 60, 55, '1', 'Tecla 1', 'S', '(FUN-MANT-TECLA=1)'),
+('TAC-TEC', 'T2', 8, 80, 170, 60, 55, '2', 'Tecla 2', 'S', '(FUN-MANT-TECLA=2)'),
+('TAC-TEC', 'T3', 9, 150, 170, 60, 55, '3', 'Tecla 3', 'S', '(FUN-MANT-TECLA=3)'),
+('TAC-TEC', 'T0', 10, 10, 230, 60, 55, '0', 'Tecla 0', 'S', '(FUN-MANT-TECLA=0)'),
+('TAC-TEC', 'TCOMA', 11, 80, 230, 60, 55, ',', 'Tecla ,', 'S', '(FUN-MANT-TECLA=,)'),
+('TAC-TEC', 'TBORRA', 12, 150, 230, 60, 55, '<-', 'Tecla <-', 'S', '(FUN-MANT-TECLA=BACKSPACE)'),
+('TAC-TEC', 'TENTER', 13, 10, 290, 130, 55, 'Intro', 'Tecla Intro', 'S', '(FUN-MANT-TECLA=ENTER)'),
+('TAC-TEC', 'HER-SAL', 14, 150, 290, 60, 55, 'Cerrar', 'Cerrar el teclado', 'S', '');
+
+-- U-USUPAS: the employee's password, asked after BLQAUT seconds without use (Pide_Empleado_Password):
+-- the password finds its user (EN1TXT, EN2TXT) and Aceptar sends the user's code back (DATO).
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES ('U-USUPAS', 'Clave del empleado', 400, 200, 0, 'U', 'N', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, VISTXT, EN1TXT, EN2TXT, ACDTXT) VALUES
+('U-USUPAS', 'PASUSU', 1, 'Clave del empleado', 150, 30, 200, 30, 20, 'A', 'P', 'S', '', '(PASUSU)', '(DATO=CODUSU)', '(BOT-HER-ENV)'),
+('U-USUPAS', 'DATO', 2, 'Empleado', 10, 10, 10, 10, 10, 'A', '', 'S', 'N', '', '', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('U-USUPAS', 'L_PASUSU', 1, 20, 30, 120, 30, 'Clave', 'S');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
+('U-USUPAS', 'HER-ENV', 1, 150, 90, 120, 45, 'Aceptar', 'Entrar con esta clave', 'S');
 
 -- M-CFGTAR: scheduled tasks (Carga_Tareas reads the active ones for the user or XTODOS; the main screen
 -- runs their ACCCFGTAR actions from FEICFGTAR to FEFCFGTAR, between HINCFGTAR and HFICFGTAR, every

@@ -1971,6 +1971,30 @@ INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 ('XTODOS', 'BRALETRO-AME', 'Nivel de personalizaciones aplicadas', '1000', 'GEN'),
 ('XTODOS', 'TPVTACDOC', 'Documento del TPV', 'TIC', 'TPV');
 
+-- The touch layout of TPV-TAC (TpvTac_Inicio, FR_MANT.89.vb): gaps, the grid and button size of the
+-- articles, the families and the employees, in the screen's design units.
+INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
+('XTODOS', 'TPVTAC001', 'TPV táctil: Separación horizontal entre botones', '5', 'TPV'),
+('XTODOS', 'TPVTAC002', 'TPV táctil: Separación vertical entre botones', '5', 'TPV'),
+('XTODOS', 'TPVTAC003', 'TPV táctil: Columnas de artículos', '4', 'TPV'),
+('XTODOS', 'TPVTAC004', 'TPV táctil: Filas de artículos', '3', 'TPV'),
+('XTODOS', 'TPVTAC005', 'TPV táctil: Ancho del botón de artículo', '110', 'TPV'),
+('XTODOS', 'TPVTAC006', 'TPV táctil: Alto del botón de artículo', '80', 'TPV'),
+('XTODOS', 'TPVTAC007', 'TPV táctil: Columna de inicio de los artículos', '240', 'TPV'),
+('XTODOS', 'TPVTAC008', 'TPV táctil: Fila de inicio de los artículos', '10', 'TPV'),
+('XTODOS', 'TPVTAC009', 'TPV táctil: Columnas de familias', '2', 'TPV'),
+('XTODOS', 'TPVTAC010', 'TPV táctil: Filas de familias', '4', 'TPV'),
+('XTODOS', 'TPVTAC011', 'TPV táctil: Ancho del botón de familia', '105', 'TPV'),
+('XTODOS', 'TPVTAC012', 'TPV táctil: Alto del botón de familia', '80', 'TPV'),
+('XTODOS', 'TPVTAC013', 'TPV táctil: Columna de inicio de las familias', '10', 'TPV'),
+('XTODOS', 'TPVTAC014', 'TPV táctil: Fila de inicio de las familias', '10', 'TPV'),
+('XTODOS', 'TPVTAC015', 'TPV táctil: Columnas de empleados', '4', 'TPV'),
+('XTODOS', 'TPVTAC016', 'TPV táctil: Filas de empleados', '1', 'TPV'),
+('XTODOS', 'TPVTAC017', 'TPV táctil: Ancho del botón de empleado', '110', 'TPV'),
+('XTODOS', 'TPVTAC018', 'TPV táctil: Alto del botón de empleado', '50', 'TPV'),
+('XTODOS', 'TPVTAC019', 'TPV táctil: Columna de inicio de los empleados', '240', 'TPV'),
+('XTODOS', 'TPVTAC020', 'TPV táctil: Fila de inicio de los empleados', '280', 'TPV');
+
 -- Counters (ACU): DRNACU 2 numbers the customer delivery notes and tickets (CAC).
 INSERT INTO ACU (DRNACU, DESACU, NUMACU) VALUES
 (1, 'PRESUPUESTOS DE CLIENTES', 0),
@@ -1993,6 +2017,8 @@ INSERT INTO ART (CODART, DESART, FAMART, PV1ART, IVAART, EANART, UPCART, PROART,
 ('0005', 'DETERGENTE 3 L', 3, 6.50, '1', '8400000000055', 3.80, 1, 'S', 'N');
 INSERT INTO ARA (ARTARA, ALMARA, LOTARA, ENTARA, SALARA) VALUES
 ('0001', 1, '', 100, 10), ('0002', 1, '', 80, 5), ('0003', 1, '', 240, 24), ('0004', 1, '', 60, 6), ('0005', 1, '', 20, 2);
+-- The fruit is sold by weight (KOUART K): on TPV-TAC the POS scale weighs it.
+UPDATE ART SET KOUART = 'K' WHERE CODART IN ('0001', '0002');
 
 INSERT INTO CLI (CODCLI, NOMCLI, RZSCLI, CIFCLI, DIRCLI, POBCLI, CPOCLI, PROCLI, TELCLI, FPACLI, AGECLI, IVACLI, REQCLI, BLQCLI) VALUES
 (1, 'CLIENTE CONTADO', 'CLIENTE CONTADO', '', '', 'VALENCIA', '46001', 'VALENCIA', '', 1, 1, 'S', 'N', 'N'),

@@ -23,6 +23,8 @@ cp "$bin/EpelOcx.dll" /C/WSOFYS-7/AxInterop.EpelOcx.dll
 # The settings are the program's once laid out (it adds companies and rewrites passwords in them).
 [ -e /C/WSOFYS-7/CONFIG.TXT ] || cp install/CONFIG.TXT /C/WSOFYS-7/CONFIG.TXT
 [ -e /C/SOFYSDAT/EMP1/SOFYSSQL.TXT ] || cp install/SOFYSSQL.TXT /C/SOFYSDAT/EMP1/SOFYSSQL.TXT
+# The picture the touch screens draw their buttons on (TpvTac_Inicio).
+cp install/BpcBot01.png /C/WSOFYS-7/BpcBot01.png
 # Graba_Odbc writes its values into this key and can't create it on Mono (it clones an ODBC driver entry).
 mkdir -p ~/.mono/registry/CurrentUser/software/odbc/odbc.ini/braletro
 

@@ -340,7 +340,7 @@ Partial Public Class FR_MANT
                 ' The base file is loaded only once. Each button gets a Clone, so Datos_Imagen_Tpv
                 ' draws on its own copy and not on the shared Image.
                 If Imagen Is Nothing Then
-                    Imagen = Image.FromFile(WsofysPath & "\BpcBot01.png")
+                    Imagen = Image.FromFile(Path.Combine(WsofysPath, "BpcBot01.png"))
                 End If
                 MIma(indice_ima).Image = Imagen.Clone()
                 ' With OKAYCON set, articles whose code starts with C03, C05, C06 or C07 get their
@@ -656,7 +656,7 @@ Partial Public Class FR_MANT
                 ir("ISNFAM") = "S"
 
                 If Imagen Is Nothing Then
-                    Imagen = Image.FromFile(WsofysPath & "\BpcBot01.png")
+                    Imagen = Image.FromFile(Path.Combine(WsofysPath, "BpcBot01.png"))
                 End If
                 Dim MS As MemoryStream = New MemoryStream
                 Imagen.Save(MS, Imaging.ImageFormat.Jpeg)

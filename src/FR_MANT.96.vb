@@ -235,6 +235,26 @@ Partial Public Class FR_MANT
 
                 Abre_Form(LCadena, LCampos(3) = "SI", LCampos(4) = "MODAL")
 
+            '   FUN-TECLADOTAC=CODDAC|0|400   Abre el teclado táctil TAC-TEC en esa posición para el
+            '   texto en que se está
+            Case "TECLADOTAC="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(3)
+                Comm_Par1 = LCampos(2)
+                Comm_Par2 = LCampos(3)
+                Comm_Pantalla = "TAC-TEC"
+                Abre_Form("TAC-TEC", False)
+
+            '   FUN-MANT-TECLA=1     Una tecla del teclado táctil TAC-TEC: la recibe el último texto de
+            '   la pantalla desde la que se abrió (BACKSPACE borra, ENTER hace antes sus acciones)
+            Case "MANT-TECLA="
+
+                LPos_Grid = Val(Mid(Glo_PantaOriginal, 4))
+                If LPos_Grid > 0 AndAlso LPos_Grid <= UBound(Forms) AndAlso Forms(LPos_Grid).Panta IsNot Nothing Then
+                    Forms(LPos_Grid).Panta.FR_Mant_Tecla(Traduce_Campos(Parametros, False))
+                End If
+
             '   FUN-PREP-ENVIO=ORIGEN|DESTINO|0|CAMPO|CAMPO...   Prepara el envío de datos a la
             '   pantalla que abrió ésta (la que se está ejecutando)
             Case "PREP-ENVIO="

@@ -1129,6 +1129,10 @@ Partial Public Class FR_MANT
 
             End If
 
+            ' Las pantallas táctiles (las que tienen los textos de sus botones) montan sus botones
+            ' con las listas ya leídas.
+            If Existe_Texto("BOTINIFAM") Then TpvTac_Inicio()
+
 
             'Esto se hace para que coincidan con posción de la Pag0  ' y hay algunos cambios que se realizan
             'por ejemplo el campo BAR de articulos y el del botón.Mejor de esta manera aunque se vea el detodo proceso

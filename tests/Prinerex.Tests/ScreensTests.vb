@@ -13,7 +13,7 @@ Public Class ScreensTests
 
     Private Shared Iniciado As Boolean
 
-    Private Shared Function Raiz() As String
+    Friend Shared Function Raiz() As String
         Dim Carpeta As String = AppDomain.CurrentDomain.BaseDirectory
         Do Until File.Exists(Path.Combine(Carpeta, "install", "CONFIG.TXT"))
             Carpeta = Path.GetDirectoryName(Carpeta.TrimEnd(Path.DirectorySeparatorChar))
@@ -95,21 +95,6 @@ Public Class ScreensTests
             Assert.Equal("2", Trim(F.Texto("CLICAC").Text))
             Assert.Equal(3, Lineas(F, "DAC").Rows.Count)
             Assert.Equal("0001", Trim(F.Texto("CODDAC").Text))
-        End Using
-    End Sub
-
-    ' The point of sale starts a ticket (Altas): its defaults, the articles and families to sell and
-    ' no lines yet.
-    <Fact>
-    Public Sub Tpv_Empieza_Un_Ticket_Con_Los_Articulos()
-        Using F As FR_MANT = Abre("TPV-TAC")
-            Paso(F, "Altas")
-            Assert.Equal("TIC", F.Texto("DOCCAC").Text)
-            Assert.Equal("1", F.Texto("CANTIDAD").Text)
-            Assert.Equal(5, Lineas(F, "ART").Rows.Count)
-            Assert.Equal("MANZANA GOLDEN KG", Trim(F.Texto("DESART").Text))
-            Assert.Equal(3, Lineas(F, "FAM").Rows.Count)
-            Assert.Equal(0, Lineas(F, "DAC").Rows.Count)
         End Using
     End Sub
 

@@ -1,0 +1,62 @@
+Imports System.Windows.Forms
+Imports Prinerex
+
+' The touch point of sale TPV-TAC as the shipped databases define it, with the Dibal PC scale of
+' stubs/PointOfService weighing (BALPC DIBAL). Past the licence gate the test takes the load's steps
+' (Scr_Init reads the lists, TpvTac_Inicio builds the touch buttons) and then touches the pictures
+' a user touches. Needs the services of scripts/services.sh.
+Public Class TpvTests
+
+    Private Shared Sub Toca(F As FR_MANT, Boton As String)
+        ScreensTests.Paso(F, "PictureBox_Click", F.Controls.Find(Boton, True).OfType(Of PictureBox).First(), EventArgs.Empty)
+    End Sub
+
+    ' A ticket of apples weighed on the scale (1,5 kg at 2,10) and a bottle of water (1 at 0,65): the
+    ' first line opens the ticket, each line goes to DAC and the total to CAC; an unknown code typed
+    ' is refused with the line check's message; Cobrar writes the collection and leaves the TPV empty.
+    <Fact>
+    Public Sub Venta_Tactil_Con_Un_Articulo_Pesado()
+        Dim Ticket As String = ""
+        Using Mensajes As New Mensajes_Del_Programa, F As FR_MANT = ScreensTests.Abre("TPV-TAC")
+            Try
+                File.Copy(Path.Combine(ScreensTests.Raiz(), "install", "BpcBot01.png"), Path.Combine(Comun_Publico.WsofysPath, "BpcBot01.png"), True)
+                Environment.SetEnvironmentVariable("PRINEREX_POS_DISPOSITIVOS", "DIBAL SCALE")
+                Environment.SetEnvironmentVariable("PRINEREX_POS_PESO", "1.500")
+                Comun_Publico.Par_Tab.Columns.Add("BALPC").Caption = "DIBAL"
+                Dibal.DibalPc_Conectar()
+                ScreensTests.Paso(F, "Mk_Normal")
+                ScreensTests.Paso(F, "Mk_Enabled", True)
+                ScreensTests.Paso(F, "Scr_Init", True, False)
+                ScreensTests.Paso(F, "TpvTac_Inicio")
+
+                Toca(F, "FAM01")
+                Assert.False(F.Controls.Find("ART00000020101", True).OfType(Of PictureBox).First().Visible)
+                Toca(F, "ART00000010101")
+                Toca(F, "FAM02")
+                Toca(F, "ART00000020101")
+                Ticket = F.TextoText("NUMCAC")
+                Assert.Equal("3,80", F.TextoText("TOTCAC"))
+
+                F.Texto("CODDAC").Text = "9999"
+                F.Procesa_Funcion(F.Texto("CODDAC").Acd)
+                Assert.Contains("<< AVISO >>: CODDAC ""9999"" debe existir en : CODART", Mensajes.Textos)
+
+                F.Procesa_Funcion(F.Boton("IMPYCOB").Acc)
+                Assert.Equal("", F.TextoText("NUMCAC"))
+                Dim Lineas As DataTable = Comun_Publico.Sel_Valores("", "SELECT CODDAC, CANDAC, PESDAC, TOTDAC FROM DAC WHERE DOCDAC = 'TIC' AND CDCDAC = @P1 ORDER BY LINDAC", Ticket).Tables(0)
+                Assert.Equal({"0001|0|1,5|3,15", "0003|1|0|0,65"}, Lineas.Rows.Cast(Of DataRow).Select(Function(L) Trim(L(0)) & "|" & CDbl(L(1)) & "|" & CDbl(L(2)) & "|" & CDbl(L(3))).ToArray())
+                Assert.Equal(3.8, CDbl(Comun_Publico.Sel_Valores("", "SELECT TOTCAC FROM CAC WHERE DOCCAC = 'TIC' AND NUMCAC = @P1", Ticket).Tables(0).Rows(0)(0)))
+                Assert.Equal(3.8, CDbl(Comun_Publico.Sel_Valores("", "SELECT IMPCOB FROM COB WHERE DOCCOB = 'TIC' AND CDCCOB = @P1", Ticket).Tables(0).Rows(0)(0)))
+            Finally
+                Dibal.Dibal_Cierra_Dispositivos()
+                Environment.SetEnvironmentVariable("PRINEREX_POS_DISPOSITIVOS", Nothing)
+                Environment.SetEnvironmentVariable("PRINEREX_POS_PESO", Nothing)
+                Comun_Publico.Par_Tab.Columns.Remove("BALPC")
+                For Each Tabla In {"DAC WHERE DOCDAC = 'TIC' AND CDCDAC", "CAC WHERE DOCCAC = 'TIC' AND NUMCAC", "COB WHERE DOCCOB = 'TIC' AND CDCCOB"}
+                    Comun_Publico.Sql_Valores("", "DELETE FROM " & Tabla & " = @P1", Comun_Publico.Valor(Ticket))
+                Next
+            End Try
+        End Using
+    End Sub
+
+End Class
