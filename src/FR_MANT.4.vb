@@ -116,7 +116,8 @@ sigo:
             Texto(Glo_TextoOriginal).Focus()
         End If
         Glo_PulsandoTeclaTACTEC = True
-        SendKeys.Send("{" & Tecla & "}")
+        ' Un carácter suelto va sin llaves: Mono sólo admite entre llaves los nombres de tecla.
+        SendKeys.Send(If(Len(Tecla) = 1, Tecla, "{" & Tecla & "}"))
     End Sub
 
     Private Sub FR_MANT_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
