@@ -7,6 +7,10 @@ Imports Prinerex
 ' a user touches. Needs the services of scripts/services.sh.
 Public Class TpvTests
 
+    Private Shared Sub Pon(F As FR_MANT, Campo As String, Valor As Object)
+        GetType(FR_MANT).GetField(Campo, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(F, Valor)
+    End Sub
+
     Private Shared Sub Toca(F As FR_MANT, Boton As String)
         ScreensTests.Paso(F, "PictureBox_Click", F.Controls.Find(Boton, True).OfType(Of PictureBox).First(), EventArgs.Empty)
     End Sub
@@ -55,6 +59,58 @@ Public Class TpvTests
                 For Each Tabla In {"DAC WHERE DOCDAC = 'TIC' AND CDCDAC", "CAC WHERE DOCCAC = 'TIC' AND NUMCAC", "COB WHERE DOCCOB = 'TIC' AND CDCCOB"}
                     Comun_Publico.Sql_Valores("", "DELETE FROM " & Tabla & " = @P1", Comun_Publico.Valor(Ticket))
                 Next
+            End Try
+        End Using
+    End Sub
+
+    ' The idle lock: a button touched after BLQAUT seconds without use asks for an employee's password
+    ' (U-USUPAS) until one is right, and the session goes on as that employee. Past the gate the
+    ' prompt takes the send its paint would take, finds the user on Enter and sends as Aceptar does.
+    <Fact>
+    Public Sub Bloqueo_Pide_La_Clave_Del_Empleado()
+        Dim Claves As New Queue(Of String)({"MALA", "ADMIN"})
+        Dim Atendida As FR_MANT = Nothing
+        Using F As FR_MANT = ScreensTests.Abre("TPV-TAC"), Reloj As New Timer With {.Interval = 200}
+            AddHandler Reloj.Tick, Sub()
+                                       Dim Pide As FR_MANT = Comun_Publico.Forms.Where(Function(P) P.Nombre = "U-USUPAS" AndAlso P.Panta IsNot Nothing AndAlso P.Panta.Visible).Select(Function(P) P.Panta).LastOrDefault()
+                                       If Pide Is Nothing OrElse Pide Is Atendida Then Exit Sub
+                                       Atendida = Pide
+                                       Atendida.Texto("PASUSU").Text = Claves.Dequeue()
+                                       ScreensTests.Paso(Atendida, "Haz_Enlazas", Atendida.Texto("PASUSU"), True, False)
+                                       Pon(Atendida, "Loc_Envio", "TPV-TAC|U-USUPAS|0|Comm_UCFGACC|DATO")
+                                       Pon(Atendida, "Saliendo", True)
+                                       ScreensTests.Paso(Atendida, "Envia")
+                                   End Sub
+            Reloj.Start()
+            Comun_Publico.Glo_Usu = "OTRO"
+            Comun_Publico.BloqueoSegundos = 60
+            Comun_Publico.UltimoSegundoTecleado = Date.Now.AddMinutes(-2)
+            Try
+                ScreensTests.Paso(F, "Boton_Click", F.Boton("IMPYCOB"), EventArgs.Empty)
+                Assert.Empty(Claves)
+                Assert.Equal("ADMIN", Comun_Publico.Glo_Usu)
+            Finally
+                Comun_Publico.BloqueoSegundos = 0
+                Comun_Publico.Glo_Usu = "ADMIN"
+            End Try
+        End Using
+    End Sub
+
+    ' The touch keypad: with TECTAC S a double click in a text opens TAC-TEC (FUN-TECLADOTAC), over
+    ' the screen, with the keys that type into that text.
+    <Fact>
+    Public Sub Teclado_Tactil_Se_Abre_Sobre_La_Pantalla()
+        Using F As FR_MANT = ScreensTests.Abre("TPV-TAC")
+            Comun_Publico.Par_Tab.Columns.Add("TECTAC").Caption = "S"
+            Try
+                ScreensTests.Paso(F, "Text_DoubleClick", F.Texto("CODDAC"), EventArgs.Empty)
+                Assert.Equal("TAC-TEC", Comun_Publico.Forms(Comun_Publico.Glo_PantaTacTec).Nombre)
+                Dim Teclado As FR_MANT = Comun_Publico.Forms(Comun_Publico.Glo_PantaTacTec).Panta
+                Assert.True(Teclado.TopMost)
+                Assert.Equal("(FUN-MANT-TECLA=7)", Teclado.Boton("T7").Acc)
+                Teclado.Dispose()
+            Finally
+                Comun_Publico.Par_Tab.Columns.Remove("TECTAC")
             End Try
         End Using
     End Sub
