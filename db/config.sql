@@ -288,7 +288,7 @@ CREATE TABLE GRA (
   FRMGRA VARCHAR(50) NOT NULL DEFAULT '',
   LINGRA INT NOT NULL DEFAULT 0,
   TABGRA INT NOT NULL DEFAULT 0,
-  GRAGRA VARCHAR(10) NOT NULL DEFAULT '',
+  GRAGRA VARCHAR(200) NOT NULL DEFAULT '',
   COLGRA VARCHAR(10) NOT NULL DEFAULT '',
   ANCGRA INT NOT NULL DEFAULT 0,
   CORGRA TEXT NOT NULL DEFAULT '',
@@ -296,7 +296,6 @@ CREATE TABLE GRA (
   IMAGRA VARCHAR(200) NOT NULL DEFAULT '',
   PRIMARY KEY (FRMGRA, LINGRA)
 );
-
 
 CREATE TABLE AME (
   CODAME INT NOT NULL,
@@ -354,6 +353,22 @@ INSERT INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 ('PRO', 'Proveedores', 'CODPRO'),
 ('PTOS', 'Puestos', 'NPCPTOS,CLVPTOS'),
 ('USU', 'Usuarios', 'CODUSU');
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
+('CFGTRA', 'Traspasos de datos', 'CODCFGTRA'),
+('CAP', 'Albaranes de proveedores', 'DOCCAP,TIPCAP,NUMCAP'),
+('DAP', 'Líneas de albaranes de proveedores', 'DOCDAP,TIPDAP,CDPDAP,LINDAP'),
+('CFA', 'Órdenes de fabricación', 'DOCCFA,TIPCFA,NUMCFA'),
+('DF1', 'Lo que fabrica la orden', 'DOCDF1,TIPDF1,CFADF1,LINDF1'),
+('DF2', 'Lo que consume la orden', 'DOCDF2,TIPDF2,CFADF2,LINDF2'),
+('DF4', 'Pasos de las órdenes', 'DOCDF4,TIPDF4,CFADF4,LINDF4'),
+('WDF4', 'Pasos por cambiar', 'USUWDF4,LINWDF4'),
+('CES', 'Escandallos', 'ARTCES,CLICES,TIPCES'),
+('DES', 'Líneas de los escandallos', 'ARTDES,CLIDES,TIPDES,LINDES'),
+('NECFAB', 'Necesidades de fabricación', 'CODNECFAB'),
+('WCFADPC', 'Líneas de pedido para fabricar', 'USUWCFADPC,DOCWCFADPC,TIPWCFADPC,CDCWCFADPC,LINWCFADPC'),
+('WCFAMAT', 'Materiales para fabricar', 'USUWCFAMAT,CODWCFAMAT');
+INSERT INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES ('MAE', 'Cuentas contables', 'CLVMAE'), ('DEN', 'Líneas de entregas', 'NUMDEN,LINDEN'),
+('DRR', 'Líneas de recepciones', 'NUMDRR,LINDRR');
 
 -- ---------------------------------------------------------------------------------------------------
 -- Screens. Positions and sizes are for a 1024 x 768 design (Resolu scales them to the screen).
@@ -498,14 +513,15 @@ INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT,
 -- M-CAC: customer delivery notes, with their lines (grid DAC on the record's tab: CONLIS pairs each
 -- line column with the header field it takes its value from; the LISTXT DAC texts edit a line).
 INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
-  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM, ADGFRM) VALUES
 ('M-CAC', 'Albaranes de clientes', 'CAC', 'albarán', 'albaranes', 1000, 700, 2, 1, 5, 5, 985, 560,
   'M', 'Lista', 'Albarán', 'S', 1, 5, 5, 965, 520,
-  'DOCCAC|TIPCAC|NUMCAC|FECCAC|CLICAC|ESTCAC|TOTCAC', 'Doc.|Tipo|Número|Fecha|Cliente|Estado|Total', '60|50|90|110|80|60|110', 'DOCCAC,TIPCAC,NUMCAC', '1');
+  'DOCCAC|TIPCAC|NUMCAC|FECCAC|CLICAC|ESTCAC|TOTCAC', 'Doc.|Tipo|Número|Fecha|Cliente|Estado|Total', '60|50|90|110|80|60|110', 'DOCCAC,TIPCAC,NUMCAC', '1',
+  '(FUN-ASIGNACION=TOTCAC|(FUN-TOTALESDO1=E|@DOCCAC|@TIPCAC|@NUMCAC))');
 INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT) VALUES
 ('M-CAC', 'DOCCAC', 2, 1, 'Documento (ALB albarán, TIC ticket)', 120, 20, 60, 25, 3, 'A', 'M', 'S', 'ALB', '', ''),
 ('M-CAC', 'TIPCAC', 2, 2, 'Tipo', 250, 20, 40, 25, 1, 'A', 'M', 'S', '0', '', ''),
-('M-CAC', 'NUMCAC', 2, 3, 'Número', 380, 20, 100, 25, 7, 'N', '0', 'S', '', '', ''),
+('M-CAC', 'NUMCAC', 2, 3, 'Número', 380, 20, 100, 25, 7, 'N', '0', 'S', '(FUN-CALCOPERAC=(FUN-CALCULAMAX=CAC|NUMCAC|DOCCAC = ''@DOCCAC'' AND TIPCAC = ''@TIPCAC'')|+|1)', '', ''),
 ('M-CAC', 'FECCAC', 2, 4, 'Fecha', 580, 20, 120, 25, 10, 'F', '', 'S', '!HOY', '', ''),
 ('M-CAC', 'CLICAC', 2, 5, 'Cliente', 120, 55, 80, 25, 6, 'N', '0', 'S', '', '', ''),
 ('M-CAC', 'FPACAC', 2, 6, 'Forma de pago', 380, 55, 60, 25, 4, 'N', '0', 'S', '1', '', ''),
@@ -533,12 +549,20 @@ INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL,
 ('M-CAC', 'L_DIECAC', 2, 8, 660, 55, 115, 25, 'Dir. entrega', 'S'),
 ('M-CAC', 'L_ESTCAC', 2, 9, 20, 90, 95, 25, 'Estado', 'S'),
 ('M-CAC', 'L_TOTCAC', 2, 10, 660, 90, 115, 25, 'Total', 'S');
-INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, ULTLIS) VALUES
+-- A new line takes the next line number (AANLIS), a line is saved with its amount (AAGLIS) and after
+-- it the header totals are recomputed from the lines (ACMLIS; ADGFRM after the header is saved).
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, ULTLIS,
+  AANLIS, AAGLIS, ACMLIS) VALUES
 ('M-CAC', 'DAC', 'DAC', 1, 10, 125, 950, 360, 2,
   'DOCDAC|TIPDAC|CDCDAC|LINDAC|CODDAC|DESDAC|CANDAC|PREDAC|TOTDAC', 'Doc.|Tipo|Número|Línea|Artículo|Descripción|Cantidad|Precio|Importe',
-  '0|0|0|50|120|350|90|100|120', 'DOCDAC|''@DOCCAC''|TIPDAC|''@TIPCAC''|CDCDAC|@NUMCAC', 'LINDAC', 'S', 'TOTDAC');
+  '0|0|0|50|120|350|90|100|120', 'DOCDAC|''@DOCCAC''|TIPDAC|''@TIPCAC''|CDCDAC|@NUMCAC', 'LINDAC', 'S', 'TOTDAC',
+  '(FUN-ASIGNACION=LINDAC|(FUN-CALCOPERAC=(FUN-CALCMAXLIN=DAC|LINDAC)|+|1))', '(FUN-ASIGNACION=TOTDAC|(FUN-CALCOPERAC=@CANDAC|*|@PREDAC))',
+  '(FUN-ASIGNACION=TOTCAC|(FUN-TOTALESDO1=E|@DOCCAC|@TIPCAC|@NUMCAC))');
 INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
   SELECT 'M-CAC', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
+-- The customer is looked up on M-CLI, which sends its CODCLI back into CLICAC (HER-ENV, F12).
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ENLBOT, CAMBOT) VALUES
+('M-CAC', 'CLIENTE', 2, 18, 205, 55, 90, 25, 'Clientes', 'Elegir el cliente en la lista de clientes (F12 lo devuelve)', 'S', 'M-CLI', 'CLICAC|CODCLI');
 
 -- TPV-TAC: the point of sale, by touch (TpvTac_Inicio builds its buttons from the grids FAM, ART and USU
 -- and the TPVTACnnn parameters: families, their articles and the employees). An article's button
@@ -698,6 +722,106 @@ INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL,
 INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
   SELECT 'M-CFGTAR', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
 
+-- Weighing and labels. The screens' timers (FR_MANT_Load) read the scale (Get_Peso: PESAJEPAR with
+-- an address, or PESAJECOM) while LEERPESO / LEEPESO is S: U-PESBAL shows the weight and stores it in
+-- BAL.PESBAL of the scale PESAJEBAL; U-PED-PES weighs an order line (PESDPC, less the tare);
+-- U-IMPETI weighs into PESO and prints the article's label (ETX, template ETIQUETA.TXT)
+-- (and draws its EAN-13 in image 1); U-ETI-CPC / U-ETI-DPC weigh into PESOBRU on their ETIQUETAS tab; M-ETI keeps the labels to print.
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES
+('U-PESBAL', 'Pesaje en balanza', 700, 400, 0, 'U', 'N', '1'),
+('U-PED-PES', 'Pesaje de pedidos', 700, 400, 0, 'U', 'N', '1'),
+('U-IMPETI', 'Impresión de etiquetas', 700, 400, 0, 'U', 'N', '1');
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM, TIPFRM, T00FRM, LISFRM, POSFRM) VALUES
+('U-ETI-CPC', 'Etiquetas de pedidos', 700, 400, 1, 1, 5, 5, 685, 300, 'U', 'ETIQUETAS', 'N', '1'),
+('U-ETI-DPC', 'Etiquetas de líneas de pedidos', 700, 400, 1, 1, 5, 5, 685, 300, 'U', 'ETIQUETAS', 'N', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, VISTXT) VALUES
+('U-PESBAL', 'LEERPESO', 0, 1, 'Leer el peso (S/N)', 250, 40, 40, 25, 1, 'A', 'M', 'S', 'S', ''),
+('U-PESBAL', 'PESBAL', 0, 2, 'Peso en la balanza', 250, 80, 150, 40, 12, 'N', '3', 'S', '', ''),
+('U-PED-PES', 'AUTOMATICO', 0, 1, 'Pesaje automático (S/N)', 250, 40, 40, 25, 1, 'A', 'M', 'S', 'N', ''),
+('U-PED-PES', 'KOUART', 0, 2, 'Kilos o unidades (K/U)', 250, 75, 40, 25, 1, 'A', 'M', 'S', 'K', ''),
+('U-PED-PES', 'TARA', 0, 3, 'Tara', 250, 110, 120, 25, 12, 'N', '3', 'S', '', ''),
+('U-PED-PES', 'PESDPC', 0, 4, 'Peso neto de la línea', 250, 145, 150, 40, 12, 'N', '3', 'S', '', ''),
+('U-IMPETI', 'LEEPESO', 0, 1, 'Leer el peso (S/N)', 250, 40, 40, 25, 1, 'A', 'M', 'S', 'S', ''),
+('U-IMPETI', 'CODART', 0, 2, 'Artículo', 250, 75, 150, 25, 15, 'A', 'M', 'S', '', ''),
+('U-IMPETI', 'PESO', 0, 3, 'Peso', 250, 110, 150, 40, 12, 'N', '3', 'S', '', ''),
+('U-IMPETI', 'PESOOK', 0, 4, 'Hay peso (S/N)', 250, 160, 40, 25, 1, 'A', 'M', 'S', 'N', ''),
+('U-ETI-CPC', 'LEERPESO', 1, 1, 'Leer el peso (S/N)', 250, 40, 40, 25, 1, 'A', 'M', 'S', 'S', ''),
+('U-ETI-CPC', 'PESOBRU', 1, 2, 'Peso bruto', 250, 80, 150, 40, 12, 'N', '3', 'S', '', ''),
+('U-ETI-DPC', 'LEERPESO', 1, 1, 'Leer el peso (S/N)', 250, 40, 40, 25, 1, 'A', 'M', 'S', 'S', ''),
+('U-ETI-DPC', 'PESOBRU', 1, 2, 'Peso bruto', 250, 80, 150, 40, 12, 'N', '3', 'S', '', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL)
+  SELECT FRMTXT, CONCAT('L_', NOMTXT), TABTXT, ORDTXT, 20, POYTXT, 220, 25, TXTTXT, 'S' FROM TXT
+  WHERE FRMTXT IN ('U-PESBAL', 'U-PED-PES', 'U-IMPETI', 'U-ETI-CPC', 'U-ETI-DPC') AND VISTXT <> 'N';
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('U-PESBAL', 'HER-SAL', 0, 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S', ''),
+('U-PED-PES', 'HER-SAL', 0, 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S', ''),
+('U-IMPETI', 'LEEPESO', 0, 1, 420, 110, 110, 40, 'Pesar', 'Lee el peso de la báscula', 'S', '(FUN-ASIGNACION=PESO|(FUN-LEE-PESO--=))'),
+('U-IMPETI', 'IMPRIMIR', 0, 2, 380, 300, 140, 45, 'Imprimir', 'Imprime la etiqueta del artículo con su peso', 'S',
+  '(FUN-CODE13PRIN=(FUN-SELECCIONA=SELECT EANART FROM ART WHERE CODART = ''@CODART'')|1|2|240|110)(FUN-GRAB-REGIS=ETX;CODETX|ARTETX|PESETX|USUETX;CODETX = 1;1|CODART|PESO|#USUARIO)(FUN-IMPRIMEEAN=ETIQUETA.TXT)'),
+('U-IMPETI', 'HER-SAL', 0, 3, 540, 300, 120, 45, 'Salir', 'Volver', 'S', ''),
+('U-ETI-CPC', 'IMPRIMIR', 0, 1, 380, 320, 140, 45, 'Imprimir', 'Imprime las etiquetas preparadas', 'S', '(FUN-IMPRIMEEAN=ETIQUETA.TXT)'),
+('U-ETI-CPC', 'HER-SAL', 0, 2, 540, 320, 120, 45, 'Salir', 'Volver', 'S', ''),
+('U-ETI-DPC', 'IMPRIMIR', 0, 1, 380, 320, 140, 45, 'Imprimir', 'Imprime las etiquetas preparadas', 'S', '(FUN-IMPRIMEEAN=ETIQUETA.TXT)'),
+('U-ETI-DPC', 'HER-SAL', 0, 2, 540, 320, 120, 45, 'Salir', 'Volver', 'S', '');
+
+-- M-ETI: the labels waiting to be printed (ETX), with the button that prints them.
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-ETI', 'Etiquetas', 'ETX', 'etiqueta', 'etiquetas', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Etiqueta', 'S', 1, 5, 5, 965, 520,
+  'CODETX|ARTETX|DESETX|CANETX|PESETX|USUETX', 'Número|Artículo|Descripción|Cantidad|Peso|Usuario', '80|120|350|90|90|100', 'CODETX', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT) VALUES
+('M-ETI', 'CODETX', 2, 1, 'Número de etiqueta', 200, 30, 100, 25, 6, 'N', '0', 'S'),
+('M-ETI', 'ARTETX', 2, 2, 'Artículo', 200, 65, 150, 25, 15, 'A', 'M', 'S'),
+('M-ETI', 'DESETX', 2, 3, 'Descripción', 200, 100, 500, 25, 65, 'A', 'M', 'S'),
+('M-ETI', 'CANETX', 2, 4, 'Cantidad', 200, 135, 120, 25, 12, 'N', '3', 'S'),
+('M-ETI', 'LOTETX', 2, 5, 'Lote', 200, 170, 200, 25, 20, 'A', 'M', 'S'),
+('M-ETI', 'PESETX', 2, 6, 'Peso', 200, 205, 120, 25, 12, 'N', '3', 'S'),
+('M-ETI', 'USUETX', 2, 7, 'Usuario', 200, 240, 120, 25, 10, 'A', 'M', 'S');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL)
+  SELECT 'M-ETI', CONCAT('L_', NOMTXT), 2, ORDTXT, 20, POYTXT, 170, 25, TXTTXT, 'S' FROM TXT WHERE FRMTXT = 'M-ETI';
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
+  SELECT 'M-ETI', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-ETI', 'IMPRIMIR', 0, 18, 870, 620, 110, 40, 'Imprimir', 'Imprime las etiquetas del usuario', 'S', '(FUN-IMPRIMEEAN=ETIQUETA.TXT)');
+INSERT INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES ('ETX', 'Etiquetas por imprimir', 'CODETX');
+
+-- U-BALPC: the customer's side of the PC scale. Its timer turns the adverts of the grids GEN and CRU
+-- (the view VI_BALPC of the company), each shown for its SEGUNDOS in the texts INFOGEN / INFOCRU and
+-- the images 1 and 2.
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES ('U-BALPC', 'Prinerex', 1000, 700, 0, 'U', 'N', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, VISTXT) VALUES
+('U-BALPC', 'INFOGEN', 0, 1, 'Anuncio', 20, 420, 460, 150, 9999, 'M', '', 'S', '', ''),
+('U-BALPC', 'INFOCRU', 0, 2, 'Anuncio', 520, 420, 460, 150, 9999, 'M', '', 'S', '', ''),
+('U-BALPC', 'IGEN', 0, 3, 'Anuncio general', 10, 10, 10, 10, 6, 'N', '0', 'S', '0', 'N'),
+('U-BALPC', 'ISEGGEN', 0, 4, 'Segundos', 10, 10, 10, 10, 6, 'N', '0', 'S', '0', 'N'),
+('U-BALPC', 'ICRU', 0, 5, 'Anuncio cruzado', 10, 10, 10, 10, 6, 'N', '0', 'S', '0', 'N'),
+('U-BALPC', 'ISEGCRU', 0, 6, 'Segundos', 10, 10, 10, 10, 6, 'N', '0', 'S', '0', 'N');
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, INSLIS) VALUES
+('U-BALPC', 'GEN', 'VI_BALPC', 1, 10, 10, 10, 10, 0, 'CODART|DESART|DTECART|ISNART|IMAART|OFERTAS|SEGUNDOS', 'Artículo|Descripción|Texto|Imagen|Foto|Ofertas|Segundos', '0|0|0|0|0|0|0', '', 'CODART', 'S', 'N'),
+('U-BALPC', 'CRU', 'VI_BALPC', 2, 10, 10, 10, 10, 0, 'CODART|DESART|DTECART|ISNART|IMAART|OFERTAS|SEGUNDOS', 'Artículo|Descripción|Texto|Imagen|Foto|Ofertas|Segundos', '0|0|0|0|0|0|0', '', 'CODART', 'S', 'N');
+INSERT INTO GRA (FRMGRA, LINGRA, TABGRA, GRAGRA, CARGRA) VALUES
+('U-BALPC', 1, 0, '03,1,20,20,460,380', 'S'),
+('U-BALPC', 2, 0, '03,2,520,20,460,380', 'S'),
+('U-IMPETI', 1, 0, '03,1,420,160,240,110', 'S');
+
+-- The main screen's buttons to the weighing and label screens.
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
+('PRINCIPAL', 'PESAJE', 20, 60, 410, 190, 60, 'Pesaje en balanza', 'Peso de la báscula', 'U-PESBAL', 'S'),
+('PRINCIPAL', 'PESAJEPED', 21, 270, 410, 190, 60, 'Pesaje de pedidos', 'Peso de las líneas de pedidos', 'U-PED-PES', 'S'),
+('PRINCIPAL', 'IMPETI', 22, 520, 410, 190, 60, 'Imprimir etiquetas', 'Etiqueta de un artículo pesado', 'U-IMPETI', 'S'),
+('PRINCIPAL', 'ETIQUETAS', 23, 730, 410, 190, 60, 'Etiquetas', 'Etiquetas por imprimir', 'M-ETI', 'S');
+-- Required key fields: Campos_Ok refuses to save a record whose field is below its minimum value
+-- (MIVTXT; text fields compare as text, so an empty one is below '0').
+UPDATE TXT SET MIVTXT = '0' WHERE (FRMTXT, NOMTXT) IN (('M-ART', 'CODART'), ('M-PAR', 'USUPAR'), ('M-PAR', 'CODPAR'), ('M-CAC', 'DOCCAC'), ('M-CAC', 'TIPCAC'), ('M-CFGTAR', 'USUCFGTAR'), ('M-CFGTAR', 'NOMCFGTAR'));
+UPDATE TXT SET MIVTXT = '1' WHERE (FRMTXT, NOMTXT) IN (('M-CLI', 'CODCLI'), ('M-PRO', 'CODPRO'), ('M-CAC', 'NUMCAC'));
+-- Keys of the tables of the clock-in, race and wholesaler jobs (issue 23).
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
+('CPP', 'Pedidos de proveedores', 'DOCCPP,TIPCPP,NUMCPP'),
+('DPP', 'Líneas de pedidos de proveedores', 'DOCDPP,TIPDPP,CDPDPP,LINDPP'),
+('M_CLA', 'Clasificación de las marchas', 'MARM_CLA,DORM_CLA'),
+('M_COR', 'Corredores', 'CODM_COR');
+
 -- U-ACERCADE: about the program. MODCONFIG holds the date of the screens' last update (FtpBraletro
 -- writes it); the other texts take their value when the screen opens (DEFTXT).
 INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES
@@ -717,8 +841,198 @@ INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT,
 ('U-ACERCADE', 'MODCONFIG', 5, 'Fecha de la configuración de pantallas', 250, 230, 200, 25, 30, 'A', '', 'S', '', 'N');
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
 ('U-ACERCADE', 'HER-SAL', 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S');
+-- The downloads: the program's update (simple, or complete with the listings), a previous version kept
+-- in ZACT7.yymmdd, and the company's data sent to / received from the technical service.
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('U-ACERCADE', 'ACTUALIZA', 2, 30, 265, 120, 45, 'Actualizar', 'Descarga la actualización del programa', 'S', '(FUN-RECIBE-BRA=N)'),
+('U-ACERCADE', 'ACTCOMPLETA', 3, 160, 265, 120, 45, 'Actualización completa', 'Descarga la actualización con los listados', 'S', '(FUN-RECIBE-BRA=S)'),
+('U-ACERCADE', 'VERSIONANT', 4, 290, 265, 120, 45, 'Versión anterior', 'Instala una versión anterior del programa', 'S', '(FUN-VERSIONANT=)'),
+('U-ACERCADE', 'ENVIADATOS', 5, 30, 320, 120, 45, 'Enviar datos', 'Envía los datos de la empresa al servicio técnico', 'S', '(FUN-ENVIADATOS=*.*)'),
+('U-ACERCADE', 'RECIBDATOS', 6, 160, 320, 120, 45, 'Recibir datos', 'Recibe los datos de la empresa del servicio técnico', 'S', '(FUN-RECIBDATOS=)');
+
+-- U-PIST-CLU: clocking in and out (FR_MANT's timer puts the time and date each minute, read-only, and
+-- shows the user's clock-ins of the day in FICHAJES; FICHAR records one). Opened at the start with
+-- FICHAUT S. U-TAC-CLU: the touch screen, which clocks in on opening and closes after CONTADOR seconds.
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES
+('U-PIST-CLU', 'Fichaje', 700, 450, 0, 'U', 'N', '1'),
+('U-TAC-CLU', 'Fichaje', 700, 450, 0, 'U', 'N', '1');
+INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('U-PIST-CLU', 'L_FECHA', 1, 30, 40, 150, 25, 'Fecha', 'S'),
+('U-PIST-CLU', 'L_HORA', 2, 30, 75, 150, 25, 'Hora', 'S'),
+('U-PIST-CLU', 'L_FICHADO', 3, 30, 150, 150, 25, 'Fichado', 'S'),
+('U-PIST-CLU', 'L_FICHAJES', 4, 30, 185, 150, 25, 'Fichajes de hoy', 'S'),
+('U-TAC-CLU', 'L_FICHADO', 1, 30, 40, 150, 25, 'Fichado', 'S'),
+('U-TAC-CLU', 'L_FICHAJES', 2, 30, 75, 150, 25, 'Fichajes de hoy', 'S'),
+('U-TAC-CLU', 'L_CONTADOR', 3, 30, 110, 150, 25, 'Se cierra en', 'S');
+INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, ACTTXT) VALUES
+('U-PIST-CLU', 'FECHA', 1, 'Fecha', 200, 40, 120, 25, 10, 'A', '', 'S', '!HOY', 'N'),
+('U-PIST-CLU', 'HORA', 2, 'Hora', 200, 75, 80, 25, 5, 'A', '', 'S', '!HORAPUN', 'N'),
+('U-PIST-CLU', 'FICHADO', 3, 'Fichaje hecho en esta pantalla', 200, 150, 200, 25, 20, 'A', '', 'S', '', 'N'),
+('U-PIST-CLU', 'FICHAJES', 4, 'Fichajes de hoy del usuario', 200, 185, 450, 25, 200, 'A', '', 'S', '(FUN-FICHAR-VER=)', 'N'),
+('U-TAC-CLU', 'FICHADO', 1, 'Fichaje hecho en esta pantalla', 200, 40, 200, 25, 20, 'A', '', 'S', '', 'N'),
+('U-TAC-CLU', 'FICHAJES', 2, 'Fichajes de hoy del usuario', 200, 75, 450, 25, 200, 'A', '', 'S', '(FUN-FICHAR-VER=)', 'N'),
+('U-TAC-CLU', 'CONTADOR', 3, 'Segundos hasta cerrar', 200, 110, 60, 25, 3, 'N', '0', 'S', '10', 'N');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('U-PIST-CLU', 'HORAMEN', 1, 300, 75, 40, 25, '-', 'Un minuto menos', 'S', ''),
+('U-PIST-CLU', 'HORAMAS', 2, 345, 75, 40, 25, '+', 'Un minuto más', 'S', ''),
+('U-PIST-CLU', 'FICHAR', 3, 200, 230, 200, 60, 'Fichar', 'Fichar la entrada o la salida', 'S', '(FUN-FICHAR-CLU=)(FUN-FICHAR-VER=)'),
+('U-PIST-CLU', 'HER-SAL', 4, 540, 300, 120, 45, 'Salir', 'Volver', 'S', ''),
+('U-TAC-CLU', 'HER-SAL', 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S', '');
+
+-- U-M_TAREAS: the race's tasks (FR_MANT's timer runs FUN-TARMARCHAS every 15 seconds, 5 with 0TIPO
+-- V). U-M_CRONO: the race clock: time since the start (0INICIO), runners arrived (PUESTO) and still
+-- to come (FALTAN) in MARCHA, the first of each category (grid M_CLA, NUMCAT categories); with
+-- SELEC A it alternates the data and the grid.
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES
+('U-M_TAREAS', 'Tareas de la marcha', 700, 450, 0, 'U', 'N', '1'),
+('U-M_CRONO', 'Cronómetro de la marcha', 1000, 700, 0, 'U', 'N', '1');
+INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('U-M_TAREAS', 'TITULO', 1, 30, 40, 600, 25, 'Las llegadas toman su puesto mientras esta pantalla está abierta', 'S'),
+('U-M_CRONO', 'PUBLI', 1, 30, 20, 900, 40, 'Prinerex', 'S'),
+('U-M_CRONO', 'PUBLI1', 2, 30, 600, 900, 40, '', 'S'),
+('U-M_CRONO', 'INICIO', 3, 30, 90, 200, 30, 'Salida', 'S'),
+('U-M_CRONO', 'HORA', 4, 30, 130, 200, 30, 'Hora', 'S'),
+('U-M_CRONO', 'PUESTO', 5, 30, 210, 200, 30, 'Han llegado', 'S'),
+('U-M_CRONO', 'FALTAN', 6, 30, 250, 200, 30, 'Faltan', 'S');
+INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, ACTTXT, VISTXT) VALUES
+('U-M_CRONO', 'MARCHA', 1, 'Marcha', 250, 60, 200, 25, 20, 'A', '', 'S', '(FUN-SELECCIONA=SELECT VALPAR FROM PAR WHERE CODPAR = ''0MARCHA'' AND USUPAR = ''XTODOS'')', 'N', ''),
+('U-M_CRONO', 'INICIO', 2, 'Hora de salida', 250, 90, 200, 30, 10, 'A', '', 'S', '', 'N', ''),
+('U-M_CRONO', 'HORA', 3, 'Hora', 250, 130, 200, 30, 10, 'A', '', 'S', '', 'N', ''),
+('U-M_CRONO', 'TIEMPO', 4, 'Tiempo de carrera', 250, 170, 200, 30, 10, 'A', '', 'S', '', 'N', ''),
+('U-M_CRONO', 'PUESTO', 5, 'Corredores llegados', 250, 210, 200, 30, 6, 'N', '0', 'S', '0', 'N', ''),
+('U-M_CRONO', 'FALTAN', 6, 'Corredores por llegar', 250, 250, 200, 30, 6, 'N', '0', 'S', '0', 'N', ''),
+('U-M_CRONO', 'NUMCAT', 7, 'Categorías', 10, 10, 10, 10, 3, 'N', '0', 'S', '5', 'N', 'N'),
+('U-M_CRONO', 'SELEC', 8, 'A: alterna datos y clasificación', 10, 10, 10, 10, 1, 'A', '', 'S', 'A', 'N', 'N');
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, INSLIS) VALUES
+('U-M_CRONO', 'M_CLA', 'M_CLA', 1, 500, 90, 450, 450, 0, 'POSM_CLA|DORM_CLA|CATM_CLA|MARM_CLA', 'Puesto|Dorsal|Categoría|Marcha', '60|60|200|0',
+  'MARM_CLA|''@MARCHA''', 'POSM_CLA', 'S', 'N');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
+('U-M_TAREAS', 'HER-SAL', 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S'),
+('U-M_CRONO', 'HER-SAL', 1, 840, 620, 120, 45, 'Salir', 'Volver', 'S');
 
 -- Required key fields: Campos_Ok refuses to save a record whose field is below its minimum value
 -- (MIVTXT; text fields compare as text, so an empty one is below '0').
 UPDATE TXT SET MIVTXT = '0' WHERE (FRMTXT, NOMTXT) IN (('M-ART', 'CODART'), ('M-PAR', 'USUPAR'), ('M-PAR', 'CODPAR'), ('M-CAC', 'DOCCAC'), ('M-CAC', 'TIPCAC'), ('M-CFGTAR', 'USUCFGTAR'), ('M-CFGTAR', 'NOMCFGTAR'));
-UPDATE TXT SET MIVTXT = '1' WHERE (FRMTXT, NOMTXT) IN (('M-CLI', 'CODCLI'), ('M-PRO', 'CODPRO'), ('M-CAC', 'NUMCAC'));
+UPDATE TXT SET MIVTXT = '1' WHERE (FRMTXT, NOMTXT) IN (('M-CLI', 'CODCLI'), ('M-PRO', 'CODPRO'), ('M-CAC', 'NUMCAC'), ('M-CAC', 'CLICAC'));
+
+-- M-CAC passes a delivery note on to an invoice (FUN-ENLACE-C-A: document, type and number of the note,
+-- customer side E, dated today) and shows the note again, now invoiced.
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-CAC', 'ENLACE', 2, 19, 250, 88, 180, 30, 'A factura', 'Pasar el documento al siguiente (todas sus líneas)', 'S',
+  '(FUN-ENLACE-C-A=CAC|@DOCCAC|@TIPCAC|CFC|FAC|@TIPCAC|@NUMCAC|@NUMCAC||||||||||||||E||||N||!HOY|0|0|0|A|0||)(FUN-REFRES-DAT=)');
+
+-- The other documents are M-CAC's screen on their own tables: customer quotes, orders and invoices
+-- (M-CRC, M-CPC, M-CFC) and the supplier's (M-CRP, M-CPP, M-CAP, M-CFP: PRO for CLI, CDP for CDC,
+-- side R). Each but the invoices has the button that passes it on to the next document.
+CREATE TEMPORARY TABLE DOCUMENTOS (PANTALLA VARCHAR(10), CAB CHAR(3), DET CHAR(3), TER CHAR(3), ENL CHAR(3), EOR CHAR(1),
+  DOC CHAR(3), TITULO VARCHAR(50), FI1 VARCHAR(20), FI2 VARCHAR(20), SIGCAB CHAR(3), SIGDOC CHAR(3), SIGTXT VARCHAR(20));
+INSERT INTO DOCUMENTOS VALUES
+('M-CRC', 'CRC', 'DRC', 'CLI', 'CDC', 'E', 'PRE', 'Presupuestos de clientes', 'presupuesto', 'presupuestos', 'CPC', 'PED', 'A pedido'),
+('M-CPC', 'CPC', 'DPC', 'CLI', 'CDC', 'E', 'PED', 'Pedidos de clientes', 'pedido', 'pedidos', 'CAC', 'ALB', 'A albarán'),
+('M-CFC', 'CFC', 'DFC', 'CLI', 'CDC', 'E', 'FAC', 'Facturas de clientes', 'factura', 'facturas', '', '', ''),
+('M-CRP', 'CRP', 'DRP', 'PRO', 'CDP', 'R', 'PRE', 'Presupuestos de proveedores', 'presupuesto', 'presupuestos', 'CPP', 'PED', 'A pedido'),
+('M-CPP', 'CPP', 'DPP', 'PRO', 'CDP', 'R', 'PED', 'Pedidos a proveedores', 'pedido', 'pedidos', 'CAP', 'ALB', 'A albarán'),
+('M-CAP', 'CAP', 'DAP', 'PRO', 'CDP', 'R', 'ALB', 'Albaranes de proveedores', 'albarán', 'albaranes', 'CFP', 'FAC', 'A factura'),
+('M-CFP', 'CFP', 'DFP', 'PRO', 'CDP', 'R', 'FAC', 'Facturas de proveedores', 'factura', 'facturas', '', '', '');
+DELIMITER //
+CREATE FUNCTION DOC_TEXTO(X TEXT, D_CAB CHAR(3), D_DET CHAR(3), D_TER CHAR(3), D_ENL CHAR(3), D_EOR CHAR(1)) RETURNS TEXT DETERMINISTIC
+  RETURN REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(X,
+    'CLICAC', CONCAT(D_TER, D_CAB)), 'CDCDAC', CONCAT(D_ENL, D_DET)), 'CODCLI', CONCAT('COD', D_TER)), 'M-CLI', CONCAT('M-', D_TER)),
+    'CAC', D_CAB), 'DAC', D_DET), 'E|@', CONCAT(D_EOR, '|@')), '||E||', CONCAT('||', D_EOR, '||')),
+    'Clientes', IF(D_TER = 'CLI', 'Clientes', 'Proveedores')), 'Cliente', IF(D_TER = 'CLI', 'Cliente', 'Proveedor'))//
+DELIMITER ;
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM, ADGFRM)
+  SELECT D.PANTALLA, D.TITULO, D.CAB, D.FI1, D.FI2, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+    TIPFRM, T00FRM, CONCAT(UPPER(LEFT(D.FI1, 1)), SUBSTRING(D.FI1, 2)), LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM,
+    DOC_TEXTO(SELFRM, D.CAB, D.DET, D.TER, D.ENL, D.EOR), DOC_TEXTO(NSEFRM, D.CAB, D.DET, D.TER, D.ENL, D.EOR), TSEFRM,
+    DOC_TEXTO(CORFRM, D.CAB, D.DET, D.TER, D.ENL, D.EOR), POSFRM, DOC_TEXTO(ADGFRM, D.CAB, D.DET, D.TER, D.ENL, D.EOR)
+  FROM FRM, DOCUMENTOS D WHERE NOMFRM = 'M-CAC';
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT, MIVTXT)
+  SELECT D.PANTALLA, DOC_TEXTO(NOMTXT, D.CAB, D.DET, D.TER, D.ENL, D.EOR), TABTXT, ORDTXT,
+    IF(NOMTXT = 'DOCCAC', CONCAT('Documento (', D.DOC, ')'), DOC_TEXTO(TXTTXT, D.CAB, D.DET, D.TER, D.ENL, D.EOR)),
+    POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT,
+    IF(NOMTXT = 'DOCCAC', D.DOC, DOC_TEXTO(DEFTXT, D.CAB, D.DET, D.TER, D.ENL, D.EOR)), DOC_TEXTO(LISTXT, D.CAB, D.DET, D.TER, D.ENL, D.EOR), VISTXT, MIVTXT
+  FROM TXT, DOCUMENTOS D WHERE FRMTXT = 'M-CAC';
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL)
+  SELECT D.PANTALLA, DOC_TEXTO(NOMLBL, D.CAB, D.DET, D.TER, D.ENL, D.EOR), TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL,
+    DOC_TEXTO(TXTLBL, D.CAB, D.DET, D.TER, D.ENL, D.EOR), CARLBL
+  FROM LBL, DOCUMENTOS D WHERE FRMLBL = 'M-CAC';
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, ULTLIS,
+  AANLIS, AAGLIS, ACMLIS)
+  SELECT D.PANTALLA, D.DET, D.DET, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, DOC_TEXTO(SELLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR),
+    NSELIS, TSELIS, DOC_TEXTO(CONLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR), DOC_TEXTO(CORLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR), CARLIS,
+    DOC_TEXTO(ULTLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR), DOC_TEXTO(AANLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR),
+    DOC_TEXTO(AAGLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR), DOC_TEXTO(ACMLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR)
+  FROM LIS, DOCUMENTOS D WHERE FRMLIS = 'M-CAC';
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT, ENLBOT, CAMBOT, ACCBOT)
+  SELECT D.PANTALLA, IF(NOMBOT = 'CLIENTE' AND D.TER = 'PRO', 'PROVEEDOR', NOMBOT), TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT,
+    IF(NOMBOT = 'ENLACE', D.SIGTXT, DOC_TEXTO(TXTBOT, D.CAB, D.DET, D.TER, D.ENL, D.EOR)), DOC_TEXTO(DEFBOT, D.CAB, D.DET, D.TER, D.ENL, D.EOR),
+    CARBOT, FNOBOT, FTABOT, DOC_TEXTO(ENLBOT, D.CAB, D.DET, D.TER, D.ENL, D.EOR), DOC_TEXTO(CAMBOT, D.CAB, D.DET, D.TER, D.ENL, D.EOR),
+    REPLACE(DOC_TEXTO(ACCBOT, D.CAB, D.DET, D.TER, D.ENL, D.EOR), 'CFC|FAC', CONCAT(D.SIGCAB, '|', D.SIGDOC))
+  FROM BOT, DOCUMENTOS D WHERE FRMBOT = 'M-CAC' AND (NOMBOT <> 'ENLACE' OR D.SIGCAB <> '');
+DROP FUNCTION DOC_TEXTO;
+
+-- The main screen opens them.
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT)
+  SELECT 'PRINCIPAL', CONCAT('DOC-', CAB), 30 + FIND_IN_SET(CAB, 'CRC,CPC,CFC,CRP,CPP,CAP,CFP'),
+    ELT(IF(TER = 'CLI', FIND_IN_SET(CAB, 'CRC,CPC,CFC'), FIND_IN_SET(CAB, 'CRP,CPP,CAP,CFP')), 60, 270, 520, 730), IF(TER = 'CLI', 485, 545),
+    190, 45, TITULO, TITULO, PANTALLA, 'S'
+  FROM DOCUMENTOS;
+
+-- The key columns of the documents' tables.
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
+('DRC', 'Líneas de presupuestos de clientes', 'DOCDRC,TIPDRC,CDCDRC,LINDRC'),
+('CRP', 'Presupuestos de proveedores', 'DOCCRP,TIPCRP,NUMCRP'),
+('DRP', 'Líneas de presupuestos de proveedores', 'DOCDRP,TIPDRP,CDPDRP,LINDRP'),
+('CAP', 'Albaranes de proveedores', 'DOCCAP,TIPCAP,NUMCAP'),
+('DAP', 'Líneas de albaranes de proveedores', 'DOCDAP,TIPDAP,CDPDAP,LINDAP'),
+('CFP', 'Facturas de proveedores', 'DOCCFP,TIPCFP,NUMCFP'),
+('DFP', 'Líneas de facturas de proveedores', 'DOCDFP,TIPDFP,CDPDFP,LINDFP'),
+('CDCTC', 'Documentos de clientes de tallas y colores', 'DOCCDCTC,TIPCDCTC,SERCDCTC,NUMCDCTC'),
+('DDCTC', 'Líneas de documentos de clientes de tallas y colores', 'DOCDDCTC,TIPDDCTC,SERDDCTC,NUMDDCTC,LINDDCTC'),
+('CDPTC', 'Documentos de proveedores de tallas y colores', 'DOCCDPTC,TIPCDPTC,SERCDPTC,NUMCDPTC'),
+('DDPTC', 'Líneas de documentos de proveedores de tallas y colores', 'DOCDDPTC,TIPDDPTC,SERDDPTC,NUMDDPTC,LINDDPTC');
+
+-- M-STO: stock counts, supplier delivery notes of series STOCK (FR_MANT reads SRECAP: STOCK puts
+-- the counted quantities in CANDAP, any other series in CANACTDAP). Their lines (grid DAP) come from
+-- the hand-held terminal (the button TERMINAL: FUN-RECOGE-STO) or are typed.
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-STO', 'Recuentos de existencias', 'CAP', 'recuento', 'recuentos', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Recuento', 'S', 1, 5, 5, 965, 520,
+  'DOCCAP|TIPCAP|NUMCAP|FECCAP|SRECAP|ESTCAP', 'Doc.|Tipo|Número|Fecha|Serie|Estado', '60|50|90|110|120|60', 'DOCCAP,TIPCAP,NUMCAP', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT, MIVTXT) VALUES
+('M-STO', 'DOCCAP', 2, 1, 'Documento', 120, 20, 60, 25, 3, 'A', 'M', 'S', 'ALB', '', '', '0'),
+('M-STO', 'TIPCAP', 2, 2, 'Tipo', 250, 20, 40, 25, 1, 'A', 'M', 'S', '0', '', '', '0'),
+('M-STO', 'NUMCAP', 2, 3, 'Número', 380, 20, 100, 25, 7, 'N', '0', 'S', '', '', '', '1'),
+('M-STO', 'FECCAP', 2, 4, 'Fecha', 580, 20, 120, 25, 10, 'F', '', 'S', '!HOY', '', '', ''),
+('M-STO', 'SRECAP', 2, 5, 'Serie (STOCK: recuento)', 120, 55, 150, 25, 30, 'A', 'M', 'S', 'STOCK', '', '', ''),
+('M-STO', 'ESTCAP', 2, 6, 'Estado', 380, 55, 40, 25, 1, 'A', 'M', 'S', 'P', '', '', ''),
+('M-STO', 'DOCDAP', 2, 7, 'Documento de la línea', 10, 10, 10, 10, 3, 'A', 'M', 'S', '@DOCCAP', 'DAP', 'N', ''),
+('M-STO', 'TIPDAP', 2, 8, 'Tipo de la línea', 10, 10, 10, 10, 1, 'A', 'M', 'S', '@TIPCAP', 'DAP', 'N', ''),
+('M-STO', 'CDPDAP', 2, 9, 'Número de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '@NUMCAP', 'DAP', 'N', ''),
+('M-STO', 'ALMDAP', 2, 10, 'Almacén de la línea', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', 'DAP', 'N', ''),
+('M-STO', 'LINDAP', 2, 11, 'Línea', 20, 495, 50, 25, 4, 'N', '0', 'S', '(FUN-CALCOPERAC=(FUN-CALCMAXLIN=DAP|LINDAP)|+|1)', 'DAP', '', ''),
+('M-STO', 'CODDAP', 2, 12, 'Artículo', 80, 495, 120, 25, 15, 'A', 'M', 'S', '', 'DAP', '', ''),
+('M-STO', 'DESDAP', 2, 13, 'Descripción', 210, 495, 350, 25, 50, 'A', 'M', 'S', '', 'DAP', '', ''),
+('M-STO', 'CANDAP', 2, 14, 'Contado', 570, 495, 90, 25, 10, 'N', '3', 'S', '', 'DAP', '', ''),
+('M-STO', 'CA1DAP', 2, 15, 'Anterior', 670, 495, 90, 25, 10, 'N', '3', 'S', '', 'DAP', '', ''),
+('M-STO', 'CANACTDAP', 2, 16, 'Actual', 770, 495, 90, 25, 10, 'N', '3', 'S', '', 'DAP', '', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('M-STO', 'L_DOCCAP', 2, 1, 20, 20, 95, 25, 'Documento', 'S'),
+('M-STO', 'L_TIPCAP', 2, 2, 190, 20, 55, 25, 'Tipo', 'S'),
+('M-STO', 'L_NUMCAP', 2, 3, 300, 20, 75, 25, 'Número', 'S'),
+('M-STO', 'L_FECCAP', 2, 4, 500, 20, 75, 25, 'Fecha', 'S'),
+('M-STO', 'L_SRECAP', 2, 5, 20, 55, 95, 25, 'Serie', 'S'),
+('M-STO', 'L_ESTCAP', 2, 6, 300, 55, 75, 25, 'Estado', 'S');
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, ULTLIS) VALUES
+('M-STO', 'DAP', 'DAP', 1, 10, 125, 950, 360, 2,
+  'DOCDAP|TIPDAP|CDPDAP|ALMDAP|LINDAP|CODDAP|DESDAP|CANDAP|CA1DAP|CANACTDAP', 'Doc.|Tipo|Número|Alm.|Línea|Artículo|Descripción|Contado|Anterior|Actual',
+  '0|0|0|0|50|120|350|90|90|90', 'DOCDAP|''@DOCCAP''|TIPDAP|''@TIPCAP''|CDPDAP|@NUMCAP', 'LINDAP', 'S', 'CANACTDAP');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
+  SELECT 'M-STO', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-STO', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-STO=)');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
+('PRINCIPAL', 'RECUENTOS', 10, 60, 490, 400, 60, 'Recuentos de existencias', 'Recuentos del almacén, del terminal portátil', 'M-STO', 'S');

@@ -18,7 +18,7 @@ Partial Public Class FR_MANT
 
     ' Segundos desde las 00:00 de una hora escrita H.MMSS (14:05:30 es 14.053).
     Private Function Segundos(ByVal Hora_HMMSS As Object) As Double
-        Dim Total As Long = CLng(Math.Round(Valor_Str(Hora_HMMSS) * 10000))
+        Dim Total As Long = CLng(Math.Round(Valor(Hora_HMMSS) * 10000))
         Return (Total \ 10000) * 3600 + ((Total \ 100) Mod 100) * 60 + (Total Mod 100)
     End Function
 
@@ -404,6 +404,7 @@ Partial Public Class FR_MANT
         Linea("CAN" & Det) = Cantidad_Linea_Tyc(Linea, Det)
         QuitarNulos(Linea, True, False, "")
         Graba(Det, Linea, "A")
+        Actualiza_Totales_Doc_Tyc(Eor, "ALB", Cadena(Tip_Destino), Serie, CStr(Numero))
 
         If Suma_Servido Then
             For Talla As Integer = 1 To 20

@@ -2,10 +2,10 @@ Partial Public Class FR_MANT
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Fourth group of scripted FUN- instructions: SQL and data. The SQL an instruction carries is
-    ''' the screen designer's and is run as written, after its @ and ! references are translated.
-    ''' Also loops over data, reading and writing records, filters, configuration, files,
-    ''' external programs and transfers. Same contract as Procesa_Funcion_01.
+    ''' Cuarto grupo de instrucciones FUN- de los guiones: SQL y datos. La SQL que lleva una instrucción es
+    ''' la del diseñador de la pantalla y se ejecuta tal cual, tras traducir sus referencias @ y !.
+    ''' También los bucles sobre datos, la lectura y escritura de registros, filtros, configuración, ficheros,
+    ''' programas externos y trasvases. Igual que Procesa_Funcion_01.
     ''' </summary>
     Private Function Procesa_Funcion_04(ByVal LParametros_Llamada As String, ByVal Parametros As String, ByVal Funcion As String, ByRef Funcion_Procesada As Boolean) As String
 
@@ -20,7 +20,7 @@ Partial Public Class FR_MANT
         Dim LOk As Boolean
         Dim LValor As Object
 
-        ' Every matched Case counts as handled; only Case Else clears it.
+        ' Todo Case que coincide cuenta como procesado; sólo Case Else lo pone a False.
         Funcion_Procesada = True
 
         LFuncion = ""
@@ -71,8 +71,8 @@ Partial Public Class FR_MANT
             '   Escribe en esos campos del fichero lo que tienen esos textos, en orden
             Case "LEER-REGIS=", "GRAB-REGIS="
 
-                ' Parts are file;fields;condition;texts. Fields may be split by | or by commas,
-                ' and with only three parts the condition is the last field of the second part.
+                ' Las partes son fichero;campos;condición;textos. Los campos pueden ir separados por | o por comas,
+                ' y con sólo tres partes la condición es el último campo de la segunda parte.
                 LPartes = Split(Parametros, ";")
                 If UBound(LPartes) < 2 Then
                     MsgBox("Error en la instrucción: " & LParametros_Llamada, MsgBoxStyle.SystemModal + MsgBoxStyle.Critical)
@@ -97,14 +97,14 @@ Partial Public Class FR_MANT
                         If Existe_Texto(LDestinos(LPos_Grid)) Then
                             Asigna_y_Edita(Texto(LDestinos(LPos_Grid)), LValor)
                         Else
-                            ' Variables (#T-01, #N-01, #D-...) go through the assignment itself.
+                            ' Las variables (#T-01, #N-01, #D-...) pasan por la propia asignación.
                             Procesa_Funcion("(FUN-ASIGNACION=" & LDestinos(LPos_Grid) & "|" & Cadena(LValor) & ")")
                         End If
                     Next
 
                 Else
 
-                    ' An existing record is changed; otherwise a new one is added.
+                    ' Un registro que existe se modifica; si no, se da de alta uno nuevo.
                     If LDs.Tables(0).Rows.Count > 0 Then
                         LFila = LDs.Tables(0).Rows(0)
                         LCadena = "M"
@@ -114,7 +114,7 @@ Partial Public Class FR_MANT
                     End If
 
                     For LPos_Grid = 1 To Math.Min(UBound(LCampos), UBound(LDestinos))
-                        ' A screen text gives its text; #T-01 and the like give the variable.
+                        ' Un texto de la pantalla da su texto; #T-01 y los demás dan la variable.
                         If Existe_Texto(LDestinos(LPos_Grid)) Then
                             LValor = Texto(LDestinos(LPos_Grid)).Text
                         Else
@@ -136,16 +136,16 @@ Partial Public Class FR_MANT
             '   FUN-GRABA-FILA=      Graba la fila de un bucle (FUN-BUCLEDATOS)
             Case "GRABA-FILA="
 
-                ' In a loop inside another loop the current row is the inner one.
+                ' En un bucle dentro de otro, la fila actual es la del bucle de dentro.
                 If Fila_Comu2 IsNot Nothing Then LFila = Fila_Comu2 Else LFila = Fila_Comun
                 If LFila IsNot Nothing Then Graba(LFila.Table.TableName, LFila, "M", Cnn)
 
             '   FUN-BUCLEDATOS=SELECT * FROM CLI|(ACCIONES)   Ejecuta las acciones para cada fila
             Case "BUCLEDATOS="
 
-                ' The selection may be a query, LISTA (the common data) or a table of the common
-                ' data; the actions read each row through !D-. A loop started inside another
-                ' one keeps its row apart, so both rows can be read.
+                ' La selección puede ser una consulta, LISTA (los datos comunes) o una tabla de los datos
+                ' comunes; las acciones leen cada fila con !D-. Un bucle que empieza dentro de otro
+                ' guarda su fila aparte, así que se pueden leer las dos filas.
                 LCampos = Get_Campos(Parametros)
                 ReDim Preserve LCampos(2)
                 LCadena = Traduce_Campos(Cadena(LCampos(1)), False)
@@ -167,8 +167,8 @@ Partial Public Class FR_MANT
 
                 For LPos_Grid = 2 To UBound(LCampos) - 2 Step 3
                     LCadena = LCampos(LPos_Grid)
-                    ' A listing names the field as {TABLE.FIELD}, the table being the code that
-                    ' ends the field name (CODCLI is {CLI.CODCLI}).
+                    ' Un listado nombra el campo como {TABLA.CAMPO}, y la tabla es el código con el que
+                    ' acaba el nombre del campo (CODCLI es {CLI.CODCLI}).
                     If LCampos(1) = "S" And InStr(LCadena, "{") = 0 Then LCadena = "{" & Mid(LCadena, 4) & "." & LCadena & "}"
                     LFuncion = LFuncion & Construct(Procesa_Funcion(LCampos(LPos_Grid + 1)), LCadena, LCampos(LPos_Grid + 2), LCampos(1) = "S")
                 Next
@@ -234,10 +234,211 @@ Partial Public Class FR_MANT
             '   FUN-RECALC-PRE=FECHAINI|FECHAFIN|...   Recalcula los precios de esas fechas
             Case "RECALC-PRE="
 
-                ' All articles, as the demo data load recalculates them.
+                ' Todos los artículos, como los recalcula la carga de los datos de demostración.
                 LCampos = Get_Campos(Parametros)
                 ReDim Preserve LCampos(2)
                 Version7.Recalcula_Precios(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), "", "", IdPantalla)
+
+            '   FUN-RECOGE-XLS=C:\ART_NUEVOS.XLS|ART|HOJA1|NOAVISA   Carga en una tabla las filas de una hoja de Excel
+            Case "RECOGE-XLS="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(4)
+                Recoge_Fichero_Xls(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), Procesa_Funcion(LCampos(3)), Procesa_Funcion(LCampos(4)))
+
+            '   FUN-RECOGE-CLA=C:\CONDICIONES.XLS|S   Carga las condiciones (CLA) de una hoja de Excel; S actualiza las que existan
+            Case "RECOGE-CLA="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(2)
+                Recoge_Fichero_Xls_CLA(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)))
+
+            '   FUN-RECOGEDXLS=C:\LINEAS.XLS|DPC|@CLICPC   Carga en las líneas del documento las filas de una hoja de Excel
+            Case "RECOGEDXLS="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(3)
+                Recoge_Detalle_Xls(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), Procesa_Funcion(LCampos(3)))
+
+            '   FUN-CELDA-XLS-=B7|C:\LIBRO.XLS   Devuelve el valor de una celda de una hoja de Excel
+            Case "CELDA-XLS-="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(2)
+                LFuncion = Celda_Xls(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)))
+
+            '   FUN-RECOGE-DPL=PED|0|@NUMCPL|C:\PEDIDOS.XLS   Pone los bultos de la hoja PEDIDOS en las líneas del documento
+            Case "RECOGE-DPL="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(4)
+                Recoge_DPL_Xls(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)), Procesa_Funcion(LCampos(3)), Procesa_Funcion(LCampos(4)))
+
+            '   FUN-NOMINAS-LC=C:\NOMINAS.XLS|@MES   Carga las nóminas del mes de una hoja de Logic Control
+            '   FUN-NOMINAS-A3=C:\NOMINAS.XLS|@MES   Carga las nóminas del mes de una hoja de A3 Asesor
+            Case "NOMINAS-LC=", "NOMINAS-A3="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(2)
+                If Funcion = "NOMINAS-LC=" Then
+                    Recoge_Nominas_Logic_Control(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)))
+                Else
+                    Recoge_Nominas_A3_Asesor(Procesa_Funcion(LCampos(1)), Procesa_Funcion(LCampos(2)))
+                End If
+
+            '   FUN-RECOGE-IPA=   Carga las facturas de iPartner de un libro de Excel que se elige
+            '   FUN-RECOGE-WEB=   Carga las ventas web de un libro de Excel que se elige
+            '   FUN-REGULA-XLS=   Regulariza el stock del almacén 2 con un libro de Excel que se elige
+            Case "RECOGE-IPA=", "RECOGE-WEB=", "REGULA-XLS="
+
+                If Funcion = "RECOGE-IPA=" Then Recoge_Ipartner_Dorvarix()
+                If Funcion = "RECOGE-WEB=" Then Recoge_VentasWeb_Dorvarix()
+                If Funcion = "REGULA-XLS=" Then Dorvarix_Regulariza_Almacen()
+
+            '   FUN-RECOGE-STO=   Recoge del terminal portátil el recuento en las líneas (DAP) del recuento
+            '   FUN-RECOGE-MOV=   Recoge del terminal portátil las líneas (DMO) del traspaso entre almacenes
+            '   FUN-RECOGE-EGA=   Recoge del terminal portátil las líneas (DEN) de la entrega
+            '   FUN-CAPTUR-XLS=   Vuelca lo recogido por el terminal portátil en CAPTURADOR.XLS
+            '   FUN-ENVIA-CAPT=   Envía al terminal portátil los clientes y los artículos
+            Case "RECOGE-STO=", "RECOGE-MOV=", "RECOGE-EGA=", "CAPTUR-XLS=", "ENVIA-CAPT="
+
+                If Funcion = "RECOGE-STO=" Then Recoge_Sto()
+                If Funcion = "RECOGE-MOV=" Then Recoge_Mov()
+                If Funcion = "RECOGE-EGA=" Then Recoge_Entrega()
+                If Funcion = "CAPTUR-XLS=" Then Capturador_Excel()
+                If Funcion = "ENVIA-CAPT=" Then Envia_Datos_Capturador()
+
+            '   FUN-RECOGE-DET=DAC   Recoge del terminal portátil líneas del documento (de la lista DAC)
+            '   FUN-RECOGE-ENT=DAP   Recoge del terminal portátil las entradas (código, descripción y
+            '   cantidad) en líneas del documento; crea los artículos que no existan
+            '   FUN-RECOGE-ENL=DAC   Recoge del terminal portátil las líneas y las enlaza a un documento nuevo
+            Case "RECOGE-DET=", "RECOGE-ENT=", "RECOGE-ENL="
+
+                LCadena = Traduce_Campos(Parametros, False)
+                If Funcion = "RECOGE-DET=" Then Recoge_Det(LCadena)
+                If Funcion = "RECOGE-ENT=" Then Recoge_Entradas(LCadena)
+                If Funcion = "RECOGE-ENL=" Then Recoge_Det_Enlace(LCadena)
+
+            '   FUN-RECIBE-BRA=S   Descarga la actualización del programa (S: completa, con listados)
+            Case "RECIBE-BRA="
+
+                FtpBraletro.Recibe_Braletro(Procesa_Funcion(Parametros) = "S", IdPantalla)
+
+            '   FUN-VERSIONANT=   Instala una de las versiones anteriores guardadas (ZACT7.aammdd)
+            Case "VERSIONANT="
+
+                Instalar_Version_Anterior()
+
+            '   FUN-ENVIADATOS=*.*   Envía por FTP los ficheros de la empresa (comprimidos con ARJ)
+            Case "ENVIADATOS="
+
+                FtpBraletro.Envia_Datos7(Procesa_Funcion(Parametros))
+
+            '   FUN-RECIBDATOS=   Recibe por FTP los ficheros de la empresa y los descomprime en su carpeta
+            Case "RECIBDATOS="
+
+                FtpBraletro.Recibe_Datos7()
+
+            '   FUN-DATOS-DEMO=   Genera los datos de demostración de una empresa DEMO
+            Case "DATOS-DEMO="
+
+                Datos_Demo(IdPantalla)
+
+            '   FUN-EPELSA-ENV=B|S|N|N|N|N|T1|T9|N   Envía a las balanzas Epelsa los artículos con ese
+            '   estado (borra estados, países, animales, clientes, vendedores, balanzas, borra artículos)
+            Case "EPELSA-ENV="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(9)
+                Using Balanzas As New Epelsa
+                    Balanzas.Epelsa_Enviar_Datos(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)), IdPantalla, Cadena(LCampos(7)), Cadena(LCampos(8)), Cadena(LCampos(9)))
+                End Using
+
+            '   FUN-EPELSA-REC=N|||T1|T9|N   Recoge los tickets de las balanzas Epelsa (borra totales,
+            '   fecha, hora, balanzas, comprueba ficheros ya recogidos); FUN-EPELSA-ALL= con el listado
+            '   de tickets de la balanza
+            Case "EPELSA-REC=", "EPELSA-ALL="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(6)
+                Using Balanzas As New Epelsa
+                    If Funcion = "EPELSA-REC=" Then
+                        Balanzas.Epelsa_Recoger_Tickets(IdPantalla, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)))
+                    Else
+                        Balanzas.Epelsa_Recoger_All_Tickets(IdPantalla, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)))
+                    End If
+                End Using
+
+            '   FUN-EPELSA-DEN=@TICKET|DEN   Recoge un ticket de la balanza Epelsa en la entrega (DEN)
+            '   o la recepción (DRR) de la pantalla
+            Case "EPELSA-DEN="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(2)
+                Using Balanzas As New Epelsa
+                    Balanzas.Epelsa_Recoger_Den_Drr(Cadena(LCampos(1)), Cadena(LCampos(2)), IdPantalla)
+                End Using
+
+            '   FUN-DIBAL-ENVI=B|S|D1|D9   Envía a las balanzas Dibal (DFS) los artículos con ese
+            '   estado (borra estados, balanzas); FUN-BIZERBA-EN= a las Bizerba
+            Case "DIBAL-ENVI=", "BIZERBA-EN="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(4)
+                If Funcion = "DIBAL-ENVI=" Then
+                    Dibal.Dibal_Enviar_Datos(IdPantalla, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
+                Else
+                    Bizerba.Bizerba_Enviar_Datos(IdPantalla, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
+                End If
+
+            '   FUN-DIBAL-DFS-=SERVIDOR   Envía los artículos a la base de datos DFS de Dibal
+            Case "DIBAL-DFS-="
+
+                Dibal.Enviar_Datos_DFS_MySQL(Traduce_Campos(Parametros, False))
+
+            '   FUN-DIBAL-RECO=D1|D9|E|ALB|0|123|45   Recoge los tickets de las balanzas Dibal (DFS); con
+            '   documento y ticket, ese ticket en ese documento. Devuelve SI si cogió alguno
+            Case "DIBAL-RECO="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(7)
+                Dibal.Dibal_Recoger_Tickets(IdPantalla, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)), Cadena(LCampos(7)), LOk)
+                LFuncion = If(LOk, "SI", "NO")
+
+            '   FUN-BIZERBA-PR=B1|B9   Recoge los artículos de las balanzas Bizerba;
+            '   FUN-BIZERBA-TI=B1|B9|N sus tickets (comprueba ficheros ya recogidos)
+            Case "BIZERBA-PR=", "BIZERBA-TI="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(3)
+                If Funcion = "BIZERBA-PR=" Then
+                    Bizerba.Bizerba_Recoger_Productos(IdPantalla, Cadena(LCampos(1)), Cadena(LCampos(2)))
+                Else
+                    Bizerba.Bizerba_Recoger_Tickets(IdPantalla, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)))
+                End If
+
+            '   FUN-LEE-PESO--=      Devuelve el peso de la báscula de pesaje (PESAJECOM / PESAJEPAR)
+            Case "LEE-PESO--="
+
+                Get_Peso(LValor, LOk, LCadena, "N", IdPantalla)
+                If LOk Then LFuncion = LValor
+
+            '   FUN-EPELSABALP=51|0|0||N|127.0.0.1|5000   Manda una orden a la balanza PC Epelsa
+            '   (orden, cantidad, precio, descripción, avisos con mensaje; la primera vez, su dirección
+            '   y puerto). Devuelve lo que contesta la balanza
+            '   FUN-ENVIAVISOR=TEXTO|127.0.0.1|5000   Manda un texto al visor y devuelve su lectura
+            Case "EPELSABALP=", "ENVIAVISOR="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(7)
+                ' La conexión de ComTcpiP se abre la primera vez con la dirección de Comm_Par1 y Comm_Par2.
+                If Funcion = "EPELSABALP=" Then
+                    If Cadena(LCampos(6)) <> "" Then Comm_Par1 = LCampos(6) : Comm_Par2 = LCampos(7)
+                    LFuncion = EpelsaBalPC(Valor(LCampos(1)), Valor(LCampos(2)), Valor(LCampos(3)), Cadena(LCampos(4)), False, 0, 0, 0, 0, 0, "", IdPantalla, Cadena(LCampos(5)))
+                Else
+                    If Cadena(LCampos(2)) <> "" Then Comm_Par1 = LCampos(2) : Comm_Par2 = LCampos(3)
+                    LFuncion = Envia_Msg_Visor(Cadena(LCampos(1)))
+                End If
 
             Case Else
 
@@ -256,8 +457,8 @@ Salir_Funcion:
     End Function
 
     ''' <summary>
-    ''' The SQL of an instruction with its @ and ! references and any FUN- inside it replaced by
-    ''' their values.
+    ''' La SQL de una instrucción con sus referencias @ y ! y las FUN- que lleve dentro cambiadas por
+    ''' sus valores.
     ''' </summary>
     Private Function Sql_Funcion(ByVal Instruccion As String) As String
 

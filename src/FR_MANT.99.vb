@@ -2,8 +2,8 @@ Partial Public Class FR_MANT
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Fifth group of scripted FUN- instructions: documents, printing, e-mail and collections or
-    ''' payments. Same contract as Procesa_Funcion_01.
+    ''' Quinto grupo de instrucciones FUN- de los guiones: documentos, impresión, correo y cobros o
+    ''' pagos. Igual que Procesa_Funcion_01.
     ''' </summary>
     Private Function Procesa_Funcion_05(ByVal LParametros_Llamada As String, ByVal Parametros As String, ByVal Funcion As String, ByRef Funcion_Procesada As Boolean) As String
 
@@ -21,7 +21,7 @@ Partial Public Class FR_MANT
         Dim LFila As DataRow
         Dim LOk As Boolean
 
-        ' Every matched Case counts as handled; only Case Else clears it.
+        ' Todo Case que coincide cuenta como procesado; sólo Case Else lo pone a False.
         Funcion_Procesada = True
 
         LFuncion = ""
@@ -36,15 +36,15 @@ Partial Public Class FR_MANT
                 LCampos = Get_Campos(Parametros)
                 ReDim Preserve LCampos(4)
                 If Funcion = "IMPRIMIR--=" Then
-                    ' The record's own listing, as the print button HER-IM1 prints it.
+                    ' El listado propio del registro, como lo imprime el botón de imprimir HER-IM1.
                     LListado = Fic & "_010.RPT"
                 Else
                     LListado = Traduce_Campos(Cadena(LCampos(1)), False)
                     LCampos(1) = LCampos(2)
                 End If
 
-                ' REGACT is the record on screen. Any other condition (a FUN-CONSTRUYE- for a
-                ' listing, say) is in the listing's form and is also turned into SQL.
+                ' REGACT es el registro de la pantalla. Cualquier otra condición (una FUN-CONSTRUYE- para un
+                ' listado, por ejemplo) viene en la forma del listado y también se pasa a SQL.
                 If Cadena(LCampos(1)) = "REGACT" Then
                     Condicion_Clave(True, LCond_Crystal, LCond_Sql, LNada, False)
                     If Nada(LCond_Sql, False) Then GoTo Salir_Funcion
@@ -77,8 +77,8 @@ Partial Public Class FR_MANT
                 LIni = Set_Fic_Det(LCampos(2), LCampos(1))
                 LFin = Set_Fic_Det(LCampos(6), LCampos(5))
 
-                ' The copied lines go after the lines the target document already has. The
-                ' header number is CDC… in customer files and CDP… in supplier files.
+                ' Las líneas copiadas van tras las que ya tiene el documento de destino. El
+                ' número de cabecera es CDC… en los ficheros de clientes y CDP… en los de proveedores.
                 LCampo_Num = If(LCampos(5) = "R", "CDP", "CDC") & LFin
                 LDs = Sel_Valores("", "SELECT MAX(LIN" & LFin & ") FROM " & LFin & " WHERE DOC" & LFin & " = @P1 AND TIP" & LFin & " = @P2 AND " & LCampo_Num & " = @P3", LCampos(6), LCampos(7), Valor(LCampos(8)))
                 If LDs.Tables.Count = 0 Then GoTo Salir_Funcion
@@ -118,8 +118,8 @@ Partial Public Class FR_MANT
                 LCampos = Get_Campos(Parametros)
                 ReDim Preserve LCampos(8)
 
-                ' The copy address (EMACOPIA) receives it too. The company's mail address
-                ' and SMTP server send it, as the other mails of the program.
+                ' La dirección de copia (EMACOPIA) también lo recibe. Lo envían la dirección de correo
+                ' y el servidor SMTP de la empresa, como los demás correos del programa.
                 LListado = Cadena(LCampos(3))
                 If Not Nada(LCampos(5), False) Then LListado = LListado & ";" & Cadena(LCampos(5))
 
@@ -261,6 +261,240 @@ Partial Public Class FR_MANT
                 LCampos = Get_Campos(Traduce_Campos(Parametros, False))
                 ReDim Preserve LCampos(5)
                 Carga_Co1_Pa1(If(Funcion = "HAZ-COBROS=", "E", "R"), Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)))
+
+            '   FUN-GENORD-ESC=0004|0|0   Genera una orden de fabricación del artículo (con el escandallo
+            '   del cliente y tipo); pide la cantidad a fabricar
+            Case "GENORD-ESC="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(3)
+                Genera_Ordenes_Segun_Escandallo(Cadena(LCampos(1)), Valor(LCampos(2)), Cadena(LCampos(3)))
+
+            '   FUN-GENORD-CPC=FECINI|FECFIN|CLIINI|CLIFIN|DIEINI|DIEFIN|ARTINI|ARTFIN|PRICLI|FAMINI|FAMFIN|
+            '   FEEINI|FEEFIN|AGEINI|AGEFIN|TIPCLIINI|TIPCLIFIN|NUMINI|NUMFIN   Genera las órdenes de
+            '   fabricación de los artículos de los pedidos de clientes pendientes
+            Case "GENORD-CPC="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(19)
+                Genera_Ordenes_Segun_Cpc(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)), Cadena(LCampos(7)), Cadena(LCampos(8)), Cadena(LCampos(9)), Cadena(LCampos(10)), Cadena(LCampos(11)), Cadena(LCampos(12)), Cadena(LCampos(13)), Cadena(LCampos(14)), Cadena(LCampos(15)), Cadena(LCampos(16)), Cadena(LCampos(17)), Cadena(LCampos(18)), Cadena(LCampos(19)))
+
+            '   FUN-NECESIDFAB=ARTINI|ARTFIN|FAMINI|FAMFIN|MATINI|MATFIN   Calcula las necesidades de
+            '   fabricación del usuario (NECFAB): lo que está bajo mínimos y tiene escandallo
+            Case "NECESIDFAB="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(6)
+                Comprueba_Fabricacion_Necesidad(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)))
+
+            '   FUN-GENORD-NEC=   Genera las órdenes de fabricación de las necesidades del usuario (NECFAB)
+            Case "GENORD-NEC="
+
+                Genera_Ordenes_Segun_NecFab()
+
+            '   FUN-FAB-EXISTE=FECINI|FECFIN|CLIINI|CLIFIN|DIEINI|DIEFIN|ARTINI|ARTFIN|PRICLI|FAMINI|FAMFIN|
+            '   FEEINI|FEEFIN|AGEINI|AGEFIN|TIPCLIINI|TIPCLIFIN|N|NUMINI|NUMFIN   Elige las líneas de pedido
+            '   que se pueden fabricar con las existencias (WCFADPC, WCFAMAT); con N, todas
+            Case "FAB-EXISTE="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(20)
+                Comprueba_Fabricacion_Cpc_Existencias(New DataSet, New DataSet, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)), Cadena(LCampos(7)), Cadena(LCampos(8)), Cadena(LCampos(9)), Cadena(LCampos(10)), Cadena(LCampos(11)), Cadena(LCampos(12)), Cadena(LCampos(13)), Cadena(LCampos(14)), Cadena(LCampos(15)), Cadena(LCampos(16)), Cadena(LCampos(17)), Cadena(LCampos(18)), Cadena(LCampos(19)), Cadena(LCampos(20)))
+
+            '   FUN-FAB-MATERI=   Recalcula los materiales (WCFAMAT) de las líneas de pedido elegidas
+            Case "FAB-MATERI="
+
+                Comprueba_WCFADPC_WCFAMAT()
+
+            '   FUN-GENORD-WCF=   Genera las órdenes de fabricación de las líneas de pedido elegidas (WCFADPC)
+            Case "GENORD-WCF="
+
+                Genera_Ordenes_Segun_WCfaDpc()
+
+            '   FUN-CARGA-WDF4=ARTINI|ARTFIN|PASO|OBSERVACIONES|USUARIO   Carga los pasos en curso de las
+            '   órdenes para cambiarlos (WDF4)
+            Case "CARGA-WDF4="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(5)
+                Carga_Wdf4(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)))
+
+            '   FUN-GRABA-WDF4=!USUARIO   Cierra los pasos elegidos y empieza los siguientes (XXX: orden terminada)
+            Case "GRABA-WDF4="
+
+                Graba_Wdf4(Traduce_Campos(Parametros, False))
+
+            '   FUN-DESPIECE--=FAB|0|@NUMCFA|1|TIPO   Calcula lo obtenido (DF1) del despiece de lo consumido (DF2)
+            Case "DESPIECE--="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(5)
+                DF2_DF1_Carga_Despiece(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), IdPantalla)
+
+            '   FUN-RECALC-DF2=01/01/2024|31/01/2024   Rehace con los escandallos los consumos de las órdenes de esas fechas
+            Case "RECALC-DF2="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(2)
+                Recalcula_Df2(Cadena(LCampos(1)), Cadena(LCampos(2)))
+
+            '   FUN-ENLACE-C-A=CPC|PED|0|CAC|ALB|0|desde|hasta|cliente, dirección, fecha, forma de pago,
+            '   agente y serie desde|hasta, estados de la forma de pago|E|tipo (U unificado)|forma|clave de
+            '   facturación|imprimir (S)|ruptura|fecha|línea|cantidad|número destino|M manual o A|descuentos
+            '   Pasa los documentos elegidos al siguiente (presupuesto, pedido, albarán, factura).
+            '   Devuelve los números creados
+            Case "ENLACE-C-A="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(33)
+                If Glo_Tallas Then
+                    Enlace_Doc_Sel_Tyc(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(7), LCampos(8), LCampos(9), LCampos(10), LCampos(11), LCampos(12), LCampos(13), LCampos(14),
+                                       LCampos(15), LCampos(16), LCampos(17), LCampos(18), LCampos(19), LCampos(20), LCampos(21), LCampos(23), LCampos(24), LCampos(32), LDs, LCond_Sql, "", LCampos(25))
+                    Enlace_Doc_Tyc(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(22), LCampos(23), LCampos(24), LCampos(25), LCampos(26), LCampos(27), LCampos(33), LCampos(28),
+                                   LDs, LCampos(29), LCampos(30), LCampos(31))
+                Else
+                    Enlace_Doc_Sel(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(7), LCampos(8), LCampos(9), LCampos(10), LCampos(11), LCampos(12), LCampos(13), LCampos(14),
+                                   LCampos(15), LCampos(16), LCampos(17), LCampos(18), "", "", LCampos(19), LCampos(20), LCampos(21), LCampos(23), LCampos(24), LCampos(32), LDs, LCond_Sql, "", "", "", "", "",
+                                   LCampos(25), True, "", "", "", "", "", "", "")
+                    LFuncion = Enlace_Doc(LCampos(1), LCampos(4), LCampos(5), LCampos(6), LCampos(22), LCampos(23), LCampos(28), LDs, LCampos(29), LCampos(30), LCampos(31))
+                    ' Con imprimir "S" salen los documentos creados, como los del enlace de tallas.
+                    If LFuncion <> "" And LCampos(26) = "S" Then
+                        Imprime_doc_Enlace(LCampos(4), Valor(Split(LFuncion, ",")(0)), Valor(Split(LFuncion, ",").Last), LCampos(6), "1", True, 0, 0, "", "")
+                    End If
+                End If
+
+            '   FUN-GENALB-TYC=cliente desde|hasta|dirección desde|hasta|entrega desde|hasta|modelo
+            '   desde|hasta|series|agentes|ruptura|M o P   Albaranes de tallas y colores de lo que hay
+            '   por servir de los pedidos
+            Case "GENALB-TYC="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(12)
+                Genera_Albaranes_Tyc(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(7), LCampos(8), LCampos(9), LCampos(10), LCampos(11), LCampos(12))
+
+            '   FUN-TOTALESDO1=E|ALB|0|11111   Recalcula los totales de un documento (E clientes, R
+            '   proveedores) desde sus líneas y devuelve su total
+            Case "TOTALESDO1="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(4)
+                LFila = Version7.Actualiza_Totales_Doc(LCampos(1), LCampos(2), LCampos(3), LCampos(4), -1, No_Hagas_Activated, True)
+                If LFila IsNot Nothing Then LFuncion = Cadena(LFila("TOT" & Set_Fic_Cab(LCampos(2), LCampos(1))))
+
+            '   FUN-IMPRIMEEAN=ETIQUETA.TXT   Imprime con esa plantilla las etiquetas que el usuario
+            '   tiene preparadas en ETX, cada una con los datos de su artículo
+            Case "IMPRIMEEAN="
+
+                ' Etiquetadora lee también el idioma, el formato (TXT1) y el cliente de cada etiqueta.
+                Ds_Comun = Sel_Valores("", "SELECT ETX.*, ART.*, '' AS IDIOMA, '' AS TXT1, 0 AS CLIETI FROM ETX INNER JOIN ART ON ARTETX = CODART WHERE USUETX = @P1 ORDER BY CODETX", Glo_Usu)
+                If Ds_Comun.Tables.Count > 0 Then Etiquetadora(Glo_Path & Traduce_Campos(Parametros, False), "", "", "")
+
+            '   FUN-CODE13PRIN=@EANART|1|2|300|100   Dibuja el código EAN-13 en la imagen 1 de la
+            '   pantalla (ancho de barra, ancho y alto); FUN-CODE128PRI= en código 128
+            Case "CODE13PRIN=", "CODE128PRI="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(5)
+                LCampos(1) = Procesa_Funcion(Cadena(LCampos(1)))
+                If Funcion = "CODE13PRIN=" Then
+                    Code13_Print(Cadena(LCampos(1)), MIma(Valor(LCampos(2))), Valor(LCampos(3)), Valor(LCampos(4)), Valor(LCampos(5)))
+                Else
+                    Code128_Print(Cadena(LCampos(1)), MIma(Valor(LCampos(2))), Valor(LCampos(3)), Valor(LCampos(4)), Valor(LCampos(5)))
+                End If
+
+            '   FUN-FICHAR-CLU=      Ficha la entrada o la salida del usuario (en el registro CTR,
+            '   FICHAJE: ENTRADA o SALIDA, alternas en el día). Una vez por pantalla: el texto FICHADO
+            '   guarda el fichaje hecho. Devuelve ENTRADA o SALIDA
+            Case "FICHAR-CLU="
+
+                If Existe_Texto("FICHADO") AndAlso TextoText("FICHADO") <> "" Then GoTo Salir_Funcion
+                LDs = Sel_Valores("", "SELECT COUNT(*) FROM CTR WHERE USUCTR = @P1 AND TXTCTR LIKE @P2 AND HORCTR LIKE @P3",
+                                  Mid(Glo_Usu, 1, 8), "FICHAJE%", Format(Now, "dd/MM/yyyy") & "%")
+                LFuncion = If(Valor(LDs.Tables(0).Rows(0)(0)) Mod 2 = 0, "ENTRADA", "SALIDA")
+                Controla_Braletro(LFuncion, "FICHAJE")
+                If Existe_Texto("FICHADO") Then Texto("FICHADO").Text = LFuncion & " " & Format(Now, "HH:mm")
+
+            '   FUN-FICHAR-VER=      Devuelve los fichajes de hoy del usuario (ENTRADA 08:00  SALIDA
+            '   14:00...) y los muestra en el texto FICHAJES
+            Case "FICHAR-VER="
+
+                LDs = Sel_Valores("", "SELECT HORCTR, TXTCTR FROM CTR WHERE USUCTR = @P1 AND TXTCTR LIKE @P2 AND HORCTR LIKE @P3 ORDER BY CODCTR",
+                                  Mid(Glo_Usu, 1, 8), "FICHAJE%", Format(Now, "dd/MM/yyyy") & "%")
+                For Each LFila In LDs.Tables(0).Rows
+                    LFuncion = Trim(LFuncion & "  " & Trim(Mid(LFila("TXTCTR"), 10)) & " " & Mid(LFila("HORCTR"), 12, 5))
+                Next
+                If Existe_Texto("FICHAJES") Then Texto("FICHAJES").Text = LFuncion
+
+            '   FUN-TARMARCHAS=      Tareas de las marchas (0MARCHA y 0MARCHA2): da puesto a las
+            '   llegadas de la clasificación (M_CLA), por su hora de llegada
+            Case "TARMARCHAS="
+
+                For Each LListado In {Par("0MARCHA"), Par("0MARCHA2")}
+                    If Nada(LListado, False) Then Continue For
+                    LDs = Sel_Valores("", "SELECT DORM_CLA FROM M_CLA WHERE MARM_CLA = @P1 AND POSM_CLA = 0 AND LLEM_CLA IS NOT NULL ORDER BY LLEM_CLA, DORM_CLA", LListado)
+                    LLinea = Valor(Sel_Valores("", "SELECT MAX(POSM_CLA) FROM M_CLA WHERE MARM_CLA = @P1", LListado).Tables(0).Rows(0)(0))
+                    For Each LFila In LDs.Tables(0).Rows
+                        LLinea = LLinea + 1
+                        Sql_Valores("", "UPDATE M_CLA SET POSM_CLA = @P1 WHERE MARM_CLA = @P2 AND DORM_CLA = @P3", LLinea, LListado, LFila("DORM_CLA"))
+                    Next
+                Next
+
+            '   FUN-TOPAZFORM-=      Toma la firma en la tableta de firmas; queda en FIRMA.JPG, en la
+            '   carpeta del programa
+            Case "TOPAZFORM-="
+
+                Using LFirma As New TopazForm
+                    LFirma.ShowDialog()
+                End Using
+
+            '   FUN-FIRMAR-BOR=LINEA1|LINEA2|LINEA3   Pone en blanco el recuadro de firma de la
+            '   pantalla, con esas líneas de texto arriba
+            Case "FIRMAR-BOR="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(3)
+                Firma_Linea1 = Cadena(LCampos(1)) : Firma_Linea2 = Cadena(LCampos(2)) : Firma_Linea3 = Cadena(LCampos(3))
+                If Not Controls.Contains(FirmaPicture) Then Controls.Add(FirmaPicture)
+                FirmaPicture.BringToFront()
+                Firmar_Borrar()
+
+            '   FUN-FIRMAR-GUA=      Guarda la firma del recuadro en FIRMA.jpg, en la carpeta del programa
+            Case "FIRMAR-GUA="
+
+                Firmar_Guardar()
+
+            '   FUN-ARTCENTROF=C:\FICHERO.TXT   Importa el catálogo de artículos del mayorista farmacéutico
+            Case "ARTCENTROF="
+
+                Articulos_Centro_Farmaceutico(Procesa_Funcion(Parametros))
+
+            '   FUN-PEDIDOFARM=PED|0|NUMERO   Envía al mayorista farmacéutico el pedido de proveedor
+            '   (cerrado) y apunta sus faltas. Devuelve la respuesta del mayorista
+            Case "PEDIDOFARM="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(3)
+                Pedido_Farmaceutico(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), LFuncion)
+
+            '   FUN-TELEFONO-L=NUMERO   Llama a ese teléfono por la centralita
+            '   FUN-TELEFONO-M=NUMERO|MENSAJE   Envía un SMS a ese teléfono
+            Case "TELEFONO-L=", "TELEFONO-M="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(2)
+                If Funcion = "TELEFONO-L=" Then Telefono_llamada(Cadena(LCampos(1))) Else Telefono_Mensaje(Cadena(LCampos(1)), Cadena(LCampos(2)))
+
+            '   FUN-FOTOSTECNI=      Guarda en la carpeta de cada pedido las fotos que llegan por
+            '   correo (cuenta de los parámetros FOTOSSERV, FOTOSCTA, FOTOSCLA)
+            Case "FOTOSTECNI="
+
+                FotosTecnicos_Dorvarix()
+
+            '   FUN-GENERALIED=      Crea los pedidos de los correos de encargos de la bandeja de
+            '   entrada y añade los diálogos a sus observaciones
+            Case "GENERALIED="
+
+                GENERALI_Encargos_Dialogos()
 
             Case Else
 

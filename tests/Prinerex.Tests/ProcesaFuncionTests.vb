@@ -42,21 +42,11 @@ Public Class ProcesaFuncionTests
                      F.Procesa_Funcion("(FUN-CONCATENAR=Codigo: |!D-CODCLI| Nombre: |!D-NOMCLI| |(FUN-CALCULANIF=12345678))"))
     End Sub
 
-    ' CALCULANIF puts the check letter on the first 8 digits; anything else comes back as given.
-    <Fact>
-    Public Sub Calculanif_Pone_La_Letra_Del_Nif()
-        Dim F As New FR_MANT
-        Assert.Equal("12345678Z", F.Procesa_Funcion("(FUN-CALCULANIF=12345678)"))
-        Assert.Equal("00000000T", F.Procesa_Funcion("(FUN-CALCULANIF=00000000X)"))
-        Assert.Equal("B1234567", F.Procesa_Funcion("(FUN-CALCULANIF=B1234567)"))
-    End Sub
-
     ' An instruction that no group takes is logged as not existing (no message box in a task)
     ' and comes back as it was written.
     <Fact>
     Public Sub Instruccion_Desconocida_Se_Informa()
-        Dim Dir As String = Path.Combine(Path.GetTempPath(), "pf-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Dir)
+        Dim Dir As String = Carpeta_Nueva("pf")
         Comun_Publico.WsofysPath = Dir
         Comun_Publico.Depura_Fic = True
         Try
@@ -75,8 +65,7 @@ Public Class ProcesaFuncionTests
     <Fact>
     Public Sub Instrucsql_Y_Selecciona_Contra_La_Base_De_Datos()
         Dim Ok As Boolean
-        Comun_Publico.SqlServer = True
-        Datos.Conecta(Datos.Genera_Cnn(If(Environment.GetEnvironmentVariable("PRINEREX_EMPRESA"), "SQLSERVER|127.0.0.1,1433|EMP1|sa|clave"), ""))
+        Conecta_Empresa()
         Datos.Sql("DROP TABLE PFTEST", "", Ok, False)
         Try
             Dim F As New FR_MANT

@@ -1,0 +1,428 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Prinerex
+
+' The start and administration jobs of issue 27 through the program's routines: the command line's
+' company, scheduled tasks, new company, backups, locked documents, connections, updates and data
+' sent by FTP, demo data and the licence server. Company folders are "C:\SOFYSDAT\..." as CONFIG.TXT
+' names them; on Linux "C:" is a folder in the current directory. Needs the services of
+' scripts/services.sh (and scripts/ftp.sh for the FTP jobs).
+Public Class AdministracionTests
+    Implements IDisposable
+
+    Private ReadOnly Mensajes As New Mensajes_Del_Programa
+    Private ReadOnly Carpeta As String
+    ' What the user types in each InputBox the program shows, in order (then its default is taken).
+    Private ReadOnly Respuestas As New Queue(Of String)
+    ' With Mensajes stopped: the user answers Yes to this many questions, then No (or OK); the texts.
+    Private Preguntas_Si As Integer = -1
+    Private ReadOnly Contestados As New List(Of String)
+    Private WithEvents Responde As New Timer With {.Interval = 100, .Enabled = True}
+
+    Private Sub Responde_Tick(sender As Object, e As EventArgs) Handles Responde.Tick
+        For Each F As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If F.GetType() Is GetType(Form) AndAlso F.AcceptButton IsNot Nothing AndAlso F.Controls.OfType(Of TextBox)().Any() Then
+                If Respuestas.Count > 0 Then F.Controls.OfType(Of TextBox)().First().Text = Respuestas.Dequeue()
+                F.AcceptButton.PerformClick()
+            ElseIf Preguntas_Si >= 0 AndAlso F.GetType().Name.Contains("MessageBox") Then
+                Contestados.Add(CStr(F.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F)))
+                Dim Si As Button = F.Controls.OfType(Of Button)().FirstOrDefault(Function(B) B.Text = "Yes")
+                If Si IsNot Nothing And Preguntas_Si > 0 Then Preguntas_Si -= 1 : Si.PerformClick() Else F.Controls.OfType(Of Button)().Last().PerformClick()
+            End If
+        Next
+    End Sub
+
+    Public Sub New()
+        Carpeta = Carpeta_Nueva("administracion")
+        Comun_Publico.WsofysPath = Carpeta
+        Comun_Publico.AppDrive = "C:"
+        Comun_Publico.Abrira_Config = True
+        Comun_Publico.CorrFuenteX = 1 : Comun_Publico.CorrFuenteY = 1
+        Comun_Publico.ResolucionX = 1 : Comun_Publico.ResolucionY = 1
+        Comun_Publico.Ancho_Pantalla = 1024 : Comun_Publico.Alto_Pantalla = 768
+        Comun_Publico.Glo_Desarrollo = False
+        Comun_Publico.Glo_DesarrolloBraletro = False
+        Comun_Publico.Depura_Fic = False
+        Comun_Publico.Ejecutando_Tarea = False
+        Comun_Publico.Glo_Usu = "ADMIN"
+        ReDim Comun_Publico.Forms(0)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Mensajes.Dispose()
+        Responde.Dispose()
+        If Ruta_Antes IsNot Nothing Then Environment.SetEnvironmentVariable("PATH", Ruta_Antes)
+        Comun_Publico.Glo_MainEmpresa = "" : Comun_Publico.Glo_MainUsuario = "" : Comun_Publico.Glo_MainPassword = ""
+    End Sub
+
+    ' "EMP2 ADMIN ADMIN" on the command line: the login form, once painted, opens the second company
+    ' of CONFIG.TXT, not the first (neither has data here, so the program says it is not found).
+    <Fact>
+    Public Sub Linea_De_Ordenes_Entra_En_La_Empresa_Nombrada()
+        File.WriteAllLines(Carpeta & "/CONFIG.TXT", {"SIN-INTERNET", "EMPNADA1|C:\SOFYSDAT\EMPNADA1", "EMPNADA2|C:\SOFYSDAT\EMPNADA2"})
+        Comun_Publico.Glo_MainEmpresa = "EMPNADA2" : Comun_Publico.Glo_MainUsuario = "ADMIN" : Comun_Publico.Glo_MainPassword = "ADMIN"
+        Using Inicio As New FR_INICIO
+            Inicio.Show()
+            For I As Integer = 1 To 100
+                Application.DoEvents()
+                If Mensajes.Textos.Count > 0 Then Exit For
+                Threading.Thread.Sleep(20)
+            Next
+            GetType(FR_INICIO).GetField("Conexión_erronea", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Inicio, False)
+        End Using
+        Assert.Equal("C:\SOFYSDAT\EMPNADA2\", Comun_Publico.Glo_Path)
+        Assert.Contains(Mensajes.Textos, Function(M) M.Contains("Empresa no encontrada en C:\SOFYSDAT\EMPNADA2\"))
+    End Sub
+
+    ' A task every 2 seconds (CADCFGTAR 0,02: minutes and seconds) runs at the first tick of the
+    ' clock, not at the next one, and again once 2 seconds have passed; each run is counted in CFGTAR.
+    <Fact>
+    Public Sub Tarea_Recurrente_Se_Ejecuta_En_Cada_Intervalo()
+        Conecta_Empresa()
+        Const Tarea As String = "PRUEBA CADA 2 SEGUNDOS"
+        Dim Cuenta = Function() Comun_Publico.Valor(Comun_Publico.Sel_Valores("", "SELECT CONCFGTAR FROM CFGTAR WHERE NOMCFGTAR = @P1", Tarea).Tables(0).Rows(0)(0))
+        Comun_Publico.Sql_Valores("", "DELETE FROM CFGTAR WHERE NOMCFGTAR = @P1", Tarea)
+        Comun_Publico.Sql_Valores("", "INSERT INTO CFGTAR (USUCFGTAR, NOMCFGTAR, ACTCFGTAR, FEICFGTAR, FEFCFGTAR, SEMCFGTAR, DIACFGTAR, HINCFGTAR, HFICFGTAR, CADCFGTAR, ACCCFGTAR, CONCFGTAR) " &
+                                  "VALUES ('ADMIN', @P1, 'S', @P2, @P3, '0', 0, 0, 24, 0.02, '', 0)", Tarea, Date.Today.AddDays(-1), Date.Today.AddDays(1))
+        Try
+            Comun_Publico.Carga_Tareas()
+            Dim Reloj = Sub(F As FR_MANT) GetType(FR_MANT).GetMethod("Reloj_Tick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(F, {Nothing, EventArgs.Empty})
+            Using F As New FR_MANT
+                Reloj(F)
+                Assert.Equal(1, Cuenta())
+                Reloj(F)
+                Assert.Equal(1, Cuenta())
+                Threading.Thread.Sleep(2100)
+                Reloj(F)
+                Assert.Equal(2, Cuenta())
+            End Using
+        Finally
+            Comun_Publico.Sql_Valores("", "DELETE FROM CFGTAR WHERE NOMCFGTAR = @P1", Tarea)
+        End Try
+    End Sub
+
+    ' COP1 (days between backups) with no backup yet: the start's Haz_Copia_Automatica backs the
+    ' company up into its folder (BACKUP DATABASE on the SQL Server stand-in) and notes the file and
+    ' the day (BRALETRO-COP2/-COP3). Restored as another database, the copy holds the company's data.
+    <Fact>
+    Public Sub Copia_Al_Arrancar_Se_Restaura()
+        Conecta_Empresa()
+        Comun_Publico.Glo_Catalogo = "EMP1"
+        Comun_Publico.Glo_PathSin = Carpeta
+        Parametros("COP1", "1", "BRALETRO-COP3", "")
+        Dim Ok As Boolean
+        Try
+            Comun_Publico.Haz_Copia_Automatica()
+            Dim Copia As String = Comun_Publico.Par("BRALETRO-COP2")
+            Assert.StartsWith(Carpeta & "\EMP1_" & Format(Now, "yyyyMMdd"), Copia)
+            Assert.Equal(Format(Date.Today, "dd/MM/yyyy"), Comun_Publico.Par("BRALETRO-COP3"))
+            Assert.True(Comun_Publico.Sql_Valores("", "RESTORE DATABASE COPIAEMP1 FROM DISK = @P1 WITH REPLACE", Copia))
+            Dim Articulos = Function(Base As String) Comun_Publico.Sel_Valores("", "SELECT COUNT(*) FROM " & Base & "..ART").Tables(0).Rows(0)(0)
+            Assert.NotEqual(0, Articulos("EMP1"))
+            Assert.Equal(Articulos("EMP1"), Articulos("COPIAEMP1"))
+            Assert.Empty(Mensajes.Textos)
+        Finally
+            Datos.Sql("DROP DATABASE IF EXISTS COPIAEMP1", "", Ok, False)
+            Datos.Sql("DELETE FROM PAR WHERE CODPAR IN ('BRALETRO-COP2', 'BRALETRO-COP3')", "", Ok, False)
+        End Try
+    End Sub
+
+    ' COP4 at the start: Borra_Copias_Seg deletes from the company's folder (named as CONFIG.TXT
+    ' names it, C:\SOFYSDAT\...) the company's copies older than COP4 days, but not the last one
+    ' (BRALETRO-COP2) nor the newer ones.
+    <Fact>
+    Public Sub Borra_Las_Copias_Antiguas()
+        Dim Empresa As String = "C:/SOFYSDAT/EMPCOPIAS"
+        Directory.CreateDirectory(Empresa)
+        For Each Copia In {"EMP1_20200101_0000.BAK", "EMP1_20200102_0000.BAK", "EMP1_20200103_0000.BAK", "OTRA_20200101_0000.BAK"}
+            File.WriteAllText(Empresa & "/" & Copia, "")
+            File.SetLastWriteTime(Empresa & "/" & Copia, Date.Today.AddDays(-10))
+        Next
+        File.SetLastWriteTime(Empresa & "/EMP1_20200103_0000.BAK", Date.Today.AddDays(-2))
+        Comun_Publico.SqlServer = True
+        Comun_Publico.Glo_Catalogo = "EMP1"
+        Comun_Publico.Glo_PathSin = "C:\SOFYSDAT\EMPCOPIAS"
+        Parametros("COP4", "5", "BRALETRO-COP2", "C:\SOFYSDAT\EMPCOPIAS\EMP1_20200102_0000.BAK")
+        Try
+            Comun_Publico.Borra_Copias_Seg("", "", 0)
+            Assert.Equal({"EMP1_20200102_0000.BAK", "EMP1_20200103_0000.BAK", "OTRA_20200101_0000.BAK"}, Directory.GetFiles(Empresa).Select(Function(F) Path.GetFileName(F)).OrderBy(Function(F) F).ToArray())
+        Finally
+            Directory.Delete(Empresa, True)
+        End Try
+    End Sub
+
+    ' At the start, the documents the user left locked (BLQ) in a session that did not end are freed:
+    ' Documentos_Bloqueados("0") says there were some and deletes the user's locks, not another's.
+    <Fact>
+    Public Sub Al_Entrar_Se_Liberan_Los_Documentos_Bloqueados()
+        Conecta_Empresa()
+        Dim Ok As Boolean
+        Comun_Publico.Sql_Valores("", "INSERT INTO BLQ (FICBLQ, DOCBLQ, TIPBLQ, NUMBLQ, USUBLQ, CAJBLQ) VALUES ('CAC', 'ALB', '0', 990001, 'ADMIN', 1), ('CAC', 'ALB', '0', 990002, 'OTRO', 1)")
+        Try
+            Comun_Publico.Documentos_Bloqueados("0", Ok)
+            Assert.True(Ok)
+            Assert.Equal({"OTRO"}, Comun_Publico.Sel_Valores("", "SELECT USUBLQ FROM BLQ WHERE NUMBLQ IN (990001, 990002)").Tables(0).Rows.Cast(Of DataRow).Select(Function(F) Trim(F(0))).ToArray())
+        Finally
+            Comun_Publico.Sql_Valores("", "DELETE FROM BLQ WHERE NUMBLQ IN (990001, 990002)")
+        End Try
+    End Sub
+
+    ' "Crear Empresa" on the login form, past the choice of server: the company typed
+    ' (C:\SOFYSDAT\NUEVAEMP) gets its folder and its database, restored by osql from the empty
+    ' company that ships beside the program (CREATE7.SQL, VACIASQL.bak); its connection goes into its
+    ' SOFYSSQL.TXT and CONFIG.TXT lists it. Then its first login finds the mark of a new company.
+    <Fact>
+    Public Sub Crea_Una_Empresa_Nueva_Y_Entra_En_Ella()
+        Dim Servidor As String = "SQLSERVER|127.0.0.1,1433||sa|clave"
+        Dim Ok As Boolean
+        Directory.CreateDirectory(Carpeta & "/WSOFYS-7")
+        For Each Fichero In {"CREATE7.SQL", "VACIASQL.bak"}
+            File.Copy(Path.Combine(Raiz(), "install", Fichero), Carpeta & "/WSOFYS-7/" & Fichero)
+        Next
+        File.WriteAllLines(Carpeta & "/WSOFYS-7/CONFIG.TXT", {"SQLSERVER|127.0.0.1,1433|CONFIG|sa|clave|CONFIG", "SIN-INTERNET"})
+        Comun_Publico.AppDrive = Carpeta
+        Comun_Publico.WsofysPath = Carpeta & "\WSOFYS-7"
+        ' osql on the PATH, as the start lays it out; the report's Notepad shows nothing here.
+        Programas_En_El_Path("osql")
+        Diagnostics.Process.Start("ln", "-s /bin/true """ & Carpeta & "/NOTEPAD""").WaitForExit()
+        Datos.Sql("DROP DATABASE IF EXISTS NUEVAEMP", Datos.Genera_Cnn(Servidor, ""), Ok, False)
+        If Directory.Exists("C:/SOFYSDAT/NUEVAEMP") Then Directory.Delete("C:/SOFYSDAT/NUEVAEMP", True)
+        Try
+            Respuestas.Enqueue("C:\SOFYSDAT\NUEVAEMP")
+            Using Inicio As New FR_INICIO
+                Inicio.Nueva_Empresa_SqlServer(Servidor)
+            End Using
+            Assert.Contains(Mensajes.Textos, Function(M) M.StartsWith("Empresa creada."))
+            Assert.Contains("*** EMPRESA CREADA CORRECTAMENTE ***", File.ReadAllText(Carpeta & "/WSOFYS-7/INFORME.TXT"))
+            Assert.Equal({"SQLSERVER|127.0.0.1,1433|NUEVAEMP|sa|clave"}, File.ReadAllLines("C:/SOFYSDAT/NUEVAEMP/SOFYSSQL.TXT"))
+            Assert.Contains("NUEVAEMP|C:\SOFYSDAT\NUEVAEMP", File.ReadAllLines(Carpeta & "/WSOFYS-7/CONFIG.TXT"))
+
+            Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\ODBC\ODBC.INI\BRALETRO").Close()
+            Comun_Publico.Config("*")
+            Comun_Publico.Pantalla_Inicial = "PRINCIPAL"
+            Using Inicio As New FR_INICIO
+                Inicio.Controls("USUARIO").Text = "ADMIN"
+                Inicio.Controls("PASSWORD").Text = "ADMIN"
+                Assert.True(Inicio.Path_Completo_Ok("C:\SOFYSDAT\NUEVAEMP"))
+            End Using
+            Assert.Equal("ADMIN", Comun_Publico.Glo_Usu)
+            Assert.Equal("NUEVAEMP", Comun_Publico.Par("NUEVAEMP"))
+        Finally
+            ' Back to the shipped company, out of the session of the login (its mark in USU.ULTUSU).
+            Comun_Publico.Glo_UltUsu = ""
+            Conecta_Empresa()
+            Datos.Sql("DROP DATABASE IF EXISTS NUEVAEMP", Datos.Genera_Cnn(Servidor, ""), Ok, False)
+            If Directory.Exists("C:/SOFYSDAT/NUEVAEMP") Then Directory.Delete("C:/SOFYSDAT/NUEVAEMP", True)
+        End Try
+    End Sub
+
+    ' "Crear Conexión SQL": the folder typed, C:\SOFYSDAT\CONNUEVA, is made where C: is (the current
+    ' folder here), with the connection given in its SOFYSSQL.TXT, and CONFIG.TXT lists the company.
+    <Fact>
+    Public Sub Crear_Conexion_Sql_Da_Carpeta_Y_Empresa()
+        File.WriteAllLines(Carpeta & "/CONFIG.TXT", {"SIN-INTERNET"})
+        If Directory.Exists("C:/SOFYSDAT/CONNUEVA") Then Directory.Delete("C:/SOFYSDAT/CONNUEVA", True)
+        Respuestas.Enqueue("C:\SOFYSDAT\CONNUEVA")
+        Respuestas.Enqueue("SQLSERVER|127.0.0.1,1433|EMP1|sa|clave")
+        Try
+            Using Inicio As New FR_INICIO
+                GetType(FR_INICIO).GetMethod("CreaConn_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Inicio, {Nothing, EventArgs.Empty})
+            End Using
+            Assert.Equal({"SQLSERVER|127.0.0.1,1433|EMP1|sa|clave"}, File.ReadAllLines("C:/SOFYSDAT/CONNUEVA/SOFYSSQL.TXT"))
+            Assert.Equal("CONNUEVA|C:\SOFYSDAT\CONNUEVA", File.ReadAllLines(Carpeta & "/CONFIG.TXT").Last())
+            Assert.Contains(Mensajes.Textos, Function(M) M.StartsWith("Conexión creada."))
+        Finally
+            If Directory.Exists("C:/SOFYSDAT/CONNUEVA") Then Directory.Delete("C:/SOFYSDAT/CONNUEVA", True)
+        End Try
+    End Sub
+
+    ' The company's data to the technical service and back (Envia_Datos7, Recibe_Datos7; FUN-ENVIADATOS
+    ' and FUN-RECIBDATOS on U-ACERCADE): the company's folder goes packed by ARJ to the FTP server's
+    ' /datos, and comes back from there unpacked into the folder, as it was sent.
+    <Fact>
+    Public Sub Datos_De_La_Empresa_Se_Envian_Y_Se_Reciben()
+        If Environment.GetEnvironmentVariable("PRINEREX_FTP") Is Nothing Then Environment.SetEnvironmentVariable("PRINEREX_FTP", "127.0.0.1:2121")
+        Dim Servidor As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_FTP_DIR"), "/var/tmp/prinerex-ftp"), "raiz", "datos", "empdatos.arj")
+        Dim Empresa As String = "C:/SOFYSDAT/EMPDATOS"
+        Directory.CreateDirectory(Empresa)
+        File.WriteAllText(Empresa & "/SOFYSSQL.TXT", "SQLSERVER|127.0.0.1,1433|EMP1|sa|clave")
+        File.WriteAllText(Empresa & "/EMPDATOS.TRA", "CODCLI;NOMCLI" & vbCrLf & "7;ACME ÑANDÚ")
+        Directory.CreateDirectory(Carpeta & "/WSOFYS-7")
+        Programas_En_El_Path("WSOFYS-7/ARJ", "WSOFYS-7/ARJ.EXE")
+        Comun_Publico.AppDrive = Carpeta
+        Comun_Publico.Glo_EmpDir = "EMPDATOS"
+        Comun_Publico.Glo_Path = "C:\SOFYSDAT\EMPDATOS\"
+        Comun_Publico.Glo_PathSin = "C:\SOFYSDAT\EMPDATOS"
+        Try
+            FtpBraletro.Envia_Datos7("*.*")
+            Assert.True(File.Exists(Servidor))
+            File.Delete(Empresa & "/EMPDATOS.TRA")
+            File.WriteAllText(Empresa & "/SOFYSSQL.TXT", "otra")
+
+            FtpBraletro.Recibe_Datos7()
+            For I As Integer = 1 To 100
+                If File.Exists(Empresa & "/EMPDATOS.TRA") AndAlso File.ReadAllText(Empresa & "/SOFYSSQL.TXT") <> "otra" Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+            Assert.Equal("CODCLI;NOMCLI" & vbCrLf & "7;ACME ÑANDÚ", File.ReadAllText(Empresa & "/EMPDATOS.TRA"))
+            Assert.Equal("SQLSERVER|127.0.0.1,1433|EMP1|sa|clave", File.ReadAllText(Empresa & "/SOFYSSQL.TXT"))
+            Assert.Equal(2, Mensajes.Textos.Where(Function(M) M = "Comunicación finalizada").Count())
+        Finally
+            Directory.Delete(Empresa, True)
+            File.Delete(Servidor)
+        End Try
+    End Sub
+
+    ' The program's update (Recibe_Braletro, FUN-RECIBE-BRA on U-ACERCADE), where the code fetches it as
+    ' ARJ archives (the configuration of screens from CONFIG.MDB): the archives published on the FTP
+    ' server's /wsofys-7 land in ZACT7\wsofys-7 and are unpacked there, the previous program is kept in
+    ' ZACT7.yymmdd, and the user is told to run servact7.bat (Windows' batch).
+    <Fact>
+    Public Sub Actualizacion_Se_Descarga_Y_Se_Descomprime()
+        If Environment.GetEnvironmentVariable("PRINEREX_FTP") Is Nothing Then Environment.SetEnvironmentVariable("PRINEREX_FTP", "127.0.0.1:2121")
+        Dim Ftp As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_FTP_DIR"), "/var/tmp/prinerex-ftp"), "raiz")
+        Dim Publicado As String = Carpeta & "/publicado"
+        Directory.CreateDirectory(Publicado)
+        File.WriteAllText(Publicado & "/ZENVAVIK.EXE", "nueva")
+        File.WriteAllText(Publicado & "/CONFIG.MDB", "config")
+        For Each Archivo In {"zenvavik.arj|ZENVAVIK.EXE", "config.arj|CONFIG.MDB", "wsofys-7.arj|CONFIG.MDB", "a7-rpt.arj|CONFIG.MDB"}
+            Dim Partes() As String = Archivo.Split("|"c)
+            Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("arj", "a " & Ftp & "/wsofys-7/" & Partes(0) & " " & Partes(1)) With {.WorkingDirectory = Publicado, .UseShellExecute = False, .RedirectStandardOutput = True}).WaitForExit()
+        Next
+        File.WriteAllText(Ftp & "/varios/servact7.bat", "copy zact7\wsofys-7\zenvavik.exe c:\wsofys-7")
+        File.WriteAllText(Ftp & "/varios/zenvavik.exe.config", "<configuration />")
+        ' The install: the program, and the previous update in the downloads' folder.
+        Directory.CreateDirectory(Carpeta & "/WSOFYS-7")
+        File.WriteAllText(Carpeta & "/WSOFYS-7/ZENVAVIK.EXE", "actual")
+        File.WriteAllText(Carpeta & "/WSOFYS-7/ROJO.GIF", "")
+        Programas_En_El_Path("WSOFYS-7/ARJ", "WSOFYS-7/ARJ.EXE", "XCOPY")
+        Dim Descargas As String = "C:/SOFYSDAT/ZACT7", Anterior As String = "C:/SOFYSDAT/ZACT7." & Format(Date.Today, "yyMMdd")
+        For Each Vieja In {Descargas, Anterior, "C:/SOFYSDAT/ZACT7.ANT", "C:/SOFYSDAT/zact7"}
+            If Directory.Exists(Vieja) Then Directory.Delete(Vieja, True)
+        Next
+        Directory.CreateDirectory(Descargas & "/wsofys-7")
+        File.WriteAllText(Descargas & "/wsofys-7/zenvavik.exe", "anterior")
+        Diagnostics.Process.Start("ln", "-s ZACT7 C:/SOFYSDAT/zact7").WaitForExit()
+        Comun_Publico.AppDrive = Carpeta
+        Comun_Publico.WsofysPath = Carpeta & "\WSOFYS-7"
+        Comun_Publico.Glo_PathSinEmp = "C:\SOFYSDAT\"
+        Dim Config_Sql As Boolean = Comun_Publico.Config_Sql, Config_ConnSql As String = Comun_Publico.Config_ConnSql
+        Comun_Publico.SqlServer = False
+        Comun_Publico.Config_Sql = False
+        Comun_Publico.Config_ConnSql = ""
+        Parametros("PORTA", "S", "SERVIDOR", "SQLSERVER|127.0.0.1,1433|EMP1|sa|clave", "BRALETRO-ACT", "", "BALPC", "")
+        Try
+            FtpBraletro.Recibe_Braletro(False, 0)
+            Assert.Equal("nueva", File.ReadAllText(Descargas & "/wsofys-7/ZENVAVIK.EXE"))
+            Assert.Equal("config", File.ReadAllText(Descargas & "/wsofys-7/CONFIG.MDB"))
+            Assert.Equal("anterior", File.ReadAllText(Anterior & "/wsofys-7/zenvavik.exe"))
+            Assert.True(File.Exists(Descargas & "/ULTDESC.TXT"))
+            Assert.Contains(Mensajes.Textos, Function(M) M.StartsWith("*** COMUNICACIÓN FINALIZADA ***") And M.Contains("C:\SOFYSDAT\ZACT7\SERVACT7.BAT"))
+        Finally
+            For Each Vieja In {"C:/SOFYSDAT/zact7", Descargas, Anterior, "C:/SOFYSDAT/ZACT7.ANT"}
+                If File.Exists(Vieja) Then File.Delete(Vieja) Else If Directory.Exists(Vieja) Then Directory.Delete(Vieja, True)
+            Next
+            Comun_Publico.SqlServer = True
+            Comun_Publico.Config_Sql = Config_Sql : Comun_Publico.Config_ConnSql = Config_ConnSql
+        End Try
+    End Sub
+
+    ' A previous version (Instalar_Version_Anterior, FUN-VERSIONANT on U-ACERCADE): of the updates kept in
+    ' ZACT7.yymmdd, the one chosen goes back as the program through the batch ACTEXEOK.BAT, which the
+    ' program starts before it ends; a Windows batch, which does not start here.
+    <Fact>
+    Public Sub Version_Anterior_Se_Instala_Con_Su_Lote()
+        Dim Guardada As String = "C:/SOFYSDAT/ZACT7.200102"
+        Directory.CreateDirectory(Guardada & "/wsofys-7")
+        File.WriteAllText(Guardada & "/wsofys-7/zenvavik.exe", "anterior")
+        Directory.CreateDirectory(Carpeta & "/WSOFYS-7")
+        Comun_Publico.WsofysPath = Carpeta & "\WSOFYS-7"
+        Comun_Publico.Glo_PathSinEmp = "C:\SOFYSDAT\"
+        Respuestas.Enqueue(CStr(Array.IndexOf(Comun_Publico.Directorios("C:\SOFYSDAT\ZACT7*", "C:\SOFYSDAT\"), "C:\SOFYSDAT\ZACT7.200102")))
+        Try
+            Dim Fallo As Exception = Record.Exception(Sub() Comun_Publico.Instalar_Version_Anterior())
+            Assert.Contains("copy c:\sofysdat\zact7.200102\wsofys-7\zenvavik.exe " & Carpeta & "\WSOFYS-7\zenvavik.exe", File.ReadAllLines(Carpeta & "/WSOFYS-7/ACTEXEOK.BAT"))
+            Assert.Contains(Mensajes.Textos, Function(M) M.StartsWith("*** COMUNICACIÓN FINALIZADA ***"))
+            Assert.IsType(Of FileNotFoundException)(Fallo)
+        Finally
+            Directory.Delete(Guardada, True)
+        End Try
+    End Sub
+
+    ' Demo data (Datos_Demo, FUN-DATOS-DEMO) in a company named DEMO..., here one restored from the
+    ' empty company: past the question, it adds the postcodes of Alicante, Castellón and Valencia with
+    ' their province and gives ADMIN the password DEMO. It ends with the database check (Comprobacion)
+    ' and the recalculations, which are not looked at here.
+    <Fact>
+    Public Sub Datos_De_Demostracion_En_Una_Empresa_Demo()
+        Dim Servidor As String = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433||sa|clave", "")
+        Dim Ok As Boolean
+        Assert.True(Comun_Publico.Sql_Valores(Servidor, "RESTORE DATABASE DEMOTEST FROM DISK = @P1 WITH REPLACE", Path.Combine(Raiz(), "install", "VACIASQL.bak")))
+        Environment.SetEnvironmentVariable("PRINEREX_EMPRESA", "SQLSERVER|127.0.0.1,1433|DEMOTEST|sa|clave")
+        Try
+            Conecta_Empresa()
+            Comun_Publico.Glo_EmpDir = "DEMOTEST"
+            Comun_Publico.Get_Par(True)
+            ReDim Comun_Publico.Forms(1)
+            Comun_Publico.Forms(1).Panta = New FR_MANT
+            Mensajes.Dispose()
+            Preguntas_Si = 1
+            Record.Exception(Sub() Comun_Publico.Forms(1).Panta.Procesa_Funcion("(FUN-DATOS-DEMO=)"))
+            Assert.StartsWith("AVISO: *** SE BORRARÁN TODOS LOS DATOS DE DEMOTEST", Contestados(0))
+            Dim Cpo = Comun_Publico.Sel_Valores("", "SELECT NOMCPO, PROCPO FROM CPO WHERE CODCPO IN ('03015', '12500', '46980') ORDER BY CODCPO").Tables(0).Rows.Cast(Of DataRow).Select(Function(F) Trim(F(0)) & "|" & Trim(F(1))).ToArray()
+            Assert.Equal({"ALICANTE (BARRIO JUAN XXIII)|ALICANTE", "VINAROZ|CASTELLON", "PATERNA|VALENCIA"}, Cpo)
+            Assert.Equal("DEMO", Trim(Comun_Publico.Sel_Valores("", "SELECT PASUSU FROM USU WHERE CODUSU = 'ADMIN'").Tables(0).Rows(0)(0)))
+        Finally
+            Environment.SetEnvironmentVariable("PRINEREX_EMPRESA", Nothing)
+            Conecta_Empresa()
+            Comun_Publico.Get_Par(True)
+            Datos.Sql("DROP DATABASE IF EXISTS DEMOTEST", Servidor, Ok, False)
+        End Try
+    End Sub
+
+    ' The licence server is the one CONFIG.TXT names (LICENCIAS|...), on this machine: with a licence
+    ' number and key stored, it grants neither the screen (Check_Licen) nor the technician's daily
+    ' key (Clave_Diaria, ALT+F1).
+    <Fact>
+    Public Sub El_Servidor_De_Licencias_No_Concede_Nada()
+        File.Copy(Path.Combine(Raiz(), "install", "CONFIG.TXT"), Carpeta & "/CONFIG.TXT")
+        Dim Servidor As String = Comun_Publico.Get_Campos(Comun_Publico.Config("LICENCIAS|"))(2)
+        Assert.StartsWith("127.0.0.1,", Servidor)
+        Comun_Publico.Licen_ConnSql = Datos.Genera_Cnn("SQLSERVER|" & Servidor & "|CONFIG|sa|<PASSWORD>|CONFIG SERVIDOR VIRTUAL", "")
+        Comun_Publico.Glo_Licencia = "123"
+        Dim Clave = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\ODBC\ODBC.INI\BRALETRO")
+        Clave.SetValue("ClaveBraletro", "12345678901234567890")
+        Try
+            Assert.False(Comun_Publico.Check_Licen("M-ART"))
+            Respuestas.Enqueue("12345678")
+            Assert.False(Comun_Publico.Clave_Diaria("Indique clave servicio técnico"))
+            Assert.Empty(Respuestas)
+        Finally
+            Clave.DeleteValue("ClaveBraletro", False)
+            Comun_Publico.Glo_Licencia = ""
+        End Try
+    End Sub
+
+    ' The stand-ins of stubs/Programas under these names in the test's folder, first on the PATH (until
+    ' the test ends), as the start lays them out.
+    Private Ruta_Antes As String
+    Private Sub Programas_En_El_Path(ParamArray Nombres() As String)
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Programas.exe"), Carpeta & "/Programas.exe")
+        Diagnostics.Process.Start("chmod", "+x """ & Carpeta & "/Programas.exe""").WaitForExit()
+        For Each Nombre In Nombres
+            Diagnostics.Process.Start("ln", "-s """ & Carpeta & "/Programas.exe"" """ & Carpeta & "/" & Nombre & """").WaitForExit()
+        Next
+        Ruta_Antes = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", Carpeta & ":" & Ruta_Antes)
+    End Sub
+
+    ' The checkout's root, where install/ is.
+    Private Shared Function Raiz() As String
+        Dim Carpeta As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until File.Exists(Path.Combine(Carpeta, "install", "CONFIG.TXT"))
+            Carpeta = Path.GetDirectoryName(Carpeta.TrimEnd(Path.DirectorySeparatorChar))
+        Loop
+        Return Carpeta
+    End Function
+
+End Class
