@@ -555,6 +555,8 @@ Sig_Fam:
             DibalPrinter.Close()
             DibalPrinter = Nothing
         End If
+        ' Cerrados, una nueva conexión (DibalPc_Conectar) los vuelve a abrir.
+        ScaleActive = False : TicketActive = False : PrinterActive = False : PosExplorer = Nothing
 
     End Sub
 #End Region

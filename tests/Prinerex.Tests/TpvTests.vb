@@ -6,6 +6,18 @@ Imports Prinerex
 ' (Scr_Init reads the lists, TpvTac_Inicio builds the touch buttons) and then touches the pictures
 ' a user touches. Needs the services of scripts/services.sh.
 Public Class TpvTests
+    Implements IDisposable
+
+    ' Each test starts with the configuration loaded anew (its parameters among it) and leaves it to
+    ' be loaded anew, with no keypad open.
+    Public Sub New()
+        ScreensTests.Iniciado = False
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ScreensTests.Iniciado = False
+        Comun_Publico.Glo_PantaTacTec = 0
+    End Sub
 
     Private Shared Sub Pon(F As FR_MANT, Campo As String, Valor As Object)
         GetType(FR_MANT).GetField(Campo, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(F, Valor)
@@ -55,7 +67,6 @@ Public Class TpvTests
                 Dibal.Dibal_Cierra_Dispositivos()
                 Environment.SetEnvironmentVariable("PRINEREX_POS_DISPOSITIVOS", Nothing)
                 Environment.SetEnvironmentVariable("PRINEREX_POS_PESO", Nothing)
-                Comun_Publico.Par_Tab.Columns.Remove("BALPC")
                 For Each Tabla In {"DAC WHERE DOCDAC = 'TIC' AND CDCDAC", "CAC WHERE DOCCAC = 'TIC' AND NUMCAC", "COB WHERE DOCCOB = 'TIC' AND CDCCOB"}
                     Comun_Publico.Sql_Valores("", "DELETE FROM " & Tabla & " = @P1", Comun_Publico.Valor(Ticket))
                 Next
@@ -70,7 +81,7 @@ Public Class TpvTests
     Public Sub Bloqueo_Pide_La_Clave_Del_Empleado()
         Dim Claves As New Queue(Of String)({"MALA", "ADMIN"})
         Dim Atendida As FR_MANT = Nothing
-        Using F As FR_MANT = ScreensTests.Abre("TPV-TAC"), Reloj As New Timer With {.Interval = 200}
+        Using Mensajes As New Mensajes_Del_Programa, F As FR_MANT = ScreensTests.Abre("TPV-TAC"), Reloj As New Timer With {.Interval = 200}
             AddHandler Reloj.Tick, Sub()
                                        Dim Pide As FR_MANT = Comun_Publico.Forms.Where(Function(P) P.Nombre = "U-USUPAS" AndAlso P.Panta IsNot Nothing AndAlso P.Panta.Visible).Select(Function(P) P.Panta).LastOrDefault()
                                        If Pide Is Nothing OrElse Pide Is Atendida Then Exit Sub
@@ -91,7 +102,6 @@ Public Class TpvTests
                 Assert.Equal("ADMIN", Comun_Publico.Glo_Usu)
             Finally
                 Comun_Publico.BloqueoSegundos = 0
-                Comun_Publico.Glo_Usu = "ADMIN"
             End Try
         End Using
     End Sub
@@ -100,18 +110,14 @@ Public Class TpvTests
     ' the screen, with the keys that type into that text.
     <Fact>
     Public Sub Teclado_Tactil_Se_Abre_Sobre_La_Pantalla()
-        Using F As FR_MANT = ScreensTests.Abre("TPV-TAC")
+        Using Mensajes As New Mensajes_Del_Programa, F As FR_MANT = ScreensTests.Abre("TPV-TAC")
             Comun_Publico.Par_Tab.Columns.Add("TECTAC").Caption = "S"
-            Try
-                ScreensTests.Paso(F, "Text_DoubleClick", F.Texto("CODDAC"), EventArgs.Empty)
-                Assert.Equal("TAC-TEC", Comun_Publico.Forms(Comun_Publico.Glo_PantaTacTec).Nombre)
-                Dim Teclado As FR_MANT = Comun_Publico.Forms(Comun_Publico.Glo_PantaTacTec).Panta
+            ScreensTests.Paso(F, "Text_DoubleClick", F.Texto("CODDAC"), EventArgs.Empty)
+            Assert.Equal("TAC-TEC", Comun_Publico.Forms(Comun_Publico.Glo_PantaTacTec).Nombre)
+            Using Teclado As FR_MANT = Comun_Publico.Forms(Comun_Publico.Glo_PantaTacTec).Panta
                 Assert.True(Teclado.TopMost)
                 Assert.Equal("(FUN-MANT-TECLA=7)", Teclado.Boton("T7").Acc)
-                Teclado.Dispose()
-            Finally
-                Comun_Publico.Par_Tab.Columns.Remove("TECTAC")
-            End Try
+            End Using
         End Using
     End Sub
 
