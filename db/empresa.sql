@@ -280,7 +280,6 @@ CREATE TABLE AGE (
 CREATE TABLE ART (
   CODART VARCHAR(15) NOT NULL,
   DESART VARCHAR(50) DEFAULT '',
-  LOTFABART VARCHAR(20) DEFAULT '',
   PV1ART DECIMAL(19,6),
   FAMART INT DEFAULT 1,
   IVAART CHAR(1) NOT NULL DEFAULT 1,
@@ -458,8 +457,9 @@ CREATE TABLE ART (
   CANART DECIMAL(19,6),
   LC4ART DECIMAL(19,6),
   LC5ART DECIMAL(19,6),
-  LINART INT,
+  LINART CHAR(1),
   UFVART VARCHAR(50),
+  LOTFABART VARCHAR(20) DEFAULT '',
   PRIMARY KEY (CODART)
 );
 
@@ -4766,9 +4766,6 @@ CREATE TABLE CFA (
 CREATE TABLE CFGTRA (
   CODCFGTRA CHAR(15) NOT NULL,
   DESCFGTRA TEXT,
-  TIPCFGTRA CHAR(1),
-  INICFGTRA TEXT,
-  OBSCFGTRA TEXT,
   EN1CFGTRA TEXT,
   EN2CFGTRA TEXT,
   EN3CFGTRA TEXT,
@@ -4781,6 +4778,9 @@ CREATE TABLE CFGTRA (
   GRACFGTRA CHAR(1),
   AORCFGTRA TEXT,
   ADECFGTRA TEXT,
+  TIPCFGTRA CHAR(1),
+  INICFGTRA TEXT,
+  OBSCFGTRA TEXT,
   PRIMARY KEY (CODCFGTRA)
 );
 
@@ -4934,8 +4934,6 @@ CREATE TABLE DES (
   DESPORDES DECIMAL(19,6),
   CLIDES INT NOT NULL,
   TIPDES CHAR(1) NOT NULL,
-  LINDES INT NOT NULL DEFAULT 0,
-  HCANDES DECIMAL(19,6),
   FMUDES TEXT,
   MARGENDES DECIMAL(19,6),
   ALMDES INT,
@@ -4958,7 +4956,9 @@ CREATE TABLE DES (
   DIZDES DECIMAL(19,6),
   IMPDES DECIMAL(19,6),
   MATDES CHAR(12),
-  OBSDES TEXT
+  OBSDES TEXT,
+  LINDES INT NOT NULL DEFAULT 0,
+  HCANDES DECIMAL(19,6)
 );
 
 CREATE TABLE DF1 (
@@ -9252,6 +9252,26 @@ INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 ('XTODOS', 'FOTOSSERV', 'Servidor IMAP de las fotos (servidor:puerto)', '127.0.0.1:1143', 'GEN'),
 ('XTODOS', 'FOTOSCTA', 'Cuenta de correo de las fotos', 'fotos', 'GEN'),
 ('XTODOS', 'FOTOSCLA', 'Clave de la cuenta de correo de las fotos', 'clave', 'GEN');
+
+-- NAVEGADOR: the program that opens addresses and documents (help, FUN-ABRE-EXPLO): this machine's
+-- xdg-open. SEM01 to SEM10: the CFGSEM lights of PRINCIPAL (empty: no light).
+INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
+('XTODOS', 'NAVEGADOR', 'Programa que abre las direcciones y los documentos', 'xdg-open', 'GEN'),
+('XTODOS', 'SEM01', 'Semáforo 1 del menú principal (código de CFGSEM)', 'ALBPEND', 'SEM'),
+('XTODOS', 'SEM02', 'Semáforo 2 del menú principal (código de CFGSEM)', 'STOCKBAJO', 'SEM'),
+('XTODOS', 'SEM03', 'Semáforo 3 del menú principal (código de CFGSEM)', '', 'SEM'),
+('XTODOS', 'SEM04', 'Semáforo 4 del menú principal (código de CFGSEM)', '', 'SEM'),
+('XTODOS', 'SEM05', 'Semáforo 5 del menú principal (código de CFGSEM)', '', 'SEM'),
+('XTODOS', 'SEM06', 'Semáforo 6 del menú principal (código de CFGSEM)', '', 'SEM'),
+('XTODOS', 'SEM07', 'Semáforo 7 del menú principal (código de CFGSEM)', '', 'SEM'),
+('XTODOS', 'SEM08', 'Semáforo 8 del menú principal (código de CFGSEM)', '', 'SEM'),
+('XTODOS', 'SEM09', 'Semáforo 9 del menú principal (código de CFGSEM)', '', 'SEM'),
+('XTODOS', 'SEM10', 'Semáforo 10 del menú principal (código de CFGSEM)', '', 'SEM');
+
+-- Two lights: green below AMACFGSEM, amber up to ROJCFGSEM, red from there (the value of CONCFGSEM).
+INSERT INTO CFGSEM (CODCFGSEM, DESCFGSEM, CONCFGSEM, AMACFGSEM, ROJCFGSEM, ACCCFGSEM, MENCFGSEM) VALUES
+('ALBPEND', 'Albaranes de clientes pendientes de facturar', 'SELECT COUNT(*) FROM CAC WHERE DOCCAC = ''ALB'' AND ESTCAC = ''P''', 5, 10, '(FUN-ABRE-PANTA=M-CAC)', 'Albaranes pendientes'),
+('STOCKBAJO', 'Artículos con menos de 20 unidades en almacén', 'SELECT COUNT(*) FROM ARA WHERE ENTARA - SALARA < 20', 1, 1, '(FUN-ABRE-PANTA=M-ART)', 'Existencias bajas');
 
 -- The store number of the transfers (Procesa_Traspaso, FR_MANT.45.vb); 0: the central office.
 INSERT IGNORE INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'TIE', 'Número de tienda', '0', 'GEN');
