@@ -28,6 +28,8 @@ cp "$bin/EpelOcx.dll" /C/WSOFYS-7/AxInterop.EpelOcx.dll
 # The settings are the program's once laid out (it adds companies and rewrites passwords in them).
 [ -e /C/WSOFYS-7/CONFIG.TXT ] || cp install/CONFIG.TXT /C/WSOFYS-7/CONFIG.TXT
 [ -e /C/SOFYSDAT/EMP1/SOFYSSQL.TXT ] || cp install/SOFYSSQL.TXT /C/SOFYSDAT/EMP1/SOFYSSQL.TXT
+# The picture the touch screens draw their buttons on (TpvTac_Inicio).
+cp install/BpcBot01.png /C/WSOFYS-7/BpcBot01.png
 # The hand-held terminal's transfer program, the stand-in of stubs/PtComm3, under the name the program
 # checks (ptcomm3.exe) and the one it runs (ptcomm3, which Windows completes), and its batch files.
 mkdir -p /C/jgplus5

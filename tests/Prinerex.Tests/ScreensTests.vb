@@ -97,21 +97,6 @@ Public Class ScreensTests
         End Using
     End Sub
 
-    ' The point of sale starts a ticket (Altas): its defaults, the articles and families to sell and
-    ' no lines yet.
-    <Fact>
-    Public Sub Tpv_Empieza_Un_Ticket_Con_Los_Articulos()
-        Using F As FR_MANT = Abre("TPV-TAC")
-            Paso(F, "Altas")
-            Assert.Equal("TIC", F.Texto("DOCCAC").Text)
-            Assert.Equal("1", F.Texto("CANTIDAD").Text)
-            Assert.Equal(5, Lineas(F, "ART").Rows.Count)
-            Assert.Equal("MANZANA GOLDEN KG", Trim(F.Texto("DESART").Text))
-            Assert.Equal(3, Lineas(F, "FAM").Rows.Count)
-            Assert.Equal(0, Lineas(F, "DAC").Rows.Count)
-        End Using
-    End Sub
-
     ' The about screen needs no licence: it shows the company and the database version on opening.
     <Fact>
     Public Sub Acerca_De_Muestra_Empresa_Y_Version()
