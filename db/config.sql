@@ -1040,3 +1040,20 @@ INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT,
 ('M-STO', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-STO=)');
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
 ('PRINCIPAL', 'RECUENTOS', 10, 60, 490, 400, 60, 'Recuentos de existencias', 'Recuentos del almacén, del terminal portátil', 'M-STO', 'S');
+
+-- The screens' own tables, for the copy of a screen (FUN-COPIARPANT, Copiar_Pantalla: Graba writes each
+-- row by these keys); DIV and CSS are the two of its eight tables that no screen fills here.
+CREATE TABLE `DIV` (
+  FRMDIV VARCHAR(50) NOT NULL DEFAULT '',
+  NOMDIV VARCHAR(50) NOT NULL DEFAULT '',
+  PRIMARY KEY (FRMDIV, NOMDIV)
+);
+CREATE TABLE CSS (
+  FRMCSS VARCHAR(50) NOT NULL DEFAULT '',
+  NOMCSS VARCHAR(50) NOT NULL DEFAULT '',
+  PRIMARY KEY (FRMCSS, NOMCSS)
+);
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
+('FRM', 'Pantallas', 'NOMFRM'), ('LBL', 'Etiquetas de las pantallas', 'FRMLBL,NOMLBL'), ('LIS', 'Listas de las pantallas', 'FRMLIS,NOMLIS'),
+('TXT', 'Campos de las pantallas', 'FRMTXT,NOMTXT'), ('BOT', 'Botones de las pantallas', 'FRMBOT,NOMBOT'), ('CUA', 'Cuadros de las pantallas', 'FRMCUA,NOMCUA'),
+('GRA', 'Gráficos de las pantallas', 'FRMGRA,LINGRA'), ('DIV', 'Capas de las pantallas', 'FRMDIV,NOMDIV'), ('CSS', 'Estilos de las pantallas', 'FRMCSS,NOMCSS');

@@ -158,6 +158,25 @@ Public Class PantallasTests
         End Try
     End Sub
 
+    ' U-CONFIG's COPIARPANT (FUN-COPIARPANT) copies a shipped screen under a new name, its rows in every
+    ' table of the screens (Graba by the keys of CONFIG's FIC): the copy opens with the same fields. The
+    ' message boxes are only closed (Mensajes_Del_Programa), as a Yes to "¿Desea reintentar?" would repeat
+    ' a failed statement for ever.
+    <Fact>
+    Public Sub Copiar_Pantalla_Copia_Una_Pantalla_Con_Sus_Campos()
+        Using F As FR_MANT = ScreensTests.Abre("U-CONFIG"), Avisos As New Mensajes_Del_Programa,
+              Respuestas As New Respuestas_Al_Programa("PANTALLA INICIAL:", "M-ART", "FICHERO INICIAL:", "ART", "PANTALLA FINAL:", "M-ARTCOPIA",
+                                                       "FICHERO FINAL:", "ART", "1.-", "", "2.-", "", "3.-", "")
+            Reloj.Stop()
+            F.Procesa_Acciones(F.Boton("COPIARPANT").Acc)
+        End Using
+        Dim Campos = Function(P As FR_MANT) String.Join(",", CType(GetType(FR_MANT).GetField("MTxt", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(P), MiTextbox()).Where(Function(T) T IsNot Nothing).Select(Function(T) T.Nombre))
+        Using Copia As FR_MANT = ScreensTests.Abre("M-ARTCOPIA"), Original As FR_MANT = ScreensTests.Abre("M-ART")
+            Assert.Contains("CODART", Campos(Original))
+            Assert.Equal(Campos(Original), Campos(Copia))
+        End Using
+    End Sub
+
     ' The SQL console from the technician's console (its ISQL button): a SELECT fills the grid; a DELETE
     ' shows the rows it will delete, and deletes them when confirmed (DELUPD); the export writes the
     ' rows to RESULT.TXT.
