@@ -183,7 +183,19 @@ Partial Public Class FR_MANT
                 If LCadena = "" Then
                     Carga_Cfg(False, LOk)
                 Else
-                    Carga_Panta_Config(LCadena, False)
+                    ' Como al empezar: se quitan las filas que la pantalla ya tenía en memoria y se
+                    ' leen de nuevo, con sus preferencias.
+                    For Each LValor In Split(LCadena, "|")
+                        For Each LDs In {DsFRM, DsTXT, DsLBL, DsBOT, DsLIS, DsCUA, DsGRA}
+                            For Each LFila In LDs.Tables(0).Select(LDs.Tables(0).Columns(0).ColumnName & " = '" & Replace(LValor, "'", "''") & "'")
+                                LDs.Tables(0).Rows.Remove(LFila)
+                            Next
+                        Next
+                        Carga_Panta_Config(LValor, False)
+                        For Each LFila In DsCFGPRE.Tables(0).Select("CLACFGPRE LIKE '%." & Replace(LValor, "'", "''") & ".%'")
+                            Carga_Cfg_Fila(LFila, False)
+                        Next
+                    Next
                 End If
 
             '   FUN-COPIARPANT=      Copia una pantalla

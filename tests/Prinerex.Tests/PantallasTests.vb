@@ -129,7 +129,7 @@ Public Class PantallasTests
 
     ' In design mode (CONFIG.TXT without NODISEÑO) a right click on a label takes it to the designer;
     ' its text changed there and saved (Graba) is the configuration's, and the screen shows it when it
-    ' is opened again with the configuration read anew.
+    ' is opened again with its configuration read anew (FUN-CARGA-CONF=M-ART), once.
     <Fact>
     Public Sub Disenador_Graba_El_Texto_De_Una_Etiqueta()
         ScreensTests.Abre("PRINCIPAL").Close()
@@ -146,6 +146,7 @@ Public Class PantallasTests
                 Comun_Publico.DiseñoFrm.AmedidaS.Checked = True
                 Comun_Publico.DiseñoFrm.Graba.PerformClick()
                 Assert.Equal(CStr(Etiqueta.Left), Trim(Dato("SELECT VALCFGPRE FROM CFGPRE WHERE CLACFGPRE = 'LBL.M-ART.L_CODART.POXLBL'")))
+                F.Procesa_Funcion("(FUN-CARGA-CONF=M-ART)")
             End Using
             Using F As FR_MANT = ScreensTests.Abre("M-ART")
                 Assert.Equal("Referencia", F.Controls.Find("LBLL_CODART", True).Single().Text)
