@@ -127,6 +127,26 @@ Public Class PantallasTests
         End Using
     End Sub
 
+    ' A date field's calendar button (C_FECCAC, of a new delivery note) opens U-CAL, modal: the day picked
+    ' in its calendar goes to FECHA, and HER-ENV sends it back to the field when the screen is active again
+    ' (past the gate, which drops the send that the button prepares, FUN-PREP-ENVIO prepares it).
+    <Fact>
+    Public Sub Calendario_Pone_El_Dia_Elegido_En_El_Campo()
+        Using F As FR_MANT = ScreensTests.Abre("M-CAC")
+            Paso(F, "Altas")
+            Dim Boton As MiButton = F.Boton("C_FECCAC")
+            Boton.Enabled = True
+            Cuando_Abra("U-CAL", Sub(P)
+                                     P.Procesa_Funcion("(FUN-PREP-ENVIO=M-CAC|U-CAL|0|FECCAC|FECHA)")
+                                     CType(GetType(FR_MANT).GetField("Cal", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(P), MonthCalendar).SetDate(New Date(2024, 3, 15))
+                                     Paso(P, "Envia")
+                                 End Sub)
+            Paso(F, "Boton_Click", Boton, EventArgs.Empty)
+            Paso(F, "FR_MANT_Activated", F, EventArgs.Empty)
+            Assert.Equal("15/03/2024", F.Texto("FECCAC").Text)
+        End Using
+    End Sub
+
     ' In design mode (CONFIG.TXT without NODISEÑO) a right click on a label takes it to the designer;
     ' its text changed there and saved (Graba) is the configuration's, and the screen shows it when it
     ' is opened again with its configuration read anew (FUN-CARGA-CONF=M-ART), once.
