@@ -1062,6 +1062,23 @@ INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 ('CDPTC', 'Documentos de proveedores de tallas y colores', 'DOCCDPTC,TIPCDPTC,SERCDPTC,NUMCDPTC'),
 ('DDPTC', 'Líneas de documentos de proveedores de tallas y colores', 'DOCDDPTC,TIPDDPTC,SERDDPTC,NUMDDPTC,LINDDPTC');
 
+-- The screens' own tables, for the copy of a screen (FUN-COPIARPANT, Copiar_Pantalla: Graba writes each
+-- row by these keys); DIV and CSS are the two of its eight tables that no screen fills here.
+CREATE TABLE `DIV` (
+  FRMDIV VARCHAR(50) NOT NULL DEFAULT '',
+  NOMDIV VARCHAR(50) NOT NULL DEFAULT '',
+  PRIMARY KEY (FRMDIV, NOMDIV)
+);
+CREATE TABLE CSS (
+  FRMCSS VARCHAR(50) NOT NULL DEFAULT '',
+  NOMCSS VARCHAR(50) NOT NULL DEFAULT '',
+  PRIMARY KEY (FRMCSS, NOMCSS)
+);
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
+('FRM', 'Pantallas', 'NOMFRM'), ('LBL', 'Etiquetas de las pantallas', 'FRMLBL,NOMLBL'), ('LIS', 'Listas de las pantallas', 'FRMLIS,NOMLIS'),
+('TXT', 'Campos de las pantallas', 'FRMTXT,NOMTXT'), ('BOT', 'Botones de las pantallas', 'FRMBOT,NOMBOT'), ('CUA', 'Cuadros de las pantallas', 'FRMCUA,NOMCUA'),
+('GRA', 'Gráficos de las pantallas', 'FRMGRA,LINGRA'), ('DIV', 'Capas de las pantallas', 'FRMDIV,NOMDIV'), ('CSS', 'Estilos de las pantallas', 'FRMCSS,NOMCSS');
+
 -- M-STO: stock counts, supplier delivery notes of series STOCK (FR_MANT reads SRECAP: STOCK puts
 -- the counted quantities in CANDAP, any other series in CANACTDAP). Their lines (grid DAP) come from
 -- the hand-held terminal (the button TERMINAL: FUN-RECOGE-STO) or are typed (a line without article, '-'
