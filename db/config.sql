@@ -577,55 +577,119 @@ INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT,
 INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ENLBOT, CAMBOT) VALUES
 ('M-CAC', 'CLIENTE', 2, 18, 205, 55, 90, 25, 'Clientes', 'Elegir el cliente en la lista de clientes (F12 lo devuelve)', 'S', 'M-CLI', 'CLICAC|CODCLI');
 
--- TPV-TAC: the point of sale. Tab 1 the tickets (CAC, document TIC); tab 2 the sale: the families
--- (grid FAM) and articles (grid ART) to pick from, the ticket's lines (grid DAC), the quantity to sell
--- (CANTIDAD) and the total. A new ticket starts with Altas.
+-- TPV-TAC: the point of sale, by touch (TpvTac_Inicio builds its buttons from the grids FAM, ART and USU
+-- and the TPVTACnnn parameters: families, their articles and the employees). An article's button
+-- fills the line texts and adds the line (FUN-TAC-LINDAC); a code typed in CODDAC does the same on
+-- Enter, and must be an article (EN1TXT). The first line opens the ticket (TIC, counter 2); Cobrar
+-- collects it (FUN-TAC-COBCAC). The hidden texts are those the buttons' scripts fill.
 INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
-  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, CONFRM, POSFRM) VALUES
-('TPV-TAC', 'Punto de venta', 'CAC', 'ticket', 'tickets', 1000, 700, 2, 1, 5, 5, 985, 560,
-  'M', 'Tickets', 'Venta', 'S', 1, 5, 5, 965, 520,
-  'DOCCAC|TIPCAC|NUMCAC|FECCAC|CLICAC|TOTCAC', 'Doc.|Tipo|Ticket|Fecha|Cliente|Total', '60|50|90|110|80|110', 'NUMCAC', 'DOCCAC = ''TIC''', '1');
+  TIPFRM, T00FRM, T01FRM, LISFRM, POSFRM) VALUES
+('TPV-TAC', 'Punto de venta', '', 'ticket', 'tickets', 1000, 700, 1, 1, 5, 5, 985, 560, 'U', 'Venta', '', 'N', '1');
 INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT) VALUES
-('TPV-TAC', 'DOCCAC', 2, 1, 'Documento', 90, 10, 60, 25, 3, 'A', 'M', 'S', 'TIC', '', ''),
-('TPV-TAC', 'TIPCAC', 2, 2, 'Tipo', 160, 10, 40, 25, 1, 'A', 'M', 'S', '0', '', ''),
-('TPV-TAC', 'NUMCAC', 2, 3, 'Número de ticket', 320, 10, 100, 25, 7, 'N', '0', 'S', '', '', ''),
-('TPV-TAC', 'FECCAC', 2, 4, 'Fecha', 500, 10, 120, 25, 10, 'F', '', 'S', '!HOY', '', ''),
-('TPV-TAC', 'CLICAC', 2, 5, 'Cliente', 720, 10, 80, 25, 6, 'N', '0', 'S', '1', '', ''),
-('TPV-TAC', 'FPACAC', 2, 6, 'Forma de pago', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', '', 'N'),
-('TPV-TAC', 'AGECAC', 2, 7, 'Agente', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', '', 'N'),
-('TPV-TAC', 'DIECAC', 2, 8, 'Dirección de entrega', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', '', 'N'),
-('TPV-TAC', 'ESTCAC', 2, 9, 'Estado', 10, 10, 10, 10, 1, 'A', 'M', 'S', 'P', '', 'N'),
-('TPV-TAC', 'TOTCAC', 2, 10, 'Total del ticket', 800, 480, 150, 40, 12, 'N', '2', 'S', '', '', ''),
-('TPV-TAC', 'CANTIDAD', 2, 11, 'Cantidad a vender', 610, 480, 120, 40, 10, 'N', '3', 'S', '1', '', ''),
-('TPV-TAC', 'CODFAM', 2, 12, 'Familia', 10, 10, 10, 10, 4, 'N', '0', 'S', '', 'FAM', 'N'),
-('TPV-TAC', 'NOMFAM', 2, 13, 'Nombre de la familia', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', 'FAM', 'N'),
-('TPV-TAC', 'CODART', 2, 14, 'Artículo', 10, 10, 10, 10, 15, 'A', 'M', 'S', '', 'ART', 'N'),
-('TPV-TAC', 'DESART', 2, 15, 'Descripción del artículo', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', 'ART', 'N'),
-('TPV-TAC', 'PV1ART', 2, 16, 'Precio del artículo', 10, 10, 10, 10, 12, 'N', '2', 'S', '', 'ART', 'N'),
-('TPV-TAC', 'DOCDAC', 2, 17, 'Documento de la línea', 10, 10, 10, 10, 3, 'A', 'M', 'S', '', 'DAC', 'N'),
-('TPV-TAC', 'TIPDAC', 2, 18, 'Tipo de la línea', 10, 10, 10, 10, 1, 'A', 'M', 'S', '', 'DAC', 'N'),
-('TPV-TAC', 'CDCDAC', 2, 19, 'Ticket de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '', 'DAC', 'N'),
-('TPV-TAC', 'LINDAC', 2, 20, 'Línea', 10, 10, 10, 10, 4, 'N', '0', 'S', '', 'DAC', 'N'),
-('TPV-TAC', 'CODDAC', 2, 21, 'Artículo de la línea', 10, 10, 10, 10, 15, 'A', 'M', 'S', '', 'DAC', 'N'),
-('TPV-TAC', 'DESDAC', 2, 22, 'Descripción de la línea', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', 'DAC', 'N'),
-('TPV-TAC', 'CANDAC', 2, 23, 'Cantidad de la línea', 10, 10, 10, 10, 10, 'N', '3', 'S', '', 'DAC', 'N'),
-('TPV-TAC', 'PREDAC', 2, 24, 'Precio de la línea', 10, 10, 10, 10, 12, 'N', '2', 'S', '', 'DAC', 'N'),
-('TPV-TAC', 'TOTDAC', 2, 25, 'Importe de la línea', 10, 10, 10, 10, 12, 'N', '2', 'S', '', 'DAC', 'N');
+('TPV-TAC', 'NUMCAC', 1, 1, 'Número de ticket', 10, 380, 100, 40, 7, 'N', '0', 'S', '', '', ''),
+('TPV-TAC', 'CANTIDAD', 1, 3, 'Cantidad a vender', 400, 380, 100, 40, 10, 'N', '3', 'S', '1', '', ''),
+('TPV-TAC', 'TOTCAC', 1, 4, 'Total del ticket', 520, 380, 150, 40, 12, 'N', '2', 'S', '', '', ''),
+('TPV-TAC', 'DOCCAC', 1, 5, 'Documento', 10, 10, 10, 10, 3, 'A', 'M', 'S', 'TIC', '', 'N'),
+('TPV-TAC', 'TIPCAC', 1, 6, 'Tipo', 10, 10, 10, 10, 1, 'A', 'M', 'S', '0', '', 'N'),
+('TPV-TAC', 'FECCAC', 1, 7, 'Fecha', 10, 10, 10, 10, 10, 'F', '', 'S', '!HOY', '', 'N'),
+('TPV-TAC', 'CLICAC', 1, 8, 'Cliente', 10, 10, 10, 10, 6, 'N', '0', 'S', '1', '', 'N'),
+('TPV-TAC', 'FPACAC', 1, 9, 'Forma de pago', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', '', 'N'),
+('TPV-TAC', 'AGECAC', 1, 10, 'Agente', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', '', 'N'),
+('TPV-TAC', 'ESTCAC', 1, 11, 'Estado', 10, 10, 10, 10, 1, 'A', 'M', 'S', 'P', '', 'N'),
+('TPV-TAC', 'IVACAC', 1, 12, 'Precios con IVA', 10, 10, 10, 10, 1, 'A', 'M', 'S', 'I', '', 'N'),
+('TPV-TAC', 'EMPCAC', 1, 13, 'Empleado', 10, 10, 10, 10, 8, 'A', 'M', 'S', '', '', 'N'),
+('TPV-TAC', 'CAJCAC', 1, 14, 'Caja', 10, 10, 10, 10, 4, 'N', '0', 'S', '', '', 'N'),
+('TPV-TAC', 'NOMUSU', 1, 15, 'Nombre del empleado', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', '', 'N'),
+('TPV-TAC', 'OPERACION', 1, 16, 'Operación', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', '', 'N'),
+('TPV-TAC', 'WFAM', 1, 17, 'Familia elegida', 10, 10, 10, 10, 7, 'N', '0', 'S', '', '', 'N'),
+('TPV-TAC', 'TARMESA', 1, 18, 'Tarifa', 10, 10, 10, 10, 1, 'N', '0', 'S', '1', '', 'N'),
+('TPV-TAC', 'FAMART', 1, 19, 'Familia del artículo', 10, 10, 10, 10, 7, 'N', '0', 'S', '', '', 'N'),
+('TPV-TAC', 'PV1ART', 1, 20, 'Precio 1', 10, 10, 10, 10, 12, 'N', '2', 'S', '', '', 'N'),
+('TPV-TAC', 'PV2ART', 1, 21, 'Precio 2', 10, 10, 10, 10, 12, 'N', '2', 'S', '', '', 'N'),
+('TPV-TAC', 'PV3ART', 1, 22, 'Precio 3', 10, 10, 10, 10, 12, 'N', '2', 'S', '', '', 'N'),
+('TPV-TAC', 'PV4ART', 1, 23, 'Precio 4', 10, 10, 10, 10, 12, 'N', '2', 'S', '', '', 'N'),
+('TPV-TAC', 'PV5ART', 1, 24, 'Precio 5', 10, 10, 10, 10, 12, 'N', '2', 'S', '', '', 'N'),
+('TPV-TAC', 'PV6ART', 1, 25, 'Precio 6', 10, 10, 10, 10, 12, 'N', '2', 'S', '', '', 'N'),
+('TPV-TAC', 'PESART', 1, 26, 'Peso del artículo', 10, 10, 10, 10, 12, 'N', '3', 'S', '', '', 'N'),
+('TPV-TAC', 'PE1ART', 1, 27, 'Peso 1 del artículo', 10, 10, 10, 10, 12, 'N', '3', 'S', '', '', 'N'),
+('TPV-TAC', 'GLOART', 1, 28, 'Lotes', 10, 10, 10, 10, 1, 'A', 'M', 'S', '', '', 'N'),
+('TPV-TAC', 'TE1ART', 1, 29, 'Texto del artículo', 10, 10, 10, 10, 65, 'A', 'M', 'S', '', '', 'N'),
+('TPV-TAC', 'AGRSNART', 1, 30, 'Agrupa artículos', 10, 10, 10, 10, 1, 'A', 'M', 'S', '', '', 'N'),
+('TPV-TAC', 'BOTINIFAM', 1, 31, 'Primer botón de familia', 10, 10, 10, 10, 5, 'N', '0', 'S', '', '', 'N'),
+('TPV-TAC', 'BOTFINFAM', 1, 32, 'Último botón de familia', 10, 10, 10, 10, 5, 'N', '0', 'S', '', '', 'N'),
+('TPV-TAC', 'BOTINIUSU', 1, 33, 'Primer botón de empleado', 10, 10, 10, 10, 5, 'N', '0', 'S', '', '', 'N'),
+('TPV-TAC', 'BOTFINUSU', 1, 34, 'Último botón de empleado', 10, 10, 10, 10, 5, 'N', '0', 'S', '', '', 'N'),
+('TPV-TAC', 'DOCDAC', 1, 35, 'Documento de la línea', 10, 10, 10, 10, 3, 'A', 'M', 'S', '@DOCCAC', 'DAC', 'N'),
+('TPV-TAC', 'TIPDAC', 1, 36, 'Tipo de la línea', 10, 10, 10, 10, 1, 'A', 'M', 'S', '@TIPCAC', 'DAC', 'N'),
+('TPV-TAC', 'CDCDAC', 1, 37, 'Ticket de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '@NUMCAC', 'DAC', 'N'),
+('TPV-TAC', 'LINDAC', 1, 38, 'Línea', 10, 10, 10, 10, 4, 'N', '0', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'DESDAC', 1, 40, 'Descripción de la línea', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'KOUDAC', 1, 41, 'Venta por kilos (K) o unidades', 10, 10, 10, 10, 1, 'A', 'M', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'CANDAC', 1, 42, 'Cantidad de la línea', 10, 10, 10, 10, 10, 'N', '3', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'PESDAC', 1, 43, 'Peso de la línea', 10, 10, 10, 10, 10, 'N', '3', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'PREDAC', 1, 44, 'Precio de la línea', 10, 10, 10, 10, 12, 'N', '2', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'TOTDAC', 1, 45, 'Importe de la línea', 10, 10, 10, 10, 12, 'N', '2', 'S', '', 'DAC', 'N'),
+('TPV-TAC', 'CODFAM', 1, 46, 'Familia', 10, 10, 10, 10, 7, 'N', '0', 'S', '', 'FAM', 'N'),
+('TPV-TAC', 'NOMFAM', 1, 47, 'Nombre de la familia', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', 'FAM', 'N'),
+('TPV-TAC', 'CODART', 1, 48, 'Artículo', 10, 10, 10, 10, 15, 'A', 'M', 'S', '', 'ART', 'N'),
+('TPV-TAC', 'DESART', 1, 49, 'Descripción del artículo', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', 'ART', 'N');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, LISTXT, EN1TXT, EN2TXT, ACDTXT) VALUES
+('TPV-TAC', 'CODDAC', 1, 2, 'Código de artículo', 240, 380, 150, 40, 15, 'A', 'M', 'S', 'DAC', '(CODART)', '(DESDAC=DESART|PREDAC=PV1ART|KOUDAC=KOUART)', '(FUN-TAC-LINDAC=)');
 INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
-('TPV-TAC', 'L_DOCCAC', 2, 1, 10, 10, 75, 25, 'Ticket', 'S'),
-('TPV-TAC', 'L_NUMCAC', 2, 2, 240, 10, 75, 25, 'Número', 'S'),
-('TPV-TAC', 'L_FECCAC', 2, 3, 430, 10, 65, 25, 'Fecha', 'S'),
-('TPV-TAC', 'L_CLICAC', 2, 4, 640, 10, 75, 25, 'Cliente', 'S'),
-('TPV-TAC', 'L_CANTIDAD', 2, 5, 610, 450, 120, 25, 'Cantidad', 'S'),
-('TPV-TAC', 'L_TOTCAC', 2, 6, 800, 450, 150, 25, 'Total', 'S');
+('TPV-TAC', 'L_NUMCAC', 1, 1, 10, 355, 100, 25, 'Ticket', 'S'),
+('TPV-TAC', 'L_CODDAC', 1, 2, 240, 355, 150, 25, 'Código', 'S'),
+('TPV-TAC', 'L_CANTIDAD', 1, 3, 400, 355, 100, 25, 'Cantidad', 'S'),
+('TPV-TAC', 'L_TOTCAC', 1, 4, 520, 355, 150, 25, 'Total', 'S');
 INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, INSLIS) VALUES
-('TPV-TAC', 'FAM', 'FAM', 1, 10, 50, 200, 390, 2, 'CODFAM|NOMFAM', 'Fam.|Familia', '40|140', '', 'CODFAM', 'S', 'N'),
-('TPV-TAC', 'ART', 'ART', 2, 220, 50, 380, 390, 2, 'CODART|DESART|PV1ART|FAMART', 'Código|Artículo|Precio|Fam.', '70|200|70|0', '', 'FAMART,CODART', 'S', 'N'),
-('TPV-TAC', 'DAC', 'DAC', 3, 610, 50, 360, 390, 2,
-  'DOCDAC|TIPDAC|CDCDAC|LINDAC|CODDAC|DESDAC|CANDAC|PREDAC|TOTDAC', 'Doc.|Tipo|Número|Lín.|Art.|Descripción|Cant.|Precio|Importe',
-  '0|0|0|30|50|120|50|50|55', 'DOCDAC|''@DOCCAC''|TIPDAC|''@TIPCAC''|CDCDAC|@NUMCAC', 'LINDAC', 'S', '');
-INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
-  SELECT 'TPV-TAC', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
+('TPV-TAC', 'DAC', 'DAC', 1, 710, 10, 265, 330, 1,
+  'DOCDAC|TIPDAC|CDCDAC|LINDAC|CODDAC|DESDAC|KOUDAC|CANDAC|PESDAC|PREDAC|TOTDAC', 'Doc.|Tipo|Número|Lín.|Art.|Descripción|K/U|Cant.|Peso|Precio|Importe',
+  '0|0|0|0|0|90|0|35|40|0|55', 'DOCDAC|''@DOCCAC''|TIPDAC|''@TIPCAC''|CDCDAC|@NUMCAC', 'LINDAC', 'S', 'N'),
+('TPV-TAC', 'FAM', 'FAM', 2, 10, 430, 220, 125, 1,
+  'CODFAM|NOMFAM|ISNFAM|IMAFAM|0 AS NUMBOTONES|0 AS BOTARTINI|0 AS BOTARTFIN|0 AS IBOT', 'Fam.|Familia|Img.|Imagen|Botones|Primero|Último|Botón',
+  '40|140|0|0|0|0|0|0', '', 'CODFAM', 'S', 'N'),
+('TPV-TAC', 'ART', 'ART', 3, 240, 430, 460, 125, 1,
+  'CODART|DESART|FAMART|PV1ART|PV2ART|PV3ART|PV4ART|PV5ART|PV6ART|KOUART|PESART|PE1ART|GLOART|TE1ART|AGRSNART|ISNART|IMAART|0 AS IBOT',
+  'Código|Artículo|Fam.|Precio|P2|P3|P4|P5|P6|K/U|Peso|Peso 1|Lotes|Texto|Agrupa|Img.|Imagen|Botón', '70|200|40|70|0|0|0|0|0|40|0|0|0|0|0|0|0|0', '', 'FAMART,CODART', 'S', 'N'),
+('TPV-TAC', 'USU', 'USU', 4, 710, 430, 265, 125, 1, 'CODUSU|NOMUSU|0 AS IBOT', 'Empleado|Nombre|Botón', '60|180|0', '', 'CODUSU', 'S', 'N');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, VISBOT, ACCBOT) VALUES
+('TPV-TAC', 'IMPYCOB', 1, 21, 850, 375, 125, 45, 'Cobrar', 'Cobrar el ticket y empezar otro', 'S', '', '(FUN-TAC-COBCAC=)'),
+('TPV-TAC', 'DATOS', 1, 22, 10, 10, 10, 10, '', 'Tras los datos de un artículo', 'S', 'N', ''),
+('TPV-TAC', 'VISOR', 1, 23, 10, 10, 10, 10, '', 'Visor del cliente', 'S', 'N', ''),
+('TPV-TAC', 'SELEMP', 1, 24, 10, 10, 10, 10, '', 'Tras elegir el empleado', 'S', 'N', ''),
+('TPV-TAC', 'HER-SAL', 0, 25, 850, 580, 125, 45, 'Salir', 'Salir del punto de venta', 'S', '', '');
+
+-- TAC-TEC: the touch keypad, opened by a double click on a text when TECTAC is S (FUN-TECLADOTAC). TEXTO
+-- shows the text being typed in; each key goes to the last text of the screen it was opened from
+-- (FUN-MANT-TECLA, FR_Mant_Tecla).
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM) VALUES ('TAC-TEC', 'Teclado', 230, 390, 0, 'U', 'N');
+INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT) VALUES
+('TAC-TEC', 'TEXTO', 1, 'Texto que se teclea', 10, 10, 200, 30, 50, 'A', '', 'S');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('TAC-TEC', 'T7', 1, 10, 50, 60, 55, '7', 'Tecla 7', 'S', '(FUN-MANT-TECLA=7)'),
+('TAC-TEC', 'T8', 2, 80, 50, 60, 55, '8', 'Tecla 8', 'S', '(FUN-MANT-TECLA=8)'),
+('TAC-TEC', 'T9', 3, 150, 50, 60, 55, '9', 'Tecla 9', 'S', '(FUN-MANT-TECLA=9)'),
+('TAC-TEC', 'T4', 4, 10, 110, 60, 55, '4', 'Tecla 4', 'S', '(FUN-MANT-TECLA=4)'),
+('TAC-TEC', 'T5', 5, 80, 110, 60, 55, '5', 'Tecla 5', 'S', '(FUN-MANT-TECLA=5)'),
+('TAC-TEC', 'T6', 6, 150, 110, 60, 55, '6', 'Tecla 6', 'S', '(FUN-MANT-TECLA=6)'),
+('TAC-TEC', 'T1', 7, 10, 170, 60, 55, '1', 'Tecla 1', 'S', '(FUN-MANT-TECLA=1)'),
+('TAC-TEC', 'T2', 8, 80, 170, 60, 55, '2', 'Tecla 2', 'S', '(FUN-MANT-TECLA=2)'),
+('TAC-TEC', 'T3', 9, 150, 170, 60, 55, '3', 'Tecla 3', 'S', '(FUN-MANT-TECLA=3)'),
+('TAC-TEC', 'T0', 10, 10, 230, 60, 55, '0', 'Tecla 0', 'S', '(FUN-MANT-TECLA=0)'),
+('TAC-TEC', 'TCOMA', 11, 80, 230, 60, 55, ',', 'Tecla ,', 'S', '(FUN-MANT-TECLA=,)'),
+('TAC-TEC', 'TBORRA', 12, 150, 230, 60, 55, '<-', 'Tecla <-', 'S', '(FUN-MANT-TECLA=BACKSPACE)'),
+('TAC-TEC', 'TENTER', 13, 10, 290, 130, 55, 'Intro', 'Tecla Intro', 'S', '(FUN-MANT-TECLA=ENTER)'),
+('TAC-TEC', 'HER-SAL', 14, 150, 290, 60, 55, 'Cerrar', 'Cerrar el teclado', 'S', '');
+
+-- U-USUPAS: the employee's password, asked after BLQAUT seconds without use (Pide_Empleado_Password):
+-- the password finds its user (EN1TXT, EN2TXT) and Aceptar sends the user's code back (DATO).
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES ('U-USUPAS', 'Clave del empleado', 400, 200, 0, 'U', 'N', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, VISTXT, EN1TXT, EN2TXT, ACDTXT) VALUES
+('U-USUPAS', 'PASUSU', 1, 'Clave del empleado', 150, 30, 200, 30, 20, 'A', 'P', 'S', '', '(PASUSU)', '(DATO=CODUSU)', '(BOT-HER-ENV)'),
+('U-USUPAS', 'DATO', 2, 'Empleado', 10, 10, 10, 10, 10, 'A', '', 'S', 'N', '', '', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('U-USUPAS', 'L_PASUSU', 1, 20, 30, 120, 30, 'Clave', 'S');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
+('U-USUPAS', 'HER-ENV', 1, 150, 90, 120, 45, 'Aceptar', 'Entrar con esta clave', 'S');
 
 -- M-CFGTAR: scheduled tasks (Carga_Tareas reads the active ones for the user or XTODOS; the main screen
 -- runs their ACCCFGTAR actions from FEICFGTAR to FEFCFGTAR, between HINCFGTAR and HFICFGTAR, every
@@ -998,9 +1062,28 @@ INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 ('CDPTC', 'Documentos de proveedores de tallas y colores', 'DOCCDPTC,TIPCDPTC,SERCDPTC,NUMCDPTC'),
 ('DDPTC', 'Líneas de documentos de proveedores de tallas y colores', 'DOCDDPTC,TIPDDPTC,SERDDPTC,NUMDDPTC,LINDDPTC');
 
+-- The screens' own tables, for the copy of a screen (FUN-COPIARPANT, Copiar_Pantalla: Graba writes each
+-- row by these keys); DIV and CSS are the two of its eight tables that no screen fills here.
+CREATE TABLE `DIV` (
+  FRMDIV VARCHAR(50) NOT NULL DEFAULT '',
+  NOMDIV VARCHAR(50) NOT NULL DEFAULT '',
+  PRIMARY KEY (FRMDIV, NOMDIV)
+);
+CREATE TABLE CSS (
+  FRMCSS VARCHAR(50) NOT NULL DEFAULT '',
+  NOMCSS VARCHAR(50) NOT NULL DEFAULT '',
+  PRIMARY KEY (FRMCSS, NOMCSS)
+);
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
+('FRM', 'Pantallas', 'NOMFRM'), ('LBL', 'Etiquetas de las pantallas', 'FRMLBL,NOMLBL'), ('LIS', 'Listas de las pantallas', 'FRMLIS,NOMLIS'),
+('TXT', 'Campos de las pantallas', 'FRMTXT,NOMTXT'), ('BOT', 'Botones de las pantallas', 'FRMBOT,NOMBOT'), ('CUA', 'Cuadros de las pantallas', 'FRMCUA,NOMCUA'),
+('GRA', 'Gráficos de las pantallas', 'FRMGRA,LINGRA'), ('DIV', 'Capas de las pantallas', 'FRMDIV,NOMDIV'), ('CSS', 'Estilos de las pantallas', 'FRMCSS,NOMCSS');
+
 -- M-STO: stock counts, supplier delivery notes of series STOCK (FR_MANT reads SRECAP: STOCK puts
 -- the counted quantities in CANDAP, any other series in CANACTDAP). Their lines (grid DAP) come from
--- the hand-held terminal (the button TERMINAL: FUN-RECOGE-STO) or are typed.
+-- the hand-held terminal (the button TERMINAL: FUN-RECOGE-STO) or are typed (a line without article, '-'
+-- at least, is dropped); REGULARIZA puts the stock of each line's article, warehouse and lot at what
+-- was counted (FUN-REGULA-STO).
 INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
   TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
 ('M-STO', 'Recuentos de existencias', 'CAP', 'recuento', 'recuentos', 1000, 700, 2, 1, 5, 5, 985, 560,
@@ -1018,7 +1101,7 @@ INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT,
 ('M-STO', 'CDPDAP', 2, 9, 'Número de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '@NUMCAP', 'DAP', 'N', ''),
 ('M-STO', 'ALMDAP', 2, 10, 'Almacén de la línea', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', 'DAP', 'N', ''),
 ('M-STO', 'LINDAP', 2, 11, 'Línea', 20, 495, 50, 25, 4, 'N', '0', 'S', '(FUN-CALCOPERAC=(FUN-CALCMAXLIN=DAP|LINDAP)|+|1)', 'DAP', '', ''),
-('M-STO', 'CODDAP', 2, 12, 'Artículo', 80, 495, 120, 25, 15, 'A', 'M', 'S', '', 'DAP', '', ''),
+('M-STO', 'CODDAP', 2, 12, 'Artículo', 80, 495, 120, 25, 15, 'A', 'M', 'S', '', 'DAP', '', '-'),
 ('M-STO', 'DESDAP', 2, 13, 'Descripción', 210, 495, 350, 25, 50, 'A', 'M', 'S', '', 'DAP', '', ''),
 ('M-STO', 'CANDAP', 2, 14, 'Contado', 570, 495, 90, 25, 10, 'N', '3', 'S', '', 'DAP', '', ''),
 ('M-STO', 'CA1DAP', 2, 15, 'Anterior', 670, 495, 90, 25, 10, 'N', '3', 'S', '', 'DAP', '', ''),
@@ -1037,6 +1120,118 @@ INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS,
 INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
   SELECT 'M-STO', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
 INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
-('M-STO', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-STO=)');
+('M-STO', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-STO=)'),
+('M-STO', 'REGULARIZA', 2, 21, 620, 50, 150, 40, 'Regularizar', 'Deja las existencias en lo contado (el recuento grabado)', 'S', '(FUN-REGULA-STO=)');
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
-('PRINCIPAL', 'RECUENTOS', 10, 60, 490, 400, 60, 'Recuentos de existencias', 'Recuentos del almacén, del terminal portátil', 'M-STO', 'S');
+('PRINCIPAL', 'RECUENTOS', 10, 60, 600, 190, 45, 'Recuentos de existencias', 'Recuentos del almacén, del terminal portátil', 'M-STO', 'S');
+
+-- The hand-held terminal on the documents (button TERMINAL): the customer delivery notes take its lines
+-- (FUN-RECOGE-DET) and the supplier delivery notes its goods in (FUN-RECOGE-ENT), each line priced as
+-- Recoge_Det prices it: with the line's discounts and the customer's or supplier's tariff, tariff
+-- customer and delivery postcode, held on the screen but not shown; the customer orders pass what it
+-- read to a delivery note (FUN-RECOGE-ENL; VA2CPC holds that note's number while the lines go on it).
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT) VALUES
+('M-CAC', 'CPEDIE', 2, 20, 'Código postal de la dirección de entrega', 10, 10, 10, 10, 8, 'A', 'M', 'S', '', '', 'N'),
+('M-CAC', 'TARCLI', 2, 21, 'Tarifa del cliente', 10, 10, 10, 10, 1, 'A', 'M', 'S', '', '', 'N'),
+('M-CAC', 'TTACLI', 2, 22, 'Cliente de tarifa', 10, 10, 10, 10, 6, 'N', '0', 'S', '', '', 'N'),
+('M-CAC', 'DT1DAC', 2, 23, 'Descuento 1', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAC', 'N'),
+('M-CAC', 'DT2DAC', 2, 24, 'Descuento 2', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAC', 'N'),
+('M-CAC', 'DT3DAC', 2, 25, 'Descuento 3', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAC', 'N'),
+('M-CAP', 'CPEDIP', 2, 20, 'Código postal de la dirección', 10, 10, 10, 10, 8, 'A', 'M', 'S', '', '', 'N'),
+('M-CAP', 'TARPRO', 2, 21, 'Tarifa del proveedor', 10, 10, 10, 10, 1, 'A', 'M', 'S', '', '', 'N'),
+('M-CAP', 'TTAPRO', 2, 22, 'Proveedor de tarifa', 10, 10, 10, 10, 6, 'N', '0', 'S', '', '', 'N'),
+('M-CAP', 'DT1DAP', 2, 23, 'Descuento 1', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAP', 'N'),
+('M-CAP', 'DT2DAP', 2, 24, 'Descuento 2', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAP', 'N'),
+('M-CAP', 'DT3DAP', 2, 25, 'Descuento 3', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAP', 'N'),
+('M-CPC', 'VA2CPC', 2, 20, 'Albarán al que pasan las líneas', 10, 10, 10, 10, 7, 'N', '0', 'S', '', '', 'N');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-CAC', 'TERMINAL', 2, 20, 760, 15, 140, 30, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-DET=DAC)'),
+('M-CAP', 'TERMINAL', 2, 20, 760, 15, 140, 30, 'Terminal', 'Recoge las entradas del terminal portátil', 'S', '(FUN-RECOGE-ENT=DAP)'),
+('M-CPC', 'TERMINAL', 2, 20, 760, 15, 140, 30, 'Terminal', 'Pasa a un albarán lo servido según el terminal portátil', 'S', '(FUN-RECOGE-ENL=DPC)');
+-- A line without article is no line (a new one left empty is dropped when the document is saved).
+UPDATE TXT SET MIVTXT = '-' WHERE (FRMTXT, NOMTXT) IN (('M-CAC', 'CODDAC'), ('M-CAP', 'CODDAP'), ('M-CPC', 'CODDPC'));
+
+-- M-CMO: moves between warehouses (CMO), their lines (grid DMO) from the warehouse of origin to the
+-- destination one; the button TERMINAL reads them from the hand-held terminal (FUN-RECOGE-MOV).
+-- M-CEN: deliveries (CEN), their lines (grid DEN) from the terminal too (FUN-RECOGE-EGA).
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-CMO', 'Movimientos entre almacenes', 'CMO', 'movimiento', 'movimientos', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Movimiento', 'S', 1, 5, 5, 965, 520,
+  'DOCCMO|TIPCMO|NUMCMO|FECCMO|AORCMO|ADECMO', 'Doc.|Tipo|Número|Fecha|Origen|Destino', '60|50|90|110|70|70', 'DOCCMO,TIPCMO,NUMCMO', '1'),
+('M-CEN', 'Entregas', 'CEN', 'entrega', 'entregas', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Entrega', 'S', 1, 5, 5, 965, 520,
+  'NUMCEN|FECCEN|CLICEN', 'Número|Fecha|Cliente', '90|110|80', 'NUMCEN', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT, MIVTXT) VALUES
+('M-CMO', 'DOCCMO', 2, 1, 'Documento', 120, 20, 60, 25, 3, 'A', 'M', 'S', 'MOV', '', '', '0'),
+('M-CMO', 'TIPCMO', 2, 2, 'Tipo', 250, 20, 40, 25, 1, 'A', 'M', 'S', '0', '', '', '0'),
+('M-CMO', 'NUMCMO', 2, 3, 'Número', 380, 20, 100, 25, 7, 'N', '0', 'S', '', '', '', '1'),
+('M-CMO', 'FECCMO', 2, 4, 'Fecha', 580, 20, 120, 25, 10, 'F', '', 'S', '!HOY', '', '', ''),
+('M-CMO', 'AORCMO', 2, 5, 'Almacén de origen', 120, 55, 60, 25, 4, 'N', '0', 'S', '1', '', '', ''),
+('M-CMO', 'ADECMO', 2, 6, 'Almacén de destino', 380, 55, 60, 25, 4, 'N', '0', 'S', '', '', '', ''),
+('M-CMO', 'DOCDMO', 2, 7, 'Documento de la línea', 10, 10, 10, 10, 3, 'A', 'M', 'S', '@DOCCMO', 'DMO', 'N', ''),
+('M-CMO', 'TIPDMO', 2, 8, 'Tipo de la línea', 10, 10, 10, 10, 1, 'A', 'M', 'S', '@TIPCMO', 'DMO', 'N', ''),
+('M-CMO', 'NUMDMO', 2, 9, 'Número de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '@NUMCMO', 'DMO', 'N', ''),
+('M-CMO', 'LINDMO', 2, 10, 'Línea', 20, 495, 50, 25, 4, 'N', '0', 'S', '(FUN-CALCOPERAC=(FUN-CALCMAXLIN=DMO|LINDMO)|+|1)', 'DMO', '', ''),
+('M-CMO', 'CODDMO', 2, 11, 'Artículo', 80, 495, 120, 25, 15, 'A', 'M', 'S', '', 'DMO', '', '-'),
+('M-CMO', 'AORDMO', 2, 12, 'Origen', 210, 495, 70, 25, 4, 'N', '0', 'S', '@AORCMO', 'DMO', '', ''),
+('M-CMO', 'ADEDMO', 2, 13, 'Destino', 290, 495, 70, 25, 4, 'N', '0', 'S', '@ADECMO', 'DMO', '', ''),
+('M-CMO', 'CANDMO', 2, 14, 'Cantidad', 370, 495, 90, 25, 10, 'N', '3', 'S', '', 'DMO', '', ''),
+('M-CEN', 'NUMCEN', 2, 1, 'Número', 120, 20, 100, 25, 7, 'N', '0', 'S', '', '', '', '1'),
+('M-CEN', 'FECCEN', 2, 2, 'Fecha', 380, 20, 120, 25, 10, 'F', '', 'S', '!HOY', '', '', ''),
+('M-CEN', 'CLICEN', 2, 3, 'Cliente', 580, 20, 80, 25, 6, 'N', '0', 'S', '', '', '', ''),
+('M-CEN', 'NUMDEN', 2, 4, 'Número de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '@NUMCEN', 'DEN', 'N', ''),
+('M-CEN', 'LINDEN', 2, 5, 'Línea', 20, 495, 50, 25, 4, 'N', '0', 'S', '(FUN-CALCOPERAC=(FUN-CALCMAXLIN=DEN|LINDEN)|+|1)', 'DEN', '', ''),
+('M-CEN', 'ARTDEN', 2, 6, 'Artículo', 80, 495, 120, 25, 15, 'A', 'M', 'S', '', 'DEN', '', '-'),
+('M-CEN', 'DESDEN', 2, 7, 'Descripción', 210, 495, 350, 25, 50, 'A', 'M', 'S', '', 'DEN', '', ''),
+('M-CEN', 'CANDEN', 2, 8, 'Cantidad', 570, 495, 90, 25, 10, 'N', '3', 'S', '', 'DEN', '', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('M-CMO', 'L_DOCCMO', 2, 1, 20, 20, 95, 25, 'Documento', 'S'),
+('M-CMO', 'L_TIPCMO', 2, 2, 190, 20, 55, 25, 'Tipo', 'S'),
+('M-CMO', 'L_NUMCMO', 2, 3, 300, 20, 75, 25, 'Número', 'S'),
+('M-CMO', 'L_FECCMO', 2, 4, 500, 20, 75, 25, 'Fecha', 'S'),
+('M-CMO', 'L_AORCMO', 2, 5, 20, 55, 95, 25, 'Origen', 'S'),
+('M-CMO', 'L_ADECMO', 2, 6, 300, 55, 75, 25, 'Destino', 'S'),
+('M-CEN', 'L_NUMCEN', 2, 1, 20, 20, 95, 25, 'Número', 'S'),
+('M-CEN', 'L_FECCEN', 2, 2, 300, 20, 75, 25, 'Fecha', 'S'),
+('M-CEN', 'L_CLICEN', 2, 3, 500, 20, 75, 25, 'Cliente', 'S');
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, ULTLIS) VALUES
+('M-CMO', 'DMO', 'DMO', 1, 10, 125, 950, 360, 2,
+  'DOCDMO|TIPDMO|NUMDMO|LINDMO|CODDMO|AORDMO|ADEDMO|CANDMO', 'Doc.|Tipo|Número|Línea|Artículo|Origen|Destino|Cantidad',
+  '0|0|0|50|120|70|70|90', 'DOCDMO|''@DOCCMO''|TIPDMO|''@TIPCMO''|NUMDMO|@NUMCMO', 'LINDMO', 'S', 'CANDMO'),
+('M-CEN', 'DEN', 'DEN', 1, 10, 125, 950, 360, 2,
+  'NUMDEN|LINDEN|ARTDEN|DESDEN|CANDEN', 'Número|Línea|Artículo|Descripción|Cantidad', '0|50|120|350|90', 'NUMDEN|@NUMCEN', 'LINDEN', 'S', 'CANDEN');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
+  SELECT P.NOMFRM, NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA, FRM P WHERE P.NOMFRM IN ('M-CMO', 'M-CEN');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-CMO', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-MOV=)'),
+('M-CEN', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-EGA=)');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
+('PRINCIPAL', 'MOVIMIENTOS', 11, 270, 600, 190, 45, 'Movimientos entre almacenes', 'Traspasos de un almacén a otro', 'M-CMO', 'S'),
+('PRINCIPAL', 'ENTREGAS', 12, 520, 600, 190, 45, 'Entregas', 'Entregas a clientes', 'M-CEN', 'S');
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
+('CMO', 'Movimientos entre almacenes', 'DOCCMO,TIPCMO,NUMCMO'),
+('DMO', 'Líneas de movimientos entre almacenes', 'DOCDMO,TIPDMO,NUMDMO,LINDMO'),
+('CEN', 'Entregas', 'NUMCEN');
+
+-- M-POB: the users' messages (POB; ESTPOB P while pending). FUN-MUESTRAMEN opens it on the list of the
+-- user's pending ones, of one day if given (Muestra_Mensajes).
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-POB', 'Mensajes', 'POB', 'mensaje', 'mensajes', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Mensaje', 'S', 1, 5, 5, 965, 520,
+  'FEEPOB|HORPOB|USUPOB|CPTPOB|ESTPOB', 'Fecha|Hora|Usuario|Mensaje|Estado', '110|60|90|600|60', 'FEEPOB,HORPOB', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT) VALUES
+('M-POB', 'USUPOB', 2, 1, 'Usuario', 120, 20, 100, 25, 10, 'A', 'M', 'S', '!USUARIO', '', ''),
+('M-POB', 'FEEPOB', 2, 2, 'Fecha', 380, 20, 120, 25, 10, 'F', '', 'S', '!HOY', '', ''),
+('M-POB', 'ESTPOB', 2, 3, 'Estado (P pendiente)', 640, 20, 40, 25, 1, 'A', 'M', 'S', 'P', '', ''),
+('M-POB', 'HORPOB', 2, 5, 'Hora', 10, 10, 10, 10, 8, 'N', '2', 'S', '', '', 'N'),
+('M-POB', 'CPTPOB', 2, 4, 'Mensaje', 120, 55, 800, 25, 200, 'A', '', 'S', '', '', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('M-POB', 'L_USUPOB', 2, 1, 20, 20, 95, 25, 'Usuario', 'S'),
+('M-POB', 'L_FEEPOB', 2, 2, 300, 20, 75, 25, 'Fecha', 'S'),
+('M-POB', 'L_ESTPOB', 2, 3, 560, 20, 75, 25, 'Estado', 'S'),
+('M-POB', 'L_CPTPOB', 2, 4, 20, 55, 95, 25, 'Mensaje', 'S');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
+  SELECT 'M-POB', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES ('POB', 'Mensajes de los usuarios', 'USUPOB,FEEPOB,HORPOB');

@@ -183,7 +183,19 @@ Partial Public Class FR_MANT
                 If LCadena = "" Then
                     Carga_Cfg(False, LOk)
                 Else
-                    Carga_Panta_Config(LCadena, False)
+                    ' Como al empezar: se quitan las filas que la pantalla ya tenía en memoria y se
+                    ' leen de nuevo, con sus preferencias.
+                    For Each LValor In Split(LCadena, "|")
+                        For Each LDs In {DsFRM, DsTXT, DsLBL, DsBOT, DsLIS, DsCUA, DsGRA}
+                            For Each LFila In LDs.Tables(0).Select(LDs.Tables(0).Columns(0).ColumnName & " = '" & Replace(LValor, "'", "''") & "'")
+                                LDs.Tables(0).Rows.Remove(LFila)
+                            Next
+                        Next
+                        Carga_Panta_Config(LValor, False)
+                        For Each LFila In DsCFGPRE.Tables(0).Select("CLACFGPRE LIKE '%." & Replace(LValor, "'", "''") & ".%'")
+                            Carga_Cfg_Fila(LFila, False)
+                        Next
+                    Next
                 End If
 
             '   FUN-COPIARPANT=      Copia una pantalla
@@ -314,6 +326,11 @@ Partial Public Class FR_MANT
                 If Funcion = "RECOGE-EGA=" Then Recoge_Entrega()
                 If Funcion = "CAPTUR-XLS=" Then Capturador_Excel()
                 If Funcion = "ENVIA-CAPT=" Then Envia_Datos_Capturador()
+
+            '   FUN-REGULA-STO=   Aplica a las existencias el recuento de la pantalla (M-STO)
+            Case "REGULA-STO="
+
+                Regulariza_Recuento()
 
             '   FUN-RECOGE-DET=DAC   Recoge del terminal portátil líneas del documento (de la lista DAC)
             '   FUN-RECOGE-ENT=DAP   Recoge del terminal portátil las entradas (código, descripción y

@@ -127,9 +127,29 @@ Public Class PantallasTests
         End Using
     End Sub
 
+    ' A date field's calendar button (C_FECCAC, of a new delivery note) opens U-CAL, modal: the day picked
+    ' in its calendar goes to FECHA, and HER-ENV sends it back to the field when the screen is active again
+    ' (past the gate, which drops the send that the button prepares, FUN-PREP-ENVIO prepares it).
+    <Fact>
+    Public Sub Calendario_Pone_El_Dia_Elegido_En_El_Campo()
+        Using F As FR_MANT = ScreensTests.Abre("M-CAC")
+            Paso(F, "Altas")
+            Dim Boton As MiButton = F.Boton("C_FECCAC")
+            Boton.Enabled = True
+            Cuando_Abra("U-CAL", Sub(P)
+                                     P.Procesa_Funcion("(FUN-PREP-ENVIO=M-CAC|U-CAL|0|FECCAC|FECHA)")
+                                     CType(GetType(FR_MANT).GetField("Cal", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(P), MonthCalendar).SetDate(New Date(2024, 3, 15))
+                                     Paso(P, "Envia")
+                                 End Sub)
+            Paso(F, "Boton_Click", Boton, EventArgs.Empty)
+            Paso(F, "FR_MANT_Activated", F, EventArgs.Empty)
+            Assert.Equal("15/03/2024", F.Texto("FECCAC").Text)
+        End Using
+    End Sub
+
     ' In design mode (CONFIG.TXT without NODISEÑO) a right click on a label takes it to the designer;
     ' its text changed there and saved (Graba) is the configuration's, and the screen shows it when it
-    ' is opened again with the configuration read anew.
+    ' is opened again with its configuration read anew (FUN-CARGA-CONF=M-ART), once.
     <Fact>
     Public Sub Disenador_Graba_El_Texto_De_Una_Etiqueta()
         ScreensTests.Abre("PRINCIPAL").Close()
@@ -146,6 +166,7 @@ Public Class PantallasTests
                 Comun_Publico.DiseñoFrm.AmedidaS.Checked = True
                 Comun_Publico.DiseñoFrm.Graba.PerformClick()
                 Assert.Equal(CStr(Etiqueta.Left), Trim(Dato("SELECT VALCFGPRE FROM CFGPRE WHERE CLACFGPRE = 'LBL.M-ART.L_CODART.POXLBL'")))
+                F.Procesa_Funcion("(FUN-CARGA-CONF=M-ART)")
             End Using
             Using F As FR_MANT = ScreensTests.Abre("M-ART")
                 Assert.Equal("Referencia", F.Controls.Find("LBLL_CODART", True).Single().Text)
@@ -156,6 +177,25 @@ Public Class PantallasTests
             Comun_Publico.DiseñoFrm.Close()
             Comun_Publico.Glo_Diseño = False
         End Try
+    End Sub
+
+    ' U-CONFIG's COPIARPANT (FUN-COPIARPANT) copies a shipped screen under a new name, its rows in every
+    ' table of the screens (Graba by the keys of CONFIG's FIC): the copy opens with the same fields. The
+    ' message boxes are only closed (Mensajes_Del_Programa), as a Yes to "¿Desea reintentar?" would repeat
+    ' a failed statement for ever.
+    <Fact>
+    Public Sub Copiar_Pantalla_Copia_Una_Pantalla_Con_Sus_Campos()
+        Using F As FR_MANT = ScreensTests.Abre("U-CONFIG"), Avisos As New Mensajes_Del_Programa,
+              Respuestas As New Respuestas_Al_Programa("PANTALLA INICIAL:", "M-ART", "FICHERO INICIAL:", "ART", "PANTALLA FINAL:", "M-ARTCOPIA",
+                                                       "FICHERO FINAL:", "ART", "1.-", "", "2.-", "", "3.-", "")
+            Reloj.Stop()
+            F.Procesa_Acciones(F.Boton("COPIARPANT").Acc)
+        End Using
+        Dim Campos = Function(P As FR_MANT) String.Join(",", CType(GetType(FR_MANT).GetField("MTxt", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(P), MiTextbox()).Where(Function(T) T IsNot Nothing).Select(Function(T) T.Nombre))
+        Using Copia As FR_MANT = ScreensTests.Abre("M-ARTCOPIA"), Original As FR_MANT = ScreensTests.Abre("M-ART")
+            Assert.Contains("CODART", Campos(Original))
+            Assert.Equal(Campos(Original), Campos(Copia))
+        End Using
     End Sub
 
     ' The SQL console from the technician's console (its ISQL button): a SELECT fills the grid; a DELETE
