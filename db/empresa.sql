@@ -8669,6 +8669,16 @@ CREATE TABLE Z14 (
   PRIMARY KEY (POLZ14, LINZ14)
 );
 
+-- Columns the collection and document jobs of issue 19 read and write: the receipts' notice (AVICAR)
+-- and pending amount loaded for confirmation (IRECO1, IREPA1), the invoices' CAM that the loading of
+-- collections and payments carries over (FR_MANT.63.vb).
+ALTER TABLE CAR ADD AVICAR TEXT;
+ALTER TABLE CPR ADD SGACPR CHAR(1) DEFAULT 'N';
+ALTER TABLE CFC ADD CAMCFC DECIMAL(19,6);
+ALTER TABLE CFP ADD CAMCFP DECIMAL(19,6);
+ALTER TABLE CO1 ADD IRECO1 DECIMAL(19,6);
+ALTER TABLE PA1 ADD IREPA1 DECIMAL(19,6);
+
 -- The update triggers of the quote and order lines, which the database check switches on by name
 -- (Version8.vb, ALTER TABLE ... ENABLE TRIGGER). What they did in the company template is not in the
 -- program; the pending quantities of the order lines are recounted by Recalcula_PSC_PSP. They change

@@ -137,6 +137,145 @@ Partial Public Class FR_MANT
                 ReDim Preserve LCampos(5)
                 Carga_Co1_Pa1(If(Funcion = "HAZ-COBROS=", "E", "R"), Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)))
 
+            '   FUN-UNIONRECIB=S|TIPCAS|ASICAS|ANT|0|1|1|FAC|0|5|1|E|IMPORTE|FECHA   Une el importe
+            '   pendiente del recibo inicial al final (S: automático); el asiento, si lo hay, en TIPCAS|ASICAS
+            Case "UNIONRECIB="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(14)
+                Union_Recibos(LCampos(1) = "S", LCampos(2), LCampos(3), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)), Cadena(LCampos(7)),
+                              Cadena(LCampos(8)), Cadena(LCampos(9)), Cadena(LCampos(10)), Cadena(LCampos(11)), Cadena(LCampos(12)), Valor(LCampos(13)), Cadena(LCampos(14)))
+
+            '   FUN-COMPENSANT=FAC|0|5|1|FECHA|HASTAFECHA   Compensa con la factura de proveedor los
+            '   anticipos pagados al proveedor hasta esa fecha
+            Case "COMPENSANT="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(6)
+                Compensa_Anticipos_Pro(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)))
+
+            '   FUN-NEWCAR-TPV=FAC|0|5|CLIENTE|FECHA|FPA|VENCIMIENTO|IMPORTE|COMISION|SUREF   Crea el
+            '   recibo de una factura del TPV (procedimiento PA_NEW_CAR_TPV)
+            Case "NEWCAR-TPV="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(10)
+                Datos.PA_New_Car_Tpv(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)),
+                                     Cadena(LCampos(6)), Cadena(LCampos(7)), Cadena(LCampos(8)), Cadena(LCampos(9)), Cadena(LCampos(10)))
+
+            '   FUN-CAMBALBC01=FECHA|ALB|0|NUMERO   Pasa de tipo 0 a 1 (o de 1 a 0 las terminadas en 10)
+            '   los albaranes o pedidos de clientes (C) o proveedores (P) pendientes que cumplen los datos.
+            '   FUN-CAMBLALB01=ALB|0|NUMERO|LINEA   Pasa una línea de albarán, factura o pedido de
+            '   cliente a su documento de tipo 1
+            Case "CAMBALBC10=", "CAMBALBC01=", "CAMBPEDC10=", "CAMBPEDC01=", "CAMBALBP10=", "CAMBALBP01=", "CAMBPEDP10=", "CAMBPEDP01=",
+                 "CAMBLFAC01=", "CAMBLALB01=", "CAMBLPED01="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(4)
+                Select Case Funcion
+                    Case "CAMBALBC10=" : Cambia_Tipo_Albaran_Cliente_10(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
+                    Case "CAMBALBC01=" : Cambia_Tipo_Albaran_Cliente_01(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
+                    Case "CAMBPEDC10=" : Cambia_Tipo_Pedido_Cliente_10(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
+                    Case "CAMBPEDC01=" : Cambia_Tipo_Pedido_Cliente_01(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
+                    Case "CAMBALBP10=" : Cambia_Tipo_Albaran_Proveedor_10(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
+                    Case "CAMBALBP01=" : Cambia_Tipo_Albaran_Proveedor_01(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
+                    Case "CAMBPEDP10=" : Cambia_Tipo_Pedido_Proveedor_10(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
+                    Case "CAMBPEDP01=" : Cambia_Tipo_Pedido_Proveedor_01(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
+                    Case "CAMBLFAC01=" : Cambia_Tipo_Linea_Factura_Cliente_01(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
+                    Case "CAMBLALB01=" : Cambia_Tipo_Linea_Albaran_Cliente_01(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
+                    Case "CAMBLPED01=" : Cambia_Tipo_Linea_Pedido_Cliente_01(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
+                End Select
+
+            '   FUN-PROCESAENT=NUMCEN|ENVCPC   Reparte la entrega a cliente entre sus pedidos pendientes
+            '   (sin número, la de la pantalla); lo que sobra va a un albarán
+            Case "PROCESAENT="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(2)
+                Procesa_Entrega(Cadena(LCampos(1)), Cadena(LCampos(2)))
+
+            '   FUN-PROCESAREC=      Reparte la recepción de la pantalla entre los pedidos pendientes
+            '   del proveedor; lo que sobra va a un albarán de proveedor
+            Case "PROCESAREC="
+
+                Procesa_Recepcion()
+
+            '   FUN-GENALBDMED=FECINI|FECFIN|CLIINI|CLIFIN|CCOINI|CCOFIN   Albaranes de las mediciones
+            '   FUN-GENALBCERT=NUMCMED|TEXTO|FECHA   Albarán de la medición (certificación) de un contrato
+            '   FUN-GENALB-DHO=FECINI|FECFIN|CLIINI|CLIFIN|CCOINI|CCOFIN|FASINI|FASFIN|DIEINI|DIEFIN|PERINI|PERFIN
+            '   Albaranes de las horas (DHO)
+            '   FUN-GENALB-DFP=FECINI|FECFIN|CLIINI|CLIFIN|CCOINI|CCOFIN|FASINI|FASFIN   Albaranes de las
+            '   facturas de proveedor de los centros de coste
+            '   FUN-GENALBPART=FECINI|FECFIN|CLIINI|CLIFIN   Albaranes de los partes de trabajo
+            '   FUN-GENCFAFANI=CROTAL   Factura de compra del animal
+            '   FUN-GENCFAPART=FECINI|FECFIN   Facturas de compra de los partes de trabajo
+            '   FUN-GENCFPVELL=FECINI|FECFIN|FECFRA|CLIINI|CLIFIN|MAQINI|MAQFIN   Facturas de proveedor
+            '   de las comisiones de las máquinas
+            Case "GENALBDMED=", "GENALBCERT=", "GENALB-DHO=", "GENALB-DFP=", "GENALBPART=", "GENCFAFANI=", "GENCFAPART=", "GENCFPVELL="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(12)
+                For LLinea = 1 To 12
+                    LCampos(LLinea) = Cadena(LCampos(LLinea))
+                Next
+                Select Case Funcion
+                    Case "GENALBDMED=" : Genera_Albaran_Desde_Dmed(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6))
+                    Case "GENALBCERT=" : Genera_Albaran_Desde_Dmed_Certificacion(LCampos(1), LCampos(2), LCampos(3))
+                    Case "GENALB-DHO=" : Genera_Albaran_Desde_Dho(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(7), LCampos(8), LCampos(9), LCampos(10), LCampos(11), LCampos(12))
+                    Case "GENALB-DFP=" : Genera_Albaran_Desde_Dfp(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(7), LCampos(8))
+                    Case "GENALBPART=" : Genera_Albaran_Desde_Parte_Trabajo(LCampos(1), LCampos(2), LCampos(3), LCampos(4))
+                    Case "GENCFAFANI=" : Genera_Cfa_Fani(LCampos(1))
+                    Case "GENCFAPART=" : Genera_Cfa_Desde_Parte_Trabajo(LCampos(1), LCampos(2))
+                    Case "GENCFPVELL=" : Genera_Cfp_Velleza(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(7))
+                End Select
+
+            '   FUN-GRABAR-CA1=      Graba como asientos los apuntes rápidos (CA1) del usuario
+            '   FUN-COPIARASIE=TIPFIN|ASIFIN|FECHA|DIARIO|TIPINI|ASIINI|EMPRESA   Copia las líneas de un
+            '   asiento en el de la pantalla
+            '   FUN-DOCESCANEA=      Carga en el texto DOCUMENTO el documento escaneado (.TXT) que se elija
+            Case "GRABAR-CA1="
+
+                Grabar_CA1()
+
+            Case "COPIARASIE="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(7)
+                Copiar_Asiento(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)), Cadena(LCampos(7)))
+
+            Case "DOCESCANEA="
+
+                Carga_Documento_Escaneado()
+
+            '   FUN-MUESTRAMES=AÑO|CODIGO|ART|SUFIJO   Muestra las cifras de cada mes del año del
+            '   artículo (ART), cliente (CLI) o proveedor (PRO)
+            '   FUN-TARIFACLIS=CLIINI|CLIFIN|ARTINI|ARTFIN|DATOS|FECHA|VIGENCIA|EXCEL|FAMINI|FAMFIN|TARART|
+            '   SUBINI|SUBFIN|ABREEXCEL|FICHERO|FORMATO|PDF   Tarifa de precios de los clientes. Devuelve el
+            '   fichero de Excel
+            '   FUN-GARANTICDC=CLIENTE|S   Muestra las garantías en vigor del cliente (S: avisa si no hay)
+            Case "MUESTRAMES="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(4)
+                Muestra_Meses(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
+
+            Case "TARIFACLIS="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(17)
+                For LLinea = 1 To 17
+                    LCampos(LLinea) = Cadena(LCampos(LLinea))
+                Next
+                Listado_Tarifa_Clientes(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(7), LCampos(8), LCampos(9), LCampos(10),
+                                        LCampos(11), LCampos(12), LCampos(13), LCampos(14), LCampos(15), LCampos(16), LCampos(17))
+                LFuncion = LCampos(15)
+
+            Case "GARANTICDC="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(2)
+                Garantias_Cdc(Cadena(LCampos(1)), LCampos(2) = "S")
+
             '   FUN-FICHAR-CLU=      Ficha la entrada o la salida del usuario (en el registro CTR,
             '   FICHAJE: ENTRADA o SALIDA, alternas en el día). Una vez por pantalla: el texto FICHADO
             '   guarda el fichaje hecho. Devuelve ENTRADA o SALIDA
