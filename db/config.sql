@@ -727,7 +727,11 @@ INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT,
 
 -- M-CO1: collections pending confirmation. ACUMULA holds the SQL condition on the receipts (CAR) to
 -- collect; COBROS loads the pending ones into the user's CO1 rows (FUN-HAZ-COBROS), listed in grid CO1.
-INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES ('CO1', 'Cobros pendientes de confirmar', 'USUCO1,CODCO1');
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
+('CO1', 'Cobros pendientes de confirmar', 'USUCO1,CODCO1'),
+('PA1', 'Pagos pendientes de confirmar', 'USUPA1,CODPA1'),
+('CPR', 'Recibos de proveedores', 'DOCCPR,TIPCPR,CDPCPR,NRCCPR'),
+('PAG', 'Pagos', 'DOCPAG,TIPPAG,CDPPAG,NRCPAG,ORDPAG');
 INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES ('M-CO1', 'Cobros pendientes', 1000, 700, 0, 'U', 'N', '1');
 INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
 ('M-CO1', 'L_ACUMULA', 1, 20, 20, 150, 25, 'Recibos a cobrar', 'S');

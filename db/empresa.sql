@@ -8669,15 +8669,37 @@ CREATE TABLE Z14 (
   PRIMARY KEY (POLZ14, LINZ14)
 );
 
--- Columns the collection and document jobs of issue 19 read and write: the receipts' notice (AVICAR)
--- and pending amount loaded for confirmation (IRECO1, IREPA1), the invoices' CAM that the loading of
--- collections and payments carries over (FR_MANT.63.vb).
+-- Columns the collection and document jobs of issue 19 read and write: the receipts' notice (AVICAR),
+-- agent and links (CPR), the pending amount loaded for confirmation (IRECO1, IREPA1), the invoices'
+-- CAM that the loading of collections and payments carries over (FR_MANT.63.vb); document numbers are
+-- whole numbers, as in CAR.
 ALTER TABLE CAR ADD AVICAR TEXT;
-ALTER TABLE CPR ADD SGACPR CHAR(1) DEFAULT 'N';
+ALTER TABLE CPR ADD SGACPR CHAR(1) DEFAULT 'N', ADD AGECPR INT, ADD VA0CPR CHAR(3), ADD VA1CPR CHAR(1), ADD VA3CPR DECIMAL(19,6), MODIFY VA2CPR DECIMAL(19,6), MODIFY CDPCPR INT;
 ALTER TABLE CFC ADD CAMCFC DECIMAL(19,6);
 ALTER TABLE CFP ADD CAMCFP DECIMAL(19,6);
 ALTER TABLE CO1 ADD IRECO1 DECIMAL(19,6);
 ALTER TABLE PA1 ADD IREPA1 DECIMAL(19,6);
+-- The movements of a receipt (COB, PAG) as Union_Recibos writes them (FR_MANT.83.vb), with the
+-- accounting entry they belong to (TIPA, ASIA).
+ALTER TABLE COB ADD TIPACOB CHAR(1), ADD ASIACOB INT;
+ALTER TABLE PAG MODIFY CDPPAG INT, ADD FECPAG DATETIME, ADD IMPPAG DECIMAL(19,6), ADD OPEPAG VARCHAR(2), ADD AGEPAG INT, ADD OBSPAG VARCHAR(100),
+  ADD HOYPAG DATETIME, ADD TIPAPAG CHAR(1), ADD ASIAPAG INT;
+-- The insert triggers of the movements (TR_COB_INS, TR_PAG_INS, FR_INICIO.103.vb) carry each one to its
+-- receipt: an ordinary one is paid (PAG), a merge (UN) changes the amount (IMP), 34 and 35 are expenses
+-- (GAS, SGA S or N), 33 a return (EST D); 31 changes nothing.
+DELIMITER //
+CREATE TRIGGER TR_COB_INS AFTER INSERT ON COB FOR EACH ROW
+  UPDATE CAR R SET R.PAGCAR = IFNULL(R.PAGCAR, 0) + IF(IFNULL(NEW.OPECOB, '00') IN ('UN', '31', '34', '35'), 0, NEW.IMPCOB),
+    R.IMPCAR = IFNULL(R.IMPCAR, 0) + IF(NEW.OPECOB = 'UN', NEW.IMPCOB, 0),
+    R.GASCAR = IFNULL(R.GASCAR, 0) + IF(NEW.OPECOB IN ('34', '35'), NEW.IMPCOB, 0),
+    R.SGACAR = CASE NEW.OPECOB WHEN '34' THEN 'S' WHEN '35' THEN 'N' ELSE R.SGACAR END,
+    R.ESTCAR = IF(NEW.OPECOB = '33', 'D', R.ESTCAR), R.MODCAR = 'S'
+  WHERE R.DOCCAR = NEW.DOCCOB AND R.TIPCAR = NEW.TIPCOB AND R.CDCCAR = NEW.CDCCOB AND R.NRCCAR = NEW.NRCCOB//
+CREATE TRIGGER TR_PAG_INS AFTER INSERT ON PAG FOR EACH ROW
+  UPDATE CPR R SET R.PAGCPR = IFNULL(R.PAGCPR, 0) + IF(IFNULL(NEW.OPEPAG, '00') IN ('UN', '31', '34', '35'), 0, NEW.IMPPAG),
+    R.IMPCPR = IFNULL(R.IMPCPR, 0) + IF(NEW.OPEPAG = 'UN', NEW.IMPPAG, 0)
+  WHERE R.DOCCPR = NEW.DOCPAG AND R.TIPCPR = NEW.TIPPAG AND R.CDPCPR = NEW.CDPPAG AND R.NRCCPR = NEW.NRCPAG//
+DELIMITER ;
 
 -- The update triggers of the quote and order lines, which the database check switches on by name
 -- (Version8.vb, ALTER TABLE ... ENABLE TRIGGER). What they did in the company template is not in the
@@ -8868,8 +8890,7 @@ BEGIN
 END//
 
 -- A collection (COB) of receipt NRC of a document, marked OBSCOB 'COBRO' (the caller writes its
--- observations over that). An ordinary collection raises what is paid on the receipt, as the
--- program's collection trigger does; UN, 31, 34 and 35 are the operations that don't.
+-- observations over that); the collection trigger TR_COB_INS carries it to the receipt.
 CREATE PROCEDURE PA_NEW_COB(IN DOC VARCHAR(3), IN TIP VARCHAR(1), IN CDC INT, IN NRC INT, IN CLI INT, IN FEC DATETIME, IN CAJ INT,
                             IN HOR DECIMAL(19,6), IN OPE VARCHAR(2), IN IMP DECIMAL(19,6), IN BDE VARCHAR(15), IN AGE INT,
                             IN USU VARCHAR(10), IN FPA INT, IN FEV DATETIME)
@@ -8879,10 +8900,6 @@ BEGIN
     SELECT DOC, TIP, CDC, NRC, IFNULL(MAX(C.ORDCOB), 0) + 1, CLI, FEC, CAST(CAST(NOW() AS DATE) AS DATETIME), CAJ, HOR, OPE, IMP, BDE,
            AGE, USU, FPA, FEV, 'X', 0, '', 'COBRO'
     FROM COB C WHERE C.DOCCOB = DOC AND C.TIPCOB = TIP AND C.CDCCOB = CDC AND C.NRCCOB = NRC;
-  IF IFNULL(OPE, '00') NOT IN ('UN', '31', '34', '35') THEN
-    UPDATE CAR R SET R.PAGCAR = IFNULL(R.PAGCAR, 0) + IMP
-      WHERE R.DOCCAR = DOC AND R.TIPCAR = TIP AND R.CDCCAR = CDC AND R.NRCCAR = NRC;
-  END IF;
 END//
 
 -- The position of a runner in his category (CATM_CLA) in a march: 1 the first of his category to arrive.
