@@ -731,7 +731,11 @@ INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 ('CO1', 'Cobros pendientes de confirmar', 'USUCO1,CODCO1'),
 ('PA1', 'Pagos pendientes de confirmar', 'USUPA1,CODPA1'),
 ('CPR', 'Recibos de proveedores', 'DOCCPR,TIPCPR,CDPCPR,NRCCPR'),
-('PAG', 'Pagos', 'DOCPAG,TIPPAG,CDPPAG,NRCPAG,ORDPAG');
+('PAG', 'Pagos', 'DOCPAG,TIPPAG,CDPPAG,NRCPAG,ORDPAG'),
+('CAP', 'Albaranes de proveedores', 'DOCCAP,TIPCAP,NUMCAP'),
+('DAP', 'Líneas de albaranes de proveedores', 'DOCDAP,TIPDAP,CDPDAP,LINDAP'),
+('CFP', 'Facturas de proveedores', 'DOCCFP,TIPCFP,NUMCFP'),
+('DFP', 'Líneas de facturas de proveedores', 'DOCDFP,TIPDFP,CDPDFP,LINDFP');
 INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES ('M-CO1', 'Cobros pendientes', 1000, 700, 0, 'U', 'N', '1');
 INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
 ('M-CO1', 'L_ACUMULA', 1, 20, 20, 150, 25, 'Recibos a cobrar', 'S');
