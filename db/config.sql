@@ -735,7 +735,13 @@ INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 ('CAP', 'Albaranes de proveedores', 'DOCCAP,TIPCAP,NUMCAP'),
 ('DAP', 'Líneas de albaranes de proveedores', 'DOCDAP,TIPDAP,CDPDAP,LINDAP'),
 ('CFP', 'Facturas de proveedores', 'DOCCFP,TIPCFP,NUMCFP'),
-('DFP', 'Líneas de facturas de proveedores', 'DOCDFP,TIPDFP,CDPDFP,LINDFP');
+('DFP', 'Líneas de facturas de proveedores', 'DOCDFP,TIPDFP,CDPDFP,LINDFP'),
+('DIE', 'Direcciones de entrega', 'CLIDIE,CODDIE'),
+('CMED', 'Mediciones', 'NUMCMED'),
+('DHO', 'Horas', 'CHODHO,LINDHO'),
+('CFA', 'Partes de fabricación', 'DOCCFA,TIPCFA,NUMCFA'),
+('DF1', 'Artículos fabricados', 'DOCDF1,TIPDF1,CFADF1,LINDF1'),
+('DF2', 'Artículos consumidos', 'DOCDF2,TIPDF2,CFADF2,LINDF2');
 INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES ('M-CO1', 'Cobros pendientes', 1000, 700, 0, 'U', 'N', '1');
 INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
 ('M-CO1', 'L_ACUMULA', 1, 20, 20, 150, 25, 'Recibos a cobrar', 'S');

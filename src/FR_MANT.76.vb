@@ -131,7 +131,7 @@ Partial Public Class FR_MANT
 
 
                         dr2("LINDAC") = Cuantos
-                        CODART = Cadena(drDfp("CODDFP"))
+                        CODART = Comun_Publico.Cadena(drDfp("CODDFP"))
                         If CODART = "" Then CODART = "-"
                         dr2("CODDAC") = CODART
                         dr2("KOUDAC") = drDfp("KOUDFP")
@@ -201,7 +201,7 @@ Partial Public Class FR_MANT
                                             CDbl(drDfp("FAMART")), drDfp("PV1ART"), drDfp("PV2ART"), _
                                             drDfp("PV3ART"), drDfp("PV4ART"), drDfp("PV5ART"), drDfp("PV6ART"), _
                                             drDfp("IVAART"), drDfp("UNCART"), drDfp("DT1ART"), drDfp("TARCLI"), drDfp("TTACLI"), PREDAC, DT1DAC, DT2DAC, DT3DAC, _
-                                             BaseImp, TIVA, "", Cadena(drDfp("IOFART")), Cadena(drDfp("FOFART")), 1, IdPantalla, _
+                                             BaseImp, TIVA, "", Comun_Publico.Cadena(drDfp("IOFART")), Comun_Publico.Cadena(drDfp("FOFART")), 1, IdPantalla, _
                                       False, 0.0, "", dr2("ALMDAC"))
                             End If
                         End If
@@ -222,7 +222,7 @@ Partial Public Class FR_MANT
                     'Si el Cliente tiene avisos que lo emita
                     CADENA = Datos.Sql_Sel_Dr("SELECT AVICLI FROM CLI WHERE CODCLI = " & dr("CLICAC"), Cnn)
                     If Not Nada(CADENA) Then
-                        CADENA = Cadena("Cliente " & DR1("CLICCO") & " - " & DR1("NOMCLI") & Chr(13) + Chr(10) & CADENA)
+                        CADENA = Comun_Publico.Cadena("Cliente " & DR1("CLICCO") & " - " & DR1("NOMCLI") & Chr(13) + Chr(10) & CADENA)
                         MsgBox(CADENA, vbInformation)
 
                     End If
