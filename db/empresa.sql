@@ -459,6 +459,7 @@ CREATE TABLE ART (
   LC5ART DECIMAL(19,6),
   LINART INT,
   UFVART VARCHAR(50),
+  LOTFABART VARCHAR(20) DEFAULT '',
   PRIMARY KEY (CODART)
 );
 
@@ -720,8 +721,8 @@ CREATE TABLE CLI (
   CCBCLI CHAR(10),
   CGOCLI VARCHAR(25),
   CLACLI INT,
-  CO1CLI DECIMAL(19,6),
-  CO2CLI CHAR(10),
+  CO1CLI INT,
+  CO2CLI INT,
   CO3CLI CHAR(10),
   CO4CLI CHAR(10),
   COMCLI DECIMAL(19,6),
@@ -1058,9 +1059,10 @@ CREATE TABLE CAC (
 );
 
 -- Main (Comun_Publico.2.vb) takes a missing CAC_RESTRICCIONES as switched-off database checks; this is
--- the rule its database check (Version8.2.vb) puts on the delivery notes.
+-- the rule its database check (Version8.2.vb) puts on the delivery notes, less agent and address above
+-- 0: the customer that the scale collections make (Crea_Cli) has neither, and its tickets take them.
 ALTER TABLE CAC ADD CONSTRAINT CAC_RESTRICCIONES CHECK (SUBSTRING(DOCCAC,1,2) IN ('AL','TI') AND TIPCAC > ''
-  AND NUMCAC > 0 AND NUMCAC < 9999999 AND CLICAC > 0 AND DIECAC > 0 AND FPACAC > 0 AND AGECAC > 0 AND ESTCAC NOT IN ('', ' '));
+  AND NUMCAC > 0 AND NUMCAC < 9999999 AND CLICAC > 0 AND FPACAC > 0 AND ESTCAC NOT IN ('', ' '));
 
 CREATE TABLE CFC (
   DOCCFC CHAR(3) NOT NULL,
@@ -2760,7 +2762,8 @@ CREATE TABLE DAP (
   TIPDAP CHAR(1),
   TOTDAP DECIMAL(19,6) NOT NULL DEFAULT 0,
   UNIDAP DECIMAL(19,6) NOT NULL DEFAULT 1,
-  UPCDAP DECIMAL(19,6)
+  UPCDAP DECIMAL(19,6),
+  CA1DAP DECIMAL(19,6) DEFAULT 0
 );
 
 CREATE TABLE DASC (
@@ -3738,7 +3741,7 @@ CREATE TABLE MAE (
   AGRMAE CHAR(3),
   BLQMAE CHAR(1),
   NOMVMAE VARCHAR(50),
-  CLVMAE CHAR(2) NOT NULL,
+  CLVMAE CHAR(10) NOT NULL,
   PRIMARY KEY (CLVMAE)
 );
 
@@ -4332,6 +4335,7 @@ CREATE TABLE CFA (
   ORICFA DECIMAL(19,6),
   PROCFA INT,
   TIPCFA CHAR(1) NOT NULL,
+  SECCFA VARCHAR(20) DEFAULT '',
   PRIMARY KEY (NUMCFA, TIPCFA, DOCCFA)
 );
 
@@ -4350,6 +4354,9 @@ CREATE TABLE CFGTRA (
   GRACFGTRA CHAR(1),
   AORCFGTRA TEXT,
   ADECFGTRA TEXT,
+  TIPCFGTRA CHAR(1),
+  INICFGTRA TEXT,
+  OBSCFGTRA TEXT,
   PRIMARY KEY (CODCFGTRA)
 );
 
@@ -4525,7 +4532,9 @@ CREATE TABLE DES (
   DIZDES DECIMAL(19,6),
   IMPDES DECIMAL(19,6),
   MATDES CHAR(12),
-  OBSDES TEXT
+  OBSDES TEXT,
+  LINDES INT NOT NULL DEFAULT 0,
+  HCANDES DECIMAL(19,6)
 );
 
 CREATE TABLE DF1 (
@@ -4916,7 +4925,7 @@ CREATE TABLE DRR (
 
 CREATE TABLE ETX (
   CODETX DECIMAL(19,6) NOT NULL,
-  ARTETX VARCHAR(50),
+  ARTETX VARCHAR(15),
   DESETX CHAR(65),
   TXTETX CHAR(50),
   FECETX DATETIME,
@@ -4952,6 +4961,10 @@ CREATE TABLE ETX (
   NBUETX INT,
   PRIMARY KEY (CODETX, USUETX)
 );
+
+-- The adverts the customer's screen of the PC scale (U-BALPC) turns: the articles with a picture to
+-- show (ISNART), for SEGUNDOS each.
+CREATE VIEW VI_BALPC AS SELECT CODART, DESART, DTECART, ISNART, IMAART, '' AS OFERTAS, 5 AS SEGUNDOS FROM ART WHERE ISNART = 'S';
 
 CREATE TABLE ETXTC (
   CODETXTC INT NOT NULL,
@@ -5593,6 +5606,7 @@ CREATE TABLE CPO (
   NOMCPO VARCHAR(50),
   PRIMARY KEY (CODCPO)
 );
+INSERT INTO CPO (CODCPO, NOMCPO, PROCPO) VALUES ('03', 'ALICANTE', 'ALICANTE'), ('12', 'CASTELLON', 'CASTELLON'), ('46', 'VALENCIA', 'VALENCIA');
 
 CREATE TABLE ENT (
   CODENT INT
@@ -8729,10 +8743,6 @@ CREATE TRIGGER IF NOT EXISTS TR_COB_INS AFTER INSERT ON COB FOR EACH ROW
     R.SGACAR = CASE NEW.OPECOB WHEN '34' THEN 'S' WHEN '35' THEN 'N' ELSE R.SGACAR END,
     R.ESTCAR = IF(NEW.OPECOB = '33', 'D', R.ESTCAR), R.MODCAR = 'S'
   WHERE R.DOCCAR = NEW.DOCCOB AND R.TIPCAR = NEW.TIPCOB AND R.CDCCAR = NEW.CDCCOB AND R.NRCCAR = NEW.NRCCOB//
-CREATE TRIGGER IF NOT EXISTS TR_PAG_INS AFTER INSERT ON PAG FOR EACH ROW
-  UPDATE CPR R SET R.PAGCPR = IFNULL(R.PAGCPR, 0) + IF(IFNULL(NEW.OPEPAG, '00') IN ('UN', '31', '34', '35'), 0, NEW.IMPPAG),
-    R.IMPCPR = IFNULL(R.IMPCPR, 0) + IF(NEW.OPEPAG = 'UN', NEW.IMPPAG, 0)
-  WHERE R.DOCCPR = NEW.DOCPAG AND R.TIPCPR = NEW.TIPPAG AND R.CDPCPR = NEW.CDPPAG AND R.NRCCPR = NEW.NRCPAG//
 DELIMITER ;
 
 -- The update triggers of the quote and order lines, which the database check switches on by name
@@ -8786,6 +8796,9 @@ INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 ('XTODOS', 'DEC', 'Decimales de los precios', '2', 'GEN'),
 ('XTODOS', 'BRALETRO-AME', 'Nivel de personalizaciones aplicadas', '1000', 'GEN'),
 ('XTODOS', 'TPVTACDOC', 'Documento del TPV', 'TIC', 'TPV');
+
+-- The cost the scale collections give each line (UPCDAC from ART's <TIPOCOS>ART).
+INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'TIPOCOS', 'Coste de las líneas (UPC: último precio de compra)', 'UPC', 'ART');
 
 -- Counters (ACU): DRNACU 2 numbers the customer delivery notes and tickets (CAC).
 INSERT INTO ACU (DRNACU, DESACU, NUMACU) VALUES
@@ -8851,6 +8864,31 @@ INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 ('XTODOS', 'FOTOSSERV', 'Servidor IMAP de las fotos (servidor:puerto)', '127.0.0.1:1143', 'GEN'),
 ('XTODOS', 'FOTOSCTA', 'Cuenta de correo de las fotos', 'fotos', 'GEN'),
 ('XTODOS', 'FOTOSCLA', 'Clave de la cuenta de correo de las fotos', 'clave', 'GEN');
+
+-- The store number of the transfers (Procesa_Traspaso, FR_MANT.45.vb); 0: the central office.
+INSERT IGNORE INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'TIE', 'Número de tienda', '0', 'GEN');
+
+-- A transfer (FUN-PROCESATRA=CLI-PRO|condición): customers that are suppliers too, copied from CLI to
+-- PRO of the same company (no source or target database: the company's own).
+INSERT INTO CFGTRA (CODCFGTRA, DESCFGTRA, EN1CFGTRA, EN2CFGTRA, EN3CFGTRA, SA1CFGTRA, SA2CFGTRA, SA3CFGTRA, GRACFGTRA) VALUES
+('CLI-PRO', 'Clientes --------> proveedores', '', 'CLI', 'CODCLI,NOMCLI,RZSCLI,CIFCLI,DIRCLI,POBCLI,CPOCLI,PROCLI,TELCLI,FPACLI',
+  '', 'PRO', 'CODPRO,NOMPRO,RZSPRO,CIFPRO,DIRPRO,POBPRO,CPOPRO,PROPRO,TELPRO,FPAPRO', 'S');
+
+-- Production orders: their document (FABTIPORD) and counter (ACU 96), the warehouse they take from
+-- (CFAALMORI: the default one, WAL), the order of their steps (ORDWDF4); a recipe: orange juice
+-- made from 2 kg of oranges a bottle.
+INSERT IGNORE INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
+('XTODOS', 'FABTIPORD', 'Documento de las órdenes de fabricación', 'FAB', 'FAB'),
+('XTODOS', 'CFAALMORI', 'Almacén origen de las órdenes de fabricación', '!P-WAL', 'FAB'),
+('XTODOS', 'ORDWDF4', 'Orden de los pasos de fabricación por cambiar', 'CFADF4, LINDF4', 'FAB');
+INSERT IGNORE INTO ACU (DRNACU, DESACU, NUMACU) VALUES (96, 'ORDENES DE FABRICACION', 0);
+INSERT INTO CES (ARTCES, CLICES, TIPCES, OBSCES) VALUES ('0004', 0, '0', 'Zumo recién exprimido');
+INSERT INTO DES (ARTDES, CLIDES, TIPDES, LINDES, MATDES, DESDES, CANDES) VALUES ('0004', 0, '0', 1, '0002', 'NARANJA VALENCIA KG', 2);
+-- The hand-held terminal's transfer program is ptcomm3 (CAPTIP 1; stubs/PtComm3); ST0, the stock
+-- warning that its imports of lines hold off while they run.
+INSERT IGNORE INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
+('XTODOS', 'CAPTIP', 'Programa del terminal portátil (1: ptcomm3)', '1', 'HARDW'),
+('XTODOS', 'ST0', 'Aviso de existencias a cero', 'N', 'STO');
 
 -- ---------------------------------------------------------------------------------------------------
 -- Stored procedures that module Datos calls by name (Datos.6.vb) and the functions the program's SQL

@@ -276,6 +276,103 @@ Partial Public Class FR_MANT
                 ReDim Preserve LCampos(2)
                 Garantias_Cdc(Cadena(LCampos(1)), LCampos(2) = "S")
 
+            '   FUN-GENORD-ESC=0004|0|0   Genera una orden de fabricación del artículo (con el escandallo
+            '   del cliente y tipo); pide la cantidad a fabricar
+            Case "GENORD-ESC="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(3)
+                Genera_Ordenes_Segun_Escandallo(Cadena(LCampos(1)), Valor(LCampos(2)), Cadena(LCampos(3)))
+
+            '   FUN-GENORD-CPC=FECINI|FECFIN|CLIINI|CLIFIN|DIEINI|DIEFIN|ARTINI|ARTFIN|PRICLI|FAMINI|FAMFIN|
+            '   FEEINI|FEEFIN|AGEINI|AGEFIN|TIPCLIINI|TIPCLIFIN|NUMINI|NUMFIN   Genera las órdenes de
+            '   fabricación de los artículos de los pedidos de clientes pendientes
+            Case "GENORD-CPC="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(19)
+                Genera_Ordenes_Segun_Cpc(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)), Cadena(LCampos(7)), Cadena(LCampos(8)), Cadena(LCampos(9)), Cadena(LCampos(10)), Cadena(LCampos(11)), Cadena(LCampos(12)), Cadena(LCampos(13)), Cadena(LCampos(14)), Cadena(LCampos(15)), Cadena(LCampos(16)), Cadena(LCampos(17)), Cadena(LCampos(18)), Cadena(LCampos(19)))
+
+            '   FUN-NECESIDFAB=ARTINI|ARTFIN|FAMINI|FAMFIN|MATINI|MATFIN   Calcula las necesidades de
+            '   fabricación del usuario (NECFAB): lo que está bajo mínimos y tiene escandallo
+            Case "NECESIDFAB="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(6)
+                Comprueba_Fabricacion_Necesidad(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)))
+
+            '   FUN-GENORD-NEC=   Genera las órdenes de fabricación de las necesidades del usuario (NECFAB)
+            Case "GENORD-NEC="
+
+                Genera_Ordenes_Segun_NecFab()
+
+            '   FUN-FAB-EXISTE=FECINI|FECFIN|CLIINI|CLIFIN|DIEINI|DIEFIN|ARTINI|ARTFIN|PRICLI|FAMINI|FAMFIN|
+            '   FEEINI|FEEFIN|AGEINI|AGEFIN|TIPCLIINI|TIPCLIFIN|N|NUMINI|NUMFIN   Elige las líneas de pedido
+            '   que se pueden fabricar con las existencias (WCFADPC, WCFAMAT); con N, todas
+            Case "FAB-EXISTE="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(20)
+                Comprueba_Fabricacion_Cpc_Existencias(New DataSet, New DataSet, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)), Cadena(LCampos(7)), Cadena(LCampos(8)), Cadena(LCampos(9)), Cadena(LCampos(10)), Cadena(LCampos(11)), Cadena(LCampos(12)), Cadena(LCampos(13)), Cadena(LCampos(14)), Cadena(LCampos(15)), Cadena(LCampos(16)), Cadena(LCampos(17)), Cadena(LCampos(18)), Cadena(LCampos(19)), Cadena(LCampos(20)))
+
+            '   FUN-FAB-MATERI=   Recalcula los materiales (WCFAMAT) de las líneas de pedido elegidas
+            Case "FAB-MATERI="
+
+                Comprueba_WCFADPC_WCFAMAT()
+
+            '   FUN-GENORD-WCF=   Genera las órdenes de fabricación de las líneas de pedido elegidas (WCFADPC)
+            Case "GENORD-WCF="
+
+                Genera_Ordenes_Segun_WCfaDpc()
+
+            '   FUN-CARGA-WDF4=ARTINI|ARTFIN|PASO|OBSERVACIONES|USUARIO   Carga los pasos en curso de las
+            '   órdenes para cambiarlos (WDF4)
+            Case "CARGA-WDF4="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(5)
+                Carga_Wdf4(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)))
+
+            '   FUN-GRABA-WDF4=!USUARIO   Cierra los pasos elegidos y empieza los siguientes (XXX: orden terminada)
+            Case "GRABA-WDF4="
+
+                Graba_Wdf4(Traduce_Campos(Parametros, False))
+
+            '   FUN-DESPIECE--=FAB|0|@NUMCFA|1|TIPO   Calcula lo obtenido (DF1) del despiece de lo consumido (DF2)
+            Case "DESPIECE--="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(5)
+                DF2_DF1_Carga_Despiece(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), IdPantalla)
+
+            '   FUN-RECALC-DF2=01/01/2024|31/01/2024   Rehace con los escandallos los consumos de las órdenes de esas fechas
+            Case "RECALC-DF2="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(2)
+                Recalcula_Df2(Cadena(LCampos(1)), Cadena(LCampos(2)))
+
+            '   FUN-IMPRIMEEAN=ETIQUETA.TXT   Imprime con esa plantilla las etiquetas que el usuario
+            '   tiene preparadas en ETX, cada una con los datos de su artículo
+            Case "IMPRIMEEAN="
+
+                ' Etiquetadora lee también el idioma, el formato (TXT1) y el cliente de cada etiqueta.
+                Ds_Comun = Sel_Valores("", "SELECT ETX.*, ART.*, '' AS IDIOMA, '' AS TXT1, 0 AS CLIETI FROM ETX INNER JOIN ART ON ARTETX = CODART WHERE USUETX = @P1 ORDER BY CODETX", Glo_Usu)
+                If Ds_Comun.Tables.Count > 0 Then Etiquetadora(Glo_Path & Traduce_Campos(Parametros, False), "", "", "")
+
+            '   FUN-CODE13PRIN=@EANART|1|2|300|100   Dibuja el código EAN-13 en la imagen 1 de la
+            '   pantalla (ancho de barra, ancho y alto); FUN-CODE128PRI= en código 128
+            Case "CODE13PRIN=", "CODE128PRI="
+
+                LCampos = Get_Campos(Parametros)
+                ReDim Preserve LCampos(5)
+                LCampos(1) = Procesa_Funcion(Cadena(LCampos(1)))
+                If Funcion = "CODE13PRIN=" Then
+                    Code13_Print(Cadena(LCampos(1)), MIma(Valor(LCampos(2))), Valor(LCampos(3)), Valor(LCampos(4)), Valor(LCampos(5)))
+                Else
+                    Code128_Print(Cadena(LCampos(1)), MIma(Valor(LCampos(2))), Valor(LCampos(3)), Valor(LCampos(4)), Valor(LCampos(5)))
+                End If
+
             '   FUN-FICHAR-CLU=      Ficha la entrada o la salida del usuario (en el registro CTR,
             '   FICHAJE: ENTRADA o SALIDA, alternas en el día). Una vez por pantalla: el texto FICHADO
             '   guarda el fichaje hecho. Devuelve ENTRADA o SALIDA
