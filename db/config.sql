@@ -908,5 +908,117 @@ INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS,
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
 ('M-CO1', 'COBROS', 1, 800, 15, 160, 35, 'Cargar recibos', 'Carga los recibos pendientes que cumplen la condición', 'S', '(FUN-HAZ-COBROS=@ACUMULA)(FUN-ACTULISTAS=)'),
 ('M-CO1', 'HER-SAL', 2, 840, 600, 120, 45, 'Salir', 'Volver', 'S', '');
+
+-- U-MENSAJE: a message of the program (TITULO, MENSAJE), as the warranties of a customer (Garantias_Cdc).
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES ('U-MENSAJE', 'Aviso', 800, 600, 0, 'U', 'N', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, ACTTXT) VALUES
+('U-MENSAJE', 'TITULO', 1, 'Título', 20, 20, 740, 30, 200, 'A', '', 'S', 'N'),
+('U-MENSAJE', 'MENSAJE', 2, 'Mensaje', 20, 60, 740, 420, 9999, 'A', '', 'S', 'N');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
+('U-MENSAJE', 'HER-SAL', 1, 640, 500, 120, 45, 'Salir', 'Volver', 'S');
+
+-- M-CLI: sales of each month of a year (ANOEST) of the customer (FUN-MUESTRAMES, from M02).
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT) VALUES
+('M-CLI', 'ANOEST', 2, 20, 'Año de las ventas por meses', 800, 30, 110, 25, 4, 'N', '0', 'S'),
+('M-CLI', 'VENENE', 2, 21, 'Ventas de enero', 800, 65, 110, 25, 12, 'N', '2', 'S'),
+('M-CLI', 'VENFEB', 2, 22, 'Ventas de febrero', 800, 100, 110, 25, 12, 'N', '2', 'S'),
+('M-CLI', 'VENMAR', 2, 23, 'Ventas de marzo', 800, 135, 110, 25, 12, 'N', '2', 'S'),
+('M-CLI', 'VENABR', 2, 24, 'Ventas de abril', 800, 170, 110, 25, 12, 'N', '2', 'S'),
+('M-CLI', 'VENMAY', 2, 25, 'Ventas de mayo', 800, 205, 110, 25, 12, 'N', '2', 'S'),
+('M-CLI', 'VENJUN', 2, 26, 'Ventas de junio', 800, 240, 110, 25, 12, 'N', '2', 'S'),
+('M-CLI', 'VENJUL', 2, 27, 'Ventas de julio', 800, 275, 110, 25, 12, 'N', '2', 'S'),
+('M-CLI', 'VENAGO', 2, 28, 'Ventas de agosto', 800, 310, 110, 25, 12, 'N', '2', 'S'),
+('M-CLI', 'VENSEP', 2, 29, 'Ventas de septiembre', 800, 345, 110, 25, 12, 'N', '2', 'S'),
+('M-CLI', 'VENOCT', 2, 30, 'Ventas de octubre', 800, 380, 110, 25, 12, 'N', '2', 'S'),
+('M-CLI', 'VENNOV', 2, 31, 'Ventas de noviembre', 800, 415, 110, 25, 12, 'N', '2', 'S'),
+('M-CLI', 'VENDIC', 2, 32, 'Ventas de diciembre', 800, 450, 110, 25, 12, 'N', '2', 'S');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL)
+  SELECT 'M-CLI', CONCAT('L_', NOMTXT), 2, ORDTXT, 720, POYTXT, 75, 25, IF(NOMTXT = 'ANOEST', 'Año', SUBSTRING(TXTTXT, 11)), 'S'
+  FROM TXT WHERE FRMTXT = 'M-CLI' AND NOMTXT IN ('ANOEST', 'VENENE', 'VENFEB', 'VENMAR', 'VENABR', 'VENMAY', 'VENJUN', 'VENJUL', 'VENAGO', 'VENSEP', 'VENOCT', 'VENNOV', 'VENDIC');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-CLI', 'MESES', 2, 20, 720, 485, 190, 35, 'Ventas por meses', 'Ventas de cada mes del año', 'S', '(FUN-MUESTRAMES=@ANOEST|@CODCLI|CLI|)');
+
+-- M-CA1: quick journal entries: the user's rows (CA1: date, debit or credit account, amount) become
+-- entries of type TIPO when they balance (FUN-GRABAR-CA1).
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES ('M-CA1', 'Asientos rápidos', 1000, 700, 0, 'U', 'N', '1');
+INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES ('M-CA1', 'L_TIPO', 1, 20, 20, 150, 25, 'Tipo de asiento', 'S');
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES ('CA1', 'Apuntes rápidos', 'USUCA1,FECCA1,DEBCA1,HABCA1,IMPCA1');
+INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, LISTXT, DEFTXT, VISTXT) VALUES
+('M-CA1', 'TIPO', 1, 'Tipo de los asientos', 180, 20, 40, 25, 1, 'A', 'M', 'S', '', '', ''),
+('M-CA1', 'USUCA1', 9, 'Usuario', 10, 10, 10, 10, 8, 'A', 'M', 'S', 'CA1', '!USUARIO', 'N'),
+('M-CA1', 'FECCA1', 2, 'Fecha', 20, 540, 110, 25, 10, 'F', '', 'S', 'CA1', '', ''),
+('M-CA1', 'DEBCA1', 3, 'Cuenta al debe', 140, 540, 110, 25, 10, 'A', '', 'S', 'CA1', '', ''),
+('M-CA1', 'HABCA1', 4, 'Cuenta al haber', 260, 540, 110, 25, 10, 'A', '', 'S', 'CA1', '', ''),
+('M-CA1', 'IMPCA1', 5, 'Importe', 380, 540, 100, 25, 12, 'N', '2', 'S', 'CA1', '', ''),
+('M-CA1', 'CPTCA1', 6, 'Concepto', 490, 540, 50, 25, 2, 'A', '', 'S', 'CA1', '', ''),
+('M-CA1', 'AMPCA1', 7, 'Ampliación', 550, 540, 250, 25, 35, 'A', '', 'S', 'CA1', '', ''),
+('M-CA1', 'JUSCA1', 8, 'Justificante', 810, 540, 120, 25, 20, 'A', '', 'S', 'CA1', '', '');
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, INSLIS) VALUES
+('M-CA1', 'CA1', 'CA1', 1, 20, 60, 950, 460, 0, 'FECCA1|DEBCA1|HABCA1|IMPCA1|CPTCA1|AMPCA1|JUSCA1|USUCA1',
+  'Fecha|Debe|Haber|Importe|Concepto|Ampliación|Justificante|Usuario', '110|110|110|100|60|250|120|0', 'USUCA1|''!USUARIO''', 'FECCA1', 'S', 'N');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-CA1', 'GRABAR', 1, 800, 15, 160, 35, 'Grabar asientos', 'Graba los apuntes cuadrados como asientos', 'S', '(FUN-GRABAR-CA1=)'),
+('M-CA1', 'HER-SAL', 2, 840, 600, 120, 45, 'Salir', 'Volver', 'S', '');
+
+-- M-CAS: journal entries (CAS) with their lines (DAS); COPIAR copies the lines of entry ASIORIGEN of
+-- the same type after the entry's own (FUN-COPIARASIE).
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
+('CAS', 'Asientos', 'TIPCAS,ASICAS'),
+('DAS', 'Líneas de los asientos', 'TIPDAS,ASIDAS,LINDAS'),
+('CFGDOC', 'Documentos escaneados', 'CODCFGDOC');
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-CAS', 'Asientos', 'CAS', 'asiento', 'asientos', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Asiento', 'S', 1, 5, 5, 965, 520, 'TIPCAS|ASICAS|FECCAS|DIACAS|JUSCAS', 'Tipo|Asiento|Fecha|Diario|Justificante', '60|90|110|60|200', 'TIPCAS,ASICAS', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT) VALUES
+('M-CAS', 'TIPCAS', 2, 1, 'Tipo', 120, 20, 40, 25, 1, 'A', 'M', 'S', '', '', ''),
+('M-CAS', 'ASICAS', 2, 2, 'Asiento', 250, 20, 100, 25, 7, 'N', '0', 'S', '', '', ''),
+('M-CAS', 'FECCAS', 2, 3, 'Fecha', 450, 20, 110, 25, 10, 'F', '', 'S', '!HOY', '', ''),
+('M-CAS', 'DIACAS', 2, 4, 'Diario', 650, 20, 60, 25, 3, 'A', 'M', 'S', 'APU', '', ''),
+('M-CAS', 'DOCCAS', 2, 5, 'Documento', 120, 55, 60, 25, 3, 'A', 'M', 'S', '', '', ''),
+('M-CAS', 'EORCAS', 2, 6, 'Emitida o recibida', 250, 55, 40, 25, 1, 'A', 'M', 'S', '', '', ''),
+('M-CAS', 'NUMCAS', 2, 7, 'Número del documento', 450, 55, 100, 25, 7, 'N', '0', 'S', '', '', ''),
+('M-CAS', 'JUSCAS', 2, 8, 'Justificante', 650, 55, 200, 25, 30, 'A', '', 'S', '', '', ''),
+('M-CAS', 'CLACAS', 2, 9, 'Clave', 120, 90, 200, 25, 35, 'A', '', 'S', '', '', ''),
+('M-CAS', 'ASIORIGEN', 2, 10, 'Asiento del que copiar las líneas', 650, 90, 100, 25, 7, 'N', '0', 'S', '', '', ''),
+('M-CAS', 'TIPDAS', 2, 11, 'Tipo de la línea', 10, 10, 10, 10, 1, 'A', 'M', 'S', '@TIPCAS', 'DAS', 'N'),
+('M-CAS', 'ASIDAS', 2, 12, 'Asiento de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '@ASICAS', 'DAS', 'N'),
+('M-CAS', 'LINDAS', 2, 13, 'Línea', 20, 495, 50, 25, 4, 'N', '0', 'S', '', 'DAS', ''),
+('M-CAS', 'CUEDAS', 2, 14, 'Cuenta', 80, 495, 120, 25, 10, 'A', '', 'S', '', 'DAS', ''),
+('M-CAS', 'COADAS', 2, 15, 'Debe (D) o haber (H)', 210, 495, 40, 25, 1, 'A', 'M', 'S', '', 'DAS', ''),
+('M-CAS', 'IMPDAS', 2, 16, 'Importe', 260, 495, 110, 25, 12, 'N', '2', 'S', '', 'DAS', ''),
+('M-CAS', 'CONDAS', 2, 17, 'Concepto', 380, 495, 50, 25, 3, 'N', '0', 'S', '', 'DAS', ''),
+('M-CAS', 'AMPDAS', 2, 18, 'Ampliación', 440, 495, 300, 25, 35, 'A', '', 'S', '', 'DAS', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL)
+  SELECT 'M-CAS', CONCAT('L_', NOMTXT), 2, ORDTXT, POXTXT - 100, POYTXT, 95, 25, TXTTXT, 'S' FROM TXT WHERE FRMTXT = 'M-CAS' AND LISTXT = '';
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, ULTLIS) VALUES
+('M-CAS', 'DAS', 'DAS', 1, 10, 125, 950, 360, 2, 'TIPDAS|ASIDAS|LINDAS|CUEDAS|COADAS|IMPDAS|CONDAS|AMPDAS', 'Tipo|Asiento|Línea|Cuenta|D/H|Importe|Concepto|Ampliación',
+  '0|0|50|120|50|110|70|300', 'TIPDAS|''@TIPCAS''|ASIDAS|@ASICAS', 'LINDAS', 'S', 'IMPDAS');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
+  SELECT 'M-CAS', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-CAS', 'COPIAR', 2, 20, 780, 88, 180, 30, 'Copiar líneas', 'Copia las líneas del asiento de origen', 'S', '(FUN-COPIARASIE=@TIPCAS|@ASICAS|@FECCAS|@DIACAS|@TIPCAS|@ASIORIGEN|)');
+
+-- M-CFGDOC: the layouts of the scanned documents; CARGAR puts the text of a scanned document (.TXT)
+-- in DOCUMENTO to find the data in it (FUN-DOCESCANEA).
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-CFGDOC', 'Documentos escaneados', 'CFGDOC', 'documento', 'documentos', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Documento', 'S', 1, 5, 5, 965, 520, 'CODCFGDOC|DOCCFGDOC|SIGCFGDOC', 'Código|Documento|Firma', '90|90|400', 'CODCFGDOC', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT) VALUES
+('M-CFGDOC', 'CODCFGDOC', 2, 1, 'Código', 150, 20, 100, 25, 6, 'N', '0', 'S'),
+('M-CFGDOC', 'DOCCFGDOC', 2, 2, 'Documento (FAC, ALB...)', 150, 55, 60, 25, 3, 'A', 'M', 'S'),
+('M-CFGDOC', 'DOCUMENTO', 2, 3, 'Documento escaneado', 150, 90, 800, 430, 9999, 'A', '', 'S');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL)
+  SELECT 'M-CFGDOC', CONCAT('L_', NOMTXT), 2, ORDTXT, 20, POYTXT, 120, 25, TXTTXT, 'S' FROM TXT WHERE FRMTXT = 'M-CFGDOC';
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
+  SELECT 'M-CFGDOC', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-CFGDOC', 'CARGAR', 2, 20, 780, 20, 180, 30, 'Cargar documento', 'Carga el texto de un documento escaneado', 'S', '(FUN-DOCESCANEA=)');
+
+-- The main screen opens the screens of collections and accounting.
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
-('PRINCIPAL', 'COBROS', 10, 60, 410, 400, 60, 'Cobros pendientes', 'Recibos de clientes a cobrar', 'M-CO1', 'S');
+('PRINCIPAL', 'COBROS', 40, 270, 605, 125, 45, 'Cobros pendientes', 'Recibos de clientes a cobrar', 'M-CO1', 'S'),
+('PRINCIPAL', 'ASIRAPIDOS', 41, 400, 605, 125, 45, 'Asientos rápidos', 'Apuntes rápidos que pasan a asientos', 'M-CA1', 'S'),
+('PRINCIPAL', 'ASIENTOS', 42, 530, 605, 125, 45, 'Asientos', 'Asientos con sus líneas', 'M-CAS', 'S'),
+('PRINCIPAL', 'DOCESCAN', 43, 660, 605, 125, 45, 'Documentos escaneados', 'Datos de los documentos escaneados', 'M-CFGDOC', 'S');

@@ -215,7 +215,7 @@ Partial Module Comun_Publico
         Next
         For Each r In Datos.Tables(0).Rows
             Lin = ""
-            For I = 0 To r.Table.Columns.Count - 1
+            For I = 0 To If(Nombres_Columnas <> "", UBound(Campos_Aux) - 1, r.Table.Columns.Count - 1)
                 If Nombres_Columnas <> "" Then
                     If r.Table.Columns.Item(Campos_Aux(I + 1)).DataType.ToString = "System.String" Then
                         If r.Item(Campos_Aux(I + 1)) Is System.DBNull.Value Then r.Item(Campos_Aux(I + 1)) = ""
