@@ -320,6 +320,19 @@ CREATE TABLE COL (
   PRIMARY KEY (FICCOL, NOMCOL)
 );
 
+-- The files the vendor publishes with its screens (CONFIGCLI, the same script; Datos.10.vb): the program's
+-- executable (CARFICH ZACT7) and the listings' folders, which the update (Recibe_Braletro) writes on disk;
+-- OBSFICH the file's date, yyyyMMddHHmmss. The update also copies GRA's remarks.
+CREATE TABLE FICH (
+  NOMFICH VARCHAR(100) NOT NULL,
+  CLIFICH VARCHAR(20) NOT NULL DEFAULT '',
+  CARFICH VARCHAR(100) NOT NULL DEFAULT '',
+  DATFICH LONGBLOB,
+  OBSFICH VARCHAR(14) NOT NULL DEFAULT '',
+  PRIMARY KEY (NOMFICH, CLIFICH)
+);
+ALTER TABLE GRA ADD OBSGRA VARCHAR(200) NOT NULL DEFAULT '';
+
 -- ---------------------------------------------------------------------------------------------------
 -- Tables and their key columns (Clv tables; Graba and each screen's key fields come from here)
 
@@ -513,14 +526,15 @@ INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT,
 -- M-CAC: customer delivery notes, with their lines (grid DAC on the record's tab: CONLIS pairs each
 -- line column with the header field it takes its value from; the LISTXT DAC texts edit a line).
 INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
-  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM, ADGFRM) VALUES
 ('M-CAC', 'Albaranes de clientes', 'CAC', 'albarán', 'albaranes', 1000, 700, 2, 1, 5, 5, 985, 560,
   'M', 'Lista', 'Albarán', 'S', 1, 5, 5, 965, 520,
-  'DOCCAC|TIPCAC|NUMCAC|FECCAC|CLICAC|ESTCAC|TOTCAC', 'Doc.|Tipo|Número|Fecha|Cliente|Estado|Total', '60|50|90|110|80|60|110', 'DOCCAC,TIPCAC,NUMCAC', '1');
+  'DOCCAC|TIPCAC|NUMCAC|FECCAC|CLICAC|ESTCAC|TOTCAC', 'Doc.|Tipo|Número|Fecha|Cliente|Estado|Total', '60|50|90|110|80|60|110', 'DOCCAC,TIPCAC,NUMCAC', '1',
+  '(FUN-ASIGNACION=TOTCAC|(FUN-TOTALESDO1=E|@DOCCAC|@TIPCAC|@NUMCAC))');
 INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT) VALUES
 ('M-CAC', 'DOCCAC', 2, 1, 'Documento (ALB albarán, TIC ticket)', 120, 20, 60, 25, 3, 'A', 'M', 'S', 'ALB', '', ''),
 ('M-CAC', 'TIPCAC', 2, 2, 'Tipo', 250, 20, 40, 25, 1, 'A', 'M', 'S', '0', '', ''),
-('M-CAC', 'NUMCAC', 2, 3, 'Número', 380, 20, 100, 25, 7, 'N', '0', 'S', '', '', ''),
+('M-CAC', 'NUMCAC', 2, 3, 'Número', 380, 20, 100, 25, 7, 'N', '0', 'S', '(FUN-CALCOPERAC=(FUN-CALCULAMAX=CAC|NUMCAC|DOCCAC = ''@DOCCAC'' AND TIPCAC = ''@TIPCAC'')|+|1)', '', ''),
 ('M-CAC', 'FECCAC', 2, 4, 'Fecha', 580, 20, 120, 25, 10, 'F', '', 'S', '!HOY', '', ''),
 ('M-CAC', 'CLICAC', 2, 5, 'Cliente', 120, 55, 80, 25, 6, 'N', '0', 'S', '', '', ''),
 ('M-CAC', 'FPACAC', 2, 6, 'Forma de pago', 380, 55, 60, 25, 4, 'N', '0', 'S', '1', '', ''),
@@ -548,12 +562,20 @@ INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL,
 ('M-CAC', 'L_DIECAC', 2, 8, 660, 55, 115, 25, 'Dir. entrega', 'S'),
 ('M-CAC', 'L_ESTCAC', 2, 9, 20, 90, 95, 25, 'Estado', 'S'),
 ('M-CAC', 'L_TOTCAC', 2, 10, 660, 90, 115, 25, 'Total', 'S');
-INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, ULTLIS) VALUES
+-- A new line takes the next line number (AANLIS), a line is saved with its amount (AAGLIS) and after
+-- it the header totals are recomputed from the lines (ACMLIS; ADGFRM after the header is saved).
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, ULTLIS,
+  AANLIS, AAGLIS, ACMLIS) VALUES
 ('M-CAC', 'DAC', 'DAC', 1, 10, 125, 950, 360, 2,
   'DOCDAC|TIPDAC|CDCDAC|LINDAC|CODDAC|DESDAC|CANDAC|PREDAC|TOTDAC', 'Doc.|Tipo|Número|Línea|Artículo|Descripción|Cantidad|Precio|Importe',
-  '0|0|0|50|120|350|90|100|120', 'DOCDAC|''@DOCCAC''|TIPDAC|''@TIPCAC''|CDCDAC|@NUMCAC', 'LINDAC', 'S', 'TOTDAC');
+  '0|0|0|50|120|350|90|100|120', 'DOCDAC|''@DOCCAC''|TIPDAC|''@TIPCAC''|CDCDAC|@NUMCAC', 'LINDAC', 'S', 'TOTDAC',
+  '(FUN-ASIGNACION=LINDAC|(FUN-CALCOPERAC=(FUN-CALCMAXLIN=DAC|LINDAC)|+|1))', '(FUN-ASIGNACION=TOTDAC|(FUN-CALCOPERAC=@CANDAC|*|@PREDAC))',
+  '(FUN-ASIGNACION=TOTCAC|(FUN-TOTALESDO1=E|@DOCCAC|@TIPCAC|@NUMCAC))');
 INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
   SELECT 'M-CAC', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
+-- The customer is looked up on M-CLI, which sends its CODCLI back into CLICAC (HER-ENV, F12).
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ENLBOT, CAMBOT) VALUES
+('M-CAC', 'CLIENTE', 2, 18, 205, 55, 90, 25, 'Clientes', 'Elegir el cliente en la lista de clientes (F12 lo devuelve)', 'S', 'M-CLI', 'CLICAC|CODCLI');
 
 -- TPV-TAC: the point of sale. Tab 1 the tickets (CAC, document TIC); tab 2 the sale: the families
 -- (grid FAM) and articles (grid ART) to pick from, the ticket's lines (grid DAC), the quantity to sell
@@ -837,9 +859,150 @@ INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT,
 ('U-M_TAREAS', 'HER-SAL', 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S'),
 ('U-M_CRONO', 'HER-SAL', 1, 840, 620, 120, 45, 'Salir', 'Volver', 'S');
 
+-- U-PASSWORD: the password a button with PASBOT asks for (FUN-PIDE-DATOS=U-PASSWORD: HER-ENV sends DATO
+-- back to the button's screen). U-CAL: the calendar of the date fields (their C_ buttons open it modally;
+-- a day picked in it goes to FECHA, which HER-ENV or Enter sends back to the field).
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES
+('U-PASSWORD', 'Contraseña', 420, 220, 0, 'U', 'N', '1'),
+('U-CAL', 'Calendario', 300, 330, 0, 'U', 'N', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('U-PASSWORD', 'L_DATO', 1, 30, 40, 120, 25, 'Contraseña', 'S'),
+('U-CAL', 'L_FECHA', 1, 20, 215, 70, 25, 'Fecha', 'S');
+INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT) VALUES
+('U-PASSWORD', 'DATO', 1, 'Contraseña del botón', 160, 40, 200, 25, 20, 'A', 'P', 'S'),
+('U-CAL', 'FECHA', 1, 'Fecha elegida en el calendario', 100, 215, 120, 25, 10, 'A', '', 'S');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
+('U-PASSWORD', 'HER-ENV', 1, 140, 110, 120, 45, 'Aceptar', 'Aceptar la contraseña (Intro)', 'S'),
+('U-PASSWORD', 'HER-SAL', 2, 270, 110, 120, 45, 'Salir', 'Volver sin contraseña', 'S'),
+('U-CAL', 'HER-ENV', 1, 20, 255, 120, 45, 'Aceptar', 'Poner la fecha en el campo (Intro)', 'S'),
+('U-CAL', 'HER-SAL', 2, 150, 255, 120, 45, 'Salir', 'Volver sin fecha', 'S');
+
+-- U-CFG-ACC: the technician's console (ALT+F1 with the day's key): the instructions typed in ACCIONES
+-- go back to the screen (HER-ENV), which runs them; ISQL opens the SQL console (iSql).
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES
+('U-CFG-ACC', 'Consola del servicio técnico', 800, 420, 0, 'U', 'N', '1');
+INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('U-CFG-ACC', 'L_ACCIONES', 1, 20, 20, 700, 25, 'Instrucciones (FUN-) que se ejecutan en la pantalla', 'S');
+INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT) VALUES
+('U-CFG-ACC', 'ACCIONES', 1, 'Instrucciones', 20, 50, 750, 250, 9999, 'M', '', 'S');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('U-CFG-ACC', 'HER-ENV', 1, 20, 320, 150, 45, 'Ejecutar', 'Ejecutar las instrucciones (F12)', 'S', ''),
+('U-CFG-ACC', 'ISQL', 2, 190, 320, 150, 45, 'Consola SQL', 'Consultas y cambios en la base de datos', 'S', '(FUN-ISQL------=)'),
+('U-CFG-ACC', 'HER-SAL', 3, 630, 320, 140, 45, 'Salir', 'Volver', 'S', '');
+
+-- U-CONFIG: the configuration menu (the CONFIG button of the first screen in design mode). COPIARPANT
+-- (FUN-COPIARPANT) copies a screen; it asks for the administrator's password.
+INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES
+('U-CONFIG', 'Configuración de pantallas', 700, 400, 0, 'U', 'N', '1');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ENLBOT, ACCBOT, PASBOT) VALUES
+('U-CONFIG', 'TAREAS', 1, 40, 40, 300, 60, 'Tareas programadas', 'Mantenimiento de las tareas', 'S', 'M-CFGTAR', '', ''),
+('U-CONFIG', 'COPIARPANT', 2, 40, 120, 300, 60, 'Copiar una pantalla', 'Copia una pantalla en otra nueva', 'S', '', '(FUN-COPIARPANT=)', 'ADMIN'),
+('U-CONFIG', 'HER-SAL', 3, 540, 300, 120, 45, 'Salir', 'Volver', 'S', '', '', '');
+
+-- The dashboard lights of PRINCIPAL: SEMnn shows the query of CFGSEM that the parameter SEMnn names
+-- (green, amber or red by its value), runs its actions when pressed; ACTUASEM reads them again.
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
+('PRINCIPAL', 'SEM01', 10, 60, 420, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM02', 11, 235, 420, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM03', 12, 410, 420, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM04', 13, 585, 420, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM05', 14, 760, 420, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM06', 15, 60, 480, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM07', 16, 235, 480, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM08', 17, 410, 480, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM09', 18, 585, 480, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'SEM10', 19, 760, 480, 170, 50, '', '', 'S'),
+('PRINCIPAL', 'ACTUASEM', 20, 60, 600, 200, 50, 'Actualizar semáforos', 'Vuelve a calcular los semáforos', 'S');
+
+-- Required key fields: Campos_Ok refuses to save a record whose field is below its minimum value
+-- (MIVTXT; text fields compare as text, so an empty one is below '0').
+UPDATE TXT SET MIVTXT = '0' WHERE (FRMTXT, NOMTXT) IN (('M-ART', 'CODART'), ('M-PAR', 'USUPAR'), ('M-PAR', 'CODPAR'), ('M-CAC', 'DOCCAC'), ('M-CAC', 'TIPCAC'), ('M-CFGTAR', 'USUCFGTAR'), ('M-CFGTAR', 'NOMCFGTAR'));
+UPDATE TXT SET MIVTXT = '1' WHERE (FRMTXT, NOMTXT) IN (('M-CLI', 'CODCLI'), ('M-PRO', 'CODPRO'), ('M-CAC', 'NUMCAC'), ('M-CAC', 'CLICAC'));
+
+-- M-CAC passes a delivery note on to an invoice (FUN-ENLACE-C-A: document, type and number of the note,
+-- customer side E, dated today) and shows the note again, now invoiced.
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-CAC', 'ENLACE', 2, 19, 250, 88, 180, 30, 'A factura', 'Pasar el documento al siguiente (todas sus líneas)', 'S',
+  '(FUN-ENLACE-C-A=CAC|@DOCCAC|@TIPCAC|CFC|FAC|@TIPCAC|@NUMCAC|@NUMCAC||||||||||||||E||||N||!HOY|0|0|0|A|0||)(FUN-REFRES-DAT=)');
+
+-- The other documents are M-CAC's screen on their own tables: customer quotes, orders and invoices
+-- (M-CRC, M-CPC, M-CFC) and the supplier's (M-CRP, M-CPP, M-CAP, M-CFP: PRO for CLI, CDP for CDC,
+-- side R). Each but the invoices has the button that passes it on to the next document.
+CREATE TEMPORARY TABLE DOCUMENTOS (PANTALLA VARCHAR(10), CAB CHAR(3), DET CHAR(3), TER CHAR(3), ENL CHAR(3), EOR CHAR(1),
+  DOC CHAR(3), TITULO VARCHAR(50), FI1 VARCHAR(20), FI2 VARCHAR(20), SIGCAB CHAR(3), SIGDOC CHAR(3), SIGTXT VARCHAR(20));
+INSERT INTO DOCUMENTOS VALUES
+('M-CRC', 'CRC', 'DRC', 'CLI', 'CDC', 'E', 'PRE', 'Presupuestos de clientes', 'presupuesto', 'presupuestos', 'CPC', 'PED', 'A pedido'),
+('M-CPC', 'CPC', 'DPC', 'CLI', 'CDC', 'E', 'PED', 'Pedidos de clientes', 'pedido', 'pedidos', 'CAC', 'ALB', 'A albarán'),
+('M-CFC', 'CFC', 'DFC', 'CLI', 'CDC', 'E', 'FAC', 'Facturas de clientes', 'factura', 'facturas', '', '', ''),
+('M-CRP', 'CRP', 'DRP', 'PRO', 'CDP', 'R', 'PRE', 'Presupuestos de proveedores', 'presupuesto', 'presupuestos', 'CPP', 'PED', 'A pedido'),
+('M-CPP', 'CPP', 'DPP', 'PRO', 'CDP', 'R', 'PED', 'Pedidos a proveedores', 'pedido', 'pedidos', 'CAP', 'ALB', 'A albarán'),
+('M-CAP', 'CAP', 'DAP', 'PRO', 'CDP', 'R', 'ALB', 'Albaranes de proveedores', 'albarán', 'albaranes', 'CFP', 'FAC', 'A factura'),
+('M-CFP', 'CFP', 'DFP', 'PRO', 'CDP', 'R', 'FAC', 'Facturas de proveedores', 'factura', 'facturas', '', '', '');
+DELIMITER //
+CREATE FUNCTION DOC_TEXTO(X TEXT, D_CAB CHAR(3), D_DET CHAR(3), D_TER CHAR(3), D_ENL CHAR(3), D_EOR CHAR(1)) RETURNS TEXT DETERMINISTIC
+  RETURN REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(X,
+    'CLICAC', CONCAT(D_TER, D_CAB)), 'CDCDAC', CONCAT(D_ENL, D_DET)), 'CODCLI', CONCAT('COD', D_TER)), 'M-CLI', CONCAT('M-', D_TER)),
+    'CAC', D_CAB), 'DAC', D_DET), 'E|@', CONCAT(D_EOR, '|@')), '||E||', CONCAT('||', D_EOR, '||')),
+    'Clientes', IF(D_TER = 'CLI', 'Clientes', 'Proveedores')), 'Cliente', IF(D_TER = 'CLI', 'Cliente', 'Proveedor'))//
+DELIMITER ;
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM, ADGFRM)
+  SELECT D.PANTALLA, D.TITULO, D.CAB, D.FI1, D.FI2, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+    TIPFRM, T00FRM, CONCAT(UPPER(LEFT(D.FI1, 1)), SUBSTRING(D.FI1, 2)), LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM,
+    DOC_TEXTO(SELFRM, D.CAB, D.DET, D.TER, D.ENL, D.EOR), DOC_TEXTO(NSEFRM, D.CAB, D.DET, D.TER, D.ENL, D.EOR), TSEFRM,
+    DOC_TEXTO(CORFRM, D.CAB, D.DET, D.TER, D.ENL, D.EOR), POSFRM, DOC_TEXTO(ADGFRM, D.CAB, D.DET, D.TER, D.ENL, D.EOR)
+  FROM FRM, DOCUMENTOS D WHERE NOMFRM = 'M-CAC';
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT, MIVTXT)
+  SELECT D.PANTALLA, DOC_TEXTO(NOMTXT, D.CAB, D.DET, D.TER, D.ENL, D.EOR), TABTXT, ORDTXT,
+    IF(NOMTXT = 'DOCCAC', CONCAT('Documento (', D.DOC, ')'), DOC_TEXTO(TXTTXT, D.CAB, D.DET, D.TER, D.ENL, D.EOR)),
+    POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT,
+    IF(NOMTXT = 'DOCCAC', D.DOC, DOC_TEXTO(DEFTXT, D.CAB, D.DET, D.TER, D.ENL, D.EOR)), DOC_TEXTO(LISTXT, D.CAB, D.DET, D.TER, D.ENL, D.EOR), VISTXT, MIVTXT
+  FROM TXT, DOCUMENTOS D WHERE FRMTXT = 'M-CAC';
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL)
+  SELECT D.PANTALLA, DOC_TEXTO(NOMLBL, D.CAB, D.DET, D.TER, D.ENL, D.EOR), TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL,
+    DOC_TEXTO(TXTLBL, D.CAB, D.DET, D.TER, D.ENL, D.EOR), CARLBL
+  FROM LBL, DOCUMENTOS D WHERE FRMLBL = 'M-CAC';
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, ULTLIS,
+  AANLIS, AAGLIS, ACMLIS)
+  SELECT D.PANTALLA, D.DET, D.DET, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, DOC_TEXTO(SELLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR),
+    NSELIS, TSELIS, DOC_TEXTO(CONLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR), DOC_TEXTO(CORLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR), CARLIS,
+    DOC_TEXTO(ULTLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR), DOC_TEXTO(AANLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR),
+    DOC_TEXTO(AAGLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR), DOC_TEXTO(ACMLIS, D.CAB, D.DET, D.TER, D.ENL, D.EOR)
+  FROM LIS, DOCUMENTOS D WHERE FRMLIS = 'M-CAC';
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT, ENLBOT, CAMBOT, ACCBOT)
+  SELECT D.PANTALLA, IF(NOMBOT = 'CLIENTE' AND D.TER = 'PRO', 'PROVEEDOR', NOMBOT), TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT,
+    IF(NOMBOT = 'ENLACE', D.SIGTXT, DOC_TEXTO(TXTBOT, D.CAB, D.DET, D.TER, D.ENL, D.EOR)), DOC_TEXTO(DEFBOT, D.CAB, D.DET, D.TER, D.ENL, D.EOR),
+    CARBOT, FNOBOT, FTABOT, DOC_TEXTO(ENLBOT, D.CAB, D.DET, D.TER, D.ENL, D.EOR), DOC_TEXTO(CAMBOT, D.CAB, D.DET, D.TER, D.ENL, D.EOR),
+    REPLACE(DOC_TEXTO(ACCBOT, D.CAB, D.DET, D.TER, D.ENL, D.EOR), 'CFC|FAC', CONCAT(D.SIGCAB, '|', D.SIGDOC))
+  FROM BOT, DOCUMENTOS D WHERE FRMBOT = 'M-CAC' AND (NOMBOT <> 'ENLACE' OR D.SIGCAB <> '');
+DROP FUNCTION DOC_TEXTO;
+
+-- The main screen opens them.
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT)
+  SELECT 'PRINCIPAL', CONCAT('DOC-', CAB), 30 + FIND_IN_SET(CAB, 'CRC,CPC,CFC,CRP,CPP,CAP,CFP'),
+    ELT(IF(TER = 'CLI', FIND_IN_SET(CAB, 'CRC,CPC,CFC'), FIND_IN_SET(CAB, 'CRP,CPP,CAP,CFP')), 60, 270, 520, 730), IF(TER = 'CLI', 485, 545),
+    190, 45, TITULO, TITULO, PANTALLA, 'S'
+  FROM DOCUMENTOS;
+
+-- The key columns of the documents' tables.
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
+('DRC', 'Líneas de presupuestos de clientes', 'DOCDRC,TIPDRC,CDCDRC,LINDRC'),
+('CRP', 'Presupuestos de proveedores', 'DOCCRP,TIPCRP,NUMCRP'),
+('DRP', 'Líneas de presupuestos de proveedores', 'DOCDRP,TIPDRP,CDPDRP,LINDRP'),
+('CAP', 'Albaranes de proveedores', 'DOCCAP,TIPCAP,NUMCAP'),
+('DAP', 'Líneas de albaranes de proveedores', 'DOCDAP,TIPDAP,CDPDAP,LINDAP'),
+('CFP', 'Facturas de proveedores', 'DOCCFP,TIPCFP,NUMCFP'),
+('DFP', 'Líneas de facturas de proveedores', 'DOCDFP,TIPDFP,CDPDFP,LINDFP'),
+('CDCTC', 'Documentos de clientes de tallas y colores', 'DOCCDCTC,TIPCDCTC,SERCDCTC,NUMCDCTC'),
+('DDCTC', 'Líneas de documentos de clientes de tallas y colores', 'DOCDDCTC,TIPDDCTC,SERDDCTC,NUMDDCTC,LINDDCTC'),
+('CDPTC', 'Documentos de proveedores de tallas y colores', 'DOCCDPTC,TIPCDPTC,SERCDPTC,NUMCDPTC'),
+('DDPTC', 'Líneas de documentos de proveedores de tallas y colores', 'DOCDDPTC,TIPDDPTC,SERDDPTC,NUMDDPTC,LINDDPTC');
+
 -- M-STO: stock counts, supplier delivery notes of series STOCK (FR_MANT reads SRECAP: STOCK puts
 -- the counted quantities in CANDAP, any other series in CANACTDAP). Their lines (grid DAP) come from
--- the hand-held terminal (the button TERMINAL: FUN-RECOGE-STO) or are typed.
+-- the hand-held terminal (the button TERMINAL: FUN-RECOGE-STO) or are typed (a line without article, '-'
+-- at least, is dropped); REGULARIZA puts the stock of each line's article, warehouse and lot at what
+-- was counted (FUN-REGULA-STO).
 INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
   TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
 ('M-STO', 'Recuentos de existencias', 'CAP', 'recuento', 'recuentos', 1000, 700, 2, 1, 5, 5, 985, 560,
@@ -857,7 +1020,7 @@ INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT,
 ('M-STO', 'CDPDAP', 2, 9, 'Número de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '@NUMCAP', 'DAP', 'N', ''),
 ('M-STO', 'ALMDAP', 2, 10, 'Almacén de la línea', 10, 10, 10, 10, 4, 'N', '0', 'S', '1', 'DAP', 'N', ''),
 ('M-STO', 'LINDAP', 2, 11, 'Línea', 20, 495, 50, 25, 4, 'N', '0', 'S', '(FUN-CALCOPERAC=(FUN-CALCMAXLIN=DAP|LINDAP)|+|1)', 'DAP', '', ''),
-('M-STO', 'CODDAP', 2, 12, 'Artículo', 80, 495, 120, 25, 15, 'A', 'M', 'S', '', 'DAP', '', ''),
+('M-STO', 'CODDAP', 2, 12, 'Artículo', 80, 495, 120, 25, 15, 'A', 'M', 'S', '', 'DAP', '', '-'),
 ('M-STO', 'DESDAP', 2, 13, 'Descripción', 210, 495, 350, 25, 50, 'A', 'M', 'S', '', 'DAP', '', ''),
 ('M-STO', 'CANDAP', 2, 14, 'Contado', 570, 495, 90, 25, 10, 'N', '3', 'S', '', 'DAP', '', ''),
 ('M-STO', 'CA1DAP', 2, 15, 'Anterior', 670, 495, 90, 25, 10, 'N', '3', 'S', '', 'DAP', '', ''),
@@ -876,9 +1039,121 @@ INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS,
 INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
   SELECT 'M-STO', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
 INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
-('M-STO', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-STO=)');
+('M-STO', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-STO=)'),
+('M-STO', 'REGULARIZA', 2, 21, 620, 50, 150, 40, 'Regularizar', 'Deja las existencias en lo contado (el recuento grabado)', 'S', '(FUN-REGULA-STO=)');
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
-('PRINCIPAL', 'RECUENTOS', 10, 60, 490, 400, 60, 'Recuentos de existencias', 'Recuentos del almacén, del terminal portátil', 'M-STO', 'S');
+('PRINCIPAL', 'RECUENTOS', 10, 60, 600, 190, 45, 'Recuentos de existencias', 'Recuentos del almacén, del terminal portátil', 'M-STO', 'S');
+
+-- The hand-held terminal on the documents (button TERMINAL): the customer delivery notes take its lines
+-- (FUN-RECOGE-DET) and the supplier delivery notes its goods in (FUN-RECOGE-ENT), each line priced as
+-- Recoge_Det prices it: with the line's discounts and the customer's or supplier's tariff, tariff
+-- customer and delivery postcode, held on the screen but not shown; the customer orders pass what it
+-- read to a delivery note (FUN-RECOGE-ENL; VA2CPC holds that note's number while the lines go on it).
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT) VALUES
+('M-CAC', 'CPEDIE', 2, 20, 'Código postal de la dirección de entrega', 10, 10, 10, 10, 8, 'A', 'M', 'S', '', '', 'N'),
+('M-CAC', 'TARCLI', 2, 21, 'Tarifa del cliente', 10, 10, 10, 10, 1, 'A', 'M', 'S', '', '', 'N'),
+('M-CAC', 'TTACLI', 2, 22, 'Cliente de tarifa', 10, 10, 10, 10, 6, 'N', '0', 'S', '', '', 'N'),
+('M-CAC', 'DT1DAC', 2, 23, 'Descuento 1', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAC', 'N'),
+('M-CAC', 'DT2DAC', 2, 24, 'Descuento 2', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAC', 'N'),
+('M-CAC', 'DT3DAC', 2, 25, 'Descuento 3', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAC', 'N'),
+('M-CAP', 'CPEDIP', 2, 20, 'Código postal de la dirección', 10, 10, 10, 10, 8, 'A', 'M', 'S', '', '', 'N'),
+('M-CAP', 'TARPRO', 2, 21, 'Tarifa del proveedor', 10, 10, 10, 10, 1, 'A', 'M', 'S', '', '', 'N'),
+('M-CAP', 'TTAPRO', 2, 22, 'Proveedor de tarifa', 10, 10, 10, 10, 6, 'N', '0', 'S', '', '', 'N'),
+('M-CAP', 'DT1DAP', 2, 23, 'Descuento 1', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAP', 'N'),
+('M-CAP', 'DT2DAP', 2, 24, 'Descuento 2', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAP', 'N'),
+('M-CAP', 'DT3DAP', 2, 25, 'Descuento 3', 10, 10, 10, 10, 6, 'N', '2', 'S', '', 'DAP', 'N'),
+('M-CPC', 'VA2CPC', 2, 20, 'Albarán al que pasan las líneas', 10, 10, 10, 10, 7, 'N', '0', 'S', '', '', 'N');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-CAC', 'TERMINAL', 2, 20, 760, 15, 140, 30, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-DET=DAC)'),
+('M-CAP', 'TERMINAL', 2, 20, 760, 15, 140, 30, 'Terminal', 'Recoge las entradas del terminal portátil', 'S', '(FUN-RECOGE-ENT=DAP)'),
+('M-CPC', 'TERMINAL', 2, 20, 760, 15, 140, 30, 'Terminal', 'Pasa a un albarán lo servido según el terminal portátil', 'S', '(FUN-RECOGE-ENL=DPC)');
+-- A line without article is no line (a new one left empty is dropped when the document is saved).
+UPDATE TXT SET MIVTXT = '-' WHERE (FRMTXT, NOMTXT) IN (('M-CAC', 'CODDAC'), ('M-CAP', 'CODDAP'), ('M-CPC', 'CODDPC'));
+
+-- M-CMO: moves between warehouses (CMO), their lines (grid DMO) from the warehouse of origin to the
+-- destination one; the button TERMINAL reads them from the hand-held terminal (FUN-RECOGE-MOV).
+-- M-CEN: deliveries (CEN), their lines (grid DEN) from the terminal too (FUN-RECOGE-EGA).
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-CMO', 'Movimientos entre almacenes', 'CMO', 'movimiento', 'movimientos', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Movimiento', 'S', 1, 5, 5, 965, 520,
+  'DOCCMO|TIPCMO|NUMCMO|FECCMO|AORCMO|ADECMO', 'Doc.|Tipo|Número|Fecha|Origen|Destino', '60|50|90|110|70|70', 'DOCCMO,TIPCMO,NUMCMO', '1'),
+('M-CEN', 'Entregas', 'CEN', 'entrega', 'entregas', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Entrega', 'S', 1, 5, 5, 965, 520,
+  'NUMCEN|FECCEN|CLICEN', 'Número|Fecha|Cliente', '90|110|80', 'NUMCEN', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT, MIVTXT) VALUES
+('M-CMO', 'DOCCMO', 2, 1, 'Documento', 120, 20, 60, 25, 3, 'A', 'M', 'S', 'MOV', '', '', '0'),
+('M-CMO', 'TIPCMO', 2, 2, 'Tipo', 250, 20, 40, 25, 1, 'A', 'M', 'S', '0', '', '', '0'),
+('M-CMO', 'NUMCMO', 2, 3, 'Número', 380, 20, 100, 25, 7, 'N', '0', 'S', '', '', '', '1'),
+('M-CMO', 'FECCMO', 2, 4, 'Fecha', 580, 20, 120, 25, 10, 'F', '', 'S', '!HOY', '', '', ''),
+('M-CMO', 'AORCMO', 2, 5, 'Almacén de origen', 120, 55, 60, 25, 4, 'N', '0', 'S', '1', '', '', ''),
+('M-CMO', 'ADECMO', 2, 6, 'Almacén de destino', 380, 55, 60, 25, 4, 'N', '0', 'S', '', '', '', ''),
+('M-CMO', 'DOCDMO', 2, 7, 'Documento de la línea', 10, 10, 10, 10, 3, 'A', 'M', 'S', '@DOCCMO', 'DMO', 'N', ''),
+('M-CMO', 'TIPDMO', 2, 8, 'Tipo de la línea', 10, 10, 10, 10, 1, 'A', 'M', 'S', '@TIPCMO', 'DMO', 'N', ''),
+('M-CMO', 'NUMDMO', 2, 9, 'Número de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '@NUMCMO', 'DMO', 'N', ''),
+('M-CMO', 'LINDMO', 2, 10, 'Línea', 20, 495, 50, 25, 4, 'N', '0', 'S', '(FUN-CALCOPERAC=(FUN-CALCMAXLIN=DMO|LINDMO)|+|1)', 'DMO', '', ''),
+('M-CMO', 'CODDMO', 2, 11, 'Artículo', 80, 495, 120, 25, 15, 'A', 'M', 'S', '', 'DMO', '', '-'),
+('M-CMO', 'AORDMO', 2, 12, 'Origen', 210, 495, 70, 25, 4, 'N', '0', 'S', '@AORCMO', 'DMO', '', ''),
+('M-CMO', 'ADEDMO', 2, 13, 'Destino', 290, 495, 70, 25, 4, 'N', '0', 'S', '@ADECMO', 'DMO', '', ''),
+('M-CMO', 'CANDMO', 2, 14, 'Cantidad', 370, 495, 90, 25, 10, 'N', '3', 'S', '', 'DMO', '', ''),
+('M-CEN', 'NUMCEN', 2, 1, 'Número', 120, 20, 100, 25, 7, 'N', '0', 'S', '', '', '', '1'),
+('M-CEN', 'FECCEN', 2, 2, 'Fecha', 380, 20, 120, 25, 10, 'F', '', 'S', '!HOY', '', '', ''),
+('M-CEN', 'CLICEN', 2, 3, 'Cliente', 580, 20, 80, 25, 6, 'N', '0', 'S', '', '', '', ''),
+('M-CEN', 'NUMDEN', 2, 4, 'Número de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '@NUMCEN', 'DEN', 'N', ''),
+('M-CEN', 'LINDEN', 2, 5, 'Línea', 20, 495, 50, 25, 4, 'N', '0', 'S', '(FUN-CALCOPERAC=(FUN-CALCMAXLIN=DEN|LINDEN)|+|1)', 'DEN', '', ''),
+('M-CEN', 'ARTDEN', 2, 6, 'Artículo', 80, 495, 120, 25, 15, 'A', 'M', 'S', '', 'DEN', '', '-'),
+('M-CEN', 'DESDEN', 2, 7, 'Descripción', 210, 495, 350, 25, 50, 'A', 'M', 'S', '', 'DEN', '', ''),
+('M-CEN', 'CANDEN', 2, 8, 'Cantidad', 570, 495, 90, 25, 10, 'N', '3', 'S', '', 'DEN', '', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('M-CMO', 'L_DOCCMO', 2, 1, 20, 20, 95, 25, 'Documento', 'S'),
+('M-CMO', 'L_TIPCMO', 2, 2, 190, 20, 55, 25, 'Tipo', 'S'),
+('M-CMO', 'L_NUMCMO', 2, 3, 300, 20, 75, 25, 'Número', 'S'),
+('M-CMO', 'L_FECCMO', 2, 4, 500, 20, 75, 25, 'Fecha', 'S'),
+('M-CMO', 'L_AORCMO', 2, 5, 20, 55, 95, 25, 'Origen', 'S'),
+('M-CMO', 'L_ADECMO', 2, 6, 300, 55, 75, 25, 'Destino', 'S'),
+('M-CEN', 'L_NUMCEN', 2, 1, 20, 20, 95, 25, 'Número', 'S'),
+('M-CEN', 'L_FECCEN', 2, 2, 300, 20, 75, 25, 'Fecha', 'S'),
+('M-CEN', 'L_CLICEN', 2, 3, 500, 20, 75, 25, 'Cliente', 'S');
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, ULTLIS) VALUES
+('M-CMO', 'DMO', 'DMO', 1, 10, 125, 950, 360, 2,
+  'DOCDMO|TIPDMO|NUMDMO|LINDMO|CODDMO|AORDMO|ADEDMO|CANDMO', 'Doc.|Tipo|Número|Línea|Artículo|Origen|Destino|Cantidad',
+  '0|0|0|50|120|70|70|90', 'DOCDMO|''@DOCCMO''|TIPDMO|''@TIPCMO''|NUMDMO|@NUMCMO', 'LINDMO', 'S', 'CANDMO'),
+('M-CEN', 'DEN', 'DEN', 1, 10, 125, 950, 360, 2,
+  'NUMDEN|LINDEN|ARTDEN|DESDEN|CANDEN', 'Número|Línea|Artículo|Descripción|Cantidad', '0|50|120|350|90', 'NUMDEN|@NUMCEN', 'LINDEN', 'S', 'CANDEN');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
+  SELECT P.NOMFRM, NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA, FRM P WHERE P.NOMFRM IN ('M-CMO', 'M-CEN');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-CMO', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-MOV=)'),
+('M-CEN', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-EGA=)');
+INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
+('PRINCIPAL', 'MOVIMIENTOS', 11, 270, 600, 190, 45, 'Movimientos entre almacenes', 'Traspasos de un almacén a otro', 'M-CMO', 'S'),
+('PRINCIPAL', 'ENTREGAS', 12, 520, 600, 190, 45, 'Entregas', 'Entregas a clientes', 'M-CEN', 'S');
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
+('CMO', 'Movimientos entre almacenes', 'DOCCMO,TIPCMO,NUMCMO'),
+('DMO', 'Líneas de movimientos entre almacenes', 'DOCDMO,TIPDMO,NUMDMO,LINDMO'),
+('CEN', 'Entregas', 'NUMCEN');
+
+-- M-POB: the users' messages (POB; ESTPOB P while pending). FUN-MUESTRAMEN opens it on the list of the
+-- user's pending ones, of one day if given (Muestra_Mensajes).
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-POB', 'Mensajes', 'POB', 'mensaje', 'mensajes', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Mensaje', 'S', 1, 5, 5, 965, 520,
+  'FEEPOB|HORPOB|USUPOB|CPTPOB|ESTPOB', 'Fecha|Hora|Usuario|Mensaje|Estado', '110|60|90|600|60', 'FEEPOB,HORPOB', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT) VALUES
+('M-POB', 'USUPOB', 2, 1, 'Usuario', 120, 20, 100, 25, 10, 'A', 'M', 'S', '!USUARIO', '', ''),
+('M-POB', 'FEEPOB', 2, 2, 'Fecha', 380, 20, 120, 25, 10, 'F', '', 'S', '!HOY', '', ''),
+('M-POB', 'ESTPOB', 2, 3, 'Estado (P pendiente)', 640, 20, 40, 25, 1, 'A', 'M', 'S', 'P', '', ''),
+('M-POB', 'HORPOB', 2, 5, 'Hora', 10, 10, 10, 10, 8, 'N', '2', 'S', '', '', 'N'),
+('M-POB', 'CPTPOB', 2, 4, 'Mensaje', 120, 55, 800, 25, 200, 'A', '', 'S', '', '', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('M-POB', 'L_USUPOB', 2, 1, 20, 20, 95, 25, 'Usuario', 'S'),
+('M-POB', 'L_FEEPOB', 2, 2, 300, 20, 75, 25, 'Fecha', 'S'),
+('M-POB', 'L_ESTPOB', 2, 3, 560, 20, 75, 25, 'Estado', 'S'),
+('M-POB', 'L_CPTPOB', 2, 4, 20, 55, 95, 25, 'Mensaje', 'S');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
+  SELECT 'M-POB', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES ('POB', 'Mensajes de los usuarios', 'USUPOB,FEEPOB,HORPOB');
 
 -- M-CO1: collections pending confirmation. ACUMULA holds the SQL condition on the receipts (CAR) to
 -- collect; COBROS loads the pending ones into the user's CO1 rows (FUN-HAZ-COBROS), listed in grid CO1.

@@ -387,7 +387,12 @@ Partial Public Class FR_MANT
             If NlineasViejo > 1 Then
                 If Wopcion <> "NO-EDITA" Then Edita_linea(GridNum)
                 Texto("LISCTR_" & Grid(GridNum).Nombre).Focus()
-                If Grid(GridNum).CurrentRowIndex <> -1 Then Grid(GridNum).Select(Grid(GridNum).CurrentRowIndex)
+                ' Con Mono, una rejilla que se quedó editando al añadirle filas falla al seleccionar
+                ' tras quitar la última; como en Grid_CurrentCellChanged, se sigue sin seleccionar.
+                Try
+                    If Grid(GridNum).CurrentRowIndex <> -1 Then Grid(GridNum).Select(Grid(GridNum).CurrentRowIndex)
+                Catch ex As IndexOutOfRangeException
+                End Try
             Else
                 Campos_Grid_Disable(GridNum, False, False)
                 Vacia_linea(GridNum)

@@ -2,8 +2,8 @@ Partial Public Class FR_MANT
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Fifth group of scripted FUN- instructions: documents, printing, e-mail and collections or
-    ''' payments. Same contract as Procesa_Funcion_01.
+    ''' Quinto grupo de instrucciones FUN- de los guiones: documentos, impresión, correo y cobros o
+    ''' pagos. Igual que Procesa_Funcion_01.
     ''' </summary>
     Private Function Procesa_Funcion_05(ByVal LParametros_Llamada As String, ByVal Parametros As String, ByVal Funcion As String, ByRef Funcion_Procesada As Boolean) As String
 
@@ -21,7 +21,7 @@ Partial Public Class FR_MANT
         Dim LFila As DataRow
         Dim LOk As Boolean
 
-        ' Every matched Case counts as handled; only Case Else clears it.
+        ' Todo Case que coincide cuenta como procesado; sólo Case Else lo pone a False.
         Funcion_Procesada = True
 
         LFuncion = ""
@@ -36,15 +36,15 @@ Partial Public Class FR_MANT
                 LCampos = Get_Campos(Parametros)
                 ReDim Preserve LCampos(4)
                 If Funcion = "IMPRIMIR--=" Then
-                    ' The record's own listing, as the print button HER-IM1 prints it.
+                    ' El listado propio del registro, como lo imprime el botón de imprimir HER-IM1.
                     LListado = Fic & "_010.RPT"
                 Else
                     LListado = Traduce_Campos(Cadena(LCampos(1)), False)
                     LCampos(1) = LCampos(2)
                 End If
 
-                ' REGACT is the record on screen. Any other condition (a FUN-CONSTRUYE- for a
-                ' listing, say) is in the listing's form and is also turned into SQL.
+                ' REGACT es el registro de la pantalla. Cualquier otra condición (una FUN-CONSTRUYE- para un
+                ' listado, por ejemplo) viene en la forma del listado y también se pasa a SQL.
                 If Cadena(LCampos(1)) = "REGACT" Then
                     Condicion_Clave(True, LCond_Crystal, LCond_Sql, LNada, False)
                     If Nada(LCond_Sql, False) Then GoTo Salir_Funcion
@@ -77,8 +77,8 @@ Partial Public Class FR_MANT
                 LIni = Set_Fic_Det(LCampos(2), LCampos(1))
                 LFin = Set_Fic_Det(LCampos(6), LCampos(5))
 
-                ' The copied lines go after the lines the target document already has. The
-                ' header number is CDC… in customer files and CDP… in supplier files.
+                ' Las líneas copiadas van tras las que ya tiene el documento de destino. El
+                ' número de cabecera es CDC… en los ficheros de clientes y CDP… en los de proveedores.
                 LCampo_Num = If(LCampos(5) = "R", "CDP", "CDC") & LFin
                 LDs = Sel_Valores("", "SELECT MAX(LIN" & LFin & ") FROM " & LFin & " WHERE DOC" & LFin & " = @P1 AND TIP" & LFin & " = @P2 AND " & LCampo_Num & " = @P3", LCampos(6), LCampos(7), Valor(LCampos(8)))
                 If LDs.Tables.Count = 0 Then GoTo Salir_Funcion
@@ -118,8 +118,8 @@ Partial Public Class FR_MANT
                 LCampos = Get_Campos(Parametros)
                 ReDim Preserve LCampos(8)
 
-                ' The copy address (EMACOPIA) receives it too. The company's mail address
-                ' and SMTP server send it, as the other mails of the program.
+                ' La dirección de copia (EMACOPIA) también lo recibe. Lo envían la dirección de correo
+                ' y el servidor SMTP de la empresa, como los demás correos del programa.
                 LListado = Cadena(LCampos(3))
                 If Not Nada(LCampos(5), False) Then LListado = LListado & ";" & Cadena(LCampos(5))
 
@@ -352,6 +352,49 @@ Partial Public Class FR_MANT
                 ReDim Preserve LCampos(2)
                 Recalcula_Df2(Cadena(LCampos(1)), Cadena(LCampos(2)))
 
+            '   FUN-ENLACE-C-A=CPC|PED|0|CAC|ALB|0|desde|hasta|cliente, dirección, fecha, forma de pago,
+            '   agente y serie desde|hasta, estados de la forma de pago|E|tipo (U unificado)|forma|clave de
+            '   facturación|imprimir (S)|ruptura|fecha|línea|cantidad|número destino|M manual o A|descuentos
+            '   Pasa los documentos elegidos al siguiente (presupuesto, pedido, albarán, factura).
+            '   Devuelve los números creados
+            Case "ENLACE-C-A="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(33)
+                If Glo_Tallas Then
+                    Enlace_Doc_Sel_Tyc(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(7), LCampos(8), LCampos(9), LCampos(10), LCampos(11), LCampos(12), LCampos(13), LCampos(14),
+                                       LCampos(15), LCampos(16), LCampos(17), LCampos(18), LCampos(19), LCampos(20), LCampos(21), LCampos(23), LCampos(24), LCampos(32), LDs, LCond_Sql, "", LCampos(25))
+                    Enlace_Doc_Tyc(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(22), LCampos(23), LCampos(24), LCampos(25), LCampos(26), LCampos(27), LCampos(33), LCampos(28),
+                                   LDs, LCampos(29), LCampos(30), LCampos(31))
+                Else
+                    Enlace_Doc_Sel(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(7), LCampos(8), LCampos(9), LCampos(10), LCampos(11), LCampos(12), LCampos(13), LCampos(14),
+                                   LCampos(15), LCampos(16), LCampos(17), LCampos(18), "", "", LCampos(19), LCampos(20), LCampos(21), LCampos(23), LCampos(24), LCampos(32), LDs, LCond_Sql, "", "", "", "", "",
+                                   LCampos(25), True, "", "", "", "", "", "", "")
+                    LFuncion = Enlace_Doc(LCampos(1), LCampos(4), LCampos(5), LCampos(6), LCampos(22), LCampos(23), LCampos(28), LDs, LCampos(29), LCampos(30), LCampos(31))
+                    ' Con imprimir "S" salen los documentos creados, como los del enlace de tallas.
+                    If LFuncion <> "" And LCampos(26) = "S" Then
+                        Imprime_doc_Enlace(LCampos(4), Valor(Split(LFuncion, ",")(0)), Valor(Split(LFuncion, ",").Last), LCampos(6), "1", True, 0, 0, "", "")
+                    End If
+                End If
+
+            '   FUN-GENALB-TYC=cliente desde|hasta|dirección desde|hasta|entrega desde|hasta|modelo
+            '   desde|hasta|series|agentes|ruptura|M o P   Albaranes de tallas y colores de lo que hay
+            '   por servir de los pedidos
+            Case "GENALB-TYC="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(12)
+                Genera_Albaranes_Tyc(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(7), LCampos(8), LCampos(9), LCampos(10), LCampos(11), LCampos(12))
+
+            '   FUN-TOTALESDO1=E|ALB|0|11111   Recalcula los totales de un documento (E clientes, R
+            '   proveedores) desde sus líneas y devuelve su total
+            Case "TOTALESDO1="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(4)
+                LFila = Version7.Actualiza_Totales_Doc(LCampos(1), LCampos(2), LCampos(3), LCampos(4), -1, No_Hagas_Activated, True)
+                If LFila IsNot Nothing Then LFuncion = Cadena(LFila("TOT" & Set_Fic_Cab(LCampos(2), LCampos(1))))
+
             '   FUN-IMPRIMEEAN=ETIQUETA.TXT   Imprime con esa plantilla las etiquetas que el usuario
             '   tiene preparadas en ETX, cada una con los datos de su artículo
             Case "IMPRIMEEAN="
@@ -359,6 +402,15 @@ Partial Public Class FR_MANT
                 ' Etiquetadora lee también el idioma, el formato (TXT1) y el cliente de cada etiqueta.
                 Ds_Comun = Sel_Valores("", "SELECT ETX.*, ART.*, '' AS IDIOMA, '' AS TXT1, 0 AS CLIETI FROM ETX INNER JOIN ART ON ARTETX = CODART WHERE USUETX = @P1 ORDER BY CODETX", Glo_Usu)
                 If Ds_Comun.Tables.Count > 0 Then Etiquetadora(Glo_Path & Traduce_Campos(Parametros, False), "", "", "")
+
+            '   FUN-ETIQUET-TC=ETCAR1MODE|ETIQUETA.TXT|cliente|dirección   Imprime las etiquetas de tallas y
+            '   colores preparadas en ETXTC, una por talla con cantidad, con la plantilla de ETIQUETAS que
+            '   nombra ese campo del modelo (o la fija) y el precio del cliente
+            Case "ETIQUET-TC="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(4)
+                Etiquetadora_EtxTC(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)))
 
             '   FUN-CODE13PRIN=@EANART|1|2|300|100   Dibuja el código EAN-13 en la imagen 1 de la
             '   pantalla (ancho de barra, ancho y alto); FUN-CODE128PRI= en código 128

@@ -6,6 +6,19 @@ Imports Prinerex
 ' is the load's first read of the list, Buscar/Aceptar HER-BUS/HER-ACE, Altas HER-ALT,
 ' Inserta_Linea and Graba_Detalle a new line of a grid, Graba_Datos HER-GRA, Cancelar HER-CAN.
 Public Class DocumentosTests
+    Implements IDisposable
+
+    ' Other test classes leave the program's shared state (parameters, keys, connection, loaded
+    ' screens) their own way, and so do these: each test starts with the configuration loaded anew
+    ' and leaves it to be loaded anew.
+    Public Sub New()
+        ScreensTests.Iniciado = False
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ScreensTests.Iniciado = False
+        Comun_Publico.Glo_Tallas = False
+    End Sub
 
     Private Shared Function Codigos(F As FR_MANT, Columna As String) As String
         Dim Lista As DataSet = GetType(FR_MANT).GetField("ListaDs", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F)
@@ -16,7 +29,7 @@ Public Class DocumentosTests
     ' condition; the first condition does not carry into the second.
     <Fact>
     Public Sub Busqueda_Repetida_Encuentra_Cada_Condicion()
-        Using F As FR_MANT = ScreensTests.Abre("M-ART")
+        Using F As FR_MANT = ScreensTests.Abre("M-ART"), M As New Mensajes_Del_Programa
             ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
             ScreensTests.Paso(F, "Buscar")
             F.Texto("DESART").Text = "*NARANJA*"
@@ -26,6 +39,7 @@ Public Class DocumentosTests
             F.Texto("CODART").Text = "0002:0004"
             ScreensTests.Paso(F, "Aceptar", "", "", "")
             Assert.Equal("0002,0003,0004", Codigos(F, "CODART"))
+            Assert.Empty(M.Textos)
         End Using
     End Sub
 
@@ -36,7 +50,7 @@ Public Class DocumentosTests
         Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
             ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
             ScreensTests.Paso(F, "Altas")
-            F.Texto("NUMCAC").Text = "2"
+            Dim Numero As String = F.Texto("NUMCAC").Text ' el siguiente, que la pantalla propone
             F.Texto("CLICAC").Text = "3"
             Dim G As Short = F.Gi("DAC")
             For Each Linea In {"1|0002|NARANJA VALENCIA KG|2|1,80|3,60", "2|0004|ZUMO DE NARANJA 1 L|1|1,95|1,95"}
@@ -49,11 +63,225 @@ Public Class DocumentosTests
             Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
             ScreensTests.Paso(F, "Cancelar")
             ScreensTests.Paso(F, "Buscar")
-            F.Texto("NUMCAC").Text = "2"
+            F.Texto("NUMCAC").Text = Numero
             ScreensTests.Paso(F, "Aceptar", "", "", "")
             F.Tab.SelectedIndex = 1
             Assert.Equal("3", Trim(F.Texto("CLICAC").Text))
             Assert.Equal("0002,0004", String.Join(",", ScreensTests.Lineas(F, "DAC").Rows.Cast(Of DataRow).Select(Function(R) Trim(R("CODDAC")))))
+            Assert.Empty(M.Textos)
+        End Using
+    End Sub
+
+    ' The shipped note ALB-0-1 (three lines, total 15,82) gets a line while it is modified: the
+    ' line takes number 4 and its amount, and the header totals are recomputed from the lines.
+    <Fact>
+    Public Sub Albaran_Existente_Suma_Una_Linea()
+        Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
+            ScreensTests.Paso(F, "Selecciona", False, "DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 1", "", "", "")
+            F.Tab.SelectedIndex = 1
+            ScreensTests.Paso(F, "Modifica")
+            Dim G As Short = F.Gi("DAC")
+            ScreensTests.Paso(F, "Inserta_Linea", G)
+            Assert.Equal("4", F.Texto("LINDAC").Text)
+            F.Texto("CODDAC").Text = "0004" : F.Texto("DESDAC").Text = "ZUMO DE NARANJA 1 L"
+            F.Texto("CANDAC").Text = "2" : F.Texto("PREDAC").Text = "1,95"
+            ScreensTests.Paso(F, "Graba_Detalle", G, True, True)
+            Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+            Dim Lineas As DataTable = Datos.Sel("SELECT LINDAC, TOTDAC FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 1 ORDER BY LINDAC", "", Comun_Publico.SqlDatos).Tables(0)
+            Assert.Equal("1,2,3,4", String.Join(",", Lineas.Rows.Cast(Of DataRow).Select(Function(R) CStr(R(0)))))
+            Assert.Equal(3.9D, CDec(Lineas.Rows(3)(1)))
+            ' Bases 6,50 (21 %), 7,15 (10 %) and 4,20 (4 %): 17,85 + 2,26.
+            Assert.Equal(20.11D, CDec(Datos.Sel("SELECT TOTCAC FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 1", "", Comun_Publico.SqlDatos).Tables(0).Rows(0)(0)))
+            Assert.Empty(M.Textos)
+            ' The note is left as shipped, for the other tests that read it.
+            Datos.Sql("DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 1 AND LINDAC = 4", Comun_Publico.SqlDatos)
+            Version7.Actualiza_Totales_Doc("E", "ALB", "0", "1")
+        End Using
+    End Sub
+
+    ' The customer of a new note is picked on M-CLI: the CLIENTE button opens it, F12 (Envia)
+    ' sends the chosen CODCLI back and the note takes it in CLICAC.
+    <Fact>
+    Public Sub Albaran_Toma_El_Cliente_Elegido_En_Clientes()
+        Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
+            ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+            ScreensTests.Paso(F, "Altas")
+            F.Boton("CLIENTE").Enabled = True ' la licencia lo deja apagado
+            ScreensTests.Paso(F, "Boton_Click", F.Boton("CLIENTE"), EventArgs.Empty)
+            Dim C As FR_MANT = Comun_Publico.Forms(Comun_Publico.IForm(F.Boton("CLIENTE").Enl)).Panta
+            ' The send the button asks for (Boton_Click's Comm_Envio, which M-CLI's licence gate
+            ' clears), taken as M-CLI takes it when it is painted.
+            C.Procesa_Funcion("(FUN-PREP-ENVIO=M-CAC|M-CLI|0|" & F.Boton("CLIENTE").Cam & ")")
+            ScreensTests.Paso(C, "Selecciona", False, "CODCLI = 3", "", "", "")
+            ScreensTests.Paso(C, "Envia")
+            ScreensTests.Paso(F, "Procesa_Envio")
+            Assert.Equal("3", F.Texto("CLICAC").Text)
+            Assert.Empty(M.Textos)
+        End Using
+    End Sub
+
+    ' The document on screen passes on to the next one with its button (FUN-ENLACE-C-A): the number
+    ' of the new document is the one the source keeps as its destination (VA3).
+    Private Shared Function Pasa_Al_Siguiente(F As FR_MANT, Cab As String, Doc As String, Numero As String) As String
+        ScreensTests.Paso(F, "Cancelar")
+        ScreensTests.Paso(F, "Buscar")
+        F.Texto("DOC" & Cab).Text = Doc
+        F.Texto("NUM" & Cab).Text = Numero
+        ScreensTests.Paso(F, "Aceptar", "", "", "")
+        F.Tab.SelectedIndex = 1
+        F.Boton("ENLACE").Enabled = True ' la licencia lo deja apagado
+        ScreensTests.Paso(F, "Boton_Click", F.Boton("ENLACE"), EventArgs.Empty)
+        Return CStr(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT VA3" & Cab & " FROM " & Cab & " WHERE DOC" & Cab & " = @P1 AND NUM" & Cab & " = @P2", Doc, Numero).Tables(0).Rows(0)(0)).Trim
+    End Function
+
+    ' A customer order with two lines, made on M-CPC, becomes a delivery note with its button and the
+    ' note an invoice with M-CAC's: each with the lines 1 and 2, their amounts and the totals; the
+    ' order is left served and the note invoiced (state X).
+    <Fact>
+    Public Sub Pedido_Pasa_A_Albaran_Y_El_Albaran_A_Factura()
+        Dim Pedido, Albaran, Factura As String
+        Using M As New Mensajes_Del_Programa
+            Using F As FR_MANT = ScreensTests.Abre("M-CPC")
+                ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+                ScreensTests.Paso(F, "Altas")
+                Pedido = F.Texto("NUMCPC").Text
+                F.Texto("CLICPC").Text = "2"
+                For Each Linea In {"0002|NARANJA VALENCIA KG|2|1,80", "0004|ZUMO DE NARANJA 1 L|1|1,95"}
+                    Dim V() As String = Linea.Split("|"c)
+                    ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DPC"))
+                    F.Texto("CODDPC").Text = V(0) : F.Texto("DESDPC").Text = V(1) : F.Texto("CANDPC").Text = V(2) : F.Texto("PREDPC").Text = V(3)
+                    ScreensTests.Paso(F, "Graba_Detalle", F.Gi("DPC"), True, True)
+                Next
+                Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+                Albaran = Pasa_Al_Siguiente(F, "CPC", "PED", Pedido)
+            End Using
+            Using F As FR_MANT = ScreensTests.Abre("M-CAC")
+                ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+                Factura = Pasa_Al_Siguiente(F, "CAC", "ALB", Albaran)
+            End Using
+            Assert.Empty(M.Textos)
+        End Using
+        ' Bases 3,60 (4 %) and 1,95 (10 %): 5,55 + 0,34.
+        For Each Documento In {"CPC|DPC|PED|X|" & Pedido, "CAC|DAC|ALB|X|" & Albaran, "CFC|DFC|FAC|P|" & Factura}
+            Dim D() As String = Documento.Split("|"c)
+            Dim C As DataRow = Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT EST" & D(0) & ", BAI" & D(0) & ", IIV" & D(0) & ", TOT" & D(0) & " FROM " & D(0) & " WHERE DOC" & D(0) & " = @P1 AND NUM" & D(0) & " = @P2", D(2), D(4)).Tables(0).Rows(0)
+            Dim L As DataTable = Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT LIN" & D(1) & ", COD" & D(1) & ", TOT" & D(1) & " FROM " & D(1) & " WHERE DOC" & D(1) & " = @P1 AND CDC" & D(1) & " = @P2 ORDER BY 1", D(2), D(4)).Tables(0)
+            Assert.Equal(D(3) & " 5,55 0,34 5,89", String.Join(" ", C(0), CDbl(C(1)), CDbl(C(2)), CDbl(C(3))))
+            Assert.Equal("1 0002 3,6|2 0004 1,95", String.Join("|", L.Rows.Cast(Of DataRow).Select(Function(R) String.Join(" ", R(0), Trim(R(1)), CDbl(R(2))))))
+        Next
+    End Sub
+
+    ' Each of the other document screens saves a new document of its own with a line, numbered and
+    ' priced by its scripts, and totals it (10 x 0,50 at 10 %); its button passes it on to the next.
+    <Theory>
+    <InlineData("M-CRC", "CRC", "DRC", "CLI", "PRE", "CPC|DPC|PED")>
+    <InlineData("M-CFC", "CFC", "DFC", "CLI", "FAC", "")>
+    <InlineData("M-CRP", "CRP", "DRP", "PRO", "PRE", "CPP|DPP|PED")>
+    <InlineData("M-CPP", "CPP", "DPP", "PRO", "PED", "CAP|DAP|ALB")>
+    <InlineData("M-CAP", "CAP", "DAP", "PRO", "ALB", "CFP|DFP|FAC")>
+    <InlineData("M-CFP", "CFP", "DFP", "PRO", "FAC", "")>
+    Public Sub Pantalla_De_Documento_Graba_Uno_Y_Lo_Pasa_Al_Siguiente(Pantalla As String, Cab As String, Det As String, Tercero As String, Doc As String, Siguiente As String)
+        Dim Documentos As New List(Of String)
+        Using F As FR_MANT = ScreensTests.Abre(Pantalla), M As New Mensajes_Del_Programa
+            ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+            ScreensTests.Paso(F, "Altas")
+            Documentos.Add(Cab & "|" & Det & "|" & Doc & "|" & F.Texto("NUM" & Cab).Text)
+            F.Texto(Tercero & Cab).Text = "2"
+            ScreensTests.Paso(F, "Inserta_Linea", F.Gi(Det))
+            F.Texto("COD" & Det).Text = "0003" : F.Texto("DES" & Det).Text = "AGUA MINERAL 1,5 L" : F.Texto("CAN" & Det).Text = "10" : F.Texto("PRE" & Det).Text = "0,50"
+            ScreensTests.Paso(F, "Graba_Detalle", F.Gi(Det), True, True)
+            Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+            If Siguiente <> "" Then Documentos.Add(Siguiente & "|" & Pasa_Al_Siguiente(F, Cab, Doc, Split(Documentos(0), "|")(3)))
+            Assert.Empty(M.Textos)
+        End Using
+        For Each Documento In Documentos
+            Dim D() As String = Documento.Split("|"c)
+            Dim C As DataRow = Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT " & Tercero & D(0) & ", TOT" & D(0) & ", LIN" & D(1) & ", TOT" & D(1) & " FROM " & D(0) &
+                " INNER JOIN " & D(1) & " ON DOC" & D(1) & " = DOC" & D(0) & " AND TIP" & D(1) & " = TIP" & D(0) & " AND " & If(Tercero = "CLI", "CDC", "CDP") & D(1) & " = NUM" & D(0) &
+                " WHERE DOC" & D(0) & " = @P1 AND NUM" & D(0) & " = @P2", D(2), D(3)).Tables(0).Rows(0)
+            Assert.Equal("2 5,5 1 5", String.Join(" ", C(0), CDbl(C(1)), C(2), CDbl(C(3))))
+        Next
+    End Sub
+
+    ' A size and colour company (Glo_Tallas, Max_Tallas and the listings' settings as the login sets
+    ' them) with an order of the customer: a shirt, 2 of size 1 and 3 of size 2 at 20 (total 100).
+    Private Shared Function Pedido_De_Tallas(Numero As Integer, Cliente As Integer) As FR_MANT
+        Dim F As FR_MANT = ScreensTests.Abre("M-CAC")
+        Datos.Sql("INSERT INTO MODE (CODMODE, DESMODE, PV1MODE, INVMODE) VALUES ('CAMISA" & Numero & "', 'CAMISA DE ALGODON', 20, 'N')", Comun_Publico.SqlDatos)
+        Datos.Sql("INSERT INTO CDCTC (DOCCDCTC, TIPCDCTC, SERCDCTC, NUMCDCTC, CLICDCTC, FECCDCTC, FEECDCTC, ESTCDCTC, FPACDCTC, AGECDCTC, DIECDCTC) " &
+                  "VALUES ('PED', '0', '', " & Numero & ", " & Cliente & ", '2026-12-01', '2026-12-02', 'P', 1, 1, 1)", Comun_Publico.SqlDatos)
+        Datos.Sql("INSERT INTO DDCTC (DOCDDCTC, TIPDDCTC, SERDDCTC, NUMDDCTC, LINDDCTC, MODDDCTC, COLDDCTC, PREDDCTC, TOTDDCTC, DESDDCTC, " &
+                  String.Join(", ", Enumerable.Range(1, 20).Select(Function(T) "C" & T.ToString("00") & "DDCTC, S" & T.ToString("00") & "DDCTC")) & ") " &
+                  "VALUES ('PED', '0', '', " & Numero & ", 1, 'CAMISA" & Numero & "', '01', 20, 100, 'CAMISA', 2, 0, 3, 0" & String.Concat(Enumerable.Repeat(", 0, 0", 18)) & ")", Comun_Publico.SqlDatos)
+        Comun_Publico.Glo_Tallas = True : Comun_Publico.Max_Tallas = 20
+        Comun_Publico.Carga_Lis()
+        Return F
+    End Function
+
+    ' The delivery note of the customer made from the order: its size line and total (100 + 21 %),
+    ' and the order left served (X).
+    Private Shared Sub Albaran_De_Tallas_Del_Pedido(Numero As Integer, Cliente As Integer)
+        Comun_Publico.Glo_Tallas = False
+        Assert.Equal("121", CStr(CDbl(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT TOTCDCTC FROM CDCTC WHERE DOCCDCTC = 'ALB' AND CLICDCTC = @P1", Cliente).Tables(0).Rows(0)(0))))
+        Assert.Equal("CAMISA" & Numero & " 2 3", String.Join(" ", Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT MODDDCTC, C01DDCTC, C02DDCTC FROM DDCTC INNER JOIN CDCTC ON " &
+            "DOCDDCTC = DOCCDCTC AND TIPDDCTC = TIPCDCTC AND SERDDCTC = SERCDCTC AND NUMDDCTC = NUMCDCTC WHERE DOCCDCTC = 'ALB' AND CLICDCTC = @P1 AND MODDDCTC <> '-'", Cliente).Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(CStr(V)))))
+        Assert.Equal("X", CStr(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT ESTCDCTC FROM CDCTC WHERE DOCCDCTC = 'PED' AND NUMCDCTC = @P1", Numero).Tables(0).Rows(0)(0)))
+    End Sub
+
+    ' On a size and colour company FUN-ENLACE-C-A passes the order on to a delivery note through
+    ' the size and colour link (Enlace_Doc_Sel_Tyc, Enlace_Doc_Tyc).
+    <Fact>
+    Public Sub Pedido_De_Tallas_Pasa_A_Albaran()
+        Using F As FR_MANT = Pedido_De_Tallas(7, 2), M As New Mensajes_Del_Programa
+            F.Procesa_Funcion("(FUN-ENLACE-C-A=CPC|PED|0|CAC|ALB|0|7|7||||||||||||||E||||N||!HOY|0|0|0|A|0||)")
+            Albaran_De_Tallas_Del_Pedido(7, 2)
+            Assert.Equal("Proceso finalizado", String.Join(" ## ", M.Textos))
+        End Using
+    End Sub
+
+    ' The user closes each print screen that a job opens (Abierta: one was opened).
+    Private Class Impresion_Cerrada
+        Implements IDisposable
+        Public Abierta As Boolean
+        Private WithEvents Reloj As New System.Windows.Forms.Timer With {.Interval = 100}
+
+        Public Sub New()
+            Reloj.Start()
+        End Sub
+
+        Private Sub Reloj_Tick(sender As Object, e As EventArgs) Handles Reloj.Tick
+            For Each F In System.Windows.Forms.Application.OpenForms.OfType(Of FR_IMPRIMIR)().ToList()
+                Abierta = True : F.Close()
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Reloj.Dispose()
+        End Sub
+    End Class
+
+    ' FUN-GENALB-TYC serves what the customers' size and colour orders have pending (the models
+    ' kept without stock) in delivery notes, and offers them to print.
+    <Fact>
+    Public Sub Pedidos_De_Tallas_Pendientes_Pasan_A_Albaranes()
+        Using F As FR_MANT = Pedido_De_Tallas(8, 3), M As New Mensajes_Del_Programa, I As New Impresion_Cerrada
+            F.Procesa_Funcion("(FUN-GENALB-TYC=3|3|0|9999|01/01/2000|31/12/2099||ZZZZZZZZZZ||||M)")
+            Albaran_De_Tallas_Del_Pedido(8, 3)
+            Assert.True(I.Abierta)
+            Assert.Equal("Se ha generado 1 líneas de albarán", String.Join(" ## ", M.Textos))
+        End Using
+    End Sub
+
+    ' A link with printing (S) offers the documents it made to print (Imprime_doc_Enlace): a note
+    ' of customer 2 becomes an invoice of the customer.
+    <Fact>
+    Public Sub Enlace_Con_Impresion_Ofrece_Imprimir_Lo_Creado()
+        Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa, I As New Impresion_Cerrada
+            Comun_Publico.Sql_Valores("", "INSERT INTO CAC (DOCCAC, TIPCAC, NUMCAC, CLICAC, FECCAC, ESTCAC, FPACAC, AGECAC, DIECAC) VALUES ('ALB', '0', 990101, 2, @P1, 'P', 1, 1, 1)", Date.Today)
+            Comun_Publico.Sql_Valores("", "INSERT INTO DAC (DOCDAC, TIPDAC, CDCDAC, LINDAC, CODDAC, DESDAC, CANDAC, PREDAC, TOTDAC) VALUES ('ALB', '0', 990101, 1, '0003', 'AGUA MINERAL 1,5 L', 2, 0.65, 1.30)")
+            Dim Factura As String = F.Procesa_Funcion("(FUN-ENLACE-C-A=CAC|ALB|0|CFC|FAC|0|990101|990101||||||||||||||E||||S||!HOY|0|0|0|A|0||)")
+            Assert.True(I.Abierta)
+            Assert.Equal("2", CStr(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT CLICFC FROM CFC WHERE DOCCFC = 'FAC' AND NUMCFC = @P1", Factura).Tables(0).Rows(0)(0)))
             Assert.Empty(M.Textos)
         End Using
     End Sub
