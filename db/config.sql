@@ -1291,9 +1291,52 @@ INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT,
 INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
 ('M-CFGDOC', 'CARGAR', 2, 20, 780, 20, 180, 30, 'Cargar documento', 'Carga el texto de un documento escaneado', 'S', '(FUN-DOCESCANEA=)');
 
--- The main screen opens the screens of collections and accounting.
+-- M-CEN: ENTREGAR serves the customer's pending orders with the delivery (FUN-PROCESAENT); what is
+-- left over goes to a delivery note of the customer, whose number shows in VA2CPC.
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT) VALUES
+('M-CEN', 'VA2CPC', 2, 20, 'Albarán de la entrega', 800, 140, 100, 25, 7, 'N', '0', 'S');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-CEN', 'ENTREGAR', 2, 21, 800, 95, 150, 40, 'Servir pedidos', 'Sirve con la entrega los pedidos pendientes del cliente', 'S', '(FUN-PROCESAENT=@NUMCEN|)');
+
+-- M-CRR: receptions of goods from suppliers (CRR), their lines (grid DRR); RECIBIR receives with them
+-- the supplier's pending orders (FUN-PROCESAREC) into a supplier delivery note (VA2CPP, then VA3CRR).
+INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
+  TIPFRM, T00FRM, T01FRM, LISFRM, TALFRM, PLXFRM, PLYFRM, TLXFRM, TLYFRM, SELFRM, NSEFRM, TSEFRM, CORFRM, POSFRM) VALUES
+('M-CRR', 'Recepciones', 'CRR', 'recepción', 'recepciones', 1000, 700, 2, 1, 5, 5, 985, 560,
+  'M', 'Lista', 'Recepción', 'S', 1, 5, 5, 965, 520, 'NUMCRR|FECCRR|PROCRR|VA3CRR', 'Número|Fecha|Proveedor|Albarán', '90|110|80|90', 'NUMCRR', '1');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, LISTXT, VISTXT, MIVTXT) VALUES
+('M-CRR', 'NUMCRR', 2, 1, 'Número', 120, 20, 100, 25, 7, 'N', '0', 'S', '', '', '', '1'),
+('M-CRR', 'FECCRR', 2, 2, 'Fecha', 380, 20, 120, 25, 10, 'F', '', 'S', '!HOY', '', '', ''),
+('M-CRR', 'PROCRR', 2, 3, 'Proveedor', 580, 20, 80, 25, 6, 'N', '0', 'S', '', '', '', ''),
+('M-CRR', 'DIECRR', 2, 4, 'Dirección', 120, 55, 60, 25, 4, 'N', '0', 'S', '1', '', '', ''),
+('M-CRR', 'SRECRR', 2, 5, 'Su referencia', 380, 55, 200, 25, 30, 'A', '', 'S', '', '', '', ''),
+('M-CRR', 'VA0CRR', 2, 6, 'Documento recibido', 120, 90, 60, 25, 3, 'A', 'M', 'S', '', '', '', ''),
+('M-CRR', 'VA1CRR', 2, 7, 'Tipo', 250, 90, 40, 25, 1, 'A', 'M', 'S', '', '', '', ''),
+('M-CRR', 'VA3CRR', 2, 8, 'Albarán', 380, 90, 100, 25, 7, 'N', '0', 'S', '', '', '', ''),
+('M-CRR', 'VA2CPP', 2, 9, 'Albarán del proveedor al que recibir', 800, 140, 100, 25, 7, 'N', '0', 'S', '', '', '', ''),
+('M-CRR', 'NUMDRR', 2, 10, 'Número de la línea', 10, 10, 10, 10, 7, 'N', '0', 'S', '@NUMCRR', 'DRR', 'N', ''),
+('M-CRR', 'LINDRR', 2, 11, 'Línea', 20, 495, 50, 25, 4, 'N', '0', 'S', '(FUN-CALCOPERAC=(FUN-CALCMAXLIN=DRR|LINDRR)|+|1)', 'DRR', '', ''),
+('M-CRR', 'ARTDRR', 2, 12, 'Artículo', 80, 495, 120, 25, 15, 'A', 'M', 'S', '', 'DRR', '', '-'),
+('M-CRR', 'DESDRR', 2, 13, 'Descripción', 210, 495, 300, 25, 50, 'A', 'M', 'S', '', 'DRR', '', ''),
+('M-CRR', 'CANDRR', 2, 14, 'Cantidad', 520, 495, 90, 25, 10, 'N', '3', 'S', '', 'DRR', '', ''),
+('M-CRR', 'PESDRR', 2, 15, 'Peso', 620, 495, 90, 25, 10, 'N', '3', 'S', '', 'DRR', '', ''),
+('M-CRR', 'LOTDRR', 2, 16, 'Lote', 720, 495, 100, 25, 20, 'A', '', 'S', '', 'DRR', '', ''),
+('M-CRR', 'ALMDRR', 2, 17, 'Almacén', 830, 495, 60, 25, 4, 'N', '0', 'S', '1', 'DRR', '', '');
+INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL)
+  SELECT 'M-CRR', CONCAT('L_', NOMTXT), 2, ORDTXT, POXTXT - 100, POYTXT, 95, 25, TXTTXT, 'S' FROM TXT WHERE FRMTXT = 'M-CRR' AND LISTXT = '' AND NOMTXT <> 'VA2CPP';
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, ULTLIS) VALUES
+('M-CRR', 'DRR', 'DRR', 1, 10, 125, 950, 360, 2, 'NUMDRR|LINDRR|ARTDRR|DESDRR|CANDRR|PESDRR|LOTDRR|ALMDRR',
+  'Número|Línea|Artículo|Descripción|Cantidad|Peso|Lote|Almacén', '0|50|120|300|90|90|100|60', 'NUMDRR|@NUMCRR', 'LINDRR', 'S', 'CANDRR');
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, FNOBOT, FTABOT)
+  SELECT 'M-CRR', NOMBOT, 0, ORDBOT, POXBOT, 575, 55, 40, TXTBOT, DEFBOT, 'S', 'Arial', 8 FROM BARRA;
+INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
+('M-CRR', 'RECIBIR', 2, 20, 800, 95, 150, 40, 'Recibir pedidos', 'Recibe con la recepción los pedidos pendientes del proveedor', 'S', '(FUN-PROCESAREC=)');
+INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES ('CRR', 'Recepciones', 'NUMCRR');
+
+-- The main screen opens the screens of collections, accounting and receptions.
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
-('PRINCIPAL', 'COBROS', 40, 270, 605, 125, 45, 'Cobros pendientes', 'Recibos de clientes a cobrar', 'M-CO1', 'S'),
-('PRINCIPAL', 'ASIRAPIDOS', 41, 400, 605, 125, 45, 'Asientos rápidos', 'Apuntes rápidos que pasan a asientos', 'M-CA1', 'S'),
-('PRINCIPAL', 'ASIENTOS', 42, 530, 605, 125, 45, 'Asientos', 'Asientos con sus líneas', 'M-CAS', 'S'),
-('PRINCIPAL', 'DOCESCAN', 43, 660, 605, 125, 45, 'Documentos escaneados', 'Datos de los documentos escaneados', 'M-CFGDOC', 'S');
+('PRINCIPAL', 'COBROS', 40, 60, 655, 170, 38, 'Cobros pendientes', 'Recibos de clientes a cobrar', 'M-CO1', 'S'),
+('PRINCIPAL', 'ASIRAPIDOS', 41, 235, 655, 170, 38, 'Asientos rápidos', 'Apuntes rápidos que pasan a asientos', 'M-CA1', 'S'),
+('PRINCIPAL', 'ASIENTOS', 42, 410, 655, 170, 38, 'Asientos', 'Asientos con sus líneas', 'M-CAS', 'S'),
+('PRINCIPAL', 'DOCESCAN', 43, 585, 655, 170, 38, 'Documentos escaneados', 'Datos de los documentos escaneados', 'M-CFGDOC', 'S'),
+('PRINCIPAL', 'RECEPCIONES', 44, 760, 655, 170, 38, 'Recepciones', 'Recepciones de mercancía de proveedores', 'M-CRR', 'S');

@@ -98,7 +98,7 @@ Partial Public Class FR_MANT
 
                 For Each RowC In DSC.Tables(0).Rows
                     For Each RowD In DSD.Tables(0).Rows
-                        If RowD("ARTDEN") = RowC("CODDPC") Then
+                        If Trim(RowD("ARTDEN")) = RowC("CODDPC") Then
 
                             QuitarNulos(RowD)
 

@@ -370,7 +370,7 @@ Partial Public Class FR_MANT
                     Enlace_Doc_Sel(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(7), LCampos(8), LCampos(9), LCampos(10), LCampos(11), LCampos(12), LCampos(13), LCampos(14),
                                    LCampos(15), LCampos(16), LCampos(17), LCampos(18), "", "", LCampos(19), LCampos(20), LCampos(21), LCampos(23), LCampos(24), LCampos(32), LDs, LCond_Sql, "", "", "", "", "",
                                    LCampos(25), True, "", "", "", "", "", "", "")
-                    LFuncion = Enlace_Doc(LCampos(1), LCampos(4), LCampos(5), LCampos(6), LCampos(22), LCampos(23), LCampos(28), LDs, LCampos(29), LCampos(30), LCampos(31))
+                    LFuncion = Enlace_Doc(LCampos(1), LCampos(4), LCampos(5), LCampos(6), If(Mid(LCampos(1), 3, 1) = "C", "E", "R"), LCampos(23), LCampos(28), LDs, LCampos(29), LCampos(30), LCampos(31))
                     ' Con imprimir "S" salen los documentos creados, como los del enlace de tallas.
                     If LFuncion <> "" And LCampos(26) = "S" Then
                         Imprime_doc_Enlace(LCampos(4), Valor(Split(LFuncion, ",")(0)), Valor(Split(LFuncion, ",").Last), LCampos(6), "1", True, 0, 0, "", "")
