@@ -1335,8 +1335,8 @@ INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES ('CRR', 'Recepciones', 'N
 
 -- The main screen opens the screens of collections, accounting and receptions.
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
-('PRINCIPAL', 'COBROS', 40, 60, 655, 170, 38, 'Cobros pendientes', 'Recibos de clientes a cobrar', 'M-CO1', 'S'),
-('PRINCIPAL', 'ASIRAPIDOS', 41, 235, 655, 170, 38, 'Asientos rápidos', 'Apuntes rápidos que pasan a asientos', 'M-CA1', 'S'),
-('PRINCIPAL', 'ASIENTOS', 42, 410, 655, 170, 38, 'Asientos', 'Asientos con sus líneas', 'M-CAS', 'S'),
-('PRINCIPAL', 'DOCESCAN', 43, 585, 655, 170, 38, 'Documentos escaneados', 'Datos de los documentos escaneados', 'M-CFGDOC', 'S'),
-('PRINCIPAL', 'RECEPCIONES', 44, 760, 655, 170, 38, 'Recepciones', 'Recepciones de mercancía de proveedores', 'M-CRR', 'S');
+('PRINCIPAL', 'COBROS', 40, 60, 648, 170, 27, 'Cobros pendientes', 'Recibos de clientes a cobrar', 'M-CO1', 'S'),
+('PRINCIPAL', 'ASIRAPIDOS', 41, 235, 648, 170, 27, 'Asientos rápidos', 'Apuntes rápidos que pasan a asientos', 'M-CA1', 'S'),
+('PRINCIPAL', 'ASIENTOS', 42, 410, 648, 170, 27, 'Asientos', 'Asientos con sus líneas', 'M-CAS', 'S'),
+('PRINCIPAL', 'DOCESCAN', 43, 585, 648, 170, 27, 'Documentos escaneados', 'Datos de los documentos escaneados', 'M-CFGDOC', 'S'),
+('PRINCIPAL', 'RECEPCIONES', 44, 760, 648, 170, 27, 'Recepciones', 'Recepciones de mercancía de proveedores', 'M-CRR', 'S');
