@@ -29,9 +29,10 @@ rm -f resultados*.xml
 if [ ${#clases[@]} -eq 0 ]; then
   timeout 1800 xvfb-run -a mono "$runner" Prinerex.Tests.dll -parallel none -xml resultados.xml "$@" || resultado=$?
 else
-  for c in "${clases[@]}"; do
-    timeout 900 xvfb-run -a mono "$runner" Prinerex.Tests.dll -parallel none -xml "resultados-$c.xml" -class "$c" || { resultado=1; echo "test.sh: $c falló o no acabó" >&2; }
-  done
+  # One X server for all of them.
+  xvfb-run -a bash -c 'r=0; for c in "${@:2}"; do
+      timeout 900 mono "$1" Prinerex.Tests.dll -parallel none -xml "resultados-$c.xml" -class "$c" || { r=1; echo "test.sh: $c falló o no acabó" >&2; }
+    done; exit $r' bash "$runner" "${clases[@]}" || resultado=1
 fi
 python3 - "${clases[@]}" <<'EOF2'
 import sys, xml.etree.ElementTree as ET
