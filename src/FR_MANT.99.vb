@@ -401,6 +401,13 @@ Partial Public Class FR_MANT
                 ReDim Preserve LCampos(2)
                 Garantias_Cdc(Cadena(LCampos(1)), LCampos(2) = "S")
 
+            '   FUN-VFQRCFC---=FAC|0|1|FECHA|TOTAL   Guarda en la factura (VFQRCFC) el QR Verifactu para imprimirlo
+            Case "VFQRCFC---="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(5)
+                Datos.Guarda_VFQRCFC(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)))
+
             '   FUN-GENORD-ESC=0004|0|0   Genera una orden de fabricación del artículo (con el escandallo
             '   del cliente y tipo); pide la cantidad a fabricar
             Case "GENORD-ESC="

@@ -24,9 +24,9 @@ Public Class ExternosTests
         Mensajes.Dispose()
     End Sub
 
-    ' Guarda_VFQRCFC stores in the invoice (CFC.VFQRCFC) the picture of the QR that the tax agency's
-    ' check reads: its address with the company's NIF, series and number, date and total. Read back
-    ' from the database and decoded, the picture gives that text. Needs the company database of
+    ' FUN-VFQRCFC--- (Guarda_VFQRCFC) stores in the invoice (CFC.VFQRCFC) the picture of the QR that
+    ' the tax agency's check reads: its address with the company's NIF, series and number, date and
+    ' total. Read back from the database and decoded, the picture gives that text. Needs the company database of
     ' scripts/services.sh (the column is the one the upgrade step of FR_INICIO.9.vb adds).
     <Fact>
     Public Sub Qr_De_La_Factura_Se_Lee_Con_Su_Texto()
@@ -36,7 +36,7 @@ Public Class ExternosTests
             Comun_Publico.Sql_Valores("", "DELETE FROM CFC WHERE DOCCFC = 'FAC' AND TIPCFC = 'Q' AND NUMCFC = 990001")
             Comun_Publico.Sql_Valores("", "INSERT INTO CFC (DOCCFC, TIPCFC, NUMCFC, FECCFC, CLICFC) VALUES ('FAC', 'Q', 990001, @P1, 1)", New Date(2024, 3, 15))
 
-            Datos.Guarda_VFQRCFC("FAC", "Q", "990001", "15/03/2024", "121,50")
+            Call New FR_MANT().Procesa_Funcion("(FUN-VFQRCFC---=FAC|Q|990001|15/03/2024|121,50)")
 
             Dim Imagen() As Byte = Comun_Publico.Sel_Valores("", "SELECT VFQRCFC FROM CFC WHERE DOCCFC = 'FAC' AND TIPCFC = 'Q' AND NUMCFC = 990001").Tables(0).Rows(0)(0)
             Using Foto As New System.Drawing.Bitmap(New MemoryStream(Imagen))
