@@ -98,14 +98,6 @@ Partial Module Comun_Publico
         Return Fichero
     End Function
 
-    ''' <summary>
-    ''' Imagen guardada como texto Base64.
-    ''' </summary>
-    Function Base64_Imagen(ByVal Texto As String) As Image
-        If Nada(Texto, False) Then Return Nothing
-        Return Image.FromStream(New IO.MemoryStream(Convert.FromBase64String(Texto)))
-    End Function
-
     '------------------------------------------------------------------------------------------------------------
     '-- CAMPOS Y CÓDIGOS
     '------------------------------------------------------------------------------------------------------------

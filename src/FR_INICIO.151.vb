@@ -81,8 +81,7 @@ Partial Public Class FR_INICIO
             Conecta = InputBox("Datos conexión:", "Conexión SqlServer", Conecta)
         End If
 
-        ' Con "/" MkDir crea la carpeta en su sitio también en Mono (C:\SOFYSDAT\X es C:/SOFYSDAT/X)
-        MkDir(Replace(Dir, "\", "/"))
+        MkDir(Dir)
 
         If Not Existe_dir(Dir) Then
             MsgBox("AVISO: NO SE PUDO CREAR LA CARPETA " + Dir)

@@ -108,8 +108,7 @@ ExistirAlgo:
             MsgBox("No se pudo establecer la ubicación de la carpeta SQLDATOS" & vbCrLf & "La empresa a crear debe tener un formato similar a: " & vbCrLf & vbCrLf & NombreConexion & "\SOFYSDAT\XXXXXXXX" & vbCrLf & vbCrLf & "donde XXXXXXXX es el código de la empresa")
             Exit Sub
         End If
-        ' MkDir crea la carpeta con barras "/", que valen en Windows y en Mono (donde "\" no separa carpetas)
-        If Not (Existe_dir(Glo_Unidad & "\SQLDATOS", False)) Then MkDir(Glo_Unidad & "/SQLDATOS")
+        If Not (Existe_dir(Glo_Unidad & "\SQLDATOS", False)) Then MkDir(Glo_Unidad & "\SQLDATOS")
         If Not (Existe_dir(Glo_Unidad & "\SQLDATOS", False)) Then
             MsgBox("No se pudo crear la carpeta " & Glo_Unidad & "\SQLDATOS")
             Exit Sub
@@ -222,7 +221,7 @@ ExistirAlgo:
 
         ' The folder is created only after every check and the script, so earlier exits leave
         ' nothing behind.
-        MkDir(Replace(fich, "\", "/"))
+        MkDir(fich)
         If Not (Existe_dir(fich, False)) Then
             MsgBox("AVISO: NO SE PUDO CREAR LA CARPETA " & fich)
             Exit Sub
