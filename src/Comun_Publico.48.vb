@@ -277,7 +277,28 @@ Partial Module Comun_Publico
             Depura("Get_Peso: " & ex.Message, False)
         End Try
         ' El peso es el primer número de la línea ("ST,GS,+  1.250kg" da 1.250), con su signo.
-        Numero = Text.RegularExpressions.Regex.Match(Linea, "(-\s*)?\d+([.,]\d+)?").Value
+        For Pos As Integer = 1 To Len(Linea)
+            Dim Fin As Integer = Pos
+            If Mid(Linea, Fin, 1) = "-" Then
+                Fin = Fin + 1
+                Do While Fin <= Len(Linea) AndAlso Char.IsWhiteSpace(Linea, Fin - 1)
+                    Fin = Fin + 1
+                Loop
+            End If
+            If Fin <= Len(Linea) AndAlso Char.IsDigit(Linea, Fin - 1) Then
+                Do While Fin <= Len(Linea) AndAlso Char.IsDigit(Linea, Fin - 1)
+                    Fin = Fin + 1
+                Loop
+                If Fin < Len(Linea) AndAlso (Mid(Linea, Fin, 1) = "." Or Mid(Linea, Fin, 1) = ",") AndAlso Char.IsDigit(Linea, Fin) Then
+                    Fin = Fin + 1
+                    Do While Fin <= Len(Linea) AndAlso Char.IsDigit(Linea, Fin - 1)
+                        Fin = Fin + 1
+                    Loop
+                End If
+                Numero = Mid(Linea, Pos, Fin - Pos)
+                Exit For
+            End If
+        Next
         If Prueba = "PRUEBA" Then MsgBox("Línea báscula >" & Linea & "<  Peso: " & Numero)
         If Numero <> "" Then
             Peso = Val(Replace(Numero, ",", "."))

@@ -56,11 +56,23 @@ Partial Public Class FR_MANT
 
     ' Texto con referencias !D-COLUMNA a los datos de la fila; lo demás se traduce como en pantalla.
     Private Function Traduce_Campos_Row(ByVal Tira As String, ByVal Fila As DataRow) As String
-        Tira = System.Text.RegularExpressions.Regex.Replace(Tira, "!D-([A-Z0-9_]+)",
-            Function(M As System.Text.RegularExpressions.Match)
-                If Fila IsNot Nothing AndAlso Fila.Table.Columns.IndexOf(M.Groups(1).Value) <> -1 Then Return Cadena(Fila(M.Groups(1).Value))
-                Return M.Value
-            End Function)
+        Dim Pos As Integer = InStr(Tira, "!D-")
+        Dim Fin As Integer
+        Dim Columna, Dato As String
+        Do While Pos > 0
+            Fin = Pos + 3
+            Do While Fin <= Len(Tira) AndAlso InStr("ABCDEFGHIJKLMNOPQRSTUVWXYZ0123456789_", Mid(Tira, Fin, 1)) > 0
+                Fin = Fin + 1
+            Loop
+            Columna = Mid(Tira, Pos + 3, Fin - Pos - 3)
+            If Columna <> "" And Fila IsNot Nothing AndAlso Fila.Table.Columns.IndexOf(Columna) <> -1 Then
+                Dato = Cadena(Fila(Columna))
+                Tira = Mid(Tira, 1, Pos - 1) & Dato & Mid(Tira, Fin)
+                Pos = InStr(Pos + Len(Dato), Tira, "!D-")
+            Else
+                Pos = InStr(Pos + 1, Tira, "!D-")
+            End If
+        Loop
         Return Traduce_Campos(Tira, False)
     End Function
 
@@ -170,9 +182,16 @@ Partial Public Class FR_MANT
         Ds = Sel(Query, "", "", False, False, "", "", False)
         If Ds.Tables.Count = 0 Then Exit Sub
         Using Salida As New StreamWriter(Fichero, False, System.Text.Encoding.UTF8)
-            Salida.WriteLine(Join(Ds.Tables(0).Columns.Cast(Of DataColumn).Select(Function(C) C.ColumnName).ToArray, vbTab))
+            Dim Datos_Linea(Ds.Tables(0).Columns.Count - 1) As String
+            For C As Integer = 0 To UBound(Datos_Linea)
+                Datos_Linea(C) = Ds.Tables(0).Columns(C).ColumnName
+            Next
+            Salida.WriteLine(Join(Datos_Linea, vbTab))
             For Each Fila As DataRow In Ds.Tables(0).Rows
-                Salida.WriteLine(Join(Fila.ItemArray.Select(Function(V) Replace(Replace(Cadena(V), vbTab, " "), vbCrLf, " ")).ToArray, vbTab))
+                For C As Integer = 0 To UBound(Datos_Linea)
+                    Datos_Linea(C) = Replace(Replace(Cadena(Fila(C)), vbTab, " "), vbCrLf, " ")
+                Next
+                Salida.WriteLine(Join(Datos_Linea, vbTab))
             Next
         End Using
     End Sub

@@ -1,5 +1,3 @@
-Imports System.Text.RegularExpressions
-
 Partial Public Class FR_MANT
     Inherits System.Windows.Forms.Form
 
@@ -302,7 +300,8 @@ Partial Public Class FR_MANT
         Dim Trozos() As String
         Dim Resultado As New System.Text.StringBuilder
         Dim Tablas As New List(Of String)
-        Dim Trozo As String
+        Dim Trozo, Palabra, Antes, Despues, Texto As String
+        Dim Pos, Fin As Integer
 
         If Nada(Condicion, False) Then Return Condicion
         If Clv IsNot Nothing Then
@@ -317,20 +316,75 @@ Partial Public Class FR_MANT
         For I As Integer = 0 To UBound(Trozos)
             Trozo = Trozos(I)
             If I Mod 2 = 1 Then
-                If Regex.IsMatch(Trozo, "^\d{2}/\d{2}/\d{4}$") Then
+                If Trozo Like "##/##/####" Then
                     Resultado.Append("Date (" & Mid(Trozo, 7, 4) & "," & Mid(Trozo, 4, 2) & "," & Mid(Trozo, 1, 2) & ")")
                 Else
                     Resultado.Append(Chr(34) & Replace(Replace(Trozo, Chr(34), Chr(34) & Chr(34)), "%", "*") & Chr(34))
                 End If
             Else
-                Trozo = Regex.Replace(Trozo, "\bBETWEEN\b", "in", RegexOptions.IgnoreCase)
-                Trozo = Regex.Replace(Trozo, "(?<![{.\w])([A-Z][A-Z0-9_]*)\b(?![}.(])",
-                                      Function(M As Match) Columna_Crystal(M.Value, Tablas))
-                Resultado.Append(Trozo)
+                Pos = InStr(UCase(Trozo), "BETWEEN")
+                Do While Pos > 0
+                    If (Pos = 1 OrElse Not Es_Letra_Palabra(Mid(Trozo, Pos - 1, 1))) And Not Es_Letra_Palabra(Mid(Trozo, Pos + 7, 1)) Then
+                        Trozo = Mid(Trozo, 1, Pos - 1) & "in" & Mid(Trozo, Pos + 7)
+                        Pos = InStr(Pos + 2, UCase(Trozo), "BETWEEN")
+                    Else
+                        Pos = InStr(Pos + 1, UCase(Trozo), "BETWEEN")
+                    End If
+                Loop
+                ' Cada palabra en mayúsculas que no va tras { o . ni ante }, . o ( puede ser una columna.
+                Pos = 1
+                Do While Pos <= Len(Trozo)
+                    Fin = Pos
+                    Do While Es_Letra_Palabra(Mid(Trozo, Fin, 1))
+                        Fin = Fin + 1
+                    Loop
+                    If Fin = Pos Then
+                        Resultado.Append(Mid(Trozo, Pos, 1))
+                        Fin = Pos + 1
+                    Else
+                        Palabra = Mid(Trozo, Pos, Fin - Pos)
+                        Antes = "" : Despues = Mid(Trozo, Fin, 1)
+                        If Pos > 1 Then Antes = Mid(Trozo, Pos - 1, 1)
+                        If Palabra Like "[A-Z]*" And Not Palabra Like "*[!A-Z0-9_]*" And Antes <> "{" And Antes <> "." And
+                           Despues <> "}" And Despues <> "." And Despues <> "(" Then Palabra = Columna_Crystal(Palabra, Tablas)
+                        Resultado.Append(Palabra)
+                    End If
+                    Pos = Fin
+                Loop
             End If
         Next
-        ' El AND que cierra un BETWEEN es el "to" del rango.
-        Return Regex.Replace(Resultado.ToString, "( in (?:""[^""]*""|Date \([^)]*\)|[\d.\-]+)) AND ", "$1 to ", RegexOptions.IgnoreCase)
+        ' El AND que cierra un BETWEEN es el "to" del rango: tras " in " un texto, una fecha o un número.
+        Texto = Resultado.ToString
+        Pos = InStr(UCase(Texto), " IN ")
+        Do While Pos > 0
+            Fin = Pos + 4
+            If Mid(Texto, Fin, 1) = Chr(34) Then
+                Fin = InStr(Fin + 1, Texto, Chr(34))
+            ElseIf UCase(Mid(Texto, Fin, 6)) = "DATE (" Then
+                Fin = InStr(Fin + 6, Texto, ")")
+            Else
+                Do While Fin <= Len(Texto) AndAlso (Char.IsDigit(Texto, Fin - 1) Or Mid(Texto, Fin, 1) = "." Or Mid(Texto, Fin, 1) = "-")
+                    Fin = Fin + 1
+                Loop
+                Fin = Fin - 1
+                If Fin < Pos + 4 Then Fin = 0
+            End If
+            If Fin > 0 AndAlso UCase(Mid(Texto, Fin + 1, 5)) = " AND " Then
+                Texto = Mid(Texto, 1, Fin) & " to " & Mid(Texto, Fin + 6)
+                Pos = InStr(Fin + 5, UCase(Texto), " IN ")
+            Else
+                Pos = InStr(Pos + 1, UCase(Texto), " IN ")
+            End If
+        Loop
+        Return Texto
+    End Function
+
+    ' Letra, cifra, marca o _ (lo que va dentro de una palabra de la condición).
+    Private Function Es_Letra_Palabra(ByVal Letra As String) As Boolean
+        If Letra = "" Then Return False
+        If Char.IsLetterOrDigit(Letra, 0) Then Return True
+        Return Char.GetUnicodeCategory(Letra, 0) = Globalization.UnicodeCategory.NonSpacingMark Or
+               Char.GetUnicodeCategory(Letra, 0) = Globalization.UnicodeCategory.ConnectorPunctuation
     End Function
 
     Private Function Columna_Crystal(ByVal Nombre As String, ByVal Tablas As List(Of String)) As String
