@@ -131,6 +131,12 @@ Partial Module Comun_Publico
         End Try
     End Function
 
+    ' Añade Dato al final de los valores de una consulta (Valores se declara vacío: Valores(-1)).
+    Public Sub Añade_Valor(ByRef Valores() As Object, ByVal Dato As Object)
+        ReDim Preserve Valores(UBound(Valores) + 1)
+        Valores(UBound(Valores)) = Dato
+    End Sub
+
     Private Function Es_Cnn_Sql(ByVal Cnn As String) As Boolean
         Return (SqlServer And InStr(UCase(Cnn), ".MDB") = 0) Or InStr(Cnn, "Catalog=") > 0
     End Function

@@ -87,21 +87,21 @@ Partial Module Comun_Publico
 
     ' Versión principal del SQL Server de cada conexión ya consultada (9 = 2005, 10 = 2008, 11 = 2012,
     ' 12 = 2014...).
-    Private Versiones_Servidor As New Dictionary(Of String, Integer)
+    Private Versiones_Servidor As New Collection
 
     Friend Function Version_Servidor(ByVal Cnn As String) As Integer
         Dim Ds As DataSet
         Dim Avisa_Ant As Boolean = Avisa_Error
 
         If Not SqlServer And InStr(Cnn, "Catalog=") = 0 Then Return 0
-        If Not Versiones_Servidor.ContainsKey(Cnn) Then
+        If Not Versiones_Servidor.Contains(Cnn) Then
             Avisa_Error = False
             Ds = Sel("SELECT CAST(SERVERPROPERTY('ProductVersion') AS VARCHAR(20))", "", Cnn, False, False, "", "", False)
             Avisa_Error = Avisa_Ant
             If Ds.Tables.Count = 0 OrElse Ds.Tables(0).Rows.Count = 0 Then
-                Versiones_Servidor(Cnn) = 0
+                Versiones_Servidor.Add(0, Cnn)
             Else
-                Versiones_Servidor(Cnn) = Val(Cadena(Ds.Tables(0).Rows(0)(0)))
+                Versiones_Servidor.Add(CInt(Val(Cadena(Ds.Tables(0).Rows(0)(0)))), Cnn)
             End If
         End If
         Return Versiones_Servidor(Cnn)

@@ -23,7 +23,7 @@ Partial Module Comun_Publico
     Public Function Construct(ByVal Texto As Object, ByVal Campo As String, Optional ByVal Tipo As String = "A",
                               Optional ByVal Crystal As Boolean = False) As String
         Dim Tira As String = Cadena(Texto)
-        Dim Condiciones As New List(Of String)
+        Dim Condiciones(-1) As String
         Dim Parte As String
 
         If Tira = "" Then Return ""
@@ -31,12 +31,15 @@ Partial Module Comun_Publico
 
         For Each Parte In Split(Tira, "|")
             Parte = Trim(Parte)
-            If Parte <> "" Then Condiciones.Add(Construct_Parte(Parte, Campo, Tipo, Crystal))
+            If Parte <> "" Then
+                ReDim Preserve Condiciones(UBound(Condiciones) + 1)
+                Condiciones(UBound(Condiciones)) = Construct_Parte(Parte, Campo, Tipo, Crystal)
+            End If
         Next
 
-        If Condiciones.Count = 0 Then Return ""
-        If Condiciones.Count = 1 Then Return " AND " & Condiciones(0)
-        Return " AND (" & Join(Condiciones.ToArray, If(Crystal, " or ", " OR ")) & ")"
+        If UBound(Condiciones) = -1 Then Return ""
+        If UBound(Condiciones) = 0 Then Return " AND " & Condiciones(0)
+        Return " AND (" & Join(Condiciones, If(Crystal, " or ", " OR ")) & ")"
     End Function
 
     Private Function Construct_Parte(ByVal Parte As String, ByVal Campo As String, ByVal Tipo As String, ByVal Crystal As Boolean) As String
@@ -319,16 +322,15 @@ Partial Module Comun_Publico
                                        Optional ByVal Fecha As Object = "", Optional ByVal Hora As Object = "", Optional ByVal Documento As String = "",
                                        Optional ByVal Fabricacion As String = "N", Optional ByVal Linea As String = "")
         Dim Query As String
-        Dim Valores As New List(Of Object)
+        Dim Valores() As Object
 
         Query = "SELECT LOTARA, ENTARA - SALARA AS EXIS, PESARA AS PESO FROM ARA WHERE ARTARA = @P1 AND ALMARA = @P2 AND LOTARA <> '' AND (ENTARA > SALARA OR PESARA > 0)"
-        Valores.Add(Cadena(Articulo))
-        Valores.Add(Almacen)
-        If Cantidad > 0 Then Valores.Add(Cantidad) : Query &= " AND ENTARA - SALARA >= @P" & Valores.Count
-        If Peso > 0 Then Valores.Add(Peso) : Query &= " AND PESARA >= @P" & Valores.Count
-        If Not Nada(Lote, False) Then Valores.Add(Lote) : Query &= " AND LOTARA = @P" & Valores.Count
-        If IsDate(Fecha) Then Valores.Add(CDate(Fecha)) : Query &= " AND FECEARA <= @P" & Valores.Count
-        Ds = Sel_Valores("", Query & " ORDER BY FECEARA, LOTARA", Valores.ToArray)
+        Valores = New Object() {Cadena(Articulo), Almacen}
+        If Cantidad > 0 Then Añade_Valor(Valores, Cantidad) : Query &= " AND ENTARA - SALARA >= @P" & (UBound(Valores) + 1)
+        If Peso > 0 Then Añade_Valor(Valores, Peso) : Query &= " AND PESARA >= @P" & (UBound(Valores) + 1)
+        If Not Nada(Lote, False) Then Añade_Valor(Valores, Lote) : Query &= " AND LOTARA = @P" & (UBound(Valores) + 1)
+        If IsDate(Fecha) Then Añade_Valor(Valores, CDate(Fecha)) : Query &= " AND FECEARA <= @P" & (UBound(Valores) + 1)
+        Ds = Sel_Valores("", Query & " ORDER BY FECEARA, LOTARA", Valores)
         If Ds.Tables.Count = 0 Then Ds.Tables.Add(New DataTable)
     End Sub
 

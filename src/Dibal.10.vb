@@ -10,7 +10,7 @@ Partial Module Dibal
     ''' primera.
     ''' </summary>
     Public Sub Crea_Bmp_DibalPC(ByVal Ds As DataSet, ByVal Fichero As String, ByVal Plantilla As String)
-        Dim Lineas As New List(Of String)
+        Dim Lineas As New Collection
         Dim Ruta As String = Glo_Path & Plantilla
         Dim Tabla As DataTable = Ds.Tables(0)
 
@@ -33,7 +33,7 @@ Partial Module Dibal
         Using G As Graphics = Graphics.FromImage(Mapa)
             G.Clear(Color.White)
             For I As Integer = 0 To Lineas.Count - 1
-                G.DrawString(Lineas(I), Fuente, Brushes.Black, 0, I * Alto)
+                G.DrawString(CStr(Lineas(I + 1)), Fuente, Brushes.Black, 0, I * Alto)
             Next
         End Using
         Mapa.Save(Fichero, ImageFormat.Bmp)
@@ -55,7 +55,7 @@ Partial Module Dibal
     ''' que deja Crea_Bmp_DibalPC y el pie PieBalPc, uno debajo de otro (los que haya).
     ''' </summary>
     Public Sub Crea_Ticket_Bmp_Ok()
-        Dim Partes As New List(Of Image)
+        Dim Partes As New Collection
         Dim Ticket As Image
         Dim Ancho As Integer = 0
         Dim Alto As Integer = 0

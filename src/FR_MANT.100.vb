@@ -143,11 +143,11 @@ Partial Public Class FR_MANT
     Private Sub DesBloquea_Doc(ByVal Fic_Doc As String, ByVal Doc As Object, ByVal Tip As Object, ByVal Num As Object, ByVal Usuario As String,
                                Optional ByVal Todos As Boolean = False, Optional ByVal Ser As String = "")
         Dim Query As String = "DELETE FROM BLQ WHERE FICBLQ = @P1 AND DOCBLQ = @P2 AND TIPBLQ = @P3 AND NUMBLQ = @P4"
-        Dim Valores As New List(Of Object)({Fic_Doc, Cadena(Doc), Cadena(Tip), Valor(Num)})
+        Dim Valores() As Object = {Fic_Doc, Cadena(Doc), Cadena(Tip), Valor(Num)}
 
-        If Not Todos Then Valores.Add(Usuario) : Query &= " AND USUBLQ = @P" & Valores.Count
-        If Not Nada(Ser, False) Then Valores.Add(Ser) : Query &= " AND SERBLQ = @P" & Valores.Count
-        Sql_Valores("", Query, Valores.ToArray)
+        If Not Todos Then Añade_Valor(Valores, Usuario) : Query &= " AND USUBLQ = @P" & (UBound(Valores) + 1)
+        If Not Nada(Ser, False) Then Añade_Valor(Valores, Ser) : Query &= " AND SERBLQ = @P" & (UBound(Valores) + 1)
+        Sql_Valores("", Query, Valores)
     End Sub
 
     ''' <summary>

@@ -73,7 +73,7 @@ Partial Public Class FR_MANT
     ' Suma Signo × cantidades de la fila (columnas Pre01Fic..Pre20Fic) al grupo Grupo de ARACO.
     Private Sub Suma_Araco(ByVal Fila As DataRow, ByVal Fic As String, ByVal Prefijo As String, ByVal Grupo As String, ByVal Signo As Integer)
         Dim Asignaciones As String = ""
-        Dim Valores As New List(Of Object)
+        Dim Valores(-1) As Object
         Dim Cantidad As Double
 
         If Fila.Table.Columns.IndexOf("MOD" & Fic) = -1 Then Exit Sub
@@ -81,10 +81,10 @@ Partial Public Class FR_MANT
             If Fila.Table.Columns.IndexOf(Prefijo & Format(Talla, "00") & Fic) = -1 Then Continue For
             Cantidad = Valor(Fila(Prefijo & Format(Talla, "00") & Fic))
             If Cantidad = 0 Then Continue For
-            Valores.Add(Signo * Cantidad)
-            Asignaciones &= ", " & Grupo & Format(Talla, "00") & "ARACO = ISNULL(" & Grupo & Format(Talla, "00") & "ARACO,0) + @P" & Valores.Count
+            Añade_Valor(Valores, Signo * Cantidad)
+            Asignaciones &= ", " & Grupo & Format(Talla, "00") & "ARACO = ISNULL(" & Grupo & Format(Talla, "00") & "ARACO,0) + @P" & (UBound(Valores) + 1)
         Next
-        If Valores.Count = 0 Then Exit Sub
+        If UBound(Valores) = -1 Then Exit Sub
 
         Dim Modelo As Object = Fila("MOD" & Fic), Color_Mod As Object = Fila("COL" & Fic)
         Dim Almacen As Object = If(Fila.Table.Columns.IndexOf("ALM" & Fic) <> -1, Fila("ALM" & Fic), Par("WAL"))
@@ -93,9 +93,9 @@ Partial Public Class FR_MANT
         If Ds.Tables.Count > 0 AndAlso Ds.Tables(0).Rows.Count = 0 Then
             Sql_Valores("", "INSERT INTO ARACO (MODARACO, COLARACO, ALMARACO) VALUES (@P1, @P2, @P3)", Modelo, Color_Mod, Almacen)
         End If
-        Valores.AddRange({Modelo, Color_Mod, Almacen})
-        Sql_Valores("", "UPDATE ARACO SET " & Mid(Asignaciones, 3) & " WHERE MODARACO = @P" & (Valores.Count - 2) &
-                    " AND COLARACO = @P" & (Valores.Count - 1) & " AND ALMARACO = @P" & Valores.Count, Valores.ToArray)
+        Añade_Valor(Valores, Modelo) : Añade_Valor(Valores, Color_Mod) : Añade_Valor(Valores, Almacen)
+        Sql_Valores("", "UPDATE ARACO SET " & Mid(Asignaciones, 3) & " WHERE MODARACO = @P" & (UBound(Valores) - 1) &
+                    " AND COLARACO = @P" & UBound(Valores) & " AND ALMARACO = @P" & (UBound(Valores) + 1), Valores)
     End Sub
 
     ' Suma a las existencias del artículo (ARA) entradas, salidas y peso.

@@ -374,7 +374,7 @@ Partial Public Class FR_MANT
         Dim Ds As DataSet
         Dim Origen, Linea, Cabecera As DataRow
         Dim Query As String
-        Dim Valores As List(Of Object)
+        Dim Valores() As Object
         Dim Numero As Double
         Dim Ultima As Double = 0
 
@@ -383,12 +383,12 @@ Partial Public Class FR_MANT
         Origen = Ds.Tables(0).Rows(0)
 
         ' Albarán abierto hoy para el cliente (y la dirección o el pedido según la ruptura).
-        Valores = New List(Of Object)({Serie, Tip_Destino, Cli, Date.Today})
+        Valores = New Object() {Serie, Tip_Destino, Cli, Date.Today}
         Query = "SELECT NUM" & Cab & " FROM " & Cab & " WHERE DOC" & Cab & " = 'ALB' AND SER" & Cab & " = @P1 AND TIP" & Cab & " = @P2 AND " &
                 Cli_Pro & Cab & " = @P3 AND FEC" & Cab & " = @P4 AND EST" & Cab & " = 'P'"
-        If Ruptura = "D" Then Valores.Add(Die) : Query &= " AND DIE" & Cab & " = @P" & Valores.Count
-        If Ruptura = "P" Then Valores.Add(Cadena(Viene_De_Documento_Tyc(Doc, Tip, Ser, Num, Cli_Pro))) : Query &= " AND NRE" & Cab & " = @P" & Valores.Count
-        Ds = Sel_Valores("", Query & " ORDER BY NUM" & Cab & " DESC", Valores.ToArray)
+        If Ruptura = "D" Then Añade_Valor(Valores, Die) : Query &= " AND DIE" & Cab & " = @P" & (UBound(Valores) + 1)
+        If Ruptura = "P" Then Añade_Valor(Valores, Cadena(Viene_De_Documento_Tyc(Doc, Tip, Ser, Num, Cli_Pro))) : Query &= " AND NRE" & Cab & " = @P" & (UBound(Valores) + 1)
+        Ds = Sel_Valores("", Query & " ORDER BY NUM" & Cab & " DESC", Valores)
         If Ds.Tables.Count > 0 AndAlso Ds.Tables(0).Rows.Count > 0 Then
             Numero = Valor(Ds.Tables(0).Rows(0)(0))
         Else

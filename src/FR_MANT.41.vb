@@ -33,7 +33,7 @@ Partial Public Class FR_MANT
         Dim Ter As String = If(Eor = "E", "CLI", "PRO")
         Dim Enl_ini As String = Set_Cdc_Cdp(Eor) & Det_ini, Enl_fin As String = Set_Cdc_Cdp(Eor) & Det_fin
         Dim Num As Double = Valor(Num_Destino), Lin As Double, Tercero As String = Nothing
-        Dim Creados As New List(Of String), No_Existe As Boolean
+        Dim Creados As New Collection, No_Existe As Boolean, Lista As String = ""
         Dim Cab As DataRow, Nueva As DataRow, Dnum_I, Dnum_F As Integer
 
         If DsIni Is Nothing OrElse DsIni.Tables.Count = 0 Then Return ""
@@ -51,7 +51,7 @@ Partial Public Class FR_MANT
                 Graba(Cdc_fin, Cab, "A")
                 Tercero = Cadena(Origen(Ter & Cdc_ini))
             End If
-            If Not Creados.Contains(CStr(Num)) Then Creados.Add(CStr(Num))
+            If Not Creados.Contains(CStr(Num)) Then Creados.Add(CStr(Num), CStr(Num))
             Lin = Valor(Sel_Valores("", "SELECT MAX(LIN" & Det_fin & ") FROM " & Det_fin & " WHERE DOC" & Det_fin & " = @P1 AND TIP" & Det_fin & " = @P2 AND " & Enl_fin & " = @P3", Doc_fin, Tip_fin, Num).Tables(0).Rows(0)(0))
             For Each Linea As DataRow In Get_Det_All(No_Existe, Origen("DOC" & Cdc_ini), Origen("TIP" & Cdc_ini), Origen("NUM" & Cdc_ini), Eor, "*", False).Tables(0).Rows
                 If Valor(Parcial_Lin) <> 0 And Valor(Linea("LIN" & Det_ini)) <> Valor(Parcial_Lin) Then Continue For
@@ -72,9 +72,10 @@ Partial Public Class FR_MANT
         Next
         For Each Creado As String In Creados
             Cab = Get_Cab(No_Existe, Doc_fin, Tip_fin, Creado, Eor, "*", False).Tables(0).Rows(0)
+            If Lista = "" Then Lista = Creado Else Lista = Lista & "," & Creado
             Fin_Creacion_Doc(Eor, Doc_fin, Tip_fin, Creado, 0, If(Eor = "E", Get_Cli(No_Existe, Cab(Ter & Cdc_fin), "*", False), Get_Pro(No_Existe, Cab(Ter & Cdc_fin), "*", False)), Dnum_I, Dnum_F, False, Cadena(Cab("FEC" & Cdc_fin)))
         Next
-        Return String.Join(",", Creados)
+        Return Lista
     End Function
 
     Function Fin_Creacion_Doc(ByVal Eor_Fac As String, ByVal Doc As String, ByVal Tip As String, ByVal Num As String, ByVal Vd2 As Double, ByVal DsCop As DataSet, ByRef Otro_Dnum_I As Integer, ByRef Otro_Dnum_F As Integer, ByVal Paso_Previo As Boolean, ByVal Fecha_Doc_Origen As String) As DataRow

@@ -212,7 +212,7 @@ Partial Public Class FR_MANT
         Dim Partes1(), Partes2(), Partes3() As String
         Dim Campos_Enl(), Campos_Des(), Condicion() As String
         Dim Tabla, Query, Destino, Columna As String
-        Dim Valores As List(Of Object)
+        Dim Valores() As Object
         Dim Ds As DataSet
         Dim Existe As Boolean
         Dim Pos As Integer
@@ -235,14 +235,13 @@ Partial Public Class FR_MANT
             Existe = False
             Ds = Nothing
             If Not Nada(Txt.Text, False) And Tabla <> "" Then
-                Valores = New List(Of Object)
-                Valores.Add(Trim(Txt.Text))
+                Valores = New Object() {Trim(Txt.Text)}
                 Query = "SELECT * FROM " & Tabla & " WHERE " & Campos_Enl(1) & " = @P1"
                 For K As Integer = 2 To UBound(Campos_Enl)
                     Pos = InStr(Campos_Enl(K), "=")
                     If Pos > 1 Then
-                        Valores.Add(Traduce_Campos(Mid(Campos_Enl(K), Pos + 1), False))
-                        Query &= " AND " & Trim(Mid(Campos_Enl(K), 1, Pos - 1)) & " = @P" & Valores.Count
+                        Añade_Valor(Valores, Traduce_Campos(Mid(Campos_Enl(K), Pos + 1), False))
+                        Query &= " AND " & Trim(Mid(Campos_Enl(K), 1, Pos - 1)) & " = @P" & (UBound(Valores) + 1)
                     End If
                 Next
                 If J <= UBound(Partes3) AndAlso Not Nada(Partes3(J), False) Then
@@ -251,7 +250,7 @@ Partial Public Class FR_MANT
                         Query &= " AND (" & Traduce_Campos(Condicion(1), False) & ")"
                     End If
                 End If
-                Ds = Sel_Valores(Cnn, Query, Valores.ToArray)
+                Ds = Sel_Valores(Cnn, Query, Valores)
                 Existe = Ds.Tables.Count > 0 AndAlso Ds.Tables(0).Rows.Count > 0
             End If
 
@@ -299,17 +298,21 @@ Partial Public Class FR_MANT
     Private Function Condicion_Sql_Crystal(ByVal Condicion As String) As String
         Dim Trozos() As String
         Dim Resultado As New System.Text.StringBuilder
-        Dim Tablas As New List(Of String)
+        Dim Tablas(-1) As String
         Dim Trozo, Palabra, Antes, Despues, Texto As String
         Dim Pos, Fin As Integer
 
         If Nada(Condicion, False) Then Return Condicion
         If Clv IsNot Nothing Then
             For Each T As DataTable In Clv.Tables
-                Tablas.Add(T.TableName)
+                ReDim Preserve Tablas(UBound(Tablas) + 1)
+                Tablas(UBound(Tablas)) = T.TableName
             Next
         End If
-        If Fic <> "" And Not Tablas.Contains(Fic) Then Tablas.Add(Fic)
+        If Fic <> "" And Array.IndexOf(Tablas, Fic) = -1 Then
+            ReDim Preserve Tablas(UBound(Tablas) + 1)
+            Tablas(UBound(Tablas)) = Fic
+        End If
 
         ' Los trozos pares quedan fuera de comillas; los impares son los textos.
         Trozos = Split(Condicion, "'")
@@ -387,7 +390,7 @@ Partial Public Class FR_MANT
                Char.GetUnicodeCategory(Letra, 0) = Globalization.UnicodeCategory.ConnectorPunctuation
     End Function
 
-    Private Function Columna_Crystal(ByVal Nombre As String, ByVal Tablas As List(Of String)) As String
+    Private Function Columna_Crystal(ByVal Nombre As String, ByVal Tablas() As String) As String
         For Each T As String In Tablas
             If Len(Nombre) > Len(T) AndAlso Nombre.EndsWith(T) AndAlso Clv.Tables.IndexOf(T) <> -1 AndAlso
                Clv.Tables(T).Columns.IndexOf(Nombre) <> -1 Then

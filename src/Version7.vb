@@ -487,21 +487,21 @@ Module Version7
     Private Function Graba_Totales(ByVal Eor As String, ByVal Fila_Cab As DataRow, ByVal Cab As String, ByVal Lineas As DataTable, ByVal Det As String,
                                    ByVal Portes As Double, ByVal Donde As String, ByVal ParamArray Claves() As Object) As DataRow
         Dim Columnas() As String
-        Dim Valores As New List(Of Object)
+        Dim Valores(-1) As Object
         Dim Sentencia As String = ""
         Dim I As Integer
 
         Columnas = Split(Totales_Documento(Eor, Fila_Cab, Cab, Lineas, Det, Portes), ",")
         For I = 0 To UBound(Claves)
-            Valores.Add(Claves(I))
+            Añade_Valor(Valores, Claves(I))
         Next
         For I = 0 To UBound(Columnas)
             If Columnas(I) = "" Then Continue For
-            Valores.Add(Fila_Cab(Columnas(I)))
-            Sentencia = Sentencia & "," & Columnas(I) & " = @P" & Valores.Count
+            Añade_Valor(Valores, Fila_Cab(Columnas(I)))
+            Sentencia = Sentencia & "," & Columnas(I) & " = @P" & (UBound(Valores) + 1)
         Next
         If Sentencia <> "" Then
-            Sql_Valores("", "UPDATE " & Cab & " SET " & Mid(Sentencia, 2) & Donde, Valores.ToArray())
+            Sql_Valores("", "UPDATE " & Cab & " SET " & Mid(Sentencia, 2) & Donde, Valores)
         End If
         Return Fila_Cab
     End Function
@@ -912,12 +912,13 @@ Module Version7
     ''' </summary>
     Public Sub Recalcula_Datos_Economicos(ByVal Ano As Object, ByVal Borra As String, Optional ByRef Bloqueo As Boolean = False)
         Dim Anyo As Integer = CInt(Valor(Ano))
-        Dim Articulos As New Dictionary(Of String, Double(,))
-        Dim Clientes As New Dictionary(Of String, Double())
-        Dim Proveedores As New Dictionary(Of String, Double())
+        ' Cada elemento es {código, importes}, con el código por clave.
+        Dim Articulos As New Collection
+        Dim Clientes As New Collection
+        Dim Proveedores As New Collection
         Dim Fila As DataRow
         Dim Mes As Integer, I As Integer
-        Dim Valores As List(Of Object)
+        Dim Valores() As Object
         Dim Sentencia As String
 
         If Anyo = 0 Then Exit Sub
@@ -945,9 +946,9 @@ Module Version7
             Sql_Valores("", "DELETE FROM M03 WHERE ANOM03 = @P1", Anyo)
         End If
 
-        For Each Par_Art In Articulos
-            Valores = New List(Of Object) From {Anyo, Par_Art.Key}
-            If Borra <> "S" Then Sql_Valores("", "DELETE FROM M01 WHERE ANOM01 = @P1 AND ARTM01 = @P2", Anyo, Par_Art.Key)
+        For Each Par_Art As Object() In Articulos
+            Valores = New Object() {Anyo, Par_Art(0)}
+            If Borra <> "S" Then Sql_Valores("", "DELETE FROM M01 WHERE ANOM01 = @P1 AND ARTM01 = @P2", Anyo, Par_Art(0))
             Sentencia = "INSERT INTO M01 (ANOM01, ARTM01"
             For Each Prefijo In {"UC", "UV", "IC", "IV"}
                 For Mes = 1 To 12
@@ -957,11 +958,11 @@ Module Version7
             Sentencia = Sentencia & ") VALUES (@P1, @P2"
             For I = 0 To 3
                 For Mes = 1 To 12
-                    Valores.Add(Redondea(Par_Art.Value(I, Mes), 2))
-                    Sentencia = Sentencia & ", @P" & Valores.Count
+                    Añade_Valor(Valores, Redondea(Par_Art(1)(I, Mes), 2))
+                    Sentencia = Sentencia & ", @P" & (UBound(Valores) + 1)
                 Next
             Next
-            Sql_Valores("", Sentencia & ")", Valores.ToArray())
+            Sql_Valores("", Sentencia & ")", Valores)
         Next
         Graba_Economicos("M02", "CLIM02", "IV", Anyo, Clientes, Borra)
         Graba_Economicos("M03", "PROM03", "IC", Anyo, Proveedores, Borra)
@@ -971,10 +972,11 @@ Module Version7
     End Sub
 
     Private Sub Acumula_Economicos(ByVal Ds As DataSet, ByVal Tipo_Uni As Integer, ByVal Tipo_Imp As Integer,
-                                   ByVal Articulos As Dictionary(Of String, Double(,)), ByVal Terceros As Dictionary(Of String, Double()))
+                                   ByVal Articulos As Collection, ByVal Terceros As Collection)
         Dim Fila As DataRow
         Dim Art As String, Ter As String
         Dim Mes As Integer
+        Dim Importes_Art(,), Importes_Ter() As Double
 
         If Ds.Tables.Count = 0 Then Exit Sub
         For Each Fila In Ds.Tables(0).Rows
@@ -982,37 +984,39 @@ Module Version7
             If Mes < 1 Or Mes > 12 Then Continue For
             Art = Cadena(Fila("ART"))
             If Art <> "" And Art <> "-" Then
-                If Not Articulos.ContainsKey(Art) Then Articulos(Art) = New Double(3, 12) {}
-                Articulos(Art)(Tipo_Uni, Mes) += Num_Fila(Fila, "UNI")
-                Articulos(Art)(Tipo_Imp, Mes) += Num_Fila(Fila, "IMP")
+                If Not Articulos.Contains(Art) Then Articulos.Add(New Object() {Art, New Double(3, 12) {}}, Art)
+                Importes_Art = Articulos(Art)(1)
+                Importes_Art(Tipo_Uni, Mes) += Num_Fila(Fila, "UNI")
+                Importes_Art(Tipo_Imp, Mes) += Num_Fila(Fila, "IMP")
             End If
             Ter = Cadena(Fila("CLI"))
             If Ter <> "" Then
-                If Not Terceros.ContainsKey(Ter) Then Terceros(Ter) = New Double(12) {}
-                Terceros(Ter)(Mes) += Num_Fila(Fila, "IMP")
+                If Not Terceros.Contains(Ter) Then Terceros.Add(New Object() {Ter, New Double(12) {}}, Ter)
+                Importes_Ter = Terceros(Ter)(1)
+                Importes_Ter(Mes) += Num_Fila(Fila, "IMP")
             End If
         Next
     End Sub
 
-    Private Sub Graba_Economicos(ByVal Tabla As String, ByVal Campo As String, ByVal Prefijo As String, ByVal Anyo As Integer, ByVal Terceros As Dictionary(Of String, Double()),
+    Private Sub Graba_Economicos(ByVal Tabla As String, ByVal Campo As String, ByVal Prefijo As String, ByVal Anyo As Integer, ByVal Terceros As Collection,
                                  ByVal Borra As String)
         Dim Sentencia As String
-        Dim Valores As List(Of Object)
+        Dim Valores() As Object
         Dim Mes As Integer
 
-        For Each Tercero In Terceros
-            If Borra <> "S" Then Sql_Valores("", "DELETE FROM " & Tabla & " WHERE ANO" & Tabla & " = @P1 AND " & Campo & " = @P2", Anyo, Tercero.Key)
-            Valores = New List(Of Object) From {Anyo, Tercero.Key}
+        For Each Tercero As Object() In Terceros
+            If Borra <> "S" Then Sql_Valores("", "DELETE FROM " & Tabla & " WHERE ANO" & Tabla & " = @P1 AND " & Campo & " = @P2", Anyo, Tercero(0))
+            Valores = New Object() {Anyo, Tercero(0)}
             Sentencia = "INSERT INTO " & Tabla & " (ANO" & Tabla & ", " & Campo
             For Mes = 1 To 12
                 Sentencia = Sentencia & ", " & Prefijo & Format(Mes, "00") & Tabla
             Next
             Sentencia = Sentencia & ") VALUES (@P1, @P2"
             For Mes = 1 To 12
-                Valores.Add(Redondea(Tercero.Value(Mes), 2))
-                Sentencia = Sentencia & ", @P" & Valores.Count
+                Añade_Valor(Valores, Redondea(Tercero(1)(Mes), 2))
+                Sentencia = Sentencia & ", @P" & (UBound(Valores) + 1)
             Next
-            Sql_Valores("", Sentencia & ")", Valores.ToArray())
+            Sql_Valores("", Sentencia & ")", Valores)
         Next
     End Sub
 
@@ -1374,8 +1378,9 @@ Module Version7
         Dim Dia As Date
         Dim Semana As Integer
         Dim Ds As DataSet
-        Dim Hechos As New List(Of Date)
-        Dim Semanas As New Dictionary(Of Integer, Date())
+        Dim Hechos As New Collection
+        Dim Semanas As New Collection
+        Dim Dias() As Date
         Dim Fila As DataRow
         Dim Letras As String = "DLMXJVS"
 
@@ -1387,7 +1392,7 @@ Module Version7
             Ds = Sel_Valores("", "SELECT FECCAL FROM CAL WHERE FECCAL >= @P1 AND FECCAL <= @P2", New Date(Anyo, 1, 1), New Date(Anyo, 12, 31))
             If Ds.Tables.Count > 0 Then
                 For Each Fila In Ds.Tables(0).Rows
-                    If IsDate(Fila(0)) Then Hechos.Add(CDate(Fila(0)).Date)
+                    If IsDate(Fila(0)) AndAlso Not Hechos.Contains(CStr(CDate(Fila(0)).Date.Ticks)) Then Hechos.Add(CDate(Fila(0)).Date, CStr(CDate(Fila(0)).Date.Ticks))
                 Next
             End If
         End If
@@ -1397,9 +1402,10 @@ Module Version7
             Semana = DatePart(DateInterval.WeekOfYear, Dia, FirstDayOfWeek.Monday, FirstWeekOfYear.FirstFourDays)
             If Dia.Month = 1 And Semana > 50 Then Semana = 0
             If Dia.Month = 12 And Semana = 1 Then Semana = 53
-            If Not Semanas.ContainsKey(Semana) Then Semanas(Semana) = {Dia, Dia}
-            Semanas(Semana)(1) = Dia
-            If Not Hechos.Contains(Dia) Then
+            If Not Semanas.Contains(CStr(Semana)) Then Semanas.Add(New Object() {Semana, New Date() {Dia, Dia}}, CStr(Semana))
+            Dias = Semanas(CStr(Semana))(1)
+            Dias(1) = Dia
+            If Not Hechos.Contains(CStr(Dia.Ticks)) Then
                 Sql_Valores("", "INSERT INTO CAL (FECCAL, FIECAL, SEMCAL, OBSCAL, DIACAL) VALUES (@P1, @P2, @P3, @P4, @P5)",
                             Dia, If(Dia.DayOfWeek = DayOfWeek.Sunday, "S", "N"), Semana, "", Mid(Letras, Dia.DayOfWeek + 1, 1))
             End If
@@ -1407,10 +1413,10 @@ Module Version7
         Loop
 
         Ds = Sel_Valores("", "SELECT SEMSEM FROM SEM WHERE ANOSEM = @P1", Anyo)
-        For Each Semana_Dias In Semanas
-            If Ds.Tables.Count > 0 AndAlso UBound(Ds.Tables(0).Select("SEMSEM = " & Semana_Dias.Key)) <> -1 Then Continue For
+        For Each Semana_Dias As Object() In Semanas
+            If Ds.Tables.Count > 0 AndAlso UBound(Ds.Tables(0).Select("SEMSEM = " & Semana_Dias(0))) <> -1 Then Continue For
             Sql_Valores("", "INSERT INTO SEM (ANOSEM, SEMSEM, OBSSEM, DIISEM, DIFSEM) VALUES (@P1, @P2, @P3, @P4, @P5)",
-                        Anyo, Semana_Dias.Key, "", Semana_Dias.Value(0), Semana_Dias.Value(1))
+                        Anyo, Semana_Dias(0), "", Semana_Dias(1)(0), Semana_Dias(1)(1))
         Next
     End Sub
 

@@ -18,7 +18,7 @@ Partial Module Version8
     ''' el sistema, cada uno una vez.
     ''' </summary>
     Public Sub Paises()
-        Dim Hechos As New List(Of String)
+        Dim Hechos As New Collection
         Dim Region As RegionInfo
 
         For Each Cultura As CultureInfo In CultureInfo.GetCultures(CultureTypes.SpecificCultures)
@@ -28,7 +28,7 @@ Partial Module Version8
                 Continue For
             End Try
             If Len(Region.TwoLetterISORegionName) = 2 AndAlso Not Hechos.Contains(Region.TwoLetterISORegionName) Then
-                Hechos.Add(Region.TwoLetterISORegionName)
+                Hechos.Add(Region.TwoLetterISORegionName, Region.TwoLetterISORegionName)
                 Sql_Valores("", "INSERT INTO PAI (CODPAI, NOMPAI) VALUES (@P1, @P2)", UCase(Region.TwoLetterISORegionName), Mid(UCase(Region.DisplayName), 1, 50))
             End If
         Next
