@@ -213,9 +213,11 @@ Partial Module Comun_Publico
         For I = 1 To UBound(Campos_Aux)
             Campos_Aux(I) = Cadena(Campos_Aux(I))
         Next
+        Dim Ultima As Integer
         For Each r In Datos.Tables(0).Rows
             Lin = ""
-            For I = 0 To If(Nombres_Columnas <> "", UBound(Campos_Aux) - 1, r.Table.Columns.Count - 1)
+            If Nombres_Columnas <> "" Then Ultima = UBound(Campos_Aux) - 1 Else Ultima = r.Table.Columns.Count - 1
+            For I = 0 To Ultima
                 If Nombres_Columnas <> "" Then
                     If r.Table.Columns.Item(Campos_Aux(I + 1)).DataType.ToString = "System.String" Then
                         If r.Item(Campos_Aux(I + 1)) Is System.DBNull.Value Then r.Item(Campos_Aux(I + 1)) = ""

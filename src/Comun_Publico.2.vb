@@ -258,7 +258,7 @@ Salida:
 
         ' El servidor de licencias es el que indica la línea LICENCIAS|servidor de CONFIG.TXT
         Dim Servidor_Licencias As String = Config("LICENCIAS|")
-        Servidor_Licencias = If(Servidor_Licencias = "", "servidor-virtual.example\SQLEXPRESS2019,1433", Get_Campos(Servidor_Licencias)(2))
+        If Servidor_Licencias = "" Then Servidor_Licencias = "servidor-virtual.example\SQLEXPRESS2019,1433" Else Servidor_Licencias = Get_Campos(Servidor_Licencias)(2)
         Licen_ConnSql = Datos.Genera_Cnn("SQLSERVER|" & Servidor_Licencias & "|CONFIG|sa|<PASSWORD>|CONFIG SERVIDOR VIRTUAL", "")
         FR_Ini.ShowDialog()
 

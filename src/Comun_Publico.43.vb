@@ -77,7 +77,8 @@ Partial Module Comun_Publico
         Depura("AccesoDatos: " & Query, False)
         Try
             If Es_Cnn_Sql(Cnn) Then
-                Dim DaSql As New SqlDataAdapter(Query, If(Cnn = "", Genera_Cnn("", ""), Cnn))
+                If Cnn = "" Then Cnn = Genera_Cnn("", "")
+                Dim DaSql As New SqlDataAdapter(Query, Cnn)
                 For I = 0 To UBound(Valores)
                     DaSql.SelectCommand.Parameters.AddWithValue("@P" & (I + 1), Valor_Sql(Valores(I)))
                 Next
@@ -85,7 +86,8 @@ Partial Module Comun_Publico
                 Da = DaSql
             Else
                 ' Jet toma los parámetros por su orden.
-                Dim DaOle As New OleDbDataAdapter(Query, If(Cnn = "", Genera_Cnn("", ""), Cnn))
+                If Cnn = "" Then Cnn = Genera_Cnn("", "")
+                Dim DaOle As New OleDbDataAdapter(Query, Cnn)
                 For I = 0 To UBound(Valores)
                     DaOle.SelectCommand.Parameters.AddWithValue("@P" & (I + 1), Valor_Sql(Valores(I)))
                 Next
@@ -107,10 +109,12 @@ Partial Module Comun_Publico
         Depura("AccesoDatos: " & Query, False)
         Try
             If Es_Cnn_Sql(Cnn) Then
-                Cmd = New SqlCommand(Query, New SqlConnection(If(Cnn = "", Genera_Cnn("", ""), Cnn)))
+                If Cnn = "" Then Cnn = Genera_Cnn("", "")
+                Cmd = New SqlCommand(Query, New SqlConnection(Cnn))
                 Cmd.CommandTimeout = 0
             Else
-                Cmd = New OleDbCommand(Query, New OleDbConnection(If(Cnn = "", Genera_Cnn("", ""), Cnn)))
+                If Cnn = "" Then Cnn = Genera_Cnn("", "")
+                Cmd = New OleDbCommand(Query, New OleDbConnection(Cnn))
             End If
             For I = 0 To UBound(Valores)
                 Dim P As Common.DbParameter = Cmd.CreateParameter()

@@ -142,7 +142,7 @@ Partial Module Comun_Publico
             If Not Char.IsDigit(Txt, I - 1) Then Return False
         Next
         For I = 1 To 12
-            Suma = Suma + Val(Mid(Txt, I, 1)) * If(I Mod 2 = 0, 3, 1)
+            If I Mod 2 = 0 Then Suma = Suma + Val(Mid(Txt, I, 1)) * 3 Else Suma = Suma + Val(Mid(Txt, I, 1))
         Next
         Return (10 - Suma Mod 10) Mod 10 = Val(Mid(Txt, 13, 1))
     End Function

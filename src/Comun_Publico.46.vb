@@ -108,7 +108,8 @@ Partial Module Comun_Publico
         Dim Ds As DataSet
         Dim Car As DataSet
         Dim Sin_Recibo As Boolean
-        Dim Operacion As String = If(Tipo = "DEV", "33", Tipo)
+        Dim Operacion As String = Tipo, Observacion As String = Tipo
+        If Tipo = "DEV" Then Operacion = "33" : Observacion = "DEVOLUCIÓN"
 
         If Eor <> "E" Then Exit Sub
         Ds = Sel_Valores("", "SELECT * FROM CO1 WHERE USUCO1 = @P1 ORDER BY CODCO1", Glo_Usu)
@@ -127,7 +128,7 @@ Partial Module Comun_Publico
                            Fila("DOCCO1"), Fila("TIPCO1"), Fila("CDCCO1"), Fila("NRCCO1"), Car.Tables(0).Rows(0)("CLICAR"),
                            Valor(Fila("FPACO1")), Fila("FECCO1"), Today, Hora(), Operacion, Valor(Fila("IMPCO1")),
                            Cadena(Fila("BDECO1")), Valor(Car.Tables(0).Rows(0)("AGECAR")), Glo_Usu, Cadena(Car.Tables(0).Rows(0)("JUSCAR")),
-                           If(Tipo = "DEV", "DEVOLUCIÓN", Tipo)) Then
+                           Observacion) Then
                 Sql_Valores("", "DELETE FROM CO1 WHERE USUCO1 = @P1 AND CODCO1 = @P2", Glo_Usu, Fila("CODCO1"))
             Else
                 Error_Car = True

@@ -151,7 +151,11 @@ Partial Module Comun_Publico
         If IsDate(Ultima) Then
             If DateDiff(DateInterval.Day, CDate(Ultima), Date.Today) < Dias Then Exit Sub
         End If
-        Fichero = Carpeta_Copias() & "\" & If(SqlServer, Glo_Catalogo, Glo_EmpDir) & "_" & Format(Now, "yyyyMMdd_HHmm") & If(SqlServer, ".BAK", ".MDB")
+        If SqlServer Then
+            Fichero = Carpeta_Copias() & "\" & Glo_Catalogo & "_" & Format(Now, "yyyyMMdd_HHmm") & ".BAK"
+        Else
+            Fichero = Carpeta_Copias() & "\" & Glo_EmpDir & "_" & Format(Now, "yyyyMMdd_HHmm") & ".MDB"
+        End If
         Depura("Copia de seguridad automática en " & Fichero, False)
         If SqlServer Then
             If Not Sql_Valores("", "BACKUP DATABASE @P1 TO DISK = @P2 WITH INIT", Glo_Catalogo, Fichero) Then Exit Sub
@@ -169,7 +173,9 @@ Partial Module Comun_Publico
     ''' </summary>
     Public Sub Borra_Copias_Seg(ByVal Carpeta As String, ByVal Patron As String, ByVal Dias As Integer)
         If Nada(Carpeta, False) Then Carpeta = Carpeta_Copias()
-        If Nada(Patron, False) Then Patron = If(SqlServer, Glo_Catalogo & "_*.BAK", Glo_EmpDir & "_*.MDB")
+        If Nada(Patron, False) Then
+            If SqlServer Then Patron = Glo_Catalogo & "_*.BAK" Else Patron = Glo_EmpDir & "_*.MDB"
+        End If
         If Dias <= 0 Then Dias = Valor(Par("COP4"))
         If Dias <= 0 Or Not Existe_dir(Carpeta, False) Then Exit Sub
         ' Las copias se buscan con Dir, como las demás rutas de la empresa (C:\SOFYSDAT\...)
@@ -193,7 +199,8 @@ Partial Module Comun_Publico
     ''' </summary>
     Public Sub Documentos_Bloqueados(ByVal Caja As String, ByRef Hay_Bloqueados As Boolean)
         Dim Ds As DataSet
-        Dim Donde As String = " WHERE USUBLQ = @P1" & If(Caja <> "0", " AND CAJBLQ = @P2", "")
+        Dim Donde As String = " WHERE USUBLQ = @P1"
+        If Caja <> "0" Then Donde = Donde & " AND CAJBLQ = @P2"
         Dim Avisa_Ant As Boolean = Avisa_Error
         Hay_Bloqueados = False
         Avisa_Error = False
@@ -225,7 +232,11 @@ Partial Module Comun_Publico
         Avisa_Error = Avisa_Ant
         If Ds.Tables.Count = 0 Then Exit Sub
         For Each Fila As DataRow In Ds.Tables(0).Rows
-            Lista = Lista & vbCrLf & Cadena(Fila("NOMCFGTAR")) & "   (" & If(IsDate(Fila("FULCFGTAR")), "última: " & Format(CDate(Fila("FULCFGTAR")), "dd/MM/yyyy"), "nunca ejecutada") & ")"
+            If IsDate(Fila("FULCFGTAR")) Then
+                Lista = Lista & vbCrLf & Cadena(Fila("NOMCFGTAR")) & "   (última: " & Format(CDate(Fila("FULCFGTAR")), "dd/MM/yyyy") & ")"
+            Else
+                Lista = Lista & vbCrLf & Cadena(Fila("NOMCFGTAR")) & "   (nunca ejecutada)"
+            End If
         Next
         If Lista <> "" Then
             Depura("Tareas sin ejecutar:" & Lista, False)

@@ -39,7 +39,7 @@ Partial Module Comun_Publico
 
         If UBound(Condiciones) = -1 Then Return ""
         If UBound(Condiciones) = 0 Then Return " AND " & Condiciones(0)
-        Return " AND (" & Join(Condiciones, If(Crystal, " or ", " OR ")) & ")"
+        If Crystal Then Return " AND (" & Join(Condiciones, " or ") & ")" Else Return " AND (" & Join(Condiciones, " OR ") & ")"
     End Function
 
     Private Function Construct_Parte(ByVal Parte As String, ByVal Campo As String, ByVal Tipo As String, ByVal Crystal As Boolean) As String
@@ -186,7 +186,7 @@ Partial Module Comun_Publico
         For I As Integer = 0 To UBound(Valores)
             Dim P As System.Data.Common.DbParameter = Cmd.CreateParameter()
             P.ParameterName = "@P" & (I + 1)
-            P.Value = If(Valores(I), DBNull.Value)
+            If Valores(I) Is Nothing Then P.Value = DBNull.Value Else P.Value = Valores(I)
             Cmd.Parameters.Add(P)
         Next
         Depura("AccesoDatos: " & Query, False)
@@ -242,7 +242,8 @@ Partial Module Comun_Publico
         Dim Dialogo As New OpenFileDialog
 
         Dialogo.Title = Titulo
-        Dialogo.Filter = If(Nada(Descripcion, False), Titulo, Descripcion) & " (" & Filtro & ")|" & Filtro
+        If Nada(Descripcion, False) Then Descripcion = Titulo
+        Dialogo.Filter = Descripcion & " (" & Filtro & ")|" & Filtro
         Dialogo.InitialDirectory = Carpeta
         Dialogo.CheckFileExists = True
         If Dialogo.ShowDialog() = DialogResult.OK Then Return Dialogo.FileName
@@ -279,7 +280,9 @@ Partial Module Comun_Publico
 
         ' Un nombre sin carpeta se busca donde lo busca Imprimir: la empresa y las carpetas de listados.
         If InStr(Listado, "\") = 0 Then
-            For Each Carpeta As String In {Glo_Path, AppDrive & If(SqlServer, "\BRALETRO-S7\", "\WSOFYS-7\"), AppDrive & If(SqlServer, "\BRALETRO-10\", "\WSOFYS-7\")}
+            Dim Carpetas() As String = {Glo_Path, AppDrive & "\WSOFYS-7\", AppDrive & "\WSOFYS-7\"}
+            If SqlServer Then Carpetas = New String() {Glo_Path, AppDrive & "\BRALETRO-S7\", AppDrive & "\BRALETRO-10\"}
+            For Each Carpeta As String In Carpetas
                 If Existe_fic(Carpeta & Listado) Then Listado = Carpeta & Listado : Exit For
             Next
         End If

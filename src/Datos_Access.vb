@@ -1052,7 +1052,9 @@ Module Datos_Access
             Fila = Tabla.NewRow
             For C = 1 To Columnas
                 Valor = Datos_Hoja.Cells(F, C)
-                If Valor IsNot Nothing Then Fila(C - 1) = If(Tabla.Columns(C - 1).DataType Is GetType(String), CStr(Valor), Valor)
+                If Valor IsNot Nothing Then
+                    If Tabla.Columns(C - 1).DataType Is GetType(String) Then Fila(C - 1) = CStr(Valor) Else Fila(C - 1) = Valor
+                End If
             Next
             Tabla.Rows.Add(Fila)
         Next

@@ -31,7 +31,8 @@ Partial Public Class FR_MANT
     ' Líneas del documento de tallas y colores (DDCTC o DDPTC) con los datos de su modelo (MODE).
     Private Function Get_Det_Mod_All_Tyc(ByRef No_Existe As Boolean, ByVal Doc As Object, ByVal Tip As Object, ByVal Ser As Object, ByVal Num As Object,
                                          ByVal Eor As String, Optional ByVal Campos As String = "*", Optional ByVal Avisa As Boolean = True) As DataSet
-        Dim Det As String = If(Eor = "E", "DDCTC", "DDPTC")
+        Dim Det As String
+        If Eor = "E" Then Det = "DDCTC" Else Det = "DDPTC"
         Return Lee_Fic(No_Existe, Det & " LEFT OUTER JOIN MODE ON MOD" & Det & " = CODMODE", Campos,
                        "DOC" & Det & ",TIP" & Det & ",SER" & Det & ",NUM" & Det, {Doc, Tip, Ser, Num}, Avisa, "", " ORDER BY LIN" & Det)
     End Function
@@ -107,7 +108,8 @@ Partial Public Class FR_MANT
     ''' </summary>
     Private Sub Graba_Docu(ByVal Doc As Object, ByVal Tip As Object, ByVal Num As Object, ByVal Cab As String)
         Dim Det As String = "D" & Mid(Cab, 2)
-        Dim Cdx As String = If(Mid(Cab, 3, 1) = "P", "CDP", "CDC")
+        Dim Cdx As String
+        If Mid(Cab, 3, 1) = "P" Then Cdx = "CDP" Else Cdx = "CDC"
         Dim Ds As DataSet
         Dim Lineas As DataSet
         Dim No_Existe As Boolean
@@ -184,7 +186,8 @@ Partial Public Class FR_MANT
             Case "FAC" : Letra = "F"
             Case Else : Letra = Mid(Doc, 1, 1)
         End Select
-        Return If(Eor = "R", "CDP", "CDC") & Letra & If(Elegir = "S", "*", "") & ".RPT"
+        If Elegir = "S" Then Letra = Letra & "*"
+        If Eor = "R" Then Return "CDP" & Letra & ".RPT" Else Return "CDC" & Letra & ".RPT"
     End Function
 
     ' Origen de una línea que viene de otro documento (VDL): DOC-TIP-SER-NUM.
@@ -194,7 +197,8 @@ Partial Public Class FR_MANT
 
     ' Origen de una línea que viene de otra línea (VDL): DOC-TIP-SER-NUM-LIN de la línea de origen.
     Private Function Viene_De_Linea_TyC(ByVal Linea As DataRow, ByVal Cli_Pro As String) As String
-        Dim Det As String = If(Linea.Table.Columns.IndexOf("DOCDDCTC") <> -1, "DDCTC", "DDPTC")
+        Dim Det As String
+        If Linea.Table.Columns.IndexOf("DOCDDCTC") <> -1 Then Det = "DDCTC" Else Det = "DDPTC"
         Return Mid(Viene_De_Documento_Tyc(Linea("DOC" & Det), Linea("TIP" & Det), Linea("SER" & Det), Linea("NUM" & Det), Cli_Pro) &
                    "-" & Trim(Cadena(Linea("LIN" & Det))), 1, 25)
     End Function
@@ -234,7 +238,8 @@ Partial Public Class FR_MANT
     ' Número de la factura que se da por recibida del proveedor: año/orden de sus facturas del año.
     Private Function Factura_Recibida_Automatica(ByVal Proveedor As Object, ByVal Fecha As Object) As String
         Dim Ds As DataSet
-        Dim Año As Integer = If(IsDate(Fecha), CDate(Fecha).Year, Date.Today.Year)
+        Dim Año As Integer
+        If IsDate(Fecha) Then Año = CDate(Fecha).Year Else Año = Date.Today.Year
         Dim Numero As Double = 0
 
         Ds = Sel_Valores("", "SELECT COUNT(*) FROM CFP WHERE PROCFP = @P1 AND FECCFP >= @P2 AND FECCFP < @P3",

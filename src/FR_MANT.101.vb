@@ -87,7 +87,8 @@ Partial Public Class FR_MANT
         If UBound(Valores) = -1 Then Exit Sub
 
         Dim Modelo As Object = Fila("MOD" & Fic), Color_Mod As Object = Fila("COL" & Fic)
-        Dim Almacen As Object = If(Fila.Table.Columns.IndexOf("ALM" & Fic) <> -1, Fila("ALM" & Fic), Par("WAL"))
+        Dim Almacen As Object
+        If Fila.Table.Columns.IndexOf("ALM" & Fic) <> -1 Then Almacen = Fila("ALM" & Fic) Else Almacen = Par("WAL")
         If Nada(Almacen, True) Then Almacen = Par("WAL")
         Dim Ds As DataSet = Sel_Valores("", "SELECT MODARACO FROM ARACO WHERE MODARACO = @P1 AND COLARACO = @P2 AND ALMARACO = @P3", Modelo, Color_Mod, Almacen)
         If Ds.Tables.Count > 0 AndAlso Ds.Tables(0).Rows.Count = 0 Then
@@ -123,20 +124,22 @@ Partial Public Class FR_MANT
         Dim Tablas As DataTable() = {Ant, Nue}
         Dim Fic As String
         Dim Grupo As String
+        Dim Signo As Integer
 
         For K As Integer = 0 To 1
             If Tablas(K) Is Nothing Then Continue For
-            Fic = If(Tablas(K).Columns.IndexOf("DOCDDCTC") <> -1, "DDCTC", "DDPTC")
+            If K = 0 Then Signo = -1 Else Signo = 1
+            If Tablas(K).Columns.IndexOf("DOCDDCTC") <> -1 Then Fic = "DDCTC" Else Fic = "DDPTC"
             For Each Fila As DataRow In Tablas(K).Rows
                 If Fila.RowState = DataRowState.Deleted Then Continue For
                 Select Case Cadena(Fila("DOC" & Fic))
-                    Case "PED" : Grupo = If(Eor = "E", "PC", "PP")
+                    Case "PED" : If Eor = "E" Then Grupo = "PC" Else Grupo = "PP"
                     Case "PRE" : Continue For
                     Case Else
                         If Mid(Cadena(Columna_Fila(Fila, "VDL" & Fic)), 1, 3) = "ALB" Then Continue For
-                        Grupo = If(Eor = "E", "S", "E")
+                        If Eor = "E" Then Grupo = "S" Else Grupo = "E"
                 End Select
-                Suma_Araco(Fila, Fic, "C", Grupo, If(K = 0, -1, 1))
+                Suma_Araco(Fila, Fic, "C", Grupo, Signo)
             Next
         Next
     End Sub
@@ -144,12 +147,14 @@ Partial Public Class FR_MANT
     ' Órdenes de corte (DORTC): lo ordenado (O) y lo fabricado (F) por talla, a ARACO.
     Private Sub ActLin_Dortc(ByVal Ant As DataTable, ByVal Nue As DataTable)
         Dim Tablas As DataTable() = {Ant, Nue}
+        Dim Signo As Integer
         For K As Integer = 0 To 1
             If Tablas(K) Is Nothing Then Continue For
+            If K = 0 Then Signo = -1 Else Signo = 1
             For Each Fila As DataRow In Tablas(K).Rows
                 If Fila.RowState = DataRowState.Deleted Then Continue For
-                Suma_Araco(Fila, "DORTC", "O", "O", If(K = 0, -1, 1))
-                Suma_Araco(Fila, "DORTC", "F", "F", If(K = 0, -1, 1))
+                Suma_Araco(Fila, "DORTC", "O", "O", Signo)
+                Suma_Araco(Fila, "DORTC", "F", "F", Signo)
             Next
         Next
     End Sub
@@ -157,11 +162,13 @@ Partial Public Class FR_MANT
     ' Órdenes extraordinarias (DORTE): sus cantidades por talla son prendas fabricadas (F).
     Private Sub ActLin_Dorte(ByVal Ant As DataTable, ByVal Nue As DataTable)
         Dim Tablas As DataTable() = {Ant, Nue}
+        Dim Signo As Integer
         For K As Integer = 0 To 1
             If Tablas(K) Is Nothing Then Continue For
+            If K = 0 Then Signo = -1 Else Signo = 1
             For Each Fila As DataRow In Tablas(K).Rows
                 If Fila.RowState = DataRowState.Deleted Then Continue For
-                Suma_Araco(Fila, "DORTE", "C", "F", If(K = 0, -1, 1))
+                Suma_Araco(Fila, "DORTE", "C", "F", Signo)
             Next
         Next
     End Sub
@@ -172,7 +179,7 @@ Partial Public Class FR_MANT
         Dim Signo As Integer
         For K As Integer = 0 To 1
             If Tablas(K) Is Nothing Then Continue For
-            Signo = If(K = 0, -1, 1)
+            If K = 0 Then Signo = -1 Else Signo = 1
             For Each Fila As DataRow In Tablas(K).Rows
                 If Fila.RowState = DataRowState.Deleted Then Continue For
                 Suma_Ara(Fila("ARTDORTM"), Columna_Fila(Fila, "ALMDORTM"), Columna_Fila(Fila, "LOTDORTM"), 0, Signo * Valor(Fila("CANDORTM")), 0)
@@ -187,7 +194,7 @@ Partial Public Class FR_MANT
         Dim Cantidad, Peso As Double
         For K As Integer = 0 To 1
             If Tablas(K) Is Nothing Then Continue For
-            Signo = If(K = 0, -1, 1)
+            If K = 0 Then Signo = -1 Else Signo = 1
             For Each Fila As DataRow In Tablas(K).Rows
                 If Fila.RowState = DataRowState.Deleted Then Continue For
                 Cantidad = Signo * Valor(Columna_Fila(Fila, "CANDMO"))
@@ -217,7 +224,7 @@ Partial Public Class FR_MANT
         If Not Stock Then Exit Sub
         For K As Integer = 0 To 1
             If Tablas(K) Is Nothing Then Continue For
-            Signo = If(K = 0, -1, 1)
+            If K = 0 Then Signo = -1 Else Signo = 1
             For Each Fila As DataRow In Tablas(K).Rows
                 If Fila.RowState = DataRowState.Deleted Then Continue For
                 Det = ""
@@ -245,7 +252,11 @@ Partial Public Class FR_MANT
     ''' </summary>
     Private Sub ActLin_Pre(ByVal Ant As DataTable, ByVal Nue As DataTable)
         If SqlServer Then Exit Sub
-        Depura("ACTLIN-DAS: saldos de cuentas no actualizados en base Access (" & If(Nue Is Nothing, 0, Nue.Rows.Count) & " apuntes)", False)
+        If Nue Is Nothing Then
+            Depura("ACTLIN-DAS: saldos de cuentas no actualizados en base Access (0 apuntes)", False)
+        Else
+            Depura("ACTLIN-DAS: saldos de cuentas no actualizados en base Access (" & Nue.Rows.Count & " apuntes)", False)
+        End If
     End Sub
 
 #End Region

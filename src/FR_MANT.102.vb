@@ -96,7 +96,7 @@ Partial Public Class FR_MANT
             ElseIf Mid(Linea, I, 4) = "</b>" Then
                 En_Negrita = False : I += 4
             Else
-                Negrita.Append(If(En_Negrita, Mid(Linea, I, 1), " "))
+                If En_Negrita Then Negrita.Append(Mid(Linea, I, 1)) Else Negrita.Append(" ")
                 I += 1
             End If
         Loop
@@ -168,7 +168,8 @@ Partial Public Class FR_MANT
     ' Trasvase de tipo S: las instrucciones SQL del trasvase (EN3CFGTRA) sobre su base de origen (EN1CFGTRA).
     Private Sub Procesa_Traspaso_SqlInstruc(ByVal Trasvase As DataRow, ByVal Cond As String)
         Dim Origen As String = Traduce_Campos(Cadena(Trasvase("EN1CFGTRA")), False)
-        Ejecuta_Instrucciones_Sql(Traduce_Campos(Cadena(Trasvase("EN3CFGTRA")), False), If(Nada(Origen, False), "", Genera_Cnn(Origen)))
+        If Nada(Origen, False) Then Origen = "" Else Origen = Genera_Cnn(Origen)
+        Ejecuta_Instrucciones_Sql(Traduce_Campos(Cadena(Trasvase("EN3CFGTRA")), False), Origen)
     End Sub
 
     ''' <summary>
@@ -177,7 +178,8 @@ Partial Public Class FR_MANT
     ''' </summary>
     Private Sub Envia_1_Fichero(ByVal Tabla As String, ByVal Campos As String, ByVal Cond As String, ByVal Fichero As String, ByVal IdPanta As Integer)
         Dim Ds As DataSet
-        Dim Query As String = "SELECT " & If(Nada(Campos, False), "*", Campos) & " FROM " & Tabla
+        If Nada(Campos, False) Then Campos = "*"
+        Dim Query As String = "SELECT " & Campos & " FROM " & Tabla
         If Not Nada(Cond, False) Then Query &= " WHERE " & Cond
         Ds = Sel(Query, "", "", False, False, "", "", False)
         If Ds.Tables.Count = 0 Then Exit Sub
@@ -222,7 +224,7 @@ Partial Public Class FR_MANT
                 If Fila.Table.Columns.IndexOf(Columnas(C)) <> -1 AndAlso Datos_Linea(C) <> "" Then Fila(Columnas(C)) = Datos_Linea(C)
             Next
             QuitarNulos(Fila, True, False, "")
-            Graba(Tabla, Fila, If(Solo_Nuevas = "S", "A", ""))
+            If Solo_Nuevas = "S" Then Graba(Tabla, Fila, "A") Else Graba(Tabla, Fila, "")
         Next
     End Sub
 
@@ -250,7 +252,7 @@ Partial Public Class FR_MANT
                 Case "00" : Dato = Mid(Txt, Pos + 2, 18) : Pos += 20 : Palet = Dato
                 Case "01", "02"
                     Dato = Mid(Txt, Pos + 2, 14) : Pos += 16
-                    Codigo = If(Mid(Dato, 1, 1) = "0", Mid(Dato, 2), Dato)
+                    If Mid(Dato, 1, 1) = "0" Then Codigo = Mid(Dato, 2) Else Codigo = Dato
                 Case "11", "13", "15", "17" : Pos += 8
                 Case "31"
                     Dato = Mid(Txt, Pos + 4, 6)
@@ -366,9 +368,12 @@ Partial Public Class FR_MANT
                                    ByVal Imprime_Ya As Boolean, ByVal Suma_Servido As Boolean, ByVal Fev As String, ByVal Ruptura As String,
                                    ByVal Eor As String, ByVal Tip_Destino As Object)
         Dim Tallas() As Integer = {0, T01, T02, T03, T04, T05, T06, T07, T08, T09, T10, T11, T12, T13, T14, T15, T16, T17, T18, T19, T20}
-        Dim Cab As String = If(Eor = "E", "CDCTC", "CDPTC")
-        Dim Det As String = If(Eor = "E", "DDCTC", "DDPTC")
-        Dim Cli_Pro As String = If(Eor = "E", "CLI", "PRO")
+        Dim Cab As String
+        If Eor = "E" Then Cab = "CDCTC" Else Cab = "CDPTC"
+        Dim Det As String
+        If Eor = "E" Then Det = "DDCTC" Else Det = "DDPTC"
+        Dim Cli_Pro As String
+        If Eor = "E" Then Cli_Pro = "CLI" Else Cli_Pro = "PRO"
         Dim Serie As String = Par("SER")
         Dim No_Existe As Boolean
         Dim Ds As DataSet
@@ -441,7 +446,8 @@ Partial Public Class FR_MANT
     ''' </summary>
     Private Sub Genera_Etiquetas_Etx(ByVal ParamArray Filtros() As Object)
         Dim Det As String = Cadena(Filtros(UBound(Filtros)))
-        Dim Cdx As String = If(Cadena(Filtros(6)) = "P", "CDP", "CDC")
+        Dim Cdx As String
+        If Cadena(Filtros(6)) = "P" Then Cdx = "CDP" Else Cdx = "CDC"
         Dim Lineas, Ds As DataSet
         Dim Codigo As Double = 0
 

@@ -117,7 +117,7 @@ sigo:
         End If
         Glo_PulsandoTeclaTACTEC = True
         ' Un carácter suelto va sin llaves: Mono sólo admite entre llaves los nombres de tecla.
-        SendKeys.Send(If(Len(Tecla) = 1, Tecla, "{" & Tecla & "}"))
+        If Len(Tecla) = 1 Then SendKeys.Send(Tecla) Else SendKeys.Send("{" & Tecla & "}")
     End Sub
 
     Private Sub FR_MANT_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown

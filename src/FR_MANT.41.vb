@@ -30,10 +30,11 @@ Partial Public Class FR_MANT
         ' Un destino ??? es la cabecera del documento destino (así lo pide Recoge_Det_Enlace).
         If Cdc_fin = "???" Then Cdc_fin = Set_Fic_Cab(Doc_fin, Eor)
         Dim Det_ini As String = Set_Fic_Det(Cdc_ini, Eor), Det_fin As String = Set_Fic_Det(Cdc_fin, Eor)
-        Dim Ter As String = If(Eor = "E", "CLI", "PRO")
+        Dim Ter As String
+        If Eor = "E" Then Ter = "CLI" Else Ter = "PRO"
         Dim Enl_ini As String = Set_Cdc_Cdp(Eor) & Det_ini, Enl_fin As String = Set_Cdc_Cdp(Eor) & Det_fin
         Dim Num As Double = Valor(Num_Destino), Lin As Double, Tercero As String = Nothing
-        Dim Creados As New Collection, No_Existe As Boolean, Lista As String = ""
+        Dim Creados As New Collection, No_Existe As Boolean, Lista As String = "", Estado As String, Ds_Ter As DataSet
         Dim Cab As DataRow, Nueva As DataRow, Dnum_I, Dnum_F As Integer
 
         If DsIni Is Nothing OrElse DsIni.Tables.Count = 0 Then Return ""
@@ -64,7 +65,8 @@ Partial Public Class FR_MANT
                 Sql_Valores("", "UPDATE " & Det_ini & " SET CA1" & Det_ini & " = ISNULL(CA1" & Det_ini & ", 0) + @P1 WHERE DOC" & Det_ini & " = @P2 AND TIP" & Det_ini & " = @P3 AND " & Enl_ini & " = @P4 AND LIN" & Det_ini & " = @P5",
                             Nueva("CAN" & Det_fin), Linea("DOC" & Det_ini), Linea("TIP" & Det_ini), Linea(Enl_ini), Linea("LIN" & Det_ini))
             Next
-            Sql_Valores("", "UPDATE " & Cdc_ini & " SET VA0" & Cdc_ini & " = @P1, VA1" & Cdc_ini & " = @P2, VA3" & Cdc_ini & " = @P3" & If(Cadena(Origen("DOC" & Cdc_ini)) = "PED", "", ", EST" & Cdc_ini & " = 'X'") &
+            If Cadena(Origen("DOC" & Cdc_ini)) = "PED" Then Estado = "" Else Estado = ", EST" & Cdc_ini & " = 'X'"
+            Sql_Valores("", "UPDATE " & Cdc_ini & " SET VA0" & Cdc_ini & " = @P1, VA1" & Cdc_ini & " = @P2, VA3" & Cdc_ini & " = @P3" & Estado &
                         " WHERE DOC" & Cdc_ini & " = @P4 AND TIP" & Cdc_ini & " = @P5 AND NUM" & Cdc_ini & " = @P6", Doc_fin, Tip_fin, Num, Origen("DOC" & Cdc_ini), Origen("TIP" & Cdc_ini), Origen("NUM" & Cdc_ini))
             Graba_Docu(Origen("DOC" & Cdc_ini), Origen("TIP" & Cdc_ini), Origen("NUM" & Cdc_ini), Cdc_ini)
             ' En pantalla, el número destino queda en VA2, donde lo leen quienes siguen pasando líneas.
@@ -73,7 +75,8 @@ Partial Public Class FR_MANT
         For Each Creado As String In Creados
             Cab = Get_Cab(No_Existe, Doc_fin, Tip_fin, Creado, Eor, "*", False).Tables(0).Rows(0)
             If Lista = "" Then Lista = Creado Else Lista = Lista & "," & Creado
-            Fin_Creacion_Doc(Eor, Doc_fin, Tip_fin, Creado, 0, If(Eor = "E", Get_Cli(No_Existe, Cab(Ter & Cdc_fin), "*", False), Get_Pro(No_Existe, Cab(Ter & Cdc_fin), "*", False)), Dnum_I, Dnum_F, False, Cadena(Cab("FEC" & Cdc_fin)))
+            If Eor = "E" Then Ds_Ter = Get_Cli(No_Existe, Cab(Ter & Cdc_fin), "*", False) Else Ds_Ter = Get_Pro(No_Existe, Cab(Ter & Cdc_fin), "*", False)
+            Fin_Creacion_Doc(Eor, Doc_fin, Tip_fin, Creado, 0, Ds_Ter, Dnum_I, Dnum_F, False, Cadena(Cab("FEC" & Cdc_fin)))
         Next
         Return Lista
     End Function

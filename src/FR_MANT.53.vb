@@ -145,7 +145,8 @@ Final:
     ''' CANACTDAP y PESACTDAP), y las del artículo (ENTART, SALART, PESART) en la suma de sus almacenes.
     ''' </summary>
     Private Sub Regulariza_Recuento()
-        Dim Act As String = If(Texto("SRECAP").Text = "STOCK", "", "ACT")
+        Dim Act As String
+        If Texto("SRECAP").Text = "STOCK" Then Act = "" Else Act = "ACT"
         For Each Linea As DataRow In Sel_Valores("", "SELECT * FROM DAP WHERE DOCDAP = @P1 AND TIPDAP = @P2 AND CDPDAP = @P3 AND CODDAP <> '-'",
                                                  Texto("DOCCAP").Text, Texto("TIPCAP").Text, Valor(Texto("NUMCAP").Text)).Tables(0).Rows
             Regulariza_Stock(Linea("CODDAP"), Linea("ALMDAP"), Cadena(Linea("LOTDAP")), "RECUENTO", Valor(Linea("CAN" & Act & "DAP")), Valor(Linea("PES" & Act & "DAP")))

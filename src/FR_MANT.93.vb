@@ -113,6 +113,7 @@ Partial Public Class FR_MANT
         Dim Tab_Lbl As Integer
         Dim Estilo As FontStyle
         Dim Tamaño As Single
+        Dim Fuente As String
 
         ReDim MLbl(0 To Num)
         Filas = DsLBL.Tables(0).Select("FRMLBL = '" & Replace(Pantalla, "'", "''") & "'", "TABLBL,ORDLBL,NOMLBL")
@@ -153,8 +154,8 @@ Partial Public Class FR_MANT
                 Case "9" : Estilo = FontStyle.Bold Or FontStyle.Italic
                 Case Else : Estilo = FontStyle.Regular
             End Select
-            Lbl.Font = New Font(If(Nada(Fila("FNOLBL"), False), Lbl.Font.Name, Cadena(Fila("FNOLBL"))),
-                                Resolu(Tamaño, "X", PantaOriginalX, PantaOriginalY, "LBLFONTSIZE"), Estilo)
+            If Nada(Fila("FNOLBL"), False) Then Fuente = Lbl.Font.Name Else Fuente = Cadena(Fila("FNOLBL"))
+            Lbl.Font = New Font(Fuente, Resolu(Tamaño, "X", PantaOriginalX, PantaOriginalY, "LBLFONTSIZE"), Estilo)
             Lbl.Fno = Cadena(Fila("FNOLBL"))
             Lbl.Fti = Cadena(Fila("FTILBL"))
             Lbl.Fta = Tamaño
@@ -169,7 +170,9 @@ Partial Public Class FR_MANT
             Lbl.Visible = Lbl.VisSN
 
             Tab_Lbl = Val(Cadena(Fila("TABLBL")))
-            If Tab_Lbl > Tabs Then Tab_Lbl = If(Tabs > 0, 1, 0)
+            If Tab_Lbl > Tabs Then
+                If Tabs > 0 Then Tab_Lbl = 1 Else Tab_Lbl = 0
+            End If
             If Tab_Lbl = 0 Then
                 Me.Controls.Add(Lbl)
                 Lbl.Caption = Campos_Caption(0, Me.Controls.IndexOf(Lbl), "", "0")
@@ -255,7 +258,7 @@ Partial Public Class FR_MANT
             End If
 
             If Existe_Texto("ENL_" & J & Campos_Enl(1) & "_" & Txt.Nombre) Then
-                Texto("ENL_" & J & Campos_Enl(1) & "_" & Txt.Nombre).Text = If(Existe, "1", "0")
+                If Existe Then Texto("ENL_" & J & Campos_Enl(1) & "_" & Txt.Nombre).Text = "1" Else Texto("ENL_" & J & Campos_Enl(1) & "_" & Txt.Nombre).Text = "0"
             End If
 
             If Solo_Marca Or J > UBound(Partes2) Then Continue For

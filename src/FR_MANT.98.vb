@@ -427,7 +427,7 @@ Partial Public Class FR_MANT
                 LCampos = Get_Campos(Traduce_Campos(Parametros, False))
                 ReDim Preserve LCampos(7)
                 Dibal.Dibal_Recoger_Tickets(IdPantalla, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)), Cadena(LCampos(7)), LOk)
-                LFuncion = If(LOk, "SI", "NO")
+                If LOk Then LFuncion = "SI" Else LFuncion = "NO"
 
             '   FUN-BIZERBA-PR=B1|B9   Recoge los artículos de las balanzas Bizerba;
             '   FUN-BIZERBA-TI=B1|B9|N sus tickets (comprueba ficheros ya recogidos)

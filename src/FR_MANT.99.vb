@@ -79,7 +79,7 @@ Partial Public Class FR_MANT
 
                 ' Las líneas copiadas van tras las que ya tiene el documento de destino. El
                 ' número de cabecera es CDC… en los ficheros de clientes y CDP… en los de proveedores.
-                LCampo_Num = If(LCampos(5) = "R", "CDP", "CDC") & LFin
+                If LCampos(5) = "R" Then LCampo_Num = "CDP" & LFin Else LCampo_Num = "CDC" & LFin
                 LDs = Sel_Valores("", "SELECT MAX(LIN" & LFin & ") FROM " & LFin & " WHERE DOC" & LFin & " = @P1 AND TIP" & LFin & " = @P2 AND " & LCampo_Num & " = @P3", LCampos(6), LCampos(7), Valor(LCampos(8)))
                 If LDs.Tables.Count = 0 Then GoTo Salir_Funcion
                 If LDs.Tables(0).Rows.Count > 0 AndAlso LDs.Tables(0).Rows(0).Item(0) IsNot DBNull.Value Then LLinea = LDs.Tables(0).Rows(0).Item(0)
@@ -167,7 +167,7 @@ Partial Public Class FR_MANT
                 LIni = Traduce_Campos(Parametros, False)
                 For I As Integer = 1 To UBound(MBot)
                     If MBot(I) IsNot Nothing AndAlso Mid(MBot(I).Nombre, 1, 3) = LIni AndAlso MBot(I).BackColor = MiColor("503", "", "") Then
-                        MBot(I).BackColor = MiColor(If(LIni = "ART", "512", "561"), "", "")
+                        If LIni = "ART" Then MBot(I).BackColor = MiColor("512", "", "") Else MBot(I).BackColor = MiColor("561", "", "")
                         MBot(I).ForeColor = MiColor("501", "", "")
                     End If
                 Next
@@ -179,10 +179,15 @@ Partial Public Class FR_MANT
                 If LOk Then GoTo Salir_Funcion
                 LFila = LDs.Tables(0).Rows(0)
                 LDs = Get_Cli(LOk, Valor(TextoText("CLICAC")), "TARCLI,TTACLI", False)
-                Dim LPrecio, LDto1, LDto2, LDto3, LOferta, LOfertado As Object
+                Dim LPrecio, LDto1, LDto2, LDto3, LOferta, LOfertado, LTarifa, LTipo_Tarifa As Object
+                If LOk Then
+                    LTarifa = "" : LTipo_Tarifa = ""
+                Else
+                    LTarifa = LDs.Tables(0).Rows(0)("TARCLI") : LTipo_Tarifa = LDs.Tables(0).Rows(0)("TTACLI")
+                End If
                 Precios("E", LFila("CODART"), Valor(TextoText("CANTIDAD")), TextoText("CLICAC"), TextoText("FECCAC"), "", "ALB", 0, LFila("PROART"), LFila("FAMART"),
                         LFila("PV1ART"), LFila("PV2ART"), LFila("PV3ART"), LFila("PV4ART"), LFila("PV5ART"), LFila("PV6ART"), LFila("IVAART"), LFila("UNCART"), LFila("DT1ART"),
-                        If(LOk, "", LDs.Tables(0).Rows(0)("TARCLI")), If(LOk, "", LDs.Tables(0).Rows(0)("TTACLI")), LPrecio, LDto1, LDto2, LDto3, LOferta, LOfertado,
+                        LTarifa, LTipo_Tarifa, LPrecio, LDto1, LDto2, LDto3, LOferta, LOfertado,
                         "", LFila("IOFART"), LFila("FOFART"))
                 Texto("PREDAC").Text = LPrecio
 
@@ -231,7 +236,7 @@ Partial Public Class FR_MANT
                 LFila("CDCDAC") = Valor(TextoText("NUMCAC"))
                 LFila("LINDAC") = Valor(TextoText("LINDAC"))
                 LFila("PREDAC") = Valor(TextoText("PREDAC"))
-                LFila(If(TextoText("KOUDAC") = "K", "PESDAC", "CANDAC")) = LPeso
+                If TextoText("KOUDAC") = "K" Then LFila("PESDAC") = LPeso Else LFila("CANDAC") = LPeso
                 LFila("ALMDAC") = Valor(Par("WAL"))
                 LFila("TOTDAC") = Total_Linea(LFila, "DAC")
                 QuitarNulos(LFila)
@@ -260,7 +265,8 @@ Partial Public Class FR_MANT
 
                 LCampos = Get_Campos(Traduce_Campos(Parametros, False))
                 ReDim Preserve LCampos(5)
-                Carga_Co1_Pa1(If(Funcion = "HAZ-COBROS=", "E", "R"), Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)))
+                If Funcion = "HAZ-COBROS=" Then LIni = "E" Else LIni = "R"
+                Carga_Co1_Pa1(LIni, Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)))
 
             '   FUN-UNIONRECIB=S|TIPCAS|ASICAS|ANT|0|1|1|FAC|0|5|1|E|IMPORTE|FECHA   Une el importe
             '   pendiente del recibo inicial al final (S: automático); el asiento, si lo hay, en TIPCAS|ASICAS
@@ -502,7 +508,8 @@ Partial Public Class FR_MANT
                     Enlace_Doc_Sel(LCampos(1), LCampos(2), LCampos(3), LCampos(4), LCampos(5), LCampos(6), LCampos(7), LCampos(8), LCampos(9), LCampos(10), LCampos(11), LCampos(12), LCampos(13), LCampos(14),
                                    LCampos(15), LCampos(16), LCampos(17), LCampos(18), "", "", LCampos(19), LCampos(20), LCampos(21), LCampos(23), LCampos(24), LCampos(32), LDs, LCond_Sql, "", "", "", "", "",
                                    LCampos(25), True, "", "", "", "", "", "", "")
-                    LFuncion = Enlace_Doc(LCampos(1), LCampos(4), LCampos(5), LCampos(6), If(Mid(LCampos(1), 3, 1) = "C", "E", "R"), LCampos(23), LCampos(28), LDs, LCampos(29), LCampos(30), LCampos(31))
+                    If Mid(LCampos(1), 3, 1) = "C" Then LIni = "E" Else LIni = "R"
+                    LFuncion = Enlace_Doc(LCampos(1), LCampos(4), LCampos(5), LCampos(6), LIni, LCampos(23), LCampos(28), LDs, LCampos(29), LCampos(30), LCampos(31))
                     ' Con imprimir "S" salen los documentos creados, como los del enlace de tallas.
                     If LFuncion <> "" And LCampos(26) = "S" Then
                         Imprime_doc_Enlace(LCampos(4), Valor(Split(LFuncion, ",")(0)), Valor(Split(LFuncion, ",").Last), LCampos(6), "1", True, 0, 0, "", "")
@@ -565,7 +572,7 @@ Partial Public Class FR_MANT
                 If Existe_Texto("FICHADO") AndAlso TextoText("FICHADO") <> "" Then GoTo Salir_Funcion
                 LDs = Sel_Valores("", "SELECT COUNT(*) FROM CTR WHERE USUCTR = @P1 AND TXTCTR LIKE @P2 AND HORCTR LIKE @P3",
                                   Mid(Glo_Usu, 1, 8), "FICHAJE%", Format(Now, "dd/MM/yyyy") & "%")
-                LFuncion = If(Valor(LDs.Tables(0).Rows(0)(0)) Mod 2 = 0, "ENTRADA", "SALIDA")
+                If Valor(LDs.Tables(0).Rows(0)(0)) Mod 2 = 0 Then LFuncion = "ENTRADA" Else LFuncion = "SALIDA"
                 Controla_Braletro(LFuncion, "FICHAJE")
                 If Existe_Texto("FICHADO") Then Texto("FICHADO").Text = LFuncion & " " & Format(Now, "HH:mm")
 

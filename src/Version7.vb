@@ -29,7 +29,7 @@ Module Version7
             Try
                 Select Case Type.GetTypeCode(Col.DataType)
                     Case TypeCode.String
-                        Fila(Col) = If(Blancos, "", " ")
+                        If Blancos Then Fila(Col) = "" Else Fila(Col) = " "
                     Case TypeCode.Char
                         Fila(Col) = " "c
                     Case TypeCode.Boolean
@@ -131,7 +131,11 @@ Module Version7
             Nombre = ""
             If Fila.Table.Columns.IndexOf("RZSCLI") <> -1 Then Nombre = Cadena(Fila("RZSCLI"))
             If Nombre = "" And Fila.Table.Columns.IndexOf("NOMCLI") <> -1 Then Nombre = Cadena(Fila("NOMCLI"))
-            Datos.Crea_Mae(Fila("CUECLI"), Nombre, If(Fila.Table.Columns.IndexOf("CIFCLI") <> -1, Fila("CIFCLI"), ""))
+            If Fila.Table.Columns.IndexOf("CIFCLI") <> -1 Then
+                Datos.Crea_Mae(Fila("CUECLI"), Nombre, Fila("CIFCLI"))
+            Else
+                Datos.Crea_Mae(Fila("CUECLI"), Nombre, "")
+            End If
         End If
     End Sub
 
@@ -446,7 +450,8 @@ Module Version7
                                           Optional ByVal Menor_90 As Boolean = False) As DataRow
         Dim Cab As String = Set_Fic_Cab(Doc, Eor)
         Dim Det As String = Set_Fic_Det(Doc, Eor)
-        Dim Enlace As String = If(Eor = "E" Or Eor = "6", "CDC", "CDP") & Det
+        Dim Enlace As String
+        If Eor = "E" Or Eor = "6" Then Enlace = "CDC" & Det Else Enlace = "CDP" & Det
         Dim Ds_Cab As DataSet, Ds_Lin As DataSet
 
         Ds_Cab = Sel_Valores("", "SELECT * FROM " & Cab & " WHERE DOC" & Cab & " = @P1 AND TIP" & Cab & " = @P2 AND NUM" & Cab & " = @P3", Doc, Tip, Num)
@@ -828,7 +833,7 @@ Module Version7
             Prefijo = Cadena(Ds.Tables(0).Rows(0)("LOTFABART"))
         End If
 
-        Lote = If(Prefijo <> "", Prefijo & "-", "") & Format(Dia, "yyMMdd")
+        If Prefijo <> "" Then Lote = Prefijo & "-" & Format(Dia, "yyMMdd") Else Lote = Format(Dia, "yyMMdd")
 
         If Par("LOTAUTOCOM") = "E" And IdPantalla > 0 Then
             If Comun_Publico.Forms IsNot Nothing AndAlso IdPantalla <= UBound(Comun_Publico.Forms) AndAlso Comun_Publico.Forms(IdPantalla).Panta IsNot Nothing Then
@@ -1213,7 +1218,7 @@ Module Version7
 
         For I = Len(Digitos) To 1 Step -1
             Suma += CInt(Mid(Digitos, I, 1)) * Peso
-            Peso = If(Peso = 3, 1, 3)
+            If Peso = 3 Then Peso = 1 Else Peso = 3
         Next
         Return CStr((10 - Suma Mod 10) Mod 10)
     End Function
@@ -1275,7 +1280,11 @@ Module Version7
         If Ds.Tables.Count = 0 Then Exit Sub
         For Each Fila In Ds.Tables(0).Rows
             If Activar And UCase(Cadena(Fila("NAME"))) = "TR_DAP_AFT_COSTE" Then Continue For
-            Datos.Sql("ALTER TABLE [" & Cadena(Fila("TABLA")) & "] " & If(Activar, "ENABLE", "DISABLE") & " TRIGGER [" & Cadena(Fila("NAME")) & "]", Cnn, False, False)
+            If Activar Then
+                Datos.Sql("ALTER TABLE [" & Cadena(Fila("TABLA")) & "] ENABLE TRIGGER [" & Cadena(Fila("NAME")) & "]", Cnn, False, False)
+            Else
+                Datos.Sql("ALTER TABLE [" & Cadena(Fila("TABLA")) & "] DISABLE TRIGGER [" & Cadena(Fila("NAME")) & "]", Cnn, False, False)
+            End If
         Next
     End Sub
 
@@ -1286,14 +1295,20 @@ Module Version7
     ''' </summary>
     Public Sub Restricciones(ByVal Activar As Boolean, Optional ByVal Claves As Boolean = False, Optional ByVal Cnn As String = "")
         Dim Ds As DataSet
+        Dim Query As String
         Dim Fila As DataRow
 
         If Not SqlServer And InStr(Cnn, "Catalog=") = 0 Then Exit Sub
-        Ds = Datos.Sel("SELECT NAME, OBJECT_NAME(PARENT_OBJ) AS TABLA FROM SYSOBJECTS WHERE XTYPE = 'C'" & If(Claves, " OR XTYPE = 'F'", ""),
-                       "", Cnn, False, False, "", "", False)
+        Query = "SELECT NAME, OBJECT_NAME(PARENT_OBJ) AS TABLA FROM SYSOBJECTS WHERE XTYPE = 'C'"
+        If Claves Then Query = Query & " OR XTYPE = 'F'"
+        Ds = Datos.Sel(Query, "", Cnn, False, False, "", "", False)
         If Ds.Tables.Count = 0 Then Exit Sub
         For Each Fila In Ds.Tables(0).Rows
-            Datos.Sql("ALTER TABLE [" & Cadena(Fila("TABLA")) & "] " & If(Activar, "CHECK", "NOCHECK") & " CONSTRAINT [" & Cadena(Fila("NAME")) & "]", Cnn, False, False)
+            If Activar Then
+                Datos.Sql("ALTER TABLE [" & Cadena(Fila("TABLA")) & "] CHECK CONSTRAINT [" & Cadena(Fila("NAME")) & "]", Cnn, False, False)
+            Else
+                Datos.Sql("ALTER TABLE [" & Cadena(Fila("TABLA")) & "] NOCHECK CONSTRAINT [" & Cadena(Fila("NAME")) & "]", Cnn, False, False)
+            End If
         Next
     End Sub
 
@@ -1381,6 +1396,7 @@ Module Version7
         Dim Hechos As New Collection
         Dim Semanas As New Collection
         Dim Dias() As Date
+        Dim Festivo As String
         Dim Fila As DataRow
         Dim Letras As String = "DLMXJVS"
 
@@ -1406,8 +1422,9 @@ Module Version7
             Dias = Semanas(CStr(Semana))(1)
             Dias(1) = Dia
             If Not Hechos.Contains(CStr(Dia.Ticks)) Then
+                If Dia.DayOfWeek = DayOfWeek.Sunday Then Festivo = "S" Else Festivo = "N"
                 Sql_Valores("", "INSERT INTO CAL (FECCAL, FIECAL, SEMCAL, OBSCAL, DIACAL) VALUES (@P1, @P2, @P3, @P4, @P5)",
-                            Dia, If(Dia.DayOfWeek = DayOfWeek.Sunday, "S", "N"), Semana, "", Mid(Letras, Dia.DayOfWeek + 1, 1))
+                            Dia, Festivo, Semana, "", Mid(Letras, Dia.DayOfWeek + 1, 1))
             End If
             Dia = Dia.AddDays(1)
         Loop
@@ -1429,11 +1446,14 @@ Module Version7
     ''' </summary>
     Public Sub Enlace_Conta(ByVal Usuario As String, ByVal Eor As String, ByVal Tip As String, ByVal FecIni As Object, ByVal FecFin As Object,
                             ByVal NumIni As Object, ByVal NumFin As Object, ByVal CliIni As Object, ByVal CliFin As Object, Optional ByVal Automatico As Boolean = False)
-        Dim Cab As String = If(Eor = "E", "CFC", "CFP")
-        Dim Ter As String = If(Eor = "E", "CLI", "PRO")
+        Dim Cab, Ter, Debe, Haber, Ventas, Nombre_Ter, Tipo_Asiento As String
+        If Eor = "E" Then
+            Cab = "CFC" : Ter = "CLI" : Debe = "D" : Haber = "H" : Ventas = "VCO" : Nombre_Ter = "cliente" : Tipo_Asiento = Par("ASI700")
+        Else
+            Cab = "CFP" : Ter = "PRO" : Debe = "H" : Haber = "D" : Ventas = "CCO" : Nombre_Ter = "proveedor" : Tipo_Asiento = Par("ASI600")
+        End If
         Dim Ds As DataSet, Ds_Ter As DataSet, Ds_Asi As DataSet
         Dim Fila As DataRow
-        Dim Tipo_Asiento As String = Par(If(Eor = "E", "ASI700", "ASI600"))
         Dim Asiento As Integer
         Dim Linea As Integer
         Dim Cuenta As String
@@ -1466,18 +1486,18 @@ Module Version7
 
             Linea = 0
             Cuenta = Cadena(Ds_Ter.Tables(0).Rows(0)(0))
-            Apunte(Tipo_Asiento, Asiento, Linea, Fila("FEC" & Cab), Cuenta, Num_Fila(Fila, "TOT" & Cab), If(Eor = "E", "D", "H"), Cadena(Ds_Ter.Tables(0).Rows(0)(1)), Fila("NUM" & Cab))
-            Apunte(Tipo_Asiento, Asiento, Linea, Fila("FEC" & Cab), Par(If(Eor = "E", "VCO", "CCO")), Num_Fila(Fila, "BAI" & Cab), If(Eor = "E", "H", "D"), Cadena(Ds_Ter.Tables(0).Rows(0)(1)), Fila("NUM" & Cab))
+            Apunte(Tipo_Asiento, Asiento, Linea, Fila("FEC" & Cab), Cuenta, Num_Fila(Fila, "TOT" & Cab), Debe, Cadena(Ds_Ter.Tables(0).Rows(0)(1)), Fila("NUM" & Cab))
+            Apunte(Tipo_Asiento, Asiento, Linea, Fila("FEC" & Cab), Par(Ventas), Num_Fila(Fila, "BAI" & Cab), Haber, Cadena(Ds_Ter.Tables(0).Rows(0)(1)), Fila("NUM" & Cab))
             For K = 1 To 6
                 Importe = Redondea(Num_Fila(Fila, "BA" & K & Cab) * Num_Fila(Fila, "IV" & K & Cab) / 100, 2)
-                Apunte(Tipo_Asiento, Asiento, Linea, Fila("FEC" & Cab), Par("CC" & K), Importe, If(Eor = "E", "H", "D"), "IVA " & Num_Fila(Fila, "IV" & K & Cab) & "%", Fila("NUM" & Cab))
+                Apunte(Tipo_Asiento, Asiento, Linea, Fila("FEC" & Cab), Par("CC" & K), Importe, Haber, "IVA " & Num_Fila(Fila, "IV" & K & Cab) & "%", Fila("NUM" & Cab))
                 Importe = Redondea(Num_Fila(Fila, "BA" & K & Cab) * Num_Fila(Fila, "RQ" & K & Cab) / 100, 2)
-                Apunte(Tipo_Asiento, Asiento, Linea, Fila("FEC" & Cab), Par("CR" & K), Importe, If(Eor = "E", "H", "D"), "RECARGO " & Num_Fila(Fila, "RQ" & K & Cab) & "%", Fila("NUM" & Cab))
+                Apunte(Tipo_Asiento, Asiento, Linea, Fila("FEC" & Cab), Par("CR" & K), Importe, Haber, "RECARGO " & Num_Fila(Fila, "RQ" & K & Cab) & "%", Fila("NUM" & Cab))
             Next
         Next
 
         If Aviso <> "" And Not Automatico And Not Ejecutando_Tarea Then
-            MsgBox("AVISO: Facturas sin cuenta contable de " & If(Eor = "E", "cliente", "proveedor") & ", no se contabilizan:" & Aviso, MsgBoxStyle.Exclamation)
+            MsgBox("AVISO: Facturas sin cuenta contable de " & Nombre_Ter & ", no se contabilizan:" & Aviso, MsgBoxStyle.Exclamation)
         End If
     End Sub
 
@@ -1655,7 +1675,9 @@ Module Version7
     Private Function Num_Valor(ByVal Dato As Object) As Double
         If Dato Is Nothing OrElse Dato Is DBNull.Value Then Return 0
         If TypeOf Dato Is String Then Return Valor(Dato)
-        If TypeOf Dato Is Boolean Then Return If(CBool(Dato), 1, 0)
+        If TypeOf Dato Is Boolean Then
+            If CBool(Dato) Then Return 1 Else Return 0
+        End If
         Try
             Return CDbl(Dato)
         Catch ex As Exception

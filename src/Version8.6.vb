@@ -8,7 +8,7 @@ Partial Module Version8
     ''' la traza.
     ''' </summary>
     Public Sub Deshabilita_Tri_Res(Optional ByVal Clave As String = "#001#", Optional ByVal Deshabilita As Boolean = True)
-        Depura(If(Deshabilita, "Desactiva", "Activa") & " triggers y restricciones " & Clave, False)
+        If Deshabilita Then Depura("Desactiva triggers y restricciones " & Clave, False) Else Depura("Activa triggers y restricciones " & Clave, False)
         Triggers(Not Deshabilita)
         Restricciones(Not Deshabilita)
     End Sub
