@@ -409,19 +409,20 @@ INSERT INTO BARRA VALUES
 ('HER-AYU', 16, 875, 'Ayuda', 'Ayuda (F1)'),
 ('HER-SAL', 17, 933, 'Salir', 'Salir (Esc)');
 
--- PRINCIPAL: the main screen, one button per screen of the program's jobs (ENLBOT opens it).
+-- PRINCIPAL: the main screen, one button per screen of the program's jobs (ENLBOT opens it). Its buttons
+-- stand in rows 56 apart, 50 high: a text longer than the button's width reads on two lines under Mono.
 INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, POSFRM, LISFRM) VALUES ('PRINCIPAL', 'Prinerex', 1000, 700, '1', 'N');
 INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL, FTALBL) VALUES
 ('PRINCIPAL', 'TITULO', 1, 40, 20, 900, 40, 'Menú principal', 'S', 16);
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
-('PRINCIPAL', 'ARTICULOS', 1, 40, 75, 175, 40, 'Artículos', 'Mantenimiento de artículos', 'M-ART', 'S'),
-('PRINCIPAL', 'CLIENTES', 2, 225, 75, 175, 40, 'Clientes', 'Mantenimiento de clientes', 'M-CLI', 'S'),
-('PRINCIPAL', 'PROVEEDORES', 3, 410, 75, 175, 40, 'Proveedores', 'Mantenimiento de proveedores', 'M-PRO', 'S'),
-('PRINCIPAL', 'PARAMETROS', 4, 595, 75, 175, 40, 'Parámetros', 'Parámetros de la empresa', 'M-PAR', 'S'),
-('PRINCIPAL', 'ALBARANES', 5, 40, 121, 175, 40, 'Albaranes de clientes', 'Albaranes de venta con sus líneas', 'M-CAC', 'S'),
-('PRINCIPAL', 'TPV', 6, 225, 121, 175, 40, 'Punto de venta', 'Venta en el TPV', 'TPV-TAC', 'S'),
-('PRINCIPAL', 'TAREAS', 7, 780, 75, 175, 40, 'Tareas programadas', 'Tareas que el programa lanza solo', 'M-CFGTAR', 'S'),
-('PRINCIPAL', 'ACERCADE', 8, 225, 305, 175, 40, 'Acerca de', 'Versión de la base de datos y datos de la sesión', 'U-ACERCADE', 'S'),
+('PRINCIPAL', 'ARTICULOS', 1, 40, 75, 175, 50, 'Artículos', 'Mantenimiento de artículos', 'M-ART', 'S'),
+('PRINCIPAL', 'CLIENTES', 2, 225, 75, 175, 50, 'Clientes', 'Mantenimiento de clientes', 'M-CLI', 'S'),
+('PRINCIPAL', 'PROVEEDORES', 3, 410, 75, 175, 50, 'Proveedores', 'Mantenimiento de proveedores', 'M-PRO', 'S'),
+('PRINCIPAL', 'PARAMETROS', 4, 595, 75, 175, 50, 'Parámetros', 'Parámetros de la empresa', 'M-PAR', 'S'),
+('PRINCIPAL', 'ALBARANES', 5, 40, 131, 175, 50, 'Albaranes de clientes', 'Albaranes de venta con sus líneas', 'M-CAC', 'S'),
+('PRINCIPAL', 'TPV', 6, 225, 131, 175, 50, 'Punto de venta', 'Venta en el TPV', 'TPV-TAC', 'S'),
+('PRINCIPAL', 'TAREAS', 7, 780, 75, 175, 50, 'Tareas programadas', 'Tareas que el programa lanza solo', 'M-CFGTAR', 'S'),
+('PRINCIPAL', 'ACERCADE', 8, 225, 355, 175, 50, 'Acerca de', 'Versión de la base de datos y datos de la sesión', 'U-ACERCADE', 'S'),
 ('PRINCIPAL', 'HER-SAL', 9, 800, 600, 120, 50, 'Salir', 'Salir de Prinerex', '', 'S');
 
 -- M-ART: articles. Tab 1 the list (SELFRM/NSEFRM/TSEFRM: columns, titles, widths), tab 2 the record.
@@ -820,10 +821,10 @@ INSERT INTO GRA (FRMGRA, LINGRA, TABGRA, GRAGRA, CARGRA) VALUES
 
 -- The main screen's buttons to the weighing and label screens.
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
-('PRINCIPAL', 'PESAJE', 20, 410, 259, 175, 40, 'Pesaje en balanza', 'Peso de la báscula', 'U-PESBAL', 'S'),
-('PRINCIPAL', 'PESAJEPED', 21, 595, 259, 175, 40, 'Pesaje de pedidos', 'Peso de las líneas de pedidos', 'U-PED-PES', 'S'),
-('PRINCIPAL', 'IMPETI', 22, 780, 259, 175, 40, 'Imprimir etiquetas', 'Etiqueta de un artículo pesado', 'U-IMPETI', 'S'),
-('PRINCIPAL', 'ETIQUETAS', 23, 40, 305, 175, 40, 'Etiquetas', 'Etiquetas por imprimir', 'M-ETI', 'S');
+('PRINCIPAL', 'PESAJE', 20, 410, 299, 175, 50, 'Pesaje en balanza', 'Peso de la báscula', 'U-PESBAL', 'S'),
+('PRINCIPAL', 'PESAJEPED', 21, 595, 299, 175, 50, 'Pesaje de pedidos', 'Peso de las líneas de pedidos', 'U-PED-PES', 'S'),
+('PRINCIPAL', 'IMPETI', 22, 780, 299, 175, 50, 'Imprimir etiquetas', 'Etiqueta de un artículo pesado', 'U-IMPETI', 'S'),
+('PRINCIPAL', 'ETIQUETAS', 23, 40, 355, 175, 50, 'Etiquetas', 'Etiquetas por imprimir', 'M-ETI', 'S');
 -- Required key fields: Campos_Ok refuses to save a record whose field is below its minimum value
 -- (MIVTXT; text fields compare as text, so an empty one is below '0').
 UPDATE TXT SET MIVTXT = '0' WHERE (FRMTXT, NOMTXT) IN (('M-ART', 'CODART'), ('M-PAR', 'USUPAR'), ('M-PAR', 'CODPAR'), ('M-CAC', 'DOCCAC'), ('M-CAC', 'TIPCAC'), ('M-CFGTAR', 'USUCFGTAR'), ('M-CFGTAR', 'NOMCFGTAR'));
@@ -966,16 +967,16 @@ INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT,
 -- The dashboard lights of PRINCIPAL: SEMnn shows the query of CFGSEM that the parameter SEMnn names
 -- (green, amber or red by its value), runs its actions when pressed; ACTUASEM reads them again.
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES
-('PRINCIPAL', 'SEM01', 10, 40, 397, 175, 40, '', '', 'S'),
-('PRINCIPAL', 'SEM02', 11, 225, 397, 175, 40, '', '', 'S'),
-('PRINCIPAL', 'SEM03', 12, 410, 397, 175, 40, '', '', 'S'),
-('PRINCIPAL', 'SEM04', 13, 595, 397, 175, 40, '', '', 'S'),
-('PRINCIPAL', 'SEM05', 14, 780, 397, 175, 40, '', '', 'S'),
-('PRINCIPAL', 'SEM06', 15, 40, 443, 175, 40, '', '', 'S'),
-('PRINCIPAL', 'SEM07', 16, 225, 443, 175, 40, '', '', 'S'),
-('PRINCIPAL', 'SEM08', 17, 410, 443, 175, 40, '', '', 'S'),
-('PRINCIPAL', 'SEM09', 18, 595, 443, 175, 40, '', '', 'S'),
-('PRINCIPAL', 'SEM10', 19, 780, 443, 175, 40, '', '', 'S'),
+('PRINCIPAL', 'SEM01', 10, 40, 420, 175, 40, '', '', 'S'),
+('PRINCIPAL', 'SEM02', 11, 225, 420, 175, 40, '', '', 'S'),
+('PRINCIPAL', 'SEM03', 12, 410, 420, 175, 40, '', '', 'S'),
+('PRINCIPAL', 'SEM04', 13, 595, 420, 175, 40, '', '', 'S'),
+('PRINCIPAL', 'SEM05', 14, 780, 420, 175, 40, '', '', 'S'),
+('PRINCIPAL', 'SEM06', 15, 40, 476, 175, 40, '', '', 'S'),
+('PRINCIPAL', 'SEM07', 16, 225, 476, 175, 40, '', '', 'S'),
+('PRINCIPAL', 'SEM08', 17, 410, 476, 175, 40, '', '', 'S'),
+('PRINCIPAL', 'SEM09', 18, 595, 476, 175, 40, '', '', 'S'),
+('PRINCIPAL', 'SEM10', 19, 780, 476, 175, 40, '', '', 'S'),
 ('PRINCIPAL', 'ACTUASEM', 20, 40, 600, 200, 50, 'Actualizar semáforos', 'Vuelve a calcular los semáforos', 'S');
 
 -- Required key fields: Campos_Ok refuses to save a record whose field is below its minimum value
@@ -1044,8 +1045,8 @@ DROP FUNCTION DOC_TEXTO;
 -- The main screen opens them.
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT)
   SELECT 'PRINCIPAL', CONCAT('DOC-', CAB), 30 + FIND_IN_SET(CAB, 'CRC,CPC,CFC,CRP,CPP,CAP,CFP'),
-    ELT(FIND_IN_SET(CAB, 'CRC,CPC,CFC,CRP,CPP,CAP,CFP'), 410, 595, 780, 40, 225, 410, 595), IF(TER = 'CLI', 121, 167),
-    175, 40, TITULO, TITULO, PANTALLA, 'S'
+    ELT(FIND_IN_SET(CAB, 'CRC,CPC,CFC,CRP,CPP,CAP,CFP'), 410, 595, 780, 40, 225, 410, 595), IF(TER = 'CLI', 131, 187),
+    175, 50, TITULO, TITULO, PANTALLA, 'S'
   FROM DOCUMENTOS;
 
 -- The key columns of the documents' tables.
@@ -1123,7 +1124,7 @@ INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT,
 ('M-STO', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-STO=)'),
 ('M-STO', 'REGULARIZA', 2, 21, 620, 50, 150, 40, 'Regularizar', 'Deja las existencias en lo contado (el recuento grabado)', 'S', '(FUN-REGULA-STO=)');
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
-('PRINCIPAL', 'RECUENTOS', 10, 40, 259, 175, 40, 'Recuentos de existencias', 'Recuentos del almacén, del terminal portátil', 'M-STO', 'S');
+('PRINCIPAL', 'RECUENTOS', 10, 40, 299, 175, 50, 'Recuentos de existencias', 'Recuentos del almacén, del terminal portátil', 'M-STO', 'S');
 
 -- The hand-held terminal on the documents (button TERMINAL): the customer delivery notes take its lines
 -- (FUN-RECOGE-DET) and the supplier delivery notes its goods in (FUN-RECOGE-ENT), each line priced as
@@ -1207,8 +1208,8 @@ INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT,
 ('M-CMO', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-MOV=)'),
 ('M-CEN', 'TERMINAL', 2, 20, 800, 50, 150, 40, 'Terminal', 'Recoge las líneas del terminal portátil', 'S', '(FUN-RECOGE-EGA=)');
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
-('PRINCIPAL', 'MOVIMIENTOS', 11, 225, 259, 175, 40, 'Movimientos entre almacenes', 'Traspasos de un almacén a otro', 'M-CMO', 'S'),
-('PRINCIPAL', 'ENTREGAS', 12, 40, 213, 175, 40, 'Entregas', 'Entregas a clientes', 'M-CEN', 'S');
+('PRINCIPAL', 'MOVIMIENTOS', 11, 225, 299, 175, 50, 'Movimientos entre almacenes', 'Traspasos de un almacén a otro', 'M-CMO', 'S'),
+('PRINCIPAL', 'ENTREGAS', 12, 40, 243, 175, 50, 'Entregas', 'Entregas a clientes', 'M-CEN', 'S');
 INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 ('CMO', 'Movimientos entre almacenes', 'DOCCMO,TIPCMO,NUMCMO'),
 ('DMO', 'Líneas de movimientos entre almacenes', 'DOCDMO,TIPDMO,NUMDMO,LINDMO'),
@@ -1416,8 +1417,8 @@ INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES ('CRR', 'Recepciones', 'N
 
 -- The main screen opens the screens of collections, accounting and receptions.
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, ENLBOT, CARBOT) VALUES
-('PRINCIPAL', 'COBROS', 40, 225, 213, 175, 40, 'Cobros pendientes', 'Recibos de clientes a cobrar', 'M-CO1', 'S'),
-('PRINCIPAL', 'ASIRAPIDOS', 41, 410, 213, 175, 40, 'Asientos rápidos', 'Apuntes rápidos que pasan a asientos', 'M-CA1', 'S'),
-('PRINCIPAL', 'ASIENTOS', 42, 595, 213, 175, 40, 'Asientos', 'Asientos con sus líneas', 'M-CAS', 'S'),
-('PRINCIPAL', 'DOCESCAN', 43, 780, 213, 175, 40, 'Documentos escaneados', 'Datos de los documentos escaneados', 'M-CFGDOC', 'S'),
-('PRINCIPAL', 'RECEPCIONES', 44, 780, 167, 175, 40, 'Recepciones', 'Recepciones de mercancía de proveedores', 'M-CRR', 'S');
+('PRINCIPAL', 'COBROS', 40, 225, 243, 175, 50, 'Cobros pendientes', 'Recibos de clientes a cobrar', 'M-CO1', 'S'),
+('PRINCIPAL', 'ASIRAPIDOS', 41, 410, 243, 175, 50, 'Asientos rápidos', 'Apuntes rápidos que pasan a asientos', 'M-CA1', 'S'),
+('PRINCIPAL', 'ASIENTOS', 42, 595, 243, 175, 50, 'Asientos', 'Asientos con sus líneas', 'M-CAS', 'S'),
+('PRINCIPAL', 'DOCESCAN', 43, 780, 243, 175, 50, 'Documentos escaneados', 'Datos de los documentos escaneados', 'M-CFGDOC', 'S'),
+('PRINCIPAL', 'RECEPCIONES', 44, 780, 187, 175, 50, 'Recepciones', 'Recepciones de mercancía de proveedores', 'M-CRR', 'S');
