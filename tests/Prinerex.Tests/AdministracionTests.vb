@@ -178,7 +178,7 @@ Public Class AdministracionTests
         Dim Ok As Boolean
         Directory.CreateDirectory(Carpeta & "/WSOFYS-7")
         For Each Fichero In {"CREATE7.SQL", "VACIASQL.bak"}
-            File.Copy(Path.Combine(Raiz(), "install", Fichero), Carpeta & "/WSOFYS-7/" & Fichero)
+            File.Copy(Path.Combine(ScreensTests.Raiz(), "install", Fichero), Carpeta & "/WSOFYS-7/" & Fichero)
         Next
         File.WriteAllLines(Carpeta & "/WSOFYS-7/CONFIG.TXT", {"SQLSERVER|127.0.0.1,1433|CONFIG|sa|clave|CONFIG", "SIN-INTERNET"})
         Comun_Publico.AppDrive = Carpeta
@@ -357,7 +357,7 @@ Public Class AdministracionTests
     Public Sub Datos_De_Demostracion_En_Una_Empresa_Demo()
         Dim Servidor As String = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433||sa|clave", "")
         Dim Ok As Boolean
-        Assert.True(Comun_Publico.Sql_Valores(Servidor, "RESTORE DATABASE DEMOTEST FROM DISK = @P1 WITH REPLACE", Path.Combine(Raiz(), "install", "VACIASQL.bak")))
+        Assert.True(Comun_Publico.Sql_Valores(Servidor, "RESTORE DATABASE DEMOTEST FROM DISK = @P1 WITH REPLACE", Path.Combine(ScreensTests.Raiz(), "install", "VACIASQL.bak")))
         Environment.SetEnvironmentVariable("PRINEREX_EMPRESA", "SQLSERVER|127.0.0.1,1433|DEMOTEST|sa|clave")
         Try
             Conecta_Empresa()
@@ -386,7 +386,7 @@ Public Class AdministracionTests
     ' key (Clave_Diaria, ALT+F1).
     <Fact>
     Public Sub El_Servidor_De_Licencias_No_Concede_Nada()
-        File.Copy(Path.Combine(Raiz(), "install", "CONFIG.TXT"), Carpeta & "/CONFIG.TXT")
+        File.Copy(Path.Combine(ScreensTests.Raiz(), "install", "CONFIG.TXT"), Carpeta & "/CONFIG.TXT")
         Dim Servidor As String = Comun_Publico.Get_Campos(Comun_Publico.Config("LICENCIAS|"))(2)
         Assert.StartsWith("127.0.0.1,", Servidor)
         Comun_Publico.Licen_ConnSql = Datos.Genera_Cnn("SQLSERVER|" & Servidor & "|CONFIG|sa|<PASSWORD>|CONFIG SERVIDOR VIRTUAL", "")
@@ -416,14 +416,5 @@ Public Class AdministracionTests
         Ruta_Antes = Environment.GetEnvironmentVariable("PATH")
         Environment.SetEnvironmentVariable("PATH", Carpeta & ":" & Ruta_Antes)
     End Sub
-
-    ' The checkout's root, where install/ is.
-    Private Shared Function Raiz() As String
-        Dim Carpeta As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until File.Exists(Path.Combine(Carpeta, "install", "CONFIG.TXT"))
-            Carpeta = Path.GetDirectoryName(Carpeta.TrimEnd(Path.DirectorySeparatorChar))
-        Loop
-        Return Carpeta
-    End Function
 
 End Class

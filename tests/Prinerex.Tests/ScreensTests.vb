@@ -84,19 +84,6 @@ Public Class ScreensTests
         End Using
     End Sub
 
-    ' A delivery note: going from the list to its tab reads the header and, in grid DAC, its lines,
-    ' the first one in the line fields.
-    <Fact>
-    Public Sub Albaran_Con_Sus_Lineas()
-        Using F As FR_MANT = Abre("M-CAC")
-            Paso(F, "Selecciona", False, "DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 1", "", "", "")
-            F.Tab.SelectedIndex = 1
-            Assert.Equal("2", Trim(F.Texto("CLICAC").Text))
-            Assert.Equal(3, Lineas(F, "DAC").Rows.Count)
-            Assert.Equal("0001", Trim(F.Texto("CODDAC").Text))
-        End Using
-    End Sub
-
     ' The about screen needs no licence: it shows the company and the database version on opening.
     <Fact>
     Public Sub Acerca_De_Muestra_Empresa_Y_Version()

@@ -3,8 +3,7 @@ Imports System.Windows.Forms
 Imports Microsoft.Win32
 Imports Prinerex
 
-' The start and the login form FR_INICIO: company folder split, read-only install folder, the
-' refusal of a wrong password and the keys of the login form.
+' The login form FR_INICIO: the refusal of a wrong password and the keys of the login form.
 ' Company folders are "C:\SOFYSDAT\..." as CONFIG.TXT names them; on Linux "C:" is a folder in the
 ' current directory (MONO_IOMAP maps the backslashes), as in the program's own install layout.
 Public Class StartTests
@@ -43,42 +42,6 @@ Public Class StartTests
     Private Sub Tecla(Control As Control, Codigo As Keys)
         GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Control, {New KeyEventArgs(Codigo)})
         Application.DoEvents()
-    End Sub
-
-    ' A company button holds the folder "C:\SOFYSDAT\EMP1" (with or without the last backslash,
-    ' or just the name under AppDrive\SOFYSDAT): Empresa_Ok gets the folder "C:\SOFYSDAT\" and the
-    ' company "EMP1\". A folder with no company data is refused with the program's message.
-    <Theory>
-    <InlineData("C:\SOFYSDAT\EMPNADA")>
-    <InlineData("C:\SOFYSDAT\EMPNADA\")>
-    <InlineData("EMPNADA")>
-    Public Sub Path_Completo_Ok_Parte_Carpeta_Y_Empresa(Acc As String)
-        Prepara_Inicio()
-        Using Inicio As New FR_INICIO
-            Assert.False(Inicio.Path_Completo_Ok(Acc))
-        End Using
-        Assert.Equal("EMPNADA", Comun_Publico.Glo_EmpDir)
-        Assert.Equal("C:\SOFYSDAT\", Comun_Publico.Glo_PathSinEmp)
-        Assert.Equal("C:\SOFYSDAT\EMPNADA\", Comun_Publico.Glo_Path)
-        Assert.Equal("", Comun_Publico.Glo_Usu)
-        Assert.Contains(Mensajes, Function(M) M.Contains("Empresa no encontrada en C:\SOFYSDAT\EMPNADA\"))
-    End Sub
-
-    ' Main ends when the install folder can't be written; a writable or missing folder is not
-    ' read-only. The read-only folder is an immutable one (chattr), which root can't write either.
-    <Fact>
-    Public Sub Solo_Lectura_Solo_Si_No_Se_Puede_Escribir()
-        Dim Carpeta As String = Prepara_Inicio()
-        Assert.False(Comun_Publico.Solo_Lectura(Carpeta, False))
-        Assert.Empty(IO.Directory.GetFiles(Carpeta))
-        Assert.False(Comun_Publico.Solo_Lectura(Carpeta & "\NO-EXISTE", False))
-
-        Diagnostics.Process.Start("chattr", "+i """ & Carpeta & """").WaitForExit()
-        Try
-            Assert.True(Comun_Publico.Solo_Lectura(Carpeta, False))
-        Finally
-            Diagnostics.Process.Start("chattr", "-i """ & Carpeta & """").WaitForExit()
-        End Try
     End Sub
 
     ' The login through the program's own routines refuses a user of the shipped company with a

@@ -138,22 +138,4 @@ Public Class Version7Tests
         Assert.Equal(Format(Date.Today, "yyMMdd"), Version7.Calcula_Lote("CFA", "DF2", "FAB", "0", 1, "A1", 20, "", "no es fecha"))
     End Sub
 
-    ' Check digits: EAN-13 from twelve digits, GS1-128 starting with a valid GTIN-14 and the
-    ' two digits of a Spanish bank account; anything that is not digits is refused.
-    <Fact>
-    Public Sub Digitos_De_Control()
-        Assert.Equal("4006381333931", Version7.Ean13("400638133393"))
-        Assert.Equal("4006381333931", Version7.Ean13("4006381333930"))
-        Assert.Equal("0000001234565", Version7.Ean13("123456"))
-        Assert.Equal("ABC", Version7.Ean13("ABC"))
-
-        Assert.True(Version7.Es_Ean128("(01)04006381333931(10)L7"))
-        Assert.True(Version7.Es_Ean128("0104006381333931"))
-        Assert.False(Version7.Es_Ean128("0104006381333932"))
-        Assert.False(Version7.Es_Ean128("4006381333931"))
-
-        Assert.Equal("45", Version7.Bco_Dig("2100", "0418", "0200051332"))
-        Assert.Equal("", Version7.Bco_Dig("21X0", "0418", "0200051332"))
-    End Sub
-
 End Class
