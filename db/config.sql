@@ -737,7 +737,8 @@ INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT,
 
 -- Weighing and labels. The screens' timers (FR_MANT_Load) read the scale (Get_Peso: PESAJEPAR with
 -- an address, or PESAJECOM) while LEERPESO / LEEPESO is S: U-PESBAL shows the weight and stores it in
--- BAL.PESBAL of the scale PESAJEBAL; U-PED-PES weighs an order line (PESDPC, less the tare);
+-- BAL.PESBAL of the scale PESAJEBAL; U-PED-PES weighs an order line (PESDPC, less the tare; with
+-- AUTOMATICO S the K line chosen in DPCPEN, the weight kept in PESOULT and LOTEFIJO put in EANAUT);
 -- U-IMPETI weighs into PESO and prints the article's label (ETX, template ETIQUETA.TXT)
 -- (and draws its EAN-13 in image 1); U-ETI-CPC / U-ETI-DPC weigh into PESOBRU on their ETIQUETAS tab; M-ETI keeps the labels to print.
 INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES
@@ -754,6 +755,9 @@ INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT,
 ('U-PED-PES', 'KOUART', 0, 2, 'Kilos o unidades (K/U)', 250, 75, 40, 25, 1, 'A', 'M', 'S', 'K', ''),
 ('U-PED-PES', 'TARA', 0, 3, 'Tara', 250, 110, 120, 25, 12, 'N', '3', 'S', '', ''),
 ('U-PED-PES', 'PESDPC', 0, 4, 'Peso neto de la línea', 250, 145, 150, 40, 12, 'N', '3', 'S', '', ''),
+('U-PED-PES', 'LOTEFIJO', 0, 5, 'Lote fijo', 250, 195, 150, 25, 20, 'A', 'M', 'S', '', ''),
+('U-PED-PES', 'EANAUT', 0, 6, 'Etiqueta o lote pesado', 250, 230, 150, 25, 30, 'A', 'M', 'S', '', ''),
+('U-PED-PES', 'PESOULT', 0, 7, 'Último peso', 250, 265, 150, 25, 12, 'N', '3', 'S', '', ''),
 ('U-IMPETI', 'LEEPESO', 0, 1, 'Leer el peso (S/N)', 250, 40, 40, 25, 1, 'A', 'M', 'S', 'S', ''),
 ('U-IMPETI', 'CODART', 0, 2, 'Artículo', 250, 75, 150, 25, 15, 'A', 'M', 'S', '', ''),
 ('U-IMPETI', 'PESO', 0, 3, 'Peso', 250, 110, 150, 40, 12, 'N', '3', 'S', '', ''),
@@ -765,6 +769,10 @@ INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT,
 INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL)
   SELECT FRMTXT, CONCAT('L_', NOMTXT), TABTXT, ORDTXT, 20, POYTXT, 220, 25, TXTTXT, 'S' FROM TXT
   WHERE FRMTXT IN ('U-PESBAL', 'U-PED-PES', 'U-IMPETI', 'U-ETI-CPC', 'U-ETI-DPC') AND VISTXT <> 'N';
+-- U-PED-PES weighs, in its automatic mode, the line chosen in DPCPEN (the orders' lines) when it is by weight.
+INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, INSLIS) VALUES
+('U-PED-PES', 'DPCPEN', 'DPC', 1, 410, 40, 280, 250, 0, 'CDCDPC|LINDPC|CODDPC|DESDPC|KOUDPC|CANDPC|PESDPC', 'Pedido|Lín.|Art.|Descripción|K/U|Cant.|Peso',
+  '45|0|45|80|25|0|45', 'DOCDPC|''PED''', 'CDCDPC,LINDPC', 'S', 'N');
 INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
 ('U-PESBAL', 'HER-SAL', 0, 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S', ''),
 ('U-PED-PES', 'HER-SAL', 0, 1, 540, 300, 120, 45, 'Salir', 'Volver', 'S', ''),

@@ -410,12 +410,13 @@ Module ComTcpiP
     End Function
 
     Function Envia_Msg_BalanzaPC(ByVal Msg As String) As String
-        If serverListener Is Nothing OrElse Not serverListener.Connected Then serverListener = New TcpClient(Comm_Par1, Comm_Par2)
-        Dim Visor As Stream = serverListener.GetStream()
+        Dim Visor As Stream
         Dim bytesToSend As Byte()
         Dim DataSent As String = ""
-        serverListener.SendBufferSize = 256
         Try
+            If serverListener Is Nothing OrElse Not serverListener.Connected Then serverListener = New TcpClient(Comm_Par1, Comm_Par2)
+            Visor = serverListener.GetStream()
+            serverListener.SendBufferSize = 256
             bytesToSend = System.Text.Encoding.ASCII.GetBytes(Msg)
             Visor.Write(bytesToSend, 0, bytesToSend.Length)
             DataSent = Escucha_BalanzaPC()
@@ -442,12 +443,13 @@ Module ComTcpiP
     End Function
 
     Function Envia_Msg_Visor(ByVal Msg As String) As String
-        If serverListener Is Nothing OrElse Not serverListener.Connected Then serverListener = New TcpClient(Comm_Par1, Comm_Par2)
-        Dim Visor As Stream = serverListener.GetStream()
+        Dim Visor As Stream
         Dim bytesToSend As Byte()
         Dim DataSent As String = ""
-        serverListener.SendBufferSize = 256
         Try
+            If serverListener Is Nothing OrElse Not serverListener.Connected Then serverListener = New TcpClient(Comm_Par1, Comm_Par2)
+            Visor = serverListener.GetStream()
+            serverListener.SendBufferSize = 256
             bytesToSend = System.Text.Encoding.ASCII.GetBytes(Msg)
             Visor.Write(bytesToSend, 0, bytesToSend.Length)
             DataSent = Escucha_Visor()

@@ -235,7 +235,8 @@ Partial Module Comun_Publico
 
     ''' <summary>
     ''' Lee el peso de la báscula: por TCP/IP (PESAJEPAR con dirección) o por el puerto serie
-    ''' PESAJECOM. Toma el número de la línea que manda la báscula; Is_Ok indica si se leyó.
+    ''' PESAJECOM. Toma el número de la línea que manda la báscula; Is_Ok indica si se leyó. Si la
+    ''' báscula no contesta, el aviso queda en Msg y en la línea de mensajes (Msg2) de la pantalla IdPanta.
     ''' Con Prueba = "PRUEBA" se muestra la línea leída.
     ''' </summary>
     Public Sub Get_Peso(ByRef Peso As Double, ByRef Is_Ok As Boolean, ByRef Msg As String, ByVal Prueba As String, Optional ByVal IdPanta As Integer = 0)
@@ -273,8 +274,9 @@ Partial Module Comun_Publico
                 Loop Until Now > Limite
             End If
         Catch ex As Exception
-            Msg = ex.Message
+            Msg = "Error en lectura del peso: " & ex.Message
             Depura("Get_Peso: " & ex.Message, False)
+            If IdPanta <> 0 Then Forms(IdPanta).Panta.Msg2.Text = Msg
         End Try
         ' El peso es el primer número de la línea ("ST,GS,+  1.250kg" da 1.250), con su signo.
         Numero = Text.RegularExpressions.Regex.Match(Linea, "(-\s*)?\d+([.,]\d+)?").Value

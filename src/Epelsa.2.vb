@@ -336,7 +336,11 @@ llega:
                                     For Lin = 0 To Cab_Tick.nLines - 1
                                         codart = formato(Lin_Tick(Lin).Item_Code, "000000", 6)
                                         Campos = "CODART, DESART, TE1ART, GLOART, UPCART, MEDART, PROART"
-                                        Ds_Art = Lee_Art_Epelsa(codart, Campos)
+                                        If Par("BALCO1ART") = "S" Then
+                                            Ds_Art = Sel_Valores("", "SELECT " & Campos & " FROM ART WHERE CO1ART = @P1", Cadena(Lin_Tick(Lin).Item_Code))
+                                        Else
+                                            Ds_Art = Lee_Art_Epelsa(codart, Campos)
+                                        End If
                                         If Mid(Cadena(Ds_Art.Tables(0).Rows(0)("TE1ART")), 1, 8) = "CLIENTE:" Then
                                             descliente = Valor(Replace(Cadena(Ds_Art.Tables(0).Rows(0)("TE1ART")), "CLIENTE:", ""))
                                             If Not Nada(descliente, True) Then

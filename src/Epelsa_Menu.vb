@@ -282,6 +282,11 @@ OtroFicheros:
                                 Cab("DIECAC") = DS_Cli.Tables(0).Rows(0)("DIXCLI")
                                 Cab("FPACAC") = DS_Cli.Tables(0).Rows(0)("FPACLI")
                                 Cab("CLIFACCAC") = DS_Cli.Tables(0).Rows(0)("CLIFACCLI")
+                                If Par("IVAPREC") = "I" Then
+                                    Cab("IVACAC") = "I"
+                                Else
+                                    Cab("IVACAC") = DS_Cli.Tables(0).Rows(0)("IVACLI")
+                                End If
 
                                 If Val(Mid(Linea, 57, 9)) <> 0 Then
                                     BaseAnt = Val(Mid(Linea, 57, 9)) - 128
@@ -424,7 +429,11 @@ OtroFicheros:
                                 Art = Mid(Linea, 8, 6)
 
                                 Campos = "CODART, DESART, GLOART, UPCART"
-                                DS_Art = Lee_Art_Epelsa(Art, Campos)
+                                If Par("BALCO1ART") = "S" Then
+                                    DS_Art = Sel_Valores("", "SELECT " & Campos & " FROM ART WHERE CO1ART = @P1", CStr(Val(Art)))
+                                Else
+                                    DS_Art = Lee_Art_Epelsa(Art, Campos)
+                                End If
 
                                 If DS_Art.Tables(0).Rows.Count = 0 Then
                                     Informe("ARTÍCULO " & Art & " NO EXISTE")
@@ -705,6 +714,9 @@ OtroFicheros:
 
                         End If
                     End While
+
+                    ' El último ticket del fichero: sus totales, que los demás reciben al empezar el siguiente
+                    If Mercancia = "TIC" And Not (Num = "") Then Call Actualiza_Totales_Doc("E", Doc, Tip, Num, -1, False)
 
                     FileClose(1)
 
