@@ -97,9 +97,10 @@ Partial Module Comun_Publico
 
     ''' <summary>
     ''' Contabiliza los cobros pendientes de confirmar del usuario (tabla CO1, Eor "E"): cada uno
-    ''' pasa a COB como operación del Tipo dado ("DEV", devolución, es la 33) sobre su recibo de
-    ''' CAR, y se borra de CO1. Error_Car queda True si alguno no se pudo grabar. Los pagos (PA1,
-    ''' Eor "R") no los pide ningún llamador. Los demás argumentos no se leen.
+    ''' pasa a COB como operación del Tipo dado ("DEV", devolución, es la 33; "01" un cobro, el
+    ''' botón CONFIRMAR de M-CO1) sobre su recibo de CAR, y se borra de CO1. Error_Car queda True
+    ''' si alguno no se pudo grabar. Los pagos (PA1, Eor "R") no los pide ningún llamador. Los
+    ''' demás argumentos no se leen.
     ''' </summary>
     Public Sub Actualiza_Co1_Pa1(ByVal Eor As String, ByVal Opcion As String, ByVal Tipo As String, ByVal Avisa As Boolean,
                                  ByVal Dato1 As String, ByVal Dato2 As String, ByVal Dato3 As String, ByVal Dato4 As String,
@@ -108,6 +109,8 @@ Partial Module Comun_Publico
         Dim Ds As DataSet
         Dim Car As DataSet
         Dim Sin_Recibo As Boolean
+        Dim Importe As Double
+        Dim Fecha As Object
         Dim Operacion As String = If(Tipo = "DEV", "33", Tipo)
 
         If Eor <> "E" Then Exit Sub
@@ -120,14 +123,20 @@ Partial Module Comun_Publico
                 Error_Car = True
                 Continue For
             End If
+            ' Un recibo cargado para cobrar (Carga_Co1_Pa1) sin importe ni fecha tecleados se cobra
+            ' hoy por lo que tiene pendiente (IRECO1).
+            Importe = Valor(Fila("IMPCO1"))
+            If Importe = 0 Then Importe = Valor(Fila("IRECO1"))
+            Fecha = Fila("FECCO1")
+            If Not IsDate(Fecha) Then Fecha = Today
             If Sql_Valores("", "INSERT INTO COB (DOCCOB, TIPCOB, CDCCOB, NRCCOB, ORDCOB, CLICOB, FPACOB, FECCOB, HOYCOB, CAJCOB, HORCOB, " &
                            "OPECOB, IMPCOB, BDECOB, AGECOB, USUCOB, JUSCOB, OBSCOB) " &
                            "SELECT @P1, @P2, @P3, @P4, ISNULL(MAX(ORDCOB),0)+1, @P5, @P6, @P7, @P8, 0, @P9, @P10, @P11, @P12, @P13, @P14, @P15, @P16 " &
                            "FROM COB WHERE DOCCOB = @P1 AND TIPCOB = @P2 AND CDCCOB = @P3 AND NRCCOB = @P4",
                            Fila("DOCCO1"), Fila("TIPCO1"), Fila("CDCCO1"), Fila("NRCCO1"), Car.Tables(0).Rows(0)("CLICAR"),
-                           Valor(Fila("FPACO1")), Fila("FECCO1"), Today, Hora(), Operacion, Valor(Fila("IMPCO1")),
+                           Valor(Fila("FPACO1")), Fecha, Today, Hora(), Operacion, Importe,
                            Cadena(Fila("BDECO1")), Valor(Car.Tables(0).Rows(0)("AGECAR")), Glo_Usu, Cadena(Car.Tables(0).Rows(0)("JUSCAR")),
-                           If(Tipo = "DEV", "DEVOLUCIÓN", Tipo)) Then
+                           If(Tipo = "DEV", "DEVOLUCIÓN", "COBRO")) Then
                 Sql_Valores("", "DELETE FROM CO1 WHERE USUCO1 = @P1 AND CODCO1 = @P2", Glo_Usu, Fila("CODCO1"))
             Else
                 Error_Car = True

@@ -34,14 +34,31 @@ Partial Public Class FR_MANT
         Dim Enl_ini As String = Set_Cdc_Cdp(Eor) & Det_ini, Enl_fin As String = Set_Cdc_Cdp(Eor) & Det_fin
         Dim Num As Double = Valor(Num_Destino), Lin As Double, Tercero As String = Nothing
         Dim Creados As New List(Of String), No_Existe As Boolean
-        Dim Cab As DataRow, Nueva As DataRow, Dnum_I, Dnum_F As Integer
+        Dim Cab As DataRow, Nueva As DataRow, Dnum_I, Dnum_F, Drn As Integer
 
         If DsIni Is Nothing OrElse DsIni.Tables.Count = 0 Then Return ""
         For Each Origen As DataRow In DsIni.Tables(0).Rows
             If Cadena(Origen("SEL")) = "N" Then Continue For
             If Valor(Num_Destino) = 0 And Not (Tipo_Enlace = "U" And Tercero = Cadena(Origen(Ter & Cdc_ini))) Then
-                ' Un documento nuevo: la cabecera del origen con el número siguiente de ese documento.
-                Num = 1 + Valor(Sel_Valores("", "SELECT MAX(NUM" & Cdc_fin & ") FROM " & Cdc_fin & " WHERE DOC" & Cdc_fin & " = @P1 AND TIP" & Cdc_fin & " = @P2", Doc_fin, Tip_fin).Tables(0).Rows(0)(0))
+                ' Un documento nuevo: la cabecera del origen con el número siguiente del contador de ese
+                ' documento (ACU, como los numera el programa: 1 pedidos, 2 albaranes, 3 facturas de
+                ' clientes, 7, 8 y 4 los de proveedores, diez más los de tipo 1), saltando los que ya
+                ' existen; sin contador, el siguiente al último.
+                Select Case Cdc_fin
+                    Case "CPC" : Drn = 1
+                    Case "CAC" : Drn = 2
+                    Case "CFC" : Drn = 3
+                    Case "CFP" : Drn = 4
+                    Case "CPP" : Drn = 7
+                    Case "CAP" : Drn = 8
+                    Case Else : Drn = 0
+                End Select
+                If Drn > 0 And Tip_fin = "1" Then Drn = Drn + 10
+                Num = 0
+                Do
+                    If Drn > 0 Then Num = Contador_Acu(No_Existe, "", "G", Drn)
+                    If Num = 0 Then Num = 1 + Valor(Sel_Valores("", "SELECT MAX(NUM" & Cdc_fin & ") FROM " & Cdc_fin & " WHERE DOC" & Cdc_fin & " = @P1 AND TIP" & Cdc_fin & " = @P2", Doc_fin, Tip_fin).Tables(0).Rows(0)(0))
+                Loop While Valor(Sel_Valores("", "SELECT COUNT(*) FROM " & Cdc_fin & " WHERE DOC" & Cdc_fin & " = @P1 AND TIP" & Cdc_fin & " = @P2 AND NUM" & Cdc_fin & " = @P3", Doc_fin, Tip_fin, Num).Tables(0).Rows(0)(0)) > 0
                 Cab = Copy_Row(Origen, Cdc_ini, Cdc_fin)
                 Cab("DOC" & Cdc_fin) = Doc_fin : Cab("TIP" & Cdc_fin) = Tip_fin : Cab("NUM" & Cdc_fin) = Num
                 Cab("FEC" & Cdc_fin) = Fecha : Cab("EST" & Cdc_fin) = "P"

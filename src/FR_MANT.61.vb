@@ -760,7 +760,7 @@ Partial Public Class FR_MANT
                 Sql = ""
 
                 Exportar_Tabulaciones(Fich_Art, Qy_Ds, Abre_Excel, "Artículo,EAN,Descripción,Envase,Precio,Descuento,Fecha Mod.,Iva" _
-                              , "ARTL06,EANL06,ENVL06,DESL06,PREL06,DT1L06,FMODCLNL06,PIVAL06")
+                              , "ARTL06,EANL06,DESL06,ENVL06,PREL06,DT1L06,FMODCLNL06,PIVAL06")
             End If
         End If
 

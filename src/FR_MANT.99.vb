@@ -262,6 +262,14 @@ Partial Public Class FR_MANT
                 ReDim Preserve LCampos(5)
                 Carga_Co1_Pa1(If(Funcion = "HAZ-COBROS=", "E", "R"), Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)))
 
+            '   FUN-ACTUCO1PA1=E|01   Confirma los cobros del usuario que están en CO1: pasan a COB como
+            '   operación 01 sobre sus recibos
+            Case "ACTUCO1PA1="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(2)
+                Actualiza_Co1_Pa1(Cadena(LCampos(1)), "N", Cadena(LCampos(2)), False, "", "", "", "", LOk, 0, 0, "N", False, 0)
+
             '   FUN-UNIONRECIB=S|TIPCAS|ASICAS|ANT|0|1|1|FAC|0|5|1|E|IMPORTE|FECHA   Une el importe
             '   pendiente del recibo inicial al final (S: automático); el asiento, si lo hay, en TIPCAS|ASICAS
             Case "UNIONRECIB="

@@ -771,7 +771,9 @@ Module Version7
             If Not Dentro(Fila, "FAICLA", "FAFCLA", Num_Valor(Familia)) Then Continue For
             If Not Dentro(Fila, "PRICLA", "PRFCLA", Num_Valor(Proveedor)) Then Continue For
             If Not Dentro(Fila, "CAICLA", "CAFCLA", Cantidad) Then Continue For
-            If Not Nada(Almacen, False) AndAlso Not Dentro(Fila, "ALICLA", "ALFCLA", Num_Valor(Almacen)) Then Continue For
+            ' Almacenes 0 a 0, los de antes de ALICLA y ALFCLA: todos (así los lee la carga de CLA).
+            If Not Nada(Almacen, False) AndAlso Not (Num_Fila(Fila, "ALICLA") = 0 And Num_Fila(Fila, "ALFCLA") = 0) AndAlso
+                Not Dentro(Fila, "ALICLA", "ALFCLA", Num_Valor(Almacen)) Then Continue For
             If Codigo_Postal <> "" And Fila.Table.Columns.IndexOf("CPICLA") <> -1 Then
                 If Not Nada(Fila("CPICLA"), False) AndAlso String.Compare(Codigo_Postal, Cadena(Fila("CPICLA")), True) < 0 Then Continue For
                 If Not Nada(Fila("CPFCLA"), False) AndAlso String.Compare(Codigo_Postal, Cadena(Fila("CPFCLA")), True) > 0 Then Continue For

@@ -81,7 +81,7 @@ Public Class DocumentosTests
             F.Tab.SelectedIndex = 1
             ScreensTests.Paso(F, "Modifica")
             Dim G As Short = F.Gi("DAC")
-            ScreensTests.Paso(F, "Inserta_Linea", G)
+            F.Procesa_Funcion("(FUN-AÑADELINEA=DAC)")
             Assert.Equal("4", F.Texto("LINDAC").Text)
             F.Texto("CODDAC").Text = "0004" : F.Texto("DESDAC").Text = "ZUMO DE NARANJA 1 L"
             F.Texto("CANDAC").Text = "2" : F.Texto("PREDAC").Text = "1,95"
@@ -135,8 +135,8 @@ Public Class DocumentosTests
     End Function
 
     ' A customer order with two lines, made on M-CPC, becomes a delivery note with its button and the
-    ' note an invoice with M-CAC's: each with the lines 1 and 2, their amounts and the totals; the
-    ' order is left served and the note invoiced (state X).
+    ' note an invoice with M-CAC's, numbered by their counters (ACU 2 and 3): each with the lines 1 and
+    ' 2, their amounts and the totals; the order is left served and the note invoiced (state X).
     <Fact>
     Public Sub Pedido_Pasa_A_Albaran_Y_El_Albaran_A_Factura()
         Dim Pedido, Albaran, Factura As String
@@ -161,6 +161,7 @@ Public Class DocumentosTests
             End Using
             Assert.Empty(M.Textos)
         End Using
+        Assert.Equal(Albaran & " " & Factura, String.Join(" ", Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT NUMACU FROM ACU WHERE DRNACU IN (2, 3) ORDER BY DRNACU").Tables(0).Rows.Cast(Of DataRow).Select(Function(R) CStr(R(0)))))
         ' Bases 3,60 (4 %) and 1,95 (10 %): 5,55 + 0,34.
         For Each Documento In {"CPC|DPC|PED|X|" & Pedido, "CAC|DAC|ALB|X|" & Albaran, "CFC|DFC|FAC|P|" & Factura}
             Dim D() As String = Documento.Split("|"c)
