@@ -288,6 +288,10 @@ Public Class FichajeTests
         Comun_Publico.Forms(1).Panta = New FR_MANT
         Filas("DELETE FROM CLI WHERE CODCLI = 50493", "INSERT INTO CLI (CODCLI, NOMCLI, FPACLI, AGECLI, IVACLI, REQCLI, DCOCLI, DPPCLI, DESCLI, DIXCLI) VALUES (50493, 'ASEGURADORA', 2, 1, 'S', 'N', 0, 0, 0, 1)")
         Filas("DELETE FROM CPC WHERE SRECPC = 'ORD-77'")
+        ' The order takes the next number of counter 1 (ACU), past the orders other jobs left (the
+        ' screens number theirs after the last one, outside the counter); put back at the end.
+        Filas("UPDATE ACU SET NUMACU = " & CStr(Dato("SELECT IFNULL(MAX(NUMACU), 0) FROM ACU WHERE DRNACU = 1")) & " WHERE DRNACU = 1",
+              "UPDATE ACU SET NUMACU = GREATEST(IFNULL(NUMACU, 0), (SELECT IFNULL(MAX(NUMCPC), 0) FROM CPC WHERE DOCCPC = 'PED' AND TIPCPC = '0')) WHERE DRNACU = 1")
         File.WriteAllText(Path.Combine(Bandeja, "1.eml"), "From: avisos@ejemplo.test" & vbCrLf & "Subject: Nuevo encargo" & vbCrLf & vbCrLf &
                           "<ORDER><ID_ORDER>ORD-77</ID_ORDER><ID_CLAIM>G-1234</ID_CLAIM><OPERATION_DATE>03/05/2026</OPERATION_DATE><COMPANY>K</COMPANY></ORDER>" & vbCrLf)
         File.WriteAllText(Path.Combine(Bandeja, "2.eml"), "From: avisos@ejemplo.test" & vbCrLf & "Subject: Nuevo diálogo" & vbCrLf & vbCrLf &
