@@ -44,15 +44,19 @@ cp "$bin/ptcomm3.exe" /C/jgplus5/ptcomm3.exe
 cp "$bin/ptcomm3.exe" /C/jgplus5/ptcomm3
 for f in install/PT600*.TXT; do [ -e "/C/WSOFYS-7/${f#install/}" ] || cp "$f" /C/WSOFYS-7/; done
 # "Crear Empresa" restores the empty company (the company of db/empresa.sql) with the script CREATE7.SQL
-# through osql. The programs the code runs by name are the stand-in of stubs/Programas: osql, NOTEPAD
-# and XCOPY on the PATH from C:\WINDOWS, ARJ (Debian's arj behind it) where the code runs it.
+# through osql. The programs the code runs by name are the stand-in of stubs/Programas: osql, NOTEPAD,
+# XCOPY and AcroRd32.exe on the PATH from C:\WINDOWS, ARJ (Debian's arj behind it) where the code runs it.
 cp install/CREATE7.SQL install/VACIASQL.bak /C/WSOFYS-7/
 mkdir -p /C/WINDOWS
 install -m 755 "$bin/Programas.exe" /C/WINDOWS/Programas.exe
-for programa in /C/WINDOWS/osql /C/WINDOWS/NOTEPAD /C/WINDOWS/XCOPY /C/WSOFYS-7/ARJ /C/WSOFYS-7/ARJ.EXE; do
+for programa in /C/WINDOWS/osql /C/WINDOWS/NOTEPAD /C/WINDOWS/XCOPY /C/WINDOWS/AcroRd32.exe /C/WSOFYS-7/ARJ /C/WSOFYS-7/ARJ.EXE; do
   ln -sf /C/WINDOWS/Programas.exe "$programa"
 done
 export PATH=/C/WINDOWS:$PATH
+# Acrobat's setup registers its program in App Paths, where the program looks it up (Abre_Fichero "ACROBAT"):
+# here in Mono's registry, as the stand-in in C:\WINDOWS.
+acrobat="/etc/mono/registry/LocalMachine/software/microsoft/windows/currentversion/app paths/acrord32.exe"
+mkdir -p "$acrobat" && printf '<values>\n<value name=""\ntype="string">/C/WINDOWS/AcroRd32.exe</value>\n</values>\n' >"$acrobat/values.xml"
 # The downloads' folder is ZACT7 and zact7 in the code, one folder on Windows.
 mkdir -p /C/SOFYSDAT/ZACT7
 [ -e /C/SOFYSDAT/zact7 ] || ln -s ZACT7 /C/SOFYSDAT/zact7

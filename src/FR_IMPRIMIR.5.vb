@@ -199,7 +199,7 @@ Partial Public Class FR_IMPRIMIR
             If MsgBoxResult.Yes = MsgBox("¿Desea subir el archivo generado a la carpeta ftp  " & vbCr & vbCr & Sfich, MsgBoxStyle.YesNo) Then
                 ' The target folder is built from Glo_Catalogo and the name found above, and
                 ' "|SUBE|" is followed by the local path of the exported file.
-                Forms(1).Panta.Procesa_Funcion("(FUN-CARPETAFTP=http://www.braletro.example/jalmera/archivos/" & Glo_Catalogo & "/" & Sfich & "|SUBE|" & FicheroExportado)
+                Forms(1).Panta.Procesa_Funcion("(FUN-CARPETAFTP=http://www.braletro.example/jalmera/archivos/" & Glo_Catalogo & "/" & Sfich & "|SUBE|" & FicheroExportado & ")")
             End If
         End If
     End Sub

@@ -124,10 +124,10 @@ Partial Public Class FR_MANT
         End If
         If Datos_Cliente.Tables(0).Rows.Count > 0 Then
             QuitarNulos(Datos_Cliente.Tables(0).Rows(0))
-            ' Only "E" templates take the contact's person, phone and email over the customer's
-            ' when they are set, and the shipping address over the customer address when street or
-            ' town differs.
-            If TipPla = "E" Then
+            ' Only "E" templates of a quote (whose query brings its contact and shipping address) take
+            ' the contact's person, phone and email over the customer's when they are set, and the
+            ' shipping address over the customer address when street or town differs.
+            If TipPla = "E" And Doc <> "" Then
                 If Not Nada(Datos_Cliente.Tables(0).Rows(0)("PERCLP")) Then Datos_Cliente.Tables(0).Rows(0)("PERCLI") = Datos_Cliente.Tables(0).Rows(0)("PERCLP")
                 If Not Nada(Datos_Cliente.Tables(0).Rows(0)("TE1CLP")) Then Datos_Cliente.Tables(0).Rows(0)("TELCLI") = Datos_Cliente.Tables(0).Rows(0)("TE1CLP")
                 If Not Nada(Datos_Cliente.Tables(0).Rows(0)("EMACLP")) Then Datos_Cliente.Tables(0).Rows(0)("EMACLI") = Datos_Cliente.Tables(0).Rows(0)("EMACLP")

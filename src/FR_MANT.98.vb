@@ -363,6 +363,17 @@ Partial Public Class FR_MANT
 
                 FtpBraletro.Recibe_Datos7()
 
+            '   FUN-CARPETAFTP=http://servidor/carpeta|SUBE|C:\FICHERO.PDF   Sube el fichero a esa carpeta del
+            '   servidor (la del documento exportado en FR_IMPRIMIR)
+            Case "CARPETAFTP="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(3)
+                If Cadena(LCampos(2)) = "SUBE" Then
+                    LCadena = Replace(Cadena(LCampos(1)), "http://", "") & "/"
+                    FtpBraletro.Envia_1_Fichero_ftp(Cadena(LCampos(3)), Mid(LCadena, 1, InStr(LCadena, "/") - 1), "jalmera@braletro.example", "<FTP_PASSWORD>", Mid(LCadena, InStr(LCadena, "/"), Len(LCadena) - InStr(LCadena, "/")), LOk)
+                End If
+
             '   FUN-DATOS-DEMO=   Genera los datos de demostración de una empresa DEMO
             Case "DATOS-DEMO="
 

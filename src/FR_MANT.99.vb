@@ -68,6 +68,27 @@ Partial Public Class FR_MANT
                     LFuncion = "SI"
                 End If
 
+            '   FUN-IMPRIMETXT=TEXTO|IMPRESORA|ANCHO|ALTO   Imprime el texto directamente por esa impresora
+            '   (en papel de ese ancho y alto si se dan)
+            Case "IMPRIMETXT="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(4)
+                Imprime_Texto_Directamente(Cadena(LCampos(1)), Cadena(LCampos(2)), Valor(LCampos(3)), Valor(LCampos(4)))
+
+            '   FUN-PRINTPDF--=C:\FACTURA.PDF   Imprime el PDF con el Acrobat
+            Case "PRINTPDF--="
+
+                PrintPDF(Traduce_Campos(Parametros, False))
+
+            '   FUN-CREA-WORD-=PRE|0|1||PRESUPUESTO.DOC|   Llena con el presupuesto, el cliente (CLI), el proveedor
+            '   (PRO) o el artículo (ART) los campos de la plantilla de Word en un .DOC de su carpeta
+            Case "CREA-WORD-="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(6)
+                Crea_Documento_Word(Cadena(LCampos(1)), Cadena(LCampos(2)), Cadena(LCampos(3)), Cadena(LCampos(4)), Cadena(LCampos(5)), Cadena(LCampos(6)))
+
             '   FUN-COPIAR-DOC=E|ALB|0|11111|E|FAC|0|22222   Copia el detalle de un documento en otro
             Case "COPIAR-DOC="
 

@@ -1,7 +1,8 @@
 ' Stand-ins for the outside programs that the program runs by name through Shell, which are not on this
-' machine: osql (SQL Server's client), NOTEPAD and XCOPY (Windows') and ARJ (the archiver, which here hands
-' on to Debian's arj). One program laid out under each name (scripts/start.sh: osql, NOTEPAD and XCOPY in
-' C:\WINDOWS on the PATH, ARJ and ARJ.EXE in the program's folder); the name it is run by picks which.
+' machine: osql (SQL Server's client), NOTEPAD and XCOPY (Windows'), ARJ (the archiver, which here hands
+' on to Debian's arj) and AcroRd32 (Acrobat Reader's printing, which hands on to CUPS's lp). One program
+' laid out under each name (scripts/start.sh: osql, NOTEPAD, XCOPY and AcroRd32.exe in C:\WINDOWS on the
+' PATH, ARJ and ARJ.EXE in the program's folder); the name it is run by picks which.
 ' The program passes Windows paths: backslashes, and a case that need not be the disk's (Windows
 ' ignores it), so each path is taken with slashes and found whatever its case (Ruta).
 Imports System.IO
@@ -14,8 +15,9 @@ Module Programas
             Case "NOTEPAD" : Return Notepad(Args)
             Case "XCOPY" : Return Xcopy(Args)
             Case "ARJ" : Return Arj(Args)
+            Case "ACRORD32" : Return Acrobat(Args)
         End Select
-        Console.Error.WriteLine("Programas: se ejecuta como osql, NOTEPAD, XCOPY o ARJ")
+        Console.Error.WriteLine("Programas: se ejecuta como osql, NOTEPAD, XCOPY, ARJ o AcroRd32")
         Return 1
     End Function
 

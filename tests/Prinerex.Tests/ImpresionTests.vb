@@ -165,6 +165,123 @@ Public Class ImpresionTests
         Assert.False(File.Exists(Path.Combine(Carpeta, "VIEJO.PDF")))
     End Sub
 
+    ' An export with no definition of its file's fields: answered Yes to "¿Desea crearla ahora?", M-CFGEXP
+    ' opens and the user saves one (three fields and their titles); the export then follows it.
+    <Fact>
+    Public Sub Exportacion_Sigue_La_Definicion_Creada_En_M_CFGEXP()
+        ScreensTests.Inicia()
+        Parametros("EXPORTDIR", Carpeta & "\EXPORT")
+        Mensajes.Dispose()
+        Comun_Publico.Sql_Valores("", "DELETE FROM CFGEXP WHERE CODCFGEXP = @P1", "CAC")
+        Using U As New Usuario("¿Desea crearla ahora?")
+            U.En_Pantalla = Sub(F)
+                                ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+                                ScreensTests.Paso(F, "Altas")
+                                F.Texto("CODCFGEXP").Text = "CAC"
+                                F.Texto("NOMCFGEXP").Text = "LINEAS DE ALBARAN"
+                                F.Texto("CAMCFGEXP").Text = "NUMCAC,CODDAC,DESDAC"
+                                F.Texto("COLCFGEXP").Text = "Albarán,Artículo,Descripción"
+                                ScreensTests.Paso(F, "Graba_Datos", "")
+                                ScreensTests.Paso(F, "Cancelar")
+                                Cierra_Pantalla(F)
+                            End Sub
+            Try
+                Using Pantalla As FR_IMPRIMIR = Abre_Pantalla()
+                    Pantalla.Abre_Fic.Checked = False
+                    Pantalla.Tab1.SelectedTab = Pestaña(Pantalla.Exportar_Tab)
+                    Espera(Function() Pantalla.Fic_Exportar.Text <> "")
+                    Pantalla.Exportar_Tab.PerformClick()
+                End Using
+                Dim Lineas() As String = File.ReadAllLines(Path.Combine(Carpeta, "EXPORT", "CAC_010.TXT"))
+                Assert.Equal("Albarán" & vbTab & "Artículo" & vbTab & "Descripción", Lineas(0))
+                Assert.Equal("1" & vbTab & "'0001'" & vbTab & "'MANZANA GOLDEN KG'", Lineas(1).TrimEnd(CChar(vbTab)))
+                Assert.Equal(4, Lineas.Length)
+            Finally
+                Comun_Publico.Sql_Valores("", "DELETE FROM CFGEXP WHERE CODCFGEXP = @P1", "CAC")
+            End Try
+        End Using
+    End Sub
+
+    ' With EXPORTDIR "ftp" the exported PDF goes, answered Yes, to the note's folder of the company on
+    ' the FTP server (FUN-CARPETAFTP): the server of scripts/ftp.sh, which holds the folder.
+    <Fact>
+    Public Sub Exportacion_Se_Sube_A_La_Carpeta_Ftp()
+        If Environment.GetEnvironmentVariable("PRINEREX_FTP") Is Nothing Then Environment.SetEnvironmentVariable("PRINEREX_FTP", "127.0.0.1:2121")
+        Dim Ftp As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_FTP_DIR"), "/var/tmp/prinerex-ftp"), "raiz", "jalmera")
+        Directory.CreateDirectory(Path.Combine(Ftp, "archivos", "EMP1", "DOCE-ALB01"))
+        Diagnostics.Process.Start("chown", "-R jalmera@braletro.example """ & Ftp & """").WaitForExit()
+        Parametros("EXPORTDIR", "ftp")
+        Mensajes.Dispose()
+        Comun_Publico.Glo_Catalogo = "EMP1"
+        ReDim Comun_Publico.Forms(1)
+        Comun_Publico.Forms(1).Panta = New FR_MANT
+        Using U As New Usuario("¿Desea subir el archivo generado")
+            Using Pantalla As FR_IMPRIMIR = Abre_Pantalla()
+                Pantalla.Abre_Fic.Checked = False
+                Pantalla.Tab1.SelectedTab = Pestaña(Pantalla.Exportar_PDF)
+                Espera(Function() Pantalla.Fic_Exportar.Text <> "")
+                Pantalla.Exportar_PDF.PerformClick()
+            End Using
+            Dim Exportado As String = Directory.GetFiles(Path.Combine(Carpeta, "SOFYSDAT", "EMP1", "EXPORT"), "CAC_010_*.PDF").Single()
+            Assert.Equal(File.ReadAllBytes(Exportado), File.ReadAllBytes(Path.Combine(Ftp, "archivos", "EMP1", "DOCE-ALB01", Path.GetFileName(Exportado))))
+            Assert.DoesNotContain(U.Textos, Function(M) M.Contains("Err"))
+        End Using
+    End Sub
+
+    ' FUN-IMPRIMETXT: the text goes straight to the printer (Imprime_Texto_Directamente).
+    <Fact>
+    Public Sub Texto_Directo_A_La_Impresora()
+        Using F As New FR_MANT
+            F.Procesa_Funcion("(FUN-IMPRIMETXT=TEXTO DE PRUEBA|" & Cola & "|0|0)")
+        End Using
+        Espera_Trabajo()
+        Assert.Empty(Mensajes.Textos)
+    End Sub
+
+    ' FUN-PRINTPDF--: a PDF exported by the program is printed by Acrobat (the stand-in of
+    ' stubs/Programas, registered in App Paths as the start does it) on the default queue.
+    <Fact>
+    Public Sub Pdf_Impreso_Con_Acrobat()
+        Dim Hay_Error As Boolean
+        Dim Fichero As String = Carpeta & "\FACTURA.PDF"
+        Comun_Publico.Exportar_Listado("PDF", "CAC_010.RPT", Fichero, "N", Seleccion, "", "", "", "", Hay_Error)
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Programas.exe"), Path.Combine(Carpeta, "AcroRd32.exe"))
+        Dim Registro As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\AcroRd32.exe"
+        Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Registro).SetValue("", Path.Combine(Carpeta, "AcroRd32.exe"))
+        Try
+            Using F As New FR_MANT
+                F.Procesa_Funcion("(FUN-PRINTPDF--=" & Fichero & ")")
+            End Using
+        Finally
+            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(Registro)
+        End Try
+        Espera_Trabajo()
+        Assert.Empty(Mensajes.Textos)
+    End Sub
+
+    ' FUN-CREA-WORD-: a Word template of the user's, its fields @@ filled with customer 2's, becomes a
+    ' .DOC of the customer's folder (C0000002) under the name given. The company is C:\SOFYSDAT\EMP1 of
+    ' the working folder, as the program runs (a name with "/" is refused).
+    <Fact>
+    Public Sub Plantilla_De_Word_Con_Los_Datos_Del_Cliente()
+        Dim Anterior As String = Directory.GetCurrentDirectory()
+        Directory.CreateDirectory(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1"))
+        File.WriteAllText(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1", "CARTA.DOC"), "Sr. @@RZSCLI__________, de @@POBCLI. Tel. @@TELCLI__." & vbCrLf)
+        Directory.SetCurrentDirectory(Carpeta)
+        Comun_Publico.Glo_Path = "C:\SOFYSDAT\EMP1\"
+        Try
+            Using F As New FR_MANT, R As New Respuestas_Al_Programa("Indique nombre del documento", "carta")
+                F.Procesa_Funcion("(FUN-CREA-WORD-=|||2|CARTA.DOC|CLI)")
+            End Using
+        Finally
+            Directory.SetCurrentDirectory(Anterior)
+        End Try
+        Dim Hecho As String = Directory.GetFiles(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1", "C0000002"), "DOC*-carta.DOC").Single()
+        Assert.Equal("Sr. ACME COMERCIAL SL , de VALENCIA. Tel. 960000001 ." & vbCrLf, File.ReadAllText(Hecho))
+        ' Word, which then opens it, is not on this machine: the program says so.
+        Assert.Equal("AVISO: No se pudo abrir C:\SOFYSDAT\EMP1\C0000002\" & Path.GetFileName(Hecho), Mensajes.Textos.Single().Split(vbCr)(0))
+    End Sub
+
     ''' <summary>FR_IMPRIMIR as HER-IM2 opens it on delivery note 1, with its listing chosen.</summary>
     Private Function Abre_Pantalla() As FR_IMPRIMIR
         Comun_Publico.Imprime("CAC*.RPT", Seleccion, Seleccion_Sql, "", "", "", "1", False, "", "", "", False, -1)
@@ -201,6 +318,42 @@ Public Class ImpresionTests
             Threading.Thread.Sleep(50)
         Next
     End Sub
+
+    ''' <summary>
+    ''' The user while it lives: answers Yes to the program's questions that hold one of Si, closes its other
+    ''' message boxes (their texts in Textos) and runs En_Pantalla once on the first screen (FR_MANT) that shows.
+    ''' </summary>
+    Private Class Usuario
+        Implements IDisposable
+
+        Public ReadOnly Textos As New List(Of String)
+        Public En_Pantalla As Action(Of FR_MANT)
+        Private ReadOnly Si() As String
+        Private WithEvents Reloj As New System.Windows.Forms.Timer With {.Interval = 100}
+
+        Public Sub New(ParamArray Si() As String)
+            Me.Si = Si
+            Reloj.Start()
+        End Sub
+
+        Private Sub Reloj_Tick(sender As Object, e As EventArgs) Handles Reloj.Tick
+            For Each F As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().ToList()
+                If F.GetType().Name.Contains("MessageBox") AndAlso F.Visible Then
+                    Dim Texto As String = CStr(F.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(F))
+                    Textos.Add(Texto)
+                    Dim Boton As System.Windows.Forms.Button = F.Controls.OfType(Of System.Windows.Forms.Button)().FirstOrDefault(Function(B) {"Yes", "Sí"}.Contains(B.Text.Replace("&", "")))
+                    If Boton IsNot Nothing AndAlso Si.Any(Function(P) Texto.Contains(P)) Then Boton.PerformClick() Else F.Close()
+                ElseIf TypeOf F Is FR_MANT AndAlso F.Visible AndAlso En_Pantalla IsNot Nothing Then
+                    F.BeginInvoke(En_Pantalla, F)
+                    En_Pantalla = Nothing
+                End If
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Reloj.Dispose()
+        End Sub
+    End Class
 
     ''' <summary>The SMTP conversation of one mail, answered as a server that takes it.</summary>
     Private Shared Function Recibe_Correo(Servidor As Net.Sockets.TcpListener) As String
