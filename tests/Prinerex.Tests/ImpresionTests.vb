@@ -7,8 +7,10 @@ Imports Prinerex
 ' them out). HER-IM1 prints CAC_010.RPT through Imprime; HER-IM2 opens FR_IMPRIMIR through Imprime with
 ' CAC*.RPT, whose buttons preview, print, export and mail. The conditions are those HER-IM1 and HER-IM2
 ' build from the screen's key (Condicion_Clave). The report stand-in reads no layout: its pages show the
-' listing's selection. Needs the services of scripts/services.sh and the print queue of scripts/cups.sh
-' (queue PRINEREX writing each job to PRINEREX_IMPRESION).
+' listing's selection. Also the export definitions (M-CFGEXP), the export to the FTP folder and the
+' instructions that print a text or a PDF and fill a Word template. Needs the services of
+' scripts/services.sh, the print queue of scripts/cups.sh (queue PRINEREX writing each job to
+' PRINEREX_IMPRESION) and the FTP server of scripts/ftp.sh.
 Public Class ImpresionTests
     Implements IDisposable
 
