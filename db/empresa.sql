@@ -9356,6 +9356,12 @@ INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 ('XTODOS', 'FOTOSCTA', 'Cuenta de correo de las fotos', 'fotos', 'GEN'),
 ('XTODOS', 'FOTOSCLA', 'Clave de la cuenta de correo de las fotos', 'clave', 'GEN');
 
+-- SIICER: the certificate (.p12) that FUN-FIRMAR---- signs the PDFs with (the company's own; none ships).
+-- SERVWHATS: the WhatsApp messages' server (FUN-WHATSAPP1-), the stand-in on this machine (scripts/servidores.sh).
+INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
+('XTODOS', 'SIICER', 'Certificado con que se firman los PDF (fichero .p12)', '', 'GEN'),
+('XTODOS', 'SERVWHATS', 'Servidor de los mensajes de WhatsApp (servidor:puerto)', '127.0.0.1:5040', 'GEN');
+
 -- NAVEGADOR: the program that opens addresses and documents (help, FUN-ABRE-EXPLO): this machine's
 -- xdg-open. SEM01 to SEM10: the CFGSEM lights of PRINCIPAL (empty: no light).
 INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES

@@ -8,6 +8,8 @@
 #  Báscula   stubs/Bascula, the weighing scale, on 127.0.0.1:5010 (the company parameters PESAJEPAR and
 #            PESAJECOM of db/empresa.sql point the weighing screens here); the weight on its plate in
 #            $PRINEREX_SERVIDORES/bascula/PESO.TXT (kilos).
+#  WhatsApp  stubs/ServidorWhatsapp, the WhatsApp messages' service, on 127.0.0.1:5040 (the company parameter
+#            SERVWHATS of db/empresa.sql points the messages here); the messages in $PRINEREX_SERVIDORES/whatsapp/WHATSAPP.TXT.
 #  Exported  PRINEREX_SMS=127.0.0.1:65005 (read by the stand-in of SMSServerAPI.dll, stubs/Centralita),
 #            PRINEREX_TELEFONO (the folder that stands for the phone, stubs/Centralita) and PRINEREX_SERVIDORES
 #            (default: the folder of the databases, $PRINEREX_DB, with ".servidores" after it).
@@ -19,7 +21,7 @@ prinerex_servidores() {
   datos=${PRINEREX_SERVIDORES:-${PRINEREX_DB:-/var/tmp/prinerex-db}.servidores}
   log=$datos/servidores.log
   mkdir -p "$datos/telefono"
-  for nombre in ServidorPedidos:5000:pedidos ServidorSms:65005:sms Bascula:5010:bascula; do
+  for nombre in ServidorPedidos:5000:pedidos ServidorSms:65005:sms Bascula:5010:bascula ServidorWhatsapp:5040:whatsapp; do
     carpeta=${nombre##*:}; puerto=${nombre#*:}; puerto=${puerto%%:*}; nombre=${nombre%%:*}
     (exec 3<>/dev/tcp/127.0.0.1/"$puerto") 2>/dev/null && continue
     dotnet build "$raiz/stubs/$nombre/$nombre.vbproj" -nologo -v q -clp:ErrorsOnly >>"$log" 2>&1 || {

@@ -37,6 +37,10 @@ cp "$bin/EpelOcx.dll" /C/WSOFYS-7/AxInterop.EpelOcx.dll
 [ -e /C/SOFYSDAT/EMP1/SOFYSSQL.TXT ] || cp install/SOFYSSQL.TXT /C/SOFYSDAT/EMP1/SOFYSSQL.TXT
 # The picture the touch screens draw their buttons on (TpvTac_Inicio).
 cp install/BpcBot01.png /C/WSOFYS-7/BpcBot01.png
+# The signature pad's background (TopazForm) and the mark stamped on a signed PDF (Firmar): blank placeholders;
+# the PDFs to sign are picked from C:\SOFYSDAT\FIRMAR.
+cp install/Firma.bmp install/FIRMA_V.PNG /C/WSOFYS-7/
+mkdir -p /C/SOFYSDAT/FIRMAR
 # The hand-held terminal's transfer program, the stand-in of stubs/PtComm3, under the name the program
 # checks (ptcomm3.exe) and the one it runs (ptcomm3, which Windows completes), and its batch files.
 mkdir -p /C/jgplus5

@@ -618,6 +618,19 @@ Partial Public Class FR_MANT
 
                 Firmar_Guardar()
 
+            '   FUN-FIRMAR----=      Firma con el certificado del parámetro SIICER el PDF que se elige
+            '   (de la carpeta FIRMAR); queda al lado como "_firmado"
+            Case "FIRMAR----="
+
+                Firmar()
+
+            '   FUN-WHATSAPP1-=NUMERO|MENSAJE   Envía un WhatsApp a ese teléfono (formato internacional)
+            Case "WHATSAPP1-="
+
+                LCampos = Get_Campos(Traduce_Campos(Parametros, False))
+                ReDim Preserve LCampos(2)
+                Whatsapp1(Cadena(LCampos(1)), Cadena(LCampos(2)))
+
             '   FUN-ARTCENTROF=C:\FICHERO.TXT   Importa el catálogo de artículos del mayorista farmacéutico
             Case "ARTCENTROF="
 

@@ -987,7 +987,10 @@ Salto:
 
         Dim instance_id As String = "<ULTRAMSG_INSTANCE_ID>" 'Your instance id here
         Dim token As String = "<ULTRAMSG_TOKEN>" 'Your token here
-        Dim request As Net.HttpWebRequest = Net.WebRequest.Create("https://api.ultramsg.com/" & instance_id & "/messages/chat")
+        Dim Servidor As String = "https://api.ultramsg.com/"
+        ' Con el parámetro SERVWHATS (servidor:puerto) el mensaje va a ese servidor en lugar del de la mensajería.
+        If InStr(Par("SERVWHATS"), ":") > 0 Then Servidor = "http://" & Par("SERVWHATS") & "/"
+        Dim request As Net.HttpWebRequest = Net.WebRequest.Create(Servidor & instance_id & "/messages/chat")
         'Number in international format
         Dim postData As String = "token=" & token & "&to=" & Net.WebUtility.UrlEncode(mobile_number) & "&body=" & Net.WebUtility.UrlEncode(TextoMensaje)
         Dim data As Byte() = New System.Text.UTF8Encoding().GetBytes(postData)

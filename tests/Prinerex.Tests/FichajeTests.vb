@@ -163,6 +163,59 @@ Public Class FichajeTests
         End Using
     End Sub
 
+    ' A PDF signed (FUN-FIRMAR----): the PDF picked in the folder FIRMAR gets the start's mark
+    ' (install/FIRMA_V.PNG, on the program's drive C: as scripts/start.sh lays it out) and is signed
+    ' with the certificate of SIICER, whose password is the program's, into its "_firmado" copy.
+    <Fact>
+    Public Sub Pdf_Elegido_Se_Firma()
+        Dim Anterior As String = Directory.GetCurrentDirectory()
+        Dim Unidad As String = Carpeta_Nueva("firmar")
+        Dim Firmar As String = Path.Combine(Unidad, "C:", "SOFYSDAT", "FIRMAR")
+        Directory.CreateDirectory(Firmar)
+        Directory.CreateDirectory(Path.Combine(Unidad, "C:", "WSOFYS-7"))
+        File.Copy(Path.Combine(ScreensTests.Raiz(), "install", "FIRMA_V.PNG"), Path.Combine(Unidad, "C:", "WSOFYS-7", "FIRMA_V.PNG"))
+        Using Pdf As New PdfSharp.Pdf.PdfDocument
+            Pdf.AddPage()
+            Pdf.Save(Path.Combine(Firmar, "CONTRATO.PDF"))
+        End Using
+        ' The company's certificate, in the PKCS#12 encryption that Mono reads (README).
+        Dim Certificado As String = Path.Combine(Unidad, "EMPRESA.p12")
+        For Each Orden As String In {"req -x509 -newkey rsa:2048 -nodes -keyout clave.pem -out cert.pem -days 2 -subj /CN=EMP1",
+                                     "pkcs12 -export -inkey clave.pem -in cert.pem -out " & Certificado & " -passout pass:<CERTIFICATE_PASSWORD> -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1"}
+            Using Openssl As Diagnostics.Process = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("openssl", Orden) With {.WorkingDirectory = Unidad, .UseShellExecute = False, .RedirectStandardError = True})
+                Openssl.StandardError.ReadToEnd()
+                Openssl.WaitForExit()
+            End Using
+        Next
+        Parametros("SIICER", Certificado)
+        Comun_Publico.Glo_PathSinEmp = "C:\SOFYSDAT\"
+        ' The user picks the PDF in the file dialog.
+        Dim Elige As New Timer With {.Interval = 100}
+        AddHandler Elige.Tick, Sub()
+                                   For Each F As Form In Application.OpenForms.Cast(Of Form)().Where(Function(D) D.GetType().Name = "DialogForm").ToList()
+                                       Dim Dialogo As Object = F.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F)
+                                       CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialogo), ComboBox).Text = "CONTRATO.PDF"
+                                       CType(GetType(FileDialog).GetField("openSaveButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialogo), Button).PerformClick()
+                                   Next
+                               End Sub
+        Directory.SetCurrentDirectory(Unidad)
+        Try
+            Elige.Start()
+            Call New FR_MANT().Procesa_Funcion("(FUN-FIRMAR----=)")
+        Finally
+            Elige.Dispose()
+            Directory.SetCurrentDirectory(Anterior)
+        End Try
+
+        Dim Firmado As String = Path.Combine(Firmar, "CONTRATO_firmado.PDF")
+        Using Pdf As UglyToad.PdfPig.PdfDocument = UglyToad.PdfPig.PdfDocument.Open(Firmado)
+            Assert.Single(Pdf.GetPage(1).GetImages())
+        End Using
+        Dim Texto As String = System.Text.Encoding.GetEncoding(28591).GetString(File.ReadAllBytes(Firmado))
+        Assert.Contains("/ByteRange", Texto)
+        Assert.Empty(Mensajes.Textos)
+    End Sub
+
     ' The wholesaler's catalogue: new articles with their description, family (family 1 when the
     ' line has none), price (PVL when the PVP is 0), VAT, codes; an article already there keeps its
     ' description and takes the new price. The families of the wholesaler are created.
@@ -229,6 +282,22 @@ Public Class FichajeTests
         Assert.Equal(Antes + 1, Lineas.Length)
         Assert.EndsWith(";600111222;Su pedido está listo", Lineas.Last())
         Assert.Empty(Mensajes.Textos)
+    End Sub
+
+    ' WhatsApp (FUN-WHATSAPP1-): a message to two numbers, each posted to the service of SERVWHATS (the
+    ' stand-in of scripts/servidores.sh), which keeps it; the program says each was sent.
+    <Fact>
+    Public Sub Whatsapp_A_Dos_Telefonos()
+        Dim Recibidos As String = Path.Combine(Environment.GetEnvironmentVariable("PRINEREX_SERVIDORES"), "whatsapp", "WHATSAPP.TXT")
+        Dim Antes As Integer = If(File.Exists(Recibidos), File.ReadAllLines(Recibidos).Length, 0)
+        Dim F As New FR_MANT
+        For Each Numero As String In {"+34600111222", "+34600333444"}
+            F.Procesa_Funcion("(FUN-WHATSAPP1-=" & Numero & "|Su pedido está listo)")
+        Next
+
+        Assert.Equal({";+34600111222;Su pedido está listo", ";+34600333444;Su pedido está listo"},
+                     File.ReadAllLines(Recibidos).Skip(Antes).Select(Function(L) Mid(L, 20)))
+        Assert.Equal({"Mensaje enviado correctamente", "Mensaje enviado correctamente"}, Mensajes.Textos)
     End Sub
 
     ' The e-mailed photos: from the mailbox of FOTOSSERV/FOTOSCTA (the IMAP server of scripts/imap.sh),
