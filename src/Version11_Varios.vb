@@ -929,9 +929,9 @@ Salto:
         signature1.Location = Glo_Empresa
         document.Pages(0).Add(signature1)
 
-        ' The path is uppercased first, so a ".pdf" extension also matches. Every ".PDF" in the
-        ' path is replaced, not only the extension.
-        File_Salida = Replace(UCase(File_Pdf), ".PDF", "_firmado.PDF")
+        ' ".pdf" matches in any case. Every ".PDF" in the path is replaced, not only the extension.
+        ' Unido para este sistema: la ruta guarda sus mayúsculas y minúsculas, que Linux distingue.
+        File_Salida = Replace(File_Pdf, ".PDF", "_firmado.PDF", , , CompareMethod.Text)
 
         document.Save(File_Salida)
         document.Close()

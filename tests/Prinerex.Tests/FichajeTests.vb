@@ -176,7 +176,7 @@ Public Class FichajeTests
         File.Copy(Path.Combine(ScreensTests.Raiz(), "install", "FIRMA_V.PNG"), Path.Combine(Unidad, "C:", "WSOFYS-7", "FIRMA_V.PNG"))
         Using Pdf As New PdfSharp.Pdf.PdfDocument
             Pdf.AddPage()
-            Pdf.Save(Path.Combine(Firmar, "CONTRATO.PDF"))
+            Pdf.Save(Path.Combine(Firmar, "Contrato.pdf"))
         End Using
         ' The company's certificate, in the PKCS#12 encryption that Mono reads (README).
         Dim Certificado As String = Path.Combine(Unidad, "EMPRESA.p12")
@@ -188,13 +188,13 @@ Public Class FichajeTests
             End Using
         Next
         Parametros("SIICER", Certificado)
-        Comun_Publico.Glo_PathSinEmp = "C:\SOFYSDAT\"
         ' The user picks the PDF in the file dialog.
         Dim Elige As New Timer With {.Interval = 100}
         AddHandler Elige.Tick, Sub()
                                    For Each F As Form In Application.OpenForms.Cast(Of Form)().Where(Function(D) D.GetType().Name = "DialogForm").ToList()
+                                       Elige.Stop()
                                        Dim Dialogo As Object = F.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F)
-                                       CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialogo), ComboBox).Text = "CONTRATO.PDF"
+                                       CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialogo), ComboBox).Text = Path.Combine(Firmar, "Contrato.pdf")
                                        CType(GetType(FileDialog).GetField("openSaveButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Dialogo), Button).PerformClick()
                                    Next
                                End Sub
@@ -207,7 +207,7 @@ Public Class FichajeTests
             Directory.SetCurrentDirectory(Anterior)
         End Try
 
-        Dim Firmado As String = Path.Combine(Firmar, "CONTRATO_firmado.PDF")
+        Dim Firmado As String = Path.Combine(Firmar, "Contrato_firmado.PDF")
         Using Pdf As UglyToad.PdfPig.PdfDocument = UglyToad.PdfPig.PdfDocument.Open(Firmado)
             Assert.Single(Pdf.GetPage(1).GetImages())
         End Using
