@@ -929,9 +929,9 @@ Salto:
         signature1.Location = Glo_Empresa
         document.Pages(0).Add(signature1)
 
-        ' The path is uppercased first, so a ".pdf" extension also matches. Every ".PDF" in the
-        ' path is replaced, not only the extension.
-        File_Salida = Replace(UCase(File_Pdf), ".PDF", "_firmado.PDF")
+        ' ".pdf" matches in any case. Every ".PDF" in the path is replaced, not only the extension.
+        ' Unido para este sistema: la ruta guarda sus mayúsculas y minúsculas, que Linux distingue.
+        File_Salida = Replace(File_Pdf, ".PDF", "_firmado.PDF", , , CompareMethod.Text)
 
         document.Save(File_Salida)
         document.Close()
@@ -987,7 +987,10 @@ Salto:
 
         Dim instance_id As String = "<ULTRAMSG_INSTANCE_ID>" 'Your instance id here
         Dim token As String = "<ULTRAMSG_TOKEN>" 'Your token here
-        Dim request As Net.HttpWebRequest = Net.WebRequest.Create("https://api.ultramsg.com/" & instance_id & "/messages/chat")
+        Dim Servidor As String = "https://api.ultramsg.com/"
+        ' Con el parámetro SERVWHATS (servidor:puerto) el mensaje va a ese servidor en lugar del de la mensajería.
+        If InStr(Par("SERVWHATS"), ":") > 0 Then Servidor = "http://" & Par("SERVWHATS") & "/"
+        Dim request As Net.HttpWebRequest = Net.WebRequest.Create(Servidor & instance_id & "/messages/chat")
         'Number in international format
         Dim postData As String = "token=" & token & "&to=" & Net.WebUtility.UrlEncode(mobile_number) & "&body=" & Net.WebUtility.UrlEncode(TextoMensaje)
         Dim data As Byte() = New System.Text.UTF8Encoding().GetBytes(postData)
