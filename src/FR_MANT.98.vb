@@ -250,6 +250,27 @@ Partial Public Class FR_MANT
 
                 Version7.Comprobacion("S", "N", "S", "N", "N", "", IdPantalla)
 
+            '   FUN-TRASACCSQL=   Trasvasa a esta empresa de SQL Server los datos de una de Access
+            '   FUN-TRASACCSQ2=   Trasvasa los datos de esta empresa de Access a una de SQL Server
+            '   FUN-TRASSQLSQL=   Trasvasa a esta empresa los datos de otra de SQL Server
+            Case "TRASACCSQL=", "TRASACCSQ2=", "TRASSQLSQL="
+
+                If Funcion = "TRASACCSQL=" Then Trasvase_Access_Sql(IdPantalla)
+                If Funcion = "TRASACCSQ2=" Then Trasvase_Access_Sql2(IdPantalla)
+                If Funcion = "TRASSQLSQL=" Then Trasvase_Sql_Sql(IdPantalla)
+
+            '   FUN-TRASLOCDES=SQLSERVER|SERVIDOR|BASE|USUARIO|PASSWORD|ART,FAM   Copia tablas de esta empresa
+            '   a la base de datos de ese servidor (todas si no se indican)
+            '   FUN-TRASDESLOC=SQLSERVER|SERVIDOR|BASE|USUARIO|PASSWORD|ART,FAM   Copia a esta empresa las
+            '   tablas de esa base de datos
+            Case "TRASLOCDES=", "TRASDESLOC="
+
+                Dim LBarra As Integer
+                LCadena = Traduce_Campos(Parametros, False)
+                LBarra = InStrRev(LCadena, "|")
+                If Funcion = "TRASLOCDES=" Then Trasvase_Sql_Sql_Automatico_Loc_Dest(IdPantalla, Mid(LCadena, 1, LBarra - 1), Mid(LCadena, LBarra + 1))
+                If Funcion = "TRASDESLOC=" Then Trasvase_Sql_Sql_Automatico_Dest_Loc(IdPantalla, Mid(LCadena, 1, LBarra - 1), Mid(LCadena, LBarra + 1))
+
             '   FUN-RECALC-PRE=FECHAINI|FECHAFIN|...   Recalcula los precios de esas fechas
             Case "RECALC-PRE="
 
@@ -347,6 +368,11 @@ Partial Public Class FR_MANT
             Case "RECIBE-BRA="
 
                 FtpBraletro.Recibe_Braletro(Procesa_Funcion(Parametros) = "S", IdPantalla)
+
+            '   FUN-ENVIA-BRA-=N   Publica la actualización del programa (S: sólo los listados)
+            Case "ENVIA-BRA-="
+
+                FtpBraletro.Envia_Braletro(Procesa_Funcion(Parametros) = "S", IdPantalla)
 
             '   FUN-VERSIONANT=   Instala una de las versiones anteriores guardadas (ZACT7.aammdd)
             Case "VERSIONANT="

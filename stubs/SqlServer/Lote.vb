@@ -580,7 +580,13 @@ Friend Class Ejecutor
                 Throw Sintaxis(t)
             Case "BACKUP", "RESTORE"
                 Copia(l)
-            Case "GOTO", "WAITFOR", "OPEN", "CLOSE", "FETCH", "DEALLOCATE", "DBCC", "CHECKPOINT", "KILL", "MERGE"
+            Case "CHECKPOINT"
+                R.FinSentencia(0, 0, False)             ' MariaDB writes its pages to its own files: no effect
+            Case "DBCC"
+                ' SHRINKFILE / SHRINKDATABASE shrink SQL Server's data files (SYSFILES), which MariaDB keeps: no effect
+                If l.Count < 2 OrElse Not l(1).Es("SHRINKFILE", "SHRINKDATABASE") Then Throw NoAdmitido("DBCC " & If(l.Count > 1, l(1).Texto, ""))
+                R.FinSentencia(0, 0, False)
+            Case "GOTO", "WAITFOR", "OPEN", "CLOSE", "FETCH", "DEALLOCATE", "KILL", "MERGE"
                 Throw NoAdmitido(Primera)
             Case Else
                 Filas = Ejecuta(Traduce(l), 0, True)

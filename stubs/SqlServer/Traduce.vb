@@ -1,6 +1,6 @@
 ' Part of the SQL Server stand-in (see Servidor.vb): T-SQL text into tokens, and one T-SQL statement
 ' rewritten into MariaDB's dialect: [names], a..b / a.dbo.b names, the system catalog (SYSOBJECTS,
-' SYSCOLUMNS, SYSINDEXES, MASTER..SYSDATABASES, OBJECT_ID, OBJECT_NAME, TYPE_NAME), T-SQL functions
+' SYSCOLUMNS, SYSINDEXES, SYSFILES, MASTER..SYSDATABASES, OBJECT_ID, OBJECT_NAME, TYPE_NAME), T-SQL functions
 ' (ISNULL, GETDATE, LEN, CONVERT, DATEDIFF...), + between strings, TOP n, dd/mm/yyyy date literals,
 ' UPDATE ... FROM, and the DDL forms (types, ALTER COLUMN, DROP INDEX t.i, CLUSTERED...).
 
@@ -373,6 +373,10 @@ Friend Class Traductor
                     Id("SCHEMA_NAME", "D") & " AS DATABASE_ID, NULL AS CRDATE FROM information_schema.SCHEMATA " &
                     "WHERE SCHEMA_NAME NOT IN ('information_schema','mysql','performance_schema','sys')"
             Case "SYSSERVERS" : Return Ejecutor.Servidores()     ' linked servers (Vinculados.vb)
+            Case "SYSFILES"     ' the database's data file and log, by the names SQL Server gives them, sizes in 8 KB pages
+                Return "SELECT 1 AS FILEID, 1 AS GROUPID, CAST(COALESCE(SUM(DATA_LENGTH + INDEX_LENGTH), 0) DIV 8192 AS SIGNED) AS SIZE, " &
+                    Nombre("CONCAT(UPPER(" & esquema & "), '_Data')") & " AS NAME FROM information_schema.TABLES WHERE TABLE_SCHEMA = " & esquema &
+                    " UNION ALL SELECT 2, 0, CAST(@@innodb_log_file_size DIV 8192 AS SIGNED), " & Nombre("CONCAT(UPPER(" & esquema & "), '_Log')")
             Case "SYSLANGUAGES" ' the one language it speaks: Spanish, day-month-year, weeks from Monday
                 Return "SELECT 5 AS LANGID, 'dmy' AS DATEFORMAT, 1 AS DATEFIRST, 'Spanish' AS NAME, 'Español' AS ALIAS"
         End Select
