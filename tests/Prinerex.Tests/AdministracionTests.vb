@@ -276,19 +276,27 @@ Public Class AdministracionTests
         End Try
     End Sub
 
-    ' The program's update ("Actualizar" on U-ACERCADE: FUN-RECIBE-BRA, Recibe_Braletro) with the shipped
-    ' settings, the screens on SQL Server: the vendor's CONFIGCLI is reached through the linked server the
-    ' code adds (the SQL Server stand-in, this same server), and the program it publishes in CONFIGCLI's
-    ' FICH lands as WSOFYS-7\ZENVAVIK.EXEOK, which ACTEXEOK.BAT (Windows' batch, which does not start
-    ' here) copies over the program; the previous program is kept in ZACT7.yymmdd, the update is noted
-    ' in ZACT7\ULTDESC.TXT and reported to the FTP server's /descargas.
+    ' A release published and installed. The vendor publishes it with FUN-ENVIA-BRA-=N (Envia_Braletro, the
+    ' InputBox's default type 3, "ConfigCLI + EXE"), its configuration on its server SOFYSVIRTUAL, as its code
+    ' requires for the upload (here an instance name of this machine's server): its screens go from CONFIG
+    ' into CONFIGCLI, stamped in U-ACERCADE's MODCONFIG, and its upload step (Subir_Ficheros_ConfigCLI) takes
+    ' the program of its share \\SERVIDORHP2022\COMPARTIDO\ZACT7 into CONFIGCLI's FICH. Mono's Dir can't list
+    ' a UNC path (its Path.GetDirectoryName gives \\server/share, which its own GetFullPath refuses), so the
+    ' same step runs again on the share as this machine has it, a folder of the test. Then the user's
+    ' "Actualizar" on U-ACERCADE (FUN-RECIBE-BRA, Recibe_Braletro) with the shipped settings, the screens on
+    ' SQL Server: the vendor's CONFIGCLI is reached through the linked server the code adds (the SQL Server
+    ' stand-in, this same server), and the program published lands as WSOFYS-7\ZENVAVIK.EXEOK, which
+    ' ACTEXEOK.BAT (Windows' batch, which does not start here) copies over the program; the previous program
+    ' is kept in ZACT7.yymmdd, the update is noted in ZACT7\ULTDESC.TXT and reported to the FTP server's
+    ' /descargas. The vendor's standing files of /varios (servact7.bat, zenvavik.exe.config), which every
+    ' update fetches and no release publishes, are laid on the FTP server here.
     <Fact>
-    Public Sub Actualizacion_Se_Descarga_Y_Se_Descomprime()
+    Public Sub Actualizacion_Publicada_Se_Instala()
         If Environment.GetEnvironmentVariable("PRINEREX_FTP") Is Nothing Then Environment.SetEnvironmentVariable("PRINEREX_FTP", "127.0.0.1:2121")
         Dim Ftp As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_FTP_DIR"), "/var/tmp/prinerex-ftp"), "raiz")
         Dim Configcli As String = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433|CONFIGCLI|sa|clave", "")
-        Comun_Publico.Sql_Valores(Configcli, "INSERT INTO FICH (NOMFICH, CLIFICH, CARFICH, DATFICH, OBSFICH) VALUES ('zenvavik.exe', 'XTODOS', 'ZACT7', @P1, '20240102030405')",
-                                  Text.Encoding.ASCII.GetBytes("nueva"))
+        Directory.CreateDirectory(Carpeta & "/COMPARTIDO/ZACT7")
+        File.WriteAllText(Carpeta & "/COMPARTIDO/ZACT7/ZENVAVIK.EXE", "nueva")
         File.WriteAllText(Ftp & "/varios/servact7.bat", "copy zact7\wsofys-7\zenvavik.exe c:\wsofys-7")
         File.WriteAllText(Ftp & "/varios/zenvavik.exe.config", "<configuration />")
         Dim Descargas As String = "C:/SOFYSDAT/ZACT7", Anterior As String = "C:/SOFYSDAT/ZACT7." & Format(Date.Today, "yyMMdd")
@@ -299,6 +307,7 @@ Public Class AdministracionTests
         File.WriteAllText(Descargas & "/wsofys-7/zenvavik.exe", "anterior")
         Diagnostics.Process.Start("ln", "-s ZACT7 C:/SOFYSDAT/zact7").WaitForExit()
         Dim Desde As Date = Date.Now.AddSeconds(-1)
+        Comun_Publico.Avisa_Error = True
         Try
             Using F As FR_MANT = ScreensTests.Abre("U-ACERCADE")
                 ' The install as the start lays it out, and the login's SQL user (install/SOFYSSQL.TXT).
@@ -309,6 +318,15 @@ Public Class AdministracionTests
                 Comun_Publico.WsofysPath = Carpeta & "\WSOFYS-7"
                 Comun_Publico.Glo_PathSinEmp = "C:\SOFYSDAT\"
                 Comun_Publico.Glo_SqlUser = "sa"
+                Dim Cliente As String = Comun_Publico.Config_ConnSql
+                Comun_Publico.Config_ConnSql = Datos.Genera_Cnn("SQLSERVER|127.0.0.1\SOFYSVIRTUAL,1433|CONFIG|sa|clave", "")
+                F.Procesa_Funcion("(FUN-ENVIA-BRA-=N)")
+                Datos.Subir_Ficheros_ConfigCLI(Carpeta & "/COMPARTIDO", "ZACT7", "ZENVAVIK.EXE", "", Comun_Publico.IForm("U-ACERCADE"))
+                Comun_Publico.Config_ConnSql = Cliente
+                Assert.Equal({"Comunicación finalizada"}, Mensajes.Textos)
+                Assert.StartsWith(" * " & Format(Date.Today, "dd/MM/yyyy"), Comun_Publico.Sel_Valores(Cliente, "SELECT DEFTXT FROM TXT WHERE FRMTXT = 'U-ACERCADE' AND NOMTXT = 'MODCONFIG'").Tables(0).Rows(0)(0))
+                Mensajes.Textos.Clear()
+
                 Dim Fallo As Exception = Record.Exception(Sub() F.Procesa_Funcion("(FUN-RECIBE-BRA=N)"))
                 Assert.IsType(Of FileNotFoundException)(Fallo)
             End Using
@@ -320,7 +338,8 @@ Public Class AdministracionTests
             Assert.Contains(Directory.GetFiles(Ftp & "/descargas"), Function(Informe) File.GetLastWriteTime(Informe) >= Desde)
             Assert.Equal({"*** COMUNICACIÓN FINALIZADA ***"}, Mensajes.Textos.Select(Function(M) M.Split(ChrW(13), ChrW(10))(0)))
         Finally
-            Comun_Publico.Sql_Valores(Configcli, "DELETE FROM FICH WHERE NOMFICH = 'zenvavik.exe'")
+            Comun_Publico.Avisa_Error = False
+            Comun_Publico.Sql_Valores(Configcli, "DELETE FROM FICH WHERE NOMFICH = 'ZENVAVIK.EXE'")
             For Each Vieja In {"C:/SOFYSDAT/zact7", Descargas, Anterior, "C:/SOFYSDAT/ZACT7.ANT"}
                 If File.Exists(Vieja) Then File.Delete(Vieja) Else If Directory.Exists(Vieja) Then Directory.Delete(Vieja, True)
             Next
@@ -352,7 +371,8 @@ Public Class AdministracionTests
     ' Demo data (Datos_Demo, FUN-DATOS-DEMO) in a company named DEMO..., here one restored from the
     ' empty company: past the question, it adds the postcodes of Alicante, Castellón and Valencia with
     ' their province and gives ADMIN the password DEMO. It ends with the database check (Comprobacion)
-    ' and the recalculations, and says so with no error on the way.
+    ' and the recalculations, and says so with no error on the way, errors shown as Main has them shown
+    ' (Avisa_Error): the log's shrink (Reduce_Log_Mdf) finds the database's files in SYSFILES.
     <Fact>
     Public Sub Datos_De_Demostracion_En_Una_Empresa_Demo()
         Dim Servidor As String = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433||sa|clave", "")
@@ -367,6 +387,7 @@ Public Class AdministracionTests
             Comun_Publico.Forms(1).Panta = New FR_MANT
             Mensajes.Dispose()
             Preguntas_Si = 1
+            Comun_Publico.Avisa_Error = True
             Comun_Publico.Forms(1).Panta.Procesa_Funcion("(FUN-DATOS-DEMO=)")
             Assert.StartsWith("AVISO: *** SE BORRARÁN TODOS LOS DATOS DE DEMOTEST", Contestados(0))
             Assert.Equal({"Datos de demostración generados"}, Contestados.Skip(1))
@@ -374,10 +395,48 @@ Public Class AdministracionTests
             Assert.Equal({"ALICANTE (BARRIO JUAN XXIII)|ALICANTE", "VINAROZ|CASTELLON", "PATERNA|VALENCIA"}, Cpo)
             Assert.Equal("DEMO", Trim(Comun_Publico.Sel_Valores("", "SELECT PASUSU FROM USU WHERE CODUSU = 'ADMIN'").Tables(0).Rows(0)(0)))
         Finally
+            Comun_Publico.Avisa_Error = False
             Environment.SetEnvironmentVariable("PRINEREX_EMPRESA", Nothing)
             Conecta_Empresa()
             Comun_Publico.Get_Par(True)
             Datos.Sql("DROP DATABASE IF EXISTS DEMOTEST", Servidor, Ok, False)
+        End Try
+    End Sub
+
+    ' A company's table to another database and back (Trasvase_Sql_Sql_Automatico_Loc_Dest and _Dest_Loc,
+    ' FUN-TRASLOCDES and FUN-TRASDESLOC) through the linked server they add for the other server's line (the
+    ' SQL Server stand-in, this same server): two companies restored from the empty one, an article changed
+    ' in the first reaches the second, changed there it comes back, and the database check that ends the
+    ' copy back says nothing.
+    <Fact>
+    Public Sub Trasvase_De_Una_Tabla_A_Otra_Base_Y_De_Vuelta()
+        Dim Servidor As String = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433||sa|clave", "")
+        Dim Ok As Boolean
+        For Each Base In {"TRASORIGEN", "TRASDESTINO"}
+            Assert.True(Comun_Publico.Sql_Valores(Servidor, "RESTORE DATABASE " & Base & " FROM DISK = @P1 WITH REPLACE", Path.Combine(Raiz(), "install", "VACIASQL.bak")))
+        Next
+        Dim Articulo = Function(Base As String) Trim(Comun_Publico.Sel_Valores(Servidor, "SELECT DESART FROM " & Base & "..ART WHERE CODART = '0003'").Tables(0).Rows(0)(0))
+        Environment.SetEnvironmentVariable("PRINEREX_EMPRESA", "SQLSERVER|127.0.0.1,1433|TRASORIGEN|sa|clave")
+        Try
+            Using F As FR_MANT = ScreensTests.Abre("U-ACERCADE")
+                Conecta_Empresa()
+                Comun_Publico.Get_Par(True)
+                Comun_Publico.Avisa_Error = True
+                Comun_Publico.Sql_Valores(Servidor, "UPDATE TRASORIGEN..ART SET DESART = 'DE IDA' WHERE CODART = '0003'")
+                F.Procesa_Funcion("(FUN-TRASLOCDES=SQLSERVER|127.0.0.1,1433|TRASDESTINO|sa|clave|ART)")
+                Assert.Equal("DE IDA", Articulo("TRASDESTINO"))
+                Comun_Publico.Sql_Valores(Servidor, "UPDATE TRASDESTINO..ART SET DESART = 'DE VUELTA' WHERE CODART = '0003'")
+                F.Procesa_Funcion("(FUN-TRASDESLOC=SQLSERVER|127.0.0.1,1433|TRASDESTINO|sa|clave|ART)")
+            End Using
+            Assert.Equal("DE VUELTA", Articulo("TRASORIGEN"))
+            Assert.Empty(Mensajes.Textos)
+        Finally
+            Comun_Publico.Avisa_Error = False
+            Environment.SetEnvironmentVariable("PRINEREX_EMPRESA", Nothing)
+            Conecta_Empresa()
+            Comun_Publico.Get_Par(True)
+            Datos.Sql("DROP DATABASE TRASORIGEN", Servidor, Ok, False)
+            Datos.Sql("DROP DATABASE TRASDESTINO", Servidor, Ok, False)
         End Try
     End Sub
 
