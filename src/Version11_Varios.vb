@@ -929,8 +929,8 @@ Salto:
         signature1.Location = Glo_Empresa
         document.Pages(0).Add(signature1)
 
-        ' ".pdf" matches in any case. Every ".PDF" in the path is replaced, not only the extension.
-        ' Unido para este sistema: la ruta guarda sus mayúsculas y minúsculas, que Linux distingue.
+        ' ".pdf" matches in any case, and the path keeps its own case, which Linux tells apart. Every
+        ' ".PDF" in the path is replaced, not only the extension.
         File_Salida = Replace(File_Pdf, ".PDF", "_firmado.PDF", , , CompareMethod.Text)
 
         document.Save(File_Salida)

@@ -413,7 +413,7 @@ Public Class AdministracionTests
         Dim Servidor As String = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433||sa|clave", "")
         Dim Ok As Boolean
         For Each Base In {"TRASORIGEN", "TRASDESTINO"}
-            Assert.True(Comun_Publico.Sql_Valores(Servidor, "RESTORE DATABASE " & Base & " FROM DISK = @P1 WITH REPLACE", Path.Combine(Raiz(), "install", "VACIASQL.bak")))
+            Assert.True(Comun_Publico.Sql_Valores(Servidor, "RESTORE DATABASE " & Base & " FROM DISK = @P1 WITH REPLACE", Path.Combine(ScreensTests.Raiz(), "install", "VACIASQL.bak")))
         Next
         Dim Articulo = Function(Base As String) Trim(Comun_Publico.Sel_Valores(Servidor, "SELECT DESART FROM " & Base & "..ART WHERE CODART = '0003'").Tables(0).Rows(0)(0))
         Environment.SetEnvironmentVariable("PRINEREX_EMPRESA", "SQLSERVER|127.0.0.1,1433|TRASORIGEN|sa|clave")
