@@ -16,6 +16,7 @@ Module FtpBraletro
         Dim ArjS7 As String
         Dim ArjRDL As String
         Dim ArjCOPY As String
+        Dim Compartido As String
 
         'Abre a nivel de proceso
         FtpError = False
@@ -28,6 +29,10 @@ Module FtpBraletro
         ArjRDL = "*.RDL"
 
         ArjCOPY = ""
+
+        ' La carpeta compartida de la que se publica es la que indica la línea COMPARTIDO|carpeta de CONFIG.TXT
+        Compartido = Config("COMPARTIDO|")
+        If Compartido = "" Then Compartido = "\\SERVIDORHP2022\COMPARTIDO" Else Compartido = Get_Campos(Compartido)(2)
 
         If Glo_Desarrollo And Not (Listados) Then
             s = "C:\PUNTONET\00_FORM11\BIN\RELEASE\ZENVAVIK.EXE"
@@ -162,8 +167,8 @@ Module FtpBraletro
         Application.DoEvents()
 
         If Listados Then
-            Subir_Ficheros_ConfigCLI("\\SERVIDORHP2022\COMPARTIDO", "BRALETRO-S7", ArjS7, "", IdPanta)
-            Subir_Ficheros_ConfigCLI("\\SERVIDORHP2022\COMPARTIDO", "BRALETRO-10", ArjRDL, "", IdPanta)
+            Subir_Ficheros_ConfigCLI(Compartido, "BRALETRO-S7", ArjS7, "", IdPanta)
+            Subir_Ficheros_ConfigCLI(Compartido, "BRALETRO-10", ArjRDL, "", IdPanta)
             Desconecta()
         Else
 
@@ -201,7 +206,7 @@ Module FtpBraletro
 
 SUBE_EXE:
 
-        If ArjCOPY = "1" Or ArjCOPY = "3" Then Subir_Ficheros_ConfigCLI("\\SERVIDORHP2022\COMPARTIDO", "ZACT7", "ZENVAVIK.EXE", "", IdPanta)
+        If ArjCOPY = "1" Or ArjCOPY = "3" Then Subir_Ficheros_ConfigCLI(Compartido, "ZACT7", "ZENVAVIK.EXE", "", IdPanta)
         Cursor.Current = Cursors.Arrow
         MsgBox("Comunicación finalizada")
 

@@ -122,7 +122,7 @@ Public Class AdministracionTests
             Assert.Equal(Articulos("EMP1"), Articulos("COPIAEMP1"))
             Assert.Empty(Mensajes.Textos)
         Finally
-            Datos.Sql("DROP DATABASE IF EXISTS COPIAEMP1", "", Ok, False)
+            Datos.Sql("DROP DATABASE COPIAEMP1", "", Ok, False)
             Datos.Sql("DELETE FROM PAR WHERE CODPAR IN ('BRALETRO-COP2', 'BRALETRO-COP3')", "", Ok, False)
         End Try
     End Sub
@@ -186,7 +186,7 @@ Public Class AdministracionTests
         ' osql on the PATH, as the start lays it out; the report's Notepad shows nothing here.
         Programas_En_El_Path("osql")
         Diagnostics.Process.Start("ln", "-s /bin/true """ & Carpeta & "/NOTEPAD""").WaitForExit()
-        Datos.Sql("DROP DATABASE IF EXISTS NUEVAEMP", Datos.Genera_Cnn(Servidor, ""), Ok, False)
+        Datos.Sql("DROP DATABASE NUEVAEMP", Datos.Genera_Cnn(Servidor, ""), Ok, False)
         If Directory.Exists("C:/SOFYSDAT/NUEVAEMP") Then Directory.Delete("C:/SOFYSDAT/NUEVAEMP", True)
         Try
             Respuestas.Enqueue("C:\SOFYSDAT\NUEVAEMP")
@@ -214,7 +214,7 @@ Public Class AdministracionTests
             ' Back to the shipped company, out of the session of the login (its mark in USU.ULTUSU).
             Comun_Publico.Glo_UltUsu = ""
             Conecta_Empresa()
-            Datos.Sql("DROP DATABASE IF EXISTS NUEVAEMP", Datos.Genera_Cnn(Servidor, ""), Ok, False)
+            Datos.Sql("DROP DATABASE NUEVAEMP", Datos.Genera_Cnn(Servidor, ""), Ok, False)
             If Directory.Exists("C:/SOFYSDAT/NUEVAEMP") Then Directory.Delete("C:/SOFYSDAT/NUEVAEMP", True)
         End Try
     End Sub
@@ -280,9 +280,8 @@ Public Class AdministracionTests
     ' InputBox's default type 3, "ConfigCLI + EXE"), its configuration on its server SOFYSVIRTUAL, as its code
     ' requires for the upload (here an instance name of this machine's server): its screens go from CONFIG
     ' into CONFIGCLI, stamped in U-ACERCADE's MODCONFIG, and its upload step (Subir_Ficheros_ConfigCLI) takes
-    ' the program of its share \\SERVIDORHP2022\COMPARTIDO\ZACT7 into CONFIGCLI's FICH. Mono's Dir can't list
-    ' a UNC path (its Path.GetDirectoryName gives \\server/share, which its own GetFullPath refuses), so the
-    ' same step runs again on the share as this machine has it, a folder of the test. Then the user's
+    ' the program of the vendor's share (\\SERVIDORHP2022\COMPARTIDO, or the folder of the line COMPARTIDO| of
+    ' CONFIG.TXT: here a folder of the test) from its ZACT7 into CONFIGCLI's FICH. Then the user's
     ' "Actualizar" on U-ACERCADE (FUN-RECIBE-BRA, Recibe_Braletro) with the shipped settings, the screens on
     ' SQL Server: the vendor's CONFIGCLI is reached through the linked server the code adds (the SQL Server
     ' stand-in, this same server), and the program published lands as WSOFYS-7\ZENVAVIK.EXEOK, which
@@ -318,10 +317,11 @@ Public Class AdministracionTests
                 Comun_Publico.WsofysPath = Carpeta & "\WSOFYS-7"
                 Comun_Publico.Glo_PathSinEmp = "C:\SOFYSDAT\"
                 Comun_Publico.Glo_SqlUser = "sa"
+                ' The vendor's share, from which the program is published: a folder of the test.
+                File.WriteAllLines(Carpeta & "/WSOFYS-7/CONFIG.TXT", {"COMPARTIDO|" & Carpeta & "/COMPARTIDO"})
                 Dim Cliente As String = Comun_Publico.Config_ConnSql
                 Comun_Publico.Config_ConnSql = Datos.Genera_Cnn("SQLSERVER|127.0.0.1\SOFYSVIRTUAL,1433|CONFIG|sa|clave", "")
                 F.Procesa_Funcion("(FUN-ENVIA-BRA-=N)")
-                Datos.Subir_Ficheros_ConfigCLI(Carpeta & "/COMPARTIDO", "ZACT7", "ZENVAVIK.EXE", "", Comun_Publico.IForm("U-ACERCADE"))
                 Comun_Publico.Config_ConnSql = Cliente
                 Assert.Equal({"Comunicación finalizada"}, Mensajes.Textos)
                 Assert.StartsWith(" * " & Format(Date.Today, "dd/MM/yyyy"), Comun_Publico.Sel_Valores(Cliente, "SELECT DEFTXT FROM TXT WHERE FRMTXT = 'U-ACERCADE' AND NOMTXT = 'MODCONFIG'").Tables(0).Rows(0)(0))
@@ -399,7 +399,7 @@ Public Class AdministracionTests
             Environment.SetEnvironmentVariable("PRINEREX_EMPRESA", Nothing)
             Conecta_Empresa()
             Comun_Publico.Get_Par(True)
-            Datos.Sql("DROP DATABASE IF EXISTS DEMOTEST", Servidor, Ok, False)
+            Datos.Sql("DROP DATABASE DEMOTEST", Servidor, Ok, False)
         End Try
     End Sub
 
