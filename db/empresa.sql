@@ -295,7 +295,7 @@ CREATE TABLE ART (
   TE1ART VARCHAR(65),
   PV5ART DECIMAL(19,6),
   PV6ART DECIMAL(19,6),
-  GLOART CHAR(1),
+  GLOART CHAR(1) DEFAULT 'N',
   UNCART DECIMAL(19,6) DEFAULT 1,
   IOFART DECIMAL(19,6),
   FOFART DATETIME,
@@ -9173,13 +9173,15 @@ DELIMITER //
 
 -- The insert triggers of the movements (TR_COB_INS, TR_PAG_INS, FR_INICIO.103.vb) carry each one to its
 -- receipt: an ordinary one is paid (PAG), a merge (UN) changes the amount (IMP), 34 and 35 are expenses
--- (GAS, SGA S or N), 33 a return (EST D); 31 changes nothing.
+-- (GAS, SGA S or N), 33 a return (EST D); 31 changes nothing. A receipt with nothing left to pay (FN_FAL, on
+-- the values just set: MariaDB assigns from left to right) reads paid (EST X).
 CREATE TRIGGER TR_COB_INS AFTER INSERT ON COB FOR EACH ROW
   UPDATE CAR R SET R.PAGCAR = IFNULL(R.PAGCAR, 0) + IF(IFNULL(NEW.OPECOB, '00') IN ('UN', '31', '34', '35'), 0, NEW.IMPCOB),
     R.IMPCAR = IFNULL(R.IMPCAR, 0) + IF(NEW.OPECOB = 'UN', NEW.IMPCOB, 0),
     R.GASCAR = IFNULL(R.GASCAR, 0) + IF(NEW.OPECOB IN ('34', '35'), NEW.IMPCOB, 0),
     R.SGACAR = CASE NEW.OPECOB WHEN '34' THEN 'S' WHEN '35' THEN 'N' ELSE R.SGACAR END,
-    R.ESTCAR = IF(NEW.OPECOB = '33', 'D', R.ESTCAR), R.MODCAR = 'S'
+    R.ESTCAR = CASE WHEN NEW.OPECOB = '33' THEN 'D' WHEN FN_FAL(R.IMPCAR, R.PAGCAR, R.SGACAR, R.GASCAR) <= 0 THEN 'X' ELSE R.ESTCAR END,
+    R.MODCAR = 'S'
   WHERE R.DOCCAR = NEW.DOCCOB AND R.TIPCAR = NEW.TIPCOB AND R.CDCCAR = NEW.CDCCOB AND R.NRCCAR = NEW.NRCCOB//
 
 CREATE TRIGGER TR_PAG_INS AFTER INSERT ON PAG FOR EACH ROW
@@ -9287,18 +9289,20 @@ INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 ('XTODOS', 'PESAJEBAL', 'Balanza que guarda el peso', 'P1', 'BAL');
 INSERT INTO BAL (CODBAL, DESBAL, ACTBAL) VALUES ('P1', 'BASCULA DE PESAJE', 'N');
 
--- Counters (ACU): DRNACU 2 numbers the customer delivery notes and tickets (CAC); 11, 12, 13, 17 and 18 the
--- documents of type 1 (Cambia_Tipo_*).
+-- Counters (ACU), as the code numbers with them: 1 customer orders (CPC), 2 customer delivery notes and
+-- tickets (CAC), 3 customer invoices (CFC), 4 supplier invoices (CFP), 7 supplier orders (CPP), 8 supplier
+-- delivery notes (CAP); ten more, the documents of type 1 (Cambia_Tipo_*, Enlace_Doc).
 INSERT INTO ACU (DRNACU, DESACU, NUMACU) VALUES
-(1, 'PRESUPUESTOS DE CLIENTES', 0),
+(1, 'PEDIDOS DE CLIENTES', 0),
 (2, 'ALBARANES DE CLIENTES', 0),
 (3, 'FACTURAS DE CLIENTES', 0),
-(4, 'PEDIDOS DE CLIENTES', 0),
-(7, 'ALBARANES DE PROVEEDORES', 0),
-(8, 'FACTURAS DE PROVEEDORES', 0),
+(4, 'FACTURAS DE PROVEEDORES', 0),
+(7, 'PEDIDOS DE PROVEEDORES', 0),
+(8, 'ALBARANES DE PROVEEDORES', 0),
 (11, 'PEDIDOS DE CLIENTES TIPO 1', 0),
 (12, 'ALBARANES DE CLIENTES TIPO 1', 0),
 (13, 'FACTURAS DE CLIENTES TIPO 1', 0),
+(14, 'FACTURAS DE PROVEEDORES TIPO 1', 0),
 (17, 'PEDIDOS DE PROVEEDORES TIPO 1', 0),
 (18, 'ALBARANES DE PROVEEDORES TIPO 1', 0);
 -- Warranties of the documents (GAR S): FUN-GARANTICDC shows a customer's (Garantias_Cdc).
@@ -9317,6 +9321,7 @@ INSERT INTO ART (CODART, DESART, FAMART, PV1ART, IVAART, EANART, UPCART, PROART,
 ('0005', 'DETERGENTE 3 L', 3, 6.50, '1', '8400000000055', 3.80, 1, 'S', 'N');
 -- The sample articles' sale unit (KOUART: U units, K kilos), which the scale sends read for each article.
 UPDATE ART SET KOUART = 'U' WHERE KOUART IS NULL;
+UPDATE ART SET GLOART = 'N' WHERE GLOART IS NULL;
 INSERT INTO ARA (ARTARA, ALMARA, LOTARA, ENTARA, SALARA) VALUES
 ('0001', 1, '', 100, 10), ('0002', 1, '', 80, 5), ('0003', 1, '', 240, 24), ('0004', 1, '', 60, 6), ('0005', 1, '', 20, 2);
 -- The fruit is sold by weight (KOUART K): on TPV-TAC the POS scale weighs it.
