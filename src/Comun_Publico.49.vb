@@ -243,8 +243,9 @@ Partial Module Comun_Publico
 
         Dialogo.Title = Titulo
         If Nada(Descripcion, False) Then Descripcion = Titulo
-        Dialogo.Filter = Descripcion & " (" & Filtro & ")|" & Filtro
-        Dialogo.InitialDirectory = Carpeta
+        ' Mono distingue mayúsculas en el filtro y no entiende las "\" de la carpeta (ver MkDir)
+        Dialogo.Filter = Descripcion & " (" & Filtro & ")|" & Filtro & ";" & LCase(Filtro)
+        Dialogo.InitialDirectory = Replace(Carpeta, "\", "/")
         Dialogo.CheckFileExists = True
         If Dialogo.ShowDialog() = DialogResult.OK Then Return Dialogo.FileName
         Return ""

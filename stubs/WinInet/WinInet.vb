@@ -97,6 +97,12 @@ Public Module WinInet_Dll
         Return True
     End Function
 
+    Public Function FtpCreateDirectory(ByVal hFtpSession As Integer, ByVal lpszDirectory As String) As Boolean
+        Dim C As Conexion = Sesion(hFtpSession)
+        If C Is Nothing Then Return False
+        Return Orden(C, Ruta(C, lpszDirectory), WebRequestMethods.Ftp.MakeDirectory, False) IsNot Nothing
+    End Function
+
     Public Function FtpGetFile(ByVal hFtpSession As Integer, ByVal lpszRemoteFile As String, ByVal lpszNewFile As String,
                                ByVal fFailIfExists As Boolean, ByVal dwFlagsAndAttributes As Integer,
                                ByVal dwFlags As Integer, ByVal dwContext As Integer) As Boolean

@@ -4,22 +4,28 @@ Imports Prinerex
 
 ' Shared by the tests that run the program's jobs.
 
-''' <summary>The text of each message box the program shows while it lives; each box is closed at once.</summary>
+''' <summary>
+''' The text of each message box the program shows while it lives; a question that holds one of Si is
+''' answered Yes, each other box is closed at once.
+''' </summary>
 Friend Class Mensajes_Del_Programa
     Implements IDisposable
 
     Public ReadOnly Textos As New List(Of String)
+    Private ReadOnly Si() As String
     Private WithEvents Reloj As New Timer With {.Interval = 100}
 
-    Public Sub New()
+    Public Sub New(ParamArray Si() As String)
+        Me.Si = Si
         Reloj.Start()
     End Sub
 
     Private Sub Reloj_Tick(sender As Object, e As EventArgs) Handles Reloj.Tick
         For Each F As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form)())
             If F.GetType().Name.Contains("MessageBox") Then
-                Textos.Add(CStr(F.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F)))
-                F.Close()
+                Dim Texto As String = CStr(F.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F))
+                Textos.Add(Texto)
+                If Si.Any(Function(P) Texto.Contains(P)) Then F.DialogResult = DialogResult.Yes Else F.Close()
             End If
         Next
     End Sub

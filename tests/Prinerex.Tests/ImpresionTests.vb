@@ -175,19 +175,27 @@ Public Class ImpresionTests
         Parametros("EXPORTDIR", Carpeta & "\EXPORT")
         Mensajes.Dispose()
         Comun_Publico.Sql_Valores("", "DELETE FROM CFGEXP WHERE CODCFGEXP = @P1", "CAC")
-        Using U As New Usuario("¿Desea crearla ahora?")
-            U.En_Pantalla = Sub(F)
-                                ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
-                                ScreensTests.Paso(F, "Altas")
-                                F.Texto("CODCFGEXP").Text = "CAC"
-                                F.Texto("NOMCFGEXP").Text = "LINEAS DE ALBARAN"
-                                F.Texto("CAMCFGEXP").Text = "NUMCAC,CODDAC,DESDAC"
-                                F.Texto("COLCFGEXP").Text = "Albarán,Artículo,Descripción"
-                                ScreensTests.Paso(F, "Graba_Datos", "")
-                                ScreensTests.Paso(F, "Cancelar")
-                                Cierra_Pantalla(F)
-                            End Sub
+        ' The user fills M-CFGEXP once it shows.
+        Dim Cfgexp As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler Cfgexp.Tick, Sub()
+                                    Dim F As FR_MANT = System.Windows.Forms.Application.OpenForms.OfType(Of FR_MANT)().FirstOrDefault(Function(P) P.Visible)
+                                    If F Is Nothing Then Exit Sub
+                                    Cfgexp.Stop()
+                                    F.BeginInvoke(Sub()
+                                                      ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+                                                      ScreensTests.Paso(F, "Altas")
+                                                      F.Texto("CODCFGEXP").Text = "CAC"
+                                                      F.Texto("NOMCFGEXP").Text = "LINEAS DE ALBARAN"
+                                                      F.Texto("CAMCFGEXP").Text = "NUMCAC,CODDAC,DESDAC"
+                                                      F.Texto("COLCFGEXP").Text = "Albarán,Artículo,Descripción"
+                                                      ScreensTests.Paso(F, "Graba_Datos", "")
+                                                      ScreensTests.Paso(F, "Cancelar")
+                                                      Cierra_Pantalla(F)
+                                                  End Sub)
+                                End Sub
+        Using New Mensajes_Del_Programa("¿Desea crearla ahora?")
             Try
+                Cfgexp.Start()
                 Using Pantalla As FR_IMPRIMIR = Abre_Pantalla()
                     Pantalla.Abre_Fic.Checked = False
                     Pantalla.Tab1.SelectedTab = Pestaña(Pantalla.Exportar_Tab)
@@ -199,25 +207,27 @@ Public Class ImpresionTests
                 Assert.Equal("1" & vbTab & "'0001'" & vbTab & "'MANZANA GOLDEN KG'", Lineas(1).TrimEnd(CChar(vbTab)))
                 Assert.Equal(4, Lineas.Length)
             Finally
+                Cfgexp.Dispose()
                 Comun_Publico.Sql_Valores("", "DELETE FROM CFGEXP WHERE CODCFGEXP = @P1", "CAC")
             End Try
         End Using
     End Sub
 
     ' With EXPORTDIR "ftp" the exported PDF goes, answered Yes, to the note's folder of the company on
-    ' the FTP server (FUN-CARPETAFTP): the server of scripts/ftp.sh, which holds the folder.
+    ' the FTP server (FUN-CARPETAFTP): the server of scripts/ftp.sh, where the folder of a new note is made.
     <Fact>
     Public Sub Exportacion_Se_Sube_A_La_Carpeta_Ftp()
         If Environment.GetEnvironmentVariable("PRINEREX_FTP") Is Nothing Then Environment.SetEnvironmentVariable("PRINEREX_FTP", "127.0.0.1:2121")
         Dim Ftp As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_FTP_DIR"), "/var/tmp/prinerex-ftp"), "raiz", "jalmera")
-        Directory.CreateDirectory(Path.Combine(Ftp, "archivos", "EMP1", "DOCE-ALB01"))
+        Directory.CreateDirectory(Path.Combine(Ftp, "archivos", "EMP1"))
+        If Directory.Exists(Path.Combine(Ftp, "archivos", "EMP1", "DOCE-ALB01")) Then Directory.Delete(Path.Combine(Ftp, "archivos", "EMP1", "DOCE-ALB01"), True)
         Diagnostics.Process.Start("chown", "-R jalmera@braletro.example """ & Ftp & """").WaitForExit()
         Parametros("EXPORTDIR", "ftp")
         Mensajes.Dispose()
         Comun_Publico.Glo_Catalogo = "EMP1"
         ReDim Comun_Publico.Forms(1)
         Comun_Publico.Forms(1).Panta = New FR_MANT
-        Using U As New Usuario("¿Desea subir el archivo generado")
+        Using U As New Mensajes_Del_Programa("¿Desea subir el archivo generado")
             Using Pantalla As FR_IMPRIMIR = Abre_Pantalla()
                 Pantalla.Abre_Fic.Checked = False
                 Pantalla.Tab1.SelectedTab = Pestaña(Pantalla.Exportar_PDF)
@@ -320,42 +330,6 @@ Public Class ImpresionTests
             Threading.Thread.Sleep(50)
         Next
     End Sub
-
-    ''' <summary>
-    ''' The user while it lives: answers Yes to the program's questions that hold one of Si, closes its other
-    ''' message boxes (their texts in Textos) and runs En_Pantalla once on the first screen (FR_MANT) that shows.
-    ''' </summary>
-    Private Class Usuario
-        Implements IDisposable
-
-        Public ReadOnly Textos As New List(Of String)
-        Public En_Pantalla As Action(Of FR_MANT)
-        Private ReadOnly Si() As String
-        Private WithEvents Reloj As New System.Windows.Forms.Timer With {.Interval = 100}
-
-        Public Sub New(ParamArray Si() As String)
-            Me.Si = Si
-            Reloj.Start()
-        End Sub
-
-        Private Sub Reloj_Tick(sender As Object, e As EventArgs) Handles Reloj.Tick
-            For Each F As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().ToList()
-                If F.GetType().Name.Contains("MessageBox") AndAlso F.Visible Then
-                    Dim Texto As String = CStr(F.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(F))
-                    Textos.Add(Texto)
-                    Dim Boton As System.Windows.Forms.Button = F.Controls.OfType(Of System.Windows.Forms.Button)().FirstOrDefault(Function(B) {"Yes", "Sí"}.Contains(B.Text.Replace("&", "")))
-                    If Boton IsNot Nothing AndAlso Si.Any(Function(P) Texto.Contains(P)) Then Boton.PerformClick() Else F.Close()
-                ElseIf TypeOf F Is FR_MANT AndAlso F.Visible AndAlso En_Pantalla IsNot Nothing Then
-                    F.BeginInvoke(En_Pantalla, F)
-                    En_Pantalla = Nothing
-                End If
-            Next
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Reloj.Dispose()
-        End Sub
-    End Class
 
     ''' <summary>The SMTP conversation of one mail, answered as a server that takes it.</summary>
     Private Shared Function Recibe_Correo(Servidor As Net.Sockets.TcpListener) As String
