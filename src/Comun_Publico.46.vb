@@ -97,8 +97,9 @@ Partial Module Comun_Publico
 
     ''' <summary>
     ''' Contabiliza los cobros pendientes de confirmar del usuario (tabla CO1, Eor "E"): cada uno
-    ''' pasa a COB como operación del Tipo dado ("DEV", devolución, es la 33; "01" un cobro, el
-    ''' botón CONFIRMAR de M-CO1) sobre su recibo de CAR, y se borra de CO1. Error_Car queda True
+    ''' con importe tecleado pasa a COB como operación del Tipo dado ("DEV", devolución, es la 33;
+    ''' "01" un cobro, el botón CONFIRMAR de M-CO1) sobre su recibo de CAR, y se borra de CO1; los
+    ''' que quedan a 0 no se tocan (la siguiente carga los borra). Error_Car queda True
     ''' si alguno no se pudo grabar. Los pagos (PA1, Eor "R") no los pide ningún llamador. Los
     ''' demás argumentos no se leen.
     ''' </summary>
@@ -119,15 +120,14 @@ Partial Module Comun_Publico
         If Ds.Tables.Count = 0 Then Error_Car = True : Exit Sub
 
         For Each Fila As DataRow In Ds.Tables(0).Rows
+            Importe = Valor(Fila("IMPCO1"))
+            If Importe = 0 Then Continue For
             Car = Datos.Get_Car(Sin_Recibo, Fila("DOCCO1"), Fila("TIPCO1"), Fila("CDCCO1"), Fila("NRCCO1"), "*", False)
             If Sin_Recibo Then
                 Error_Car = True
                 Continue For
             End If
-            ' Un recibo cargado para cobrar (Carga_Co1_Pa1) sin importe ni fecha tecleados se cobra
-            ' hoy por lo que tiene pendiente (IRECO1).
-            Importe = Valor(Fila("IMPCO1"))
-            If Importe = 0 Then Importe = Valor(Fila("IRECO1"))
+            ' Sin fecha tecleada se cobra hoy.
             Fecha = Fila("FECCO1")
             If Not IsDate(Fecha) Then Fecha = Today
             If Sql_Valores("", "INSERT INTO COB (DOCCOB, TIPCOB, CDCCOB, NRCCOB, ORDCOB, CLICOB, FPACOB, FECCOB, HOYCOB, CAJCOB, HORCOB, " &
