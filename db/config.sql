@@ -1258,7 +1258,9 @@ INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES ('POB', 'Mensajes de los 
 
 -- M-CO1: collections pending confirmation. ACUMULA holds the SQL condition on the receipts (CAR) to
 -- collect; COBROS loads the pending ones into the user's CO1 rows (FUN-HAZ-COBROS), listed in grid CO1;
--- CONFIRMAR collects them (FUN-ACTUCO1PA1: a COB row each, which TR_COB_INS carries to its receipt).
+-- the user types under the grid what was collected of each (IMPCO1, bank BDECO1, date FECCO1, saved to
+-- its CO1 row); CONFIRMAR collects those with an amount (FUN-ACTUCO1PA1: a COB row each, which TR_COB_INS
+-- carries to its receipt) and leaves the rows at 0.
 INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 ('CO1', 'Cobros pendientes de confirmar', 'USUCO1,CODCO1'),
 ('PA1', 'Pagos pendientes de confirmar', 'USUPA1,CODPA1'),
@@ -1279,9 +1281,17 @@ INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL,
 ('M-CO1', 'L_ACUMULA', 1, 20, 20, 150, 25, 'Recibos a cobrar', 'S');
 INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, DEFTXT, ACTTXT) VALUES
 ('M-CO1', 'ACUMULA', 1, 'Condición de los recibos (CAR) a cobrar', 180, 20, 600, 25, 300, 'A', '', 'S', 'ESTCAR < ''X''', 'N');
+INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
+('M-CO1', 'L_IMPCO1', 2, 380, 545, 230, 25, 'Cobrado del recibo, banco, fecha', 'S');
+INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, LISTXT, DEFTXT, VISTXT) VALUES
+('M-CO1', 'USUCO1', 9, 'Usuario', 10, 10, 10, 10, 8, 'A', 'M', 'S', 'CO1', '!USUARIO', 'N'),
+('M-CO1', 'CODCO1', 10, 'Línea', 10, 10, 10, 10, 9, 'N', '0', 'S', 'CO1', '', 'N'),
+('M-CO1', 'IMPCO1', 2, 'Importe cobrado', 615, 545, 100, 25, 12, 'N', '2', 'S', 'CO1', '', ''),
+('M-CO1', 'BDECO1', 3, 'Banco', 715, 545, 100, 25, 12, 'A', '', 'S', 'CO1', '', ''),
+('M-CO1', 'FECCO1', 4, 'Fecha del cobro', 815, 545, 110, 25, 10, 'F', '', 'S', 'CO1', '', '');
 INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, INSLIS) VALUES
-('M-CO1', 'CO1', 'CO1', 1, 20, 60, 950, 480, 0, 'DOCCO1|TIPCO1|CDCCO1|NRCCO1|CLICO1|VTOCO1|IRECO1|USUCO1',
-  'Doc.|Tipo|Número|Recibo|Cliente|Vencimiento|Pendiente|Usuario', '60|50|90|60|80|110|110|0', 'USUCO1|''!USUARIO''', 'CODCO1', 'S', 'N');
+('M-CO1', 'CO1', 'CO1', 1, 20, 60, 950, 475, 0, 'DOCCO1|TIPCO1|CDCCO1|NRCCO1|CLICO1|VTOCO1|IRECO1|IMPCO1|BDECO1|FECCO1|USUCO1|CODCO1',
+  'Doc.|Tipo|Número|Recibo|Cliente|Vencimiento|Pendiente|Cobrado|Banco|Fecha|Usuario|Línea', '60|50|90|60|80|110|110|100|100|110|0|0', 'USUCO1|''!USUARIO''', 'CODCO1', 'S', 'N');
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
 ('M-CO1', 'COBROS', 1, 800, 15, 160, 35, 'Cargar recibos', 'Carga los recibos pendientes que cumplen la condición', 'S', '(FUN-HAZ-COBROS=@ACUMULA)(FUN-ACTULISTAS=)'),
 ('M-CO1', 'CONFIRMAR', 3, 660, 600, 160, 45, 'Confirmar cobros', 'Cobra los recibos cargados (pasan a COB)', 'S', '(FUN-ACTUCO1PA1=E|01)(FUN-ACTULISTAS=)'),
