@@ -504,7 +504,7 @@ llega:
                                         es_inventario = True
                                     End If
 
-                                    If (InStr(Ds_Art.Tables(0).Rows(0)("DESART"), "ALBARAN") > 0) And Ds_Art.Tables(0).Rows(0)("PROART") <> 0 Then
+                                    If (InStr(Ds_Art.Tables(0).Rows(0)("DESART"), "ALBARAN") > 0) AndAlso Ds_Art.Tables(0).Rows(0)("PROART") <> 0 Then
                                         es_albaran_de_compra = True
                                     End If
 

@@ -184,7 +184,11 @@ Partial Class Epelsa
                     RegistroDAC("NUM" & Den_Drr) = Num_Den_Drr
                     RegistroDAC("LIN" & Den_Drr) = CDbl(Mid(LineaTXT, 2, 4)) * 10
                     ArticuloLetra = Mid(LineaTXT, 8, 6)
-                    DsART = Lee_Art_Epelsa(ArticuloLetra, "CODART,DESART")
+                    If Par("BALCO1ART") = "S" Then
+                        DsART = Sel_Valores("", "SELECT CODART,DESART FROM ART WHERE CO1ART = @P1", CStr(Val(ArticuloLetra)))
+                    Else
+                        DsART = Lee_Art_Epelsa(ArticuloLetra, "CODART,DESART")
+                    End If
                     If DsART.Tables(0).Rows.Count = 0 Then
                         Informe("ARTICULO " & ArticuloLetra & " NO EXISTENTE", False, True)
                         RegistroDAC("DES" & Den_Drr) = "ARTICULO " & ArticuloLetra & " NO EXISTENTE"

@@ -287,6 +287,7 @@ OtroFicheros:
                                 Else
                                     Cab("IVACAC") = DS_Cli.Tables(0).Rows(0)("IVACLI")
                                 End If
+                                Cab("REQCAC") = DS_Cli.Tables(0).Rows(0)("REQCLI")
 
                                 If Val(Mid(Linea, 57, 9)) <> 0 Then
                                     BaseAnt = Val(Mid(Linea, 57, 9)) - 128
@@ -667,7 +668,11 @@ OtroFicheros:
                                 Lin("LINDMO") = Mid(Linea, 2, 4) * 10
                                 Art = Mid(Linea, 8, 6)
                                 Campos = "CODART, DESART, GLOART, UPCART"
-                                DS_Art = Lee_Art_Epelsa(Art, Campos)
+                                If Par("BALCO1ART") = "S" Then
+                                    DS_Art = Sel_Valores("", "SELECT " & Campos & " FROM ART WHERE CO1ART = @P1", CStr(Val(Art)))
+                                Else
+                                    DS_Art = Lee_Art_Epelsa(Art, Campos)
+                                End If
 
                                 If DS_Art.Tables(0).Rows.Count = 0 Then
                                     Informe("ARTÍCULO " & Art & " NO EXISTE")
