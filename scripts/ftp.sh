@@ -8,7 +8,8 @@
 #            Envia_1_Fichero_ftp / Recibe_1_Fichero_ftp): user "user@transfer.example", password
 #            "FTP_PASSWORD", a local user of this machine made for it (shell /bin/sh: vsftpd's PAM wants
 #            one listed in /etc/shells), chrooted in $PRINEREX_FTP_DIR/raiz, writing in its folders.
-#  Folders   raiz/html/ficheros/zclientes (the transfer steps' remote folder) and raiz/datos.
+#  Folders   raiz/html/ficheros/zclientes (the transfer steps' remote folder) and raiz/datos; the update
+#            server's (below), with raiz/varios/servact7.bat.
 #  Exported  PRINEREX_FTP=127.0.0.1:<port> (read by stubs/WinInet) and PRINEREX_FTP_DIR.
 # Each step is skipped when it is already done or already running. Needs root.
 
@@ -33,6 +34,8 @@ prinerex_ftp() {
   usermod -d "$datos/raiz" jalmera@braletro.example   # vsftpd enters the home before local_root: this run's
   echo "jalmera@braletro.example:<FTP_PASSWORD>" | chpasswd
   mkdir -p "$datos/raiz/wsofys-7" "$datos/raiz/varios" "$datos/raiz/descargas"
+  # The batch every update fetches from /varios, which no publish here uploads: a placeholder (install/).
+  cp -n "$(dirname "${BASH_SOURCE[0]}")/../install/servact7.bat" "$datos/raiz/varios/"
   chown -R jalmera@braletro.example "$datos/raiz/datos" "$datos/raiz/wsofys-7" "$datos/raiz/varios" "$datos/raiz/descargas"
 
   if ! (exec 3<>/dev/tcp/127.0.0.1/"$puerto") 2>/dev/null; then

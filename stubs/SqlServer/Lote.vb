@@ -342,6 +342,59 @@ Friend Class Ejecutor
         Return CStr(Lista).Split(","c).ToList()
     End Function
 
+    ' ---- constraints switched off ------------------------------------------------------------------------
+
+    ' ALTER TABLE t NOCHECK CONSTRAINT c (or ALL), as in SQL Server for every session until CHECK CONSTRAINT:
+    ' "base.t.c|base.x" for t and each table its foreign keys reference. MariaDB can't switch one off, so
+    ' the statements that write those tables run with its checks off (Escribe).
+    Private Shared ReadOnly Apagadas As New Concurrent.ConcurrentDictionary(Of String, Byte)
+
+    Sub Comprueba(tabla As String, nombre As String, activar As Boolean)
+        Dim Clave = (Base & "." & tabla & "." & nombre).ToLowerInvariant()
+        If activar Then
+            For Each k In Apagadas.Keys.Where(Function(x) x.StartsWith(Clave & If(nombre = "", "", "|")))
+                Apagadas.TryRemove(k, 0)
+            Next
+            Return
+        End If
+        Dim Padres = Escalar("SELECT GROUP_CONCAT(REFERENCED_TABLE_NAME) FROM information_schema.REFERENTIAL_CONSTRAINTS WHERE CONSTRAINT_SCHEMA = DATABASE() AND TABLE_NAME = " &
+                             Literal(tabla) & If(nombre = "", "", " AND CONSTRAINT_NAME = " & Literal(nombre)))
+        For Each t In (tabla & "," & Convert.ToString(Padres)).Split(","c).Where(Function(x) x <> "")
+            Apagadas((Clave & "|" & Base & "." & t).ToLowerInvariant()) = 0
+        Next
+    End Sub
+
+    ' An INSERT / UPDATE / DELETE writes a table with a constraint switched off: its name (srv.db.dbo.t, db..t, t).
+    Private Function Escribe(l As List(Of Tok)) As Boolean
+        If Apagadas.IsEmpty Then Return False
+        Dim i = If(l.Count > 2 AndAlso l(1).Es("INTO", "FROM"), 2, 1)
+        Dim Partes As New List(Of String)
+        Do
+            If i < l.Count AndAlso l(i).Tipo = TipoTok.Palabra Then
+                Partes.Add(l(i).Texto)
+                i += 1
+            Else
+                Partes.Add("")
+            End If
+            If i >= l.Count OrElse Not l(i).EsSimbolo(".") Then Exit Do
+            i += 1
+        Loop
+        Dim n = Partes.Count
+        Dim Bd = If(n >= 3, Partes(n - 3), If(n = 2 AndAlso Not Partes(0).Equals("dbo", StringComparison.OrdinalIgnoreCase), Partes(0), Base))
+        Dim Tabla = ("|" & Bd & "." & Partes(n - 1)).ToLowerInvariant()
+        Return Apagadas.Keys.Any(Function(k) k.EndsWith(Tabla))
+    End Function
+
+    ' The statement, with MariaDB's checks of constraints and foreign keys off when sin.
+    Private Function SinComprobacion(l As List(Of Tok), cmdTds As Integer, sin As Boolean) As Long
+        If sin Then Ejecuta("SET SESSION check_constraint_checks = 0, foreign_key_checks = 0", 0, False)
+        Try
+            Return Ejecuta(Traduce(l), cmdTds, True)
+        Finally
+            If sin Then Ejecuta("SET SESSION check_constraint_checks = 1, foreign_key_checks = 1", 0, False)
+        End Try
+    End Function
+
     ' ---- batches -----------------------------------------------------------------------------------------
 
     Sub EjecutaLote(texto As String)
@@ -522,11 +575,11 @@ Friend Class Ejecutor
             Case "SELECT"
                 Seleccion(l)
             Case "INSERT"
-                Filas = Ejecuta(Traduce(l), Respuesta.CMD_INSERT, True)
+                Filas = SinComprobacion(l, Respuesta.CMD_INSERT, Escribe(l))
             Case "UPDATE"
-                Filas = Ejecuta(Traduce(l), Respuesta.CMD_UPDATE, True)
+                Filas = SinComprobacion(l, Respuesta.CMD_UPDATE, Escribe(l))
             Case "DELETE"
-                Filas = Ejecuta(Traduce(l), Respuesta.CMD_DELETE, True)
+                Filas = SinComprobacion(l, Respuesta.CMD_DELETE, Escribe(l))
             Case "CREATE", "ALTER", "DROP", "TRUNCATE"
                 If l.Count > 1 AndAlso l(1).Es("DEFAULT", "RULE") Then
                     R.FinSentencia(0, 0, False)         ' bound defaults and rules: accepted, no effect here
@@ -534,12 +587,7 @@ Friend Class Ejecutor
                     Copia(l)
                 ElseIf Primera = "ALTER" AndAlso Busca(l, 1, "NOCHECK") > 1 AndAlso l(Busca(l, 1, "NOCHECK") - 1).Es("WITH") Then
                     ' WITH NOCHECK: the rows already there are not tested against the new constraint
-                    Ejecuta("SET SESSION check_constraint_checks = 0, foreign_key_checks = 0", 0, False)
-                    Try
-                        Ejecuta(Traduce(l), 0, True)
-                    Finally
-                        Ejecuta("SET SESSION check_constraint_checks = 1, foreign_key_checks = 1", 0, False)
-                    End Try
+                    SinComprobacion(l, 0, True)
                 Else
                     Ejecuta(Traduce(l), 0, True)
                 End If

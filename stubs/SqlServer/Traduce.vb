@@ -1102,18 +1102,19 @@ Friend Class Traductor
         Dim Accion = PosTabla + 1
         If Accion >= l.Count Then Return
         If l(Accion).Es("ENABLE", "DISABLE", "CHECK", "NOCHECK") AndAlso Accion + 2 < l.Count Then
-            ' MariaDB can't switch a trigger or a constraint off: here they are always on, so switching on
-            ' one that exists is done, and switching one off can't be
-            If l(Accion).Es("DISABLE", "NOCHECK") Then
+            ' MariaDB can't switch a trigger off: here triggers are always on, so switching on one that exists
+            ' is done, and switching one off can't be. A constraint is switched off as Ejecutor.Comprueba says
+            If l(Accion).Es("DISABLE") Then
                 Throw New ErrorSql(50000, "Este servidor no puede desactivar desencadenadores ni restricciones (MariaDB no lo admite).")
             End If
             Dim Nombre = l(Accion + 2).Texto
             Dim Todos = l(Accion + 2).Es("ALL")
             If l(Accion).Es("ENABLE") AndAlso Not S.ExisteDisparador(Tabla, If(Todos, "", Nombre)) AndAlso Not Todos Then
                 Throw New ErrorSql(1088, "No se encuentra el objeto """ & Nombre & """ porque no existe o no tiene permisos.")
-            ElseIf l(Accion).Es("CHECK") AndAlso Not Todos AndAlso S.ClaseRestriccion(Tabla, Nombre) = "" Then
+            ElseIf l(Accion).Es("CHECK", "NOCHECK") AndAlso Not Todos AndAlso S.ClaseRestriccion(Tabla, Nombre) = "" Then
                 Throw New ErrorSql(4917, "La restricción '" & Nombre & "' no existe.")
             End If
+            If l(Accion).Es("CHECK", "NOCHECK") Then S.Comprueba(Tabla, If(Todos, "", Nombre), l(Accion).Es("CHECK"))
             Cambia(l, 0, l.Count - 1, Une("DO 0"))
             Return
         End If

@@ -287,8 +287,8 @@ Public Class AdministracionTests
     ' stand-in, this same server), and the program published lands as WSOFYS-7\ZENVAVIK.EXEOK, which
     ' ACTEXEOK.BAT (Windows' batch, which does not start here) copies over the program; the previous program
     ' is kept in ZACT7.yymmdd, the update is noted in ZACT7\ULTDESC.TXT and reported to the FTP server's
-    ' /descargas. The vendor's standing files of /varios (servact7.bat, zenvavik.exe.config), which every
-    ' update fetches and no release publishes, are laid on the FTP server here.
+    ' /descargas. The batch that every update fetches from /varios (servact7.bat) and no release publishes is
+    ' on the FTP server as scripts/ftp.sh lays it out.
     <Fact>
     Public Sub Actualizacion_Publicada_Se_Instala()
         If Environment.GetEnvironmentVariable("PRINEREX_FTP") Is Nothing Then Environment.SetEnvironmentVariable("PRINEREX_FTP", "127.0.0.1:2121")
@@ -296,8 +296,6 @@ Public Class AdministracionTests
         Dim Configcli As String = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433|CONFIGCLI|sa|clave", "")
         Directory.CreateDirectory(Carpeta & "/COMPARTIDO/ZACT7")
         File.WriteAllText(Carpeta & "/COMPARTIDO/ZACT7/ZENVAVIK.EXE", "nueva")
-        File.WriteAllText(Ftp & "/varios/servact7.bat", "copy zact7\wsofys-7\zenvavik.exe c:\wsofys-7")
-        File.WriteAllText(Ftp & "/varios/zenvavik.exe.config", "<configuration />")
         Dim Descargas As String = "C:/SOFYSDAT/ZACT7", Anterior As String = "C:/SOFYSDAT/ZACT7." & Format(Date.Today, "yyMMdd")
         For Each Vieja In {Descargas, Anterior, "C:/SOFYSDAT/ZACT7.ANT", "C:/SOFYSDAT/zact7"}
             If Directory.Exists(Vieja) Then Directory.Delete(Vieja, True)
@@ -405,30 +403,34 @@ Public Class AdministracionTests
 
     ' A company's table to another database and back (Trasvase_Sql_Sql_Automatico_Loc_Dest and _Dest_Loc,
     ' FUN-TRASLOCDES and FUN-TRASDESLOC) through the linked server they add for the other server's line (the
-    ' SQL Server stand-in, this same server): two companies restored from the empty one, an article changed
-    ' in the first reaches the second, changed there it comes back, and the database check that ends the
-    ' copy back says nothing.
+    ' SQL Server stand-in, this same server): two companies restored from the empty one and logged into (their
+    ' foreign keys made, with lines of DAC pointing to articles), ART changed in the first reaches the second,
+    ' changed there it comes back, the table identical each time, and the database check that ends the copy
+    ' back says nothing.
     <Fact>
     Public Sub Trasvase_De_Una_Tabla_A_Otra_Base_Y_De_Vuelta()
         Dim Servidor As String = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433||sa|clave", "")
         Dim Ok As Boolean
-        For Each Base In {"TRASORIGEN", "TRASDESTINO"}
-            Assert.True(Comun_Publico.Sql_Valores(Servidor, "RESTORE DATABASE " & Base & " FROM DISK = @P1 WITH REPLACE", Path.Combine(ScreensTests.Raiz(), "install", "VACIASQL.bak")))
-        Next
-        Dim Articulo = Function(Base As String) Trim(Comun_Publico.Sel_Valores(Servidor, "SELECT DESART FROM " & Base & "..ART WHERE CODART = '0003'").Tables(0).Rows(0)(0))
-        Environment.SetEnvironmentVariable("PRINEREX_EMPRESA", "SQLSERVER|127.0.0.1,1433|TRASORIGEN|sa|clave")
+        Dim Tabla = Function(Base As String) Comun_Publico.Sel_Valores(Servidor, "SELECT * FROM " & Base & "..ART ORDER BY CODART").Tables(0).Rows.Cast(Of DataRow).Select(Function(F) String.Join("|", F.ItemArray)).ToArray()
         Try
+            For Each Base In {"TRASDESTINO", "TRASORIGEN"}
+                Assert.True(Comun_Publico.Sql_Valores(Servidor, "RESTORE DATABASE " & Base & " FROM DISK = @P1 WITH REPLACE", Path.Combine(ScreensTests.Raiz(), "install", "VACIASQL.bak")))
+                Environment.SetEnvironmentVariable("PRINEREX_EMPRESA", "SQLSERVER|127.0.0.1,1433|" & Base & "|sa|clave")
+                Conecta_Empresa()
+                Version8.Crea_Restricciones()
+            Next
             Using F As FR_MANT = ScreensTests.Abre("U-ACERCADE")
                 Conecta_Empresa()
                 Comun_Publico.Get_Par(True)
                 Comun_Publico.Avisa_Error = True
                 Comun_Publico.Sql_Valores(Servidor, "UPDATE TRASORIGEN..ART SET DESART = 'DE IDA' WHERE CODART = '0003'")
                 F.Procesa_Funcion("(FUN-TRASLOCDES=SQLSERVER|127.0.0.1,1433|TRASDESTINO|sa|clave|ART)")
-                Assert.Equal("DE IDA", Articulo("TRASDESTINO"))
+                Assert.Equal(Tabla("TRASORIGEN"), Tabla("TRASDESTINO"))
                 Comun_Publico.Sql_Valores(Servidor, "UPDATE TRASDESTINO..ART SET DESART = 'DE VUELTA' WHERE CODART = '0003'")
                 F.Procesa_Funcion("(FUN-TRASDESLOC=SQLSERVER|127.0.0.1,1433|TRASDESTINO|sa|clave|ART)")
             End Using
-            Assert.Equal("DE VUELTA", Articulo("TRASORIGEN"))
+            Assert.Contains(Tabla("TRASORIGEN"), Function(Fila) Fila.StartsWith("0003|DE VUELTA"))
+            Assert.Equal(Tabla("TRASDESTINO"), Tabla("TRASORIGEN"))
             Assert.Empty(Mensajes.Textos)
         Finally
             Comun_Publico.Avisa_Error = False
