@@ -1105,7 +1105,7 @@ Friend Class Traductor
             ' MariaDB can't switch a trigger off: here triggers are always on, so switching on one that exists
             ' is done, and switching one off can't be. A constraint is switched off as Ejecutor.Comprueba says
             If l(Accion).Es("DISABLE") Then
-                Throw New ErrorSql(50000, "Este servidor no puede desactivar desencadenadores ni restricciones (MariaDB no lo admite).")
+                Throw New ErrorSql(50000, "Este servidor no puede desactivar desencadenadores (MariaDB no lo admite).")
             End If
             Dim Nombre = l(Accion + 2).Texto
             Dim Todos = l(Accion + 2).Es("ALL")
