@@ -9189,6 +9189,13 @@ CREATE TRIGGER TR_PAG_INS AFTER INSERT ON PAG FOR EACH ROW
     R.IMPCPR = IFNULL(R.IMPCPR, 0) + IF(NEW.OPEPAG = 'UN', NEW.IMPPAG, 0)
   WHERE R.DOCCPR = NEW.DOCPAG AND R.TIPCPR = NEW.TIPPAG AND R.CDPCPR = NEW.CDPPAG AND R.NRCCPR = NEW.NRCPAG//
 
+-- A customer's note or ticket saved with a number of its own (M-CAC proposes the last one plus one)
+-- moves its counter up to it, the one the routines that number by counter take from (ACU 2, type 1
+-- ACU 12: Cambia_Tipo_*, the scale tickets), so that none of them takes its number again.
+CREATE TRIGGER TR_CAC_INS AFTER INSERT ON CAC FOR EACH ROW
+  UPDATE ACU A SET A.NUMACU = NEW.NUMCAC
+  WHERE A.DRNACU = CASE NEW.TIPCAC WHEN '0' THEN 2 WHEN '1' THEN 12 END AND IFNULL(A.NUMACU, 0) < NEW.NUMCAC//
+
 -- The spread of an entry over the cost centres (DASC, PA_GENERA_DASC of fr_inicio.75.vb): each line whose
 -- account has centres (MAECCO) gives one line a centre, of its share of the amount, numbered 10, 20...
 CREATE PROCEDURE PA_GENERA_DASC(IN TIP CHAR(1), IN ASI INT)

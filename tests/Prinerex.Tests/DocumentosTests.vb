@@ -99,6 +99,32 @@ Public Class DocumentosTests
         End Using
     End Sub
 
+    ' A note saved on M-CAC takes the number the screen proposes (the last one plus one), with the
+    ' counter (ACU 2) where the last note left it; then a type 1 note passed to type 0
+    ' (FUN-CAMBALBC10) and a scale ticket (the number Dibal's collection draws), numbered by the
+    ' counter, each take a number of their own, and the note keeps its one line.
+    <Fact>
+    Public Sub Albaran_De_Pantalla_Y_Los_Numerados_Por_Contador_No_Comparten_Numero()
+        Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
+            Comun_Publico.Sql_Valores("", "UPDATE ACU SET NUMACU = (SELECT MAX(NUMCAC) FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0') WHERE DRNACU = 2")
+            ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+            ScreensTests.Paso(F, "Altas")
+            Dim Numero As String = F.Texto("NUMCAC").Text
+            F.Texto("CLICAC").Text = "3"
+            ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DAC"))
+            F.Texto("CODDAC").Text = "0003" : F.Texto("DESDAC").Text = "AGUA MINERAL 1,5 L" : F.Texto("CANDAC").Text = "1" : F.Texto("PREDAC").Text = "0,65"
+            ScreensTests.Paso(F, "Graba_Detalle", F.Gi("DAC"), True, True)
+            Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+            Comun_Publico.Sql_Valores("", "INSERT INTO CAC (DOCCAC, TIPCAC, NUMCAC, CLICAC, FECCAC, ESTCAC, FPACAC, AGECAC, DIECAC) VALUES ('ALB', '1', 990301, 2, @P1, 'P', 1, 1, 1)", Date.Today)
+            Comun_Publico.Sql_Valores("", "INSERT INTO DAC (DOCDAC, TIPDAC, CDCDAC, LINDAC, CODDAC, DESDAC, CANDAC, PREDAC, TOTDAC) VALUES ('ALB', '1', 990301, 1, '0004', 'ZUMO DE NARANJA 1 L', 1, 1.95, 1.95)")
+            F.Procesa_Funcion("(FUN-CAMBALBC10=|ALB|1|990301)")
+            Dim Pasado As String = Trim(CStr(Comun_Publico.Sel_Valores("", "SELECT NRECAC FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '1' AND NUMCAC = 990301").Tables(0).Rows(0)(0)))
+            Assert.Equal("1", CStr(Comun_Publico.Sel_Valores("", "SELECT COUNT(*) FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = @P1", Numero).Tables(0).Rows(0)(0)))
+            Assert.Equal(3, New HashSet(Of String)({Numero, Pasado, CStr(Dibal.Numero_Ticket_Dibal())}).Count)
+            Assert.Equal("Se ha convertido 1 albaranes", String.Join(" ## ", M.Textos))
+        End Using
+    End Sub
+
     ' The customer of a new note is picked on M-CLI: the CLIENTE button opens it, F12 (Envia)
     ' sends the chosen CODCLI back and the note takes it in CLICAC.
     <Fact>
