@@ -139,6 +139,7 @@ Partial Public Class FR_MANT
                         MsgBox("Definición incorrecta de Datos. Lista " & Grid(Num_Grid).Nombre)
                         Exit Sub
                     End If
+                    If Ultima_Row_Grid(Num_Grid) > -1 Then Grid(Num_Grid).UnSelect(Ultima_Row_Grid(Num_Grid))   'La fila que dejó seleccionada Graba_Datos es del registro anterior
                     Grid(Num_Grid).SetDataBinding(Nothing, Nothing)
                     Grid(Num_Grid).SetDataBinding(GridDs(Num_Grid), "Table")
                     Grid_Modif(Num_Grid) = False

@@ -73,7 +73,8 @@ Public Class DocumentosTests
     End Sub
 
     ' The shipped note ALB-0-1 (three lines, total 15,82) gets a line while it is modified: the
-    ' line takes number 4 and its amount, and the header totals are recomputed from the lines.
+    ' line takes number 4 and its amount, and the header totals are recomputed from the lines; then a
+    ' second note, on the same screen.
     <Fact>
     Public Sub Albaran_Existente_Suma_Una_Linea()
         Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
@@ -92,6 +93,19 @@ Public Class DocumentosTests
             Assert.Equal(3.9D, CDec(Lineas.Rows(3)(1)))
             ' Bases 6,50 (21 %), 7,15 (10 %) and 4,20 (4 %): 17,85 + 2,26.
             Assert.Equal(20.11D, CDec(Datos.Sel("SELECT TOTCAC FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 1", "", Comun_Publico.SqlDatos).Tables(0).Rows(0)(0)))
+            ' A second saved note, found with Buscar on the same screen, takes its line too.
+            Comun_Publico.Sql_Valores("", "INSERT INTO CAC (DOCCAC, TIPCAC, NUMCAC, CLICAC, FECCAC, ESTCAC, FPACAC, AGECAC, DIECAC) VALUES ('ALB', '0', 990201, 2, @P1, 'P', 1, 1, 1)", Date.Today)
+            Comun_Publico.Sql_Valores("", "INSERT INTO DAC (DOCDAC, TIPDAC, CDCDAC, LINDAC, CODDAC, DESDAC, CANDAC, PREDAC, TOTDAC) VALUES ('ALB', '0', 990201, 1, '0003', 'AGUA MINERAL 1,5 L', 2, 0.65, 1.30)")
+            ScreensTests.Paso(F, "Buscar")
+            F.Texto("NUMCAC").Text = "990201"
+            ScreensTests.Paso(F, "Aceptar", "", "", "")
+            F.Tab.SelectedIndex = 1
+            ScreensTests.Paso(F, "Modifica")
+            F.Procesa_Funcion("(FUN-AÑADELINEA=DAC)")
+            F.Texto("CODDAC").Text = "0004" : F.Texto("DESDAC").Text = "ZUMO DE NARANJA 1 L" : F.Texto("CANDAC").Text = "1" : F.Texto("PREDAC").Text = "1,95"
+            ScreensTests.Paso(F, "Graba_Detalle", G, True, True)
+            Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+            Assert.Equal("2", CStr(Comun_Publico.Sel_Valores("", "SELECT COUNT(*) FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 990201").Tables(0).Rows(0)(0)))
             Assert.Empty(M.Textos)
             ' The note is left as shipped, for the other tests that read it.
             Datos.Sql("DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 1 AND LINDAC = 4", Comun_Publico.SqlDatos)
