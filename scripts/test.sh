@@ -25,24 +25,31 @@ fi
 cd tests/Prinerex.Tests/bin/Debug/net48
 export LANG=es_ES.UTF-8 MONO_IOMAP=all
 resultado=0
-rm -f resultados*.xml
+rm -f resultados*.xml salida-*.txt
 if [ ${#clases[@]} -eq 0 ]; then
   timeout 1800 xvfb-run -a mono "$runner" Prinerex.Tests.dll -parallel none -xml resultados.xml "$@" || resultado=$?
 else
-  # One X server for all of them.
-  xvfb-run -a bash -c 'r=0; for c in "${@:2}"; do
-      timeout 900 mono "$1" Prinerex.Tests.dll -parallel none -xml "resultados-$c.xml" -class "$c" || { r=1; echo "test.sh: $c falló o no acabó" >&2; }
-    done; exit $r' bash "$runner" "${clases[@]}" || resultado=1
+  # One X server for all of them. Each test's end is also written to salida-<class>.txt: Mono may hang as a
+  # class's test domain unloads, after its tests have run (its timer thread, aborted in the middle of a
+  # sort), and then the XML results are never written.
+  xvfb-run -a bash -c 'set -o pipefail; for c in "${@:2}"; do
+      timeout 300 mono "$1" Prinerex.Tests.dll -parallel none -verbose -xml "resultados-$c.xml" -class "$c" 2>&1 | tee "salida-$c.txt" | grep -v "\[STARTING\]\|\[FINISHED\]" || echo "test.sh: $c falló o no acabó" >&2
+    done' bash "$runner" "${clases[@]}"
 fi
-python3 - "${clases[@]}" <<'EOF2'
+python3 - "${clases[@]}" <<'EOF2' || resultado=1
 import sys, xml.etree.ElementTree as ET
 passed = failed = skipped = 0
 for c in sys.argv[1:] or ['']:
     try:
         a = ET.parse(f'resultados-{c}.xml' if c else 'resultados.xml').getroot().find('assembly')
     except (OSError, ET.ParseError):
-        print(f'{c or "tests"}: no results (the run stopped)'); failed += 1; continue
+        salida = open(f'salida-{c}.txt', errors='replace').read() if c else ''
+        if '  Finished:' not in salida:
+            print(f'{c or "tests"}: no results (the run stopped)'); failed += 1; continue
+        print(f'{c}: results read from its output (Mono hung as the class ended)')
+        a = {'passed': salida.count('[FINISHED]') - salida.count('[FAIL]'), 'failed': salida.count('[FAIL]'), 'skipped': salida.count('[SKIP]')}
     passed += int(a.get('passed')); failed += int(a.get('failed')) + int(a.get('errors', 0)); skipped += int(a.get('skipped'))
 print(f"{passed} passed, {failed} failed, {skipped} skipped")
+sys.exit(1 if failed else 0)
 EOF2
 exit $resultado

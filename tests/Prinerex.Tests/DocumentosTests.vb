@@ -107,8 +107,9 @@ Public Class DocumentosTests
             Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
             Assert.Equal("2", CStr(Comun_Publico.Sel_Valores("", "SELECT COUNT(*) FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 990201").Tables(0).Rows(0)(0)))
             Assert.Empty(M.Textos)
-            ' The note is left as shipped, for the other tests that read it.
-            Datos.Sql("DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 1 AND LINDAC = 4", Comun_Publico.SqlDatos)
+            ' The note is left as shipped, and the second one goes, for the other tests that read them.
+            Datos.Sql("DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND (CDCDAC = 1 AND LINDAC = 4 OR CDCDAC = 990201)", Comun_Publico.SqlDatos)
+            Datos.Sql("DELETE FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 990201", Comun_Publico.SqlDatos)
             Version7.Actualiza_Totales_Doc("E", "ALB", "0", "1")
         End Using
     End Sub
