@@ -31,9 +31,14 @@ if [ ${#clases[@]} -eq 0 ]; then
 else
   # One X server for all of them. Each test's end is also written to salida-<class>.txt: Mono may hang as a
   # class's test domain unloads, after its tests have run (its timer thread, aborted in the middle of a
-  # sort), and then the XML results are never written.
-  xvfb-run -a bash -c 'set -o pipefail; for c in "${@:2}"; do
-      timeout 300 mono "$1" Prinerex.Tests.dll -parallel none -verbose -xml "resultados-$c.xml" -class "$c" 2>&1 | tee "salida-$c.txt" | grep -v "\[STARTING\]\|\[FINISHED\]" || echo "test.sh: $c falló o no acabó" >&2
+  # sort), and then the XML results are never written; such a run is stopped 30 seconds after its end.
+  xvfb-run -a bash -c 'for c in "${@:2}"; do
+      timeout 300 mono "$1" Prinerex.Tests.dll -parallel none -verbose -xml "resultados-$c.xml" -class "$c" >"salida-$c.txt" 2>&1 &
+      p=$! s=0
+      while kill -0 $p 2>/dev/null && [ $s -lt 30 ]; do sleep 1; grep -q "  Finished:" "salida-$c.txt" && s=$((s+1)); done
+      pkill -9 -P $p 2>/dev/null
+      wait $p || echo "test.sh: $c falló o no acabó" >&2
+      grep -v "\[STARTING\]\|\[FINISHED\]" "salida-$c.txt"
     done' bash "$runner" "${clases[@]}"
 fi
 python3 - "${clases[@]}" <<'EOF2' || resultado=1
