@@ -397,10 +397,6 @@ Partial Public Class FR_MANT
                 ReDim Preserve LCampos(3)
                 If Cadena(LCampos(2)) = "SUBE" Then
                     LCadena = Replace(Cadena(LCampos(1)), "http://", "") & "/"
-                    ' La carpeta es la del documento: no existe cuando se sube el primero suyo y se crea
-                    Dim LConexion As Integer = InternetConnect(InternetOpen("vb wininet", 1, vbNullString, vbNullString, 0), Mid(LCadena, 1, InStr(LCadena, "/") - 1), 0, "jalmera@braletro.example", "<FTP_PASSWORD>", INTERNET_SERVICE_FTP, &H8000000, 0)
-                    If Not FtpSetCurrentDirectory(LConexion, Mid(LCadena, InStr(LCadena, "/"), Len(LCadena) - InStr(LCadena, "/"))) Then FtpCreateDirectory(LConexion, Mid(LCadena, InStr(LCadena, "/"), Len(LCadena) - InStr(LCadena, "/")))
-                    InternetCloseHandle(LConexion)
                     FtpBraletro.Envia_1_Fichero_ftp(Cadena(LCampos(3)), Mid(LCadena, 1, InStr(LCadena, "/") - 1), "jalmera@braletro.example", "<FTP_PASSWORD>", Mid(LCadena, InStr(LCadena, "/"), Len(LCadena) - InStr(LCadena, "/")), LOk)
                 End If
 

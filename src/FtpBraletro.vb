@@ -217,6 +217,7 @@ SUBE_EXE:
 
         If Abre_Internet(True) Then
             ConectaFtp(Web, Usuario, Password, ok, True)
+            If Not FtpSetCurrentDirectory(hConnection, Dir_Destino) Then FtpCreateDirectory(hConnection, Dir_Destino) 'La carpeta de un documento nuevo aún no existe
             Put_Fic(Fichero, Nombre_Fichero(Fichero), Web, Dir_Destino, FtpError, True, True)
             Desconecta()
         End If

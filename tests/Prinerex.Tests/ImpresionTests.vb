@@ -97,10 +97,7 @@ Public Class ImpresionTests
     ' hold the listing's selection; the text file, the note's lines (view VI_CAC_DAC).
     <Fact>
     Public Sub Exporta_Pdf_Excel_Word_Y_Texto()
-        Using Pantalla As FR_IMPRIMIR = Abre_Pantalla()
-            Pantalla.Abre_Fic.Checked = False
-            Pantalla.Tab1.SelectedTab = Pestaña(Pantalla.Exportar_PDF)
-            Espera(Function() Pantalla.Fic_Exportar.Text <> "")
+        Using Pantalla As FR_IMPRIMIR = Abre_En_Exportar()
             Pantalla.Exportar_PDF.PerformClick()
             Pantalla.Exporta_Xls.PerformClick()
             Pantalla.Exportar_Word.PerformClick()
@@ -196,10 +193,7 @@ Public Class ImpresionTests
         Using New Mensajes_Del_Programa("¿Desea crearla ahora?")
             Try
                 Cfgexp.Start()
-                Using Pantalla As FR_IMPRIMIR = Abre_Pantalla()
-                    Pantalla.Abre_Fic.Checked = False
-                    Pantalla.Tab1.SelectedTab = Pestaña(Pantalla.Exportar_Tab)
-                    Espera(Function() Pantalla.Fic_Exportar.Text <> "")
+                Using Pantalla As FR_IMPRIMIR = Abre_En_Exportar()
                     Pantalla.Exportar_Tab.PerformClick()
                 End Using
                 Dim Lineas() As String = File.ReadAllLines(Path.Combine(Carpeta, "EXPORT", "CAC_010.TXT"))
@@ -228,10 +222,7 @@ Public Class ImpresionTests
         ReDim Comun_Publico.Forms(1)
         Comun_Publico.Forms(1).Panta = New FR_MANT
         Using U As New Mensajes_Del_Programa("¿Desea subir el archivo generado")
-            Using Pantalla As FR_IMPRIMIR = Abre_Pantalla()
-                Pantalla.Abre_Fic.Checked = False
-                Pantalla.Tab1.SelectedTab = Pestaña(Pantalla.Exportar_PDF)
-                Espera(Function() Pantalla.Fic_Exportar.Text <> "")
+            Using Pantalla As FR_IMPRIMIR = Abre_En_Exportar()
                 Pantalla.Exportar_PDF.PerformClick()
             End Using
             Dim Exportado As String = Directory.GetFiles(Path.Combine(Carpeta, "SOFYSDAT", "EMP1", "EXPORT"), "CAC_010_*.PDF").Single()
@@ -300,6 +291,15 @@ Public Class ImpresionTests
         Dim Pantalla As FR_IMPRIMIR = System.Windows.Forms.Application.OpenForms.OfType(Of FR_IMPRIMIR).Single()
         Espera(Function() Pantalla.Listado.Text <> "")
         Assert.Equal(Carpeta & "\BRALETRO-S7\CAC_010.RPT", Pantalla.Listado.Text)
+        Return Pantalla
+    End Function
+
+    ''' <summary>Abre_Pantalla on the tab of the exports, with its file named and not to be opened.</summary>
+    Private Function Abre_En_Exportar() As FR_IMPRIMIR
+        Dim Pantalla As FR_IMPRIMIR = Abre_Pantalla()
+        Pantalla.Abre_Fic.Checked = False
+        Pantalla.Tab1.SelectedTab = Pestaña(Pantalla.Exportar_PDF)
+        Espera(Function() Pantalla.Fic_Exportar.Text <> "")
         Return Pantalla
     End Function
 
