@@ -9174,27 +9174,34 @@ DELIMITER //
 -- The insert triggers of the movements (TR_COB_INS, TR_PAG_INS, FR_INICIO.103.vb) carry each one to its
 -- receipt: an ordinary one is paid (PAG), a merge (UN) changes the amount (IMP), 34 and 35 are expenses
 -- (GAS, SGA S or N), 33 a return (EST D); 31 changes nothing. A receipt with nothing left to pay (FN_FAL, on
--- the values just set: MariaDB assigns from left to right) reads paid (EST X).
+-- the values just set: MariaDB assigns from left to right) in the direction of its own amount (0, or past 0
+-- the way it is paid: a credit's receipt is negative) reads paid (EST X).
+-- Each trigger does nothing while the SQL Server stand-in has it switched off (ALTER TABLE ... DISABLE
+-- TRIGGER, Version7.Triggers): the stand-in names it in @DISPARADORES_APAGADOS around a write to its table.
 CREATE TRIGGER TR_COB_INS AFTER INSERT ON COB FOR EACH ROW
   UPDATE CAR R SET R.PAGCAR = IFNULL(R.PAGCAR, 0) + IF(IFNULL(NEW.OPECOB, '00') IN ('UN', '31', '34', '35'), 0, NEW.IMPCOB),
     R.IMPCAR = IFNULL(R.IMPCAR, 0) + IF(NEW.OPECOB = 'UN', NEW.IMPCOB, 0),
     R.GASCAR = IFNULL(R.GASCAR, 0) + IF(NEW.OPECOB IN ('34', '35'), NEW.IMPCOB, 0),
     R.SGACAR = CASE NEW.OPECOB WHEN '34' THEN 'S' WHEN '35' THEN 'N' ELSE R.SGACAR END,
-    R.ESTCAR = CASE WHEN NEW.OPECOB = '33' THEN 'D' WHEN FN_FAL(R.IMPCAR, R.PAGCAR, R.SGACAR, R.GASCAR) <= 0 THEN 'X' ELSE R.ESTCAR END,
+    R.ESTCAR = CASE WHEN NEW.OPECOB = '33' THEN 'D' WHEN FN_FAL(R.IMPCAR, R.PAGCAR, R.SGACAR, R.GASCAR) * SIGN(IFNULL(R.IMPCAR, 0)) <= 0 THEN 'X' ELSE R.ESTCAR END,
     R.MODCAR = 'S'
-  WHERE R.DOCCAR = NEW.DOCCOB AND R.TIPCAR = NEW.TIPCOB AND R.CDCCAR = NEW.CDCCOB AND R.NRCCAR = NEW.NRCCOB//
+  WHERE R.DOCCAR = NEW.DOCCOB AND R.TIPCAR = NEW.TIPCOB AND R.CDCCAR = NEW.CDCCOB AND R.NRCCAR = NEW.NRCCOB
+    AND FIND_IN_SET('TR_COB_INS', IFNULL(@DISPARADORES_APAGADOS, '')) = 0//
 
 CREATE TRIGGER TR_PAG_INS AFTER INSERT ON PAG FOR EACH ROW
   UPDATE CPR R SET R.PAGCPR = IFNULL(R.PAGCPR, 0) + IF(IFNULL(NEW.OPEPAG, '00') IN ('UN', '31', '34', '35'), 0, NEW.IMPPAG),
     R.IMPCPR = IFNULL(R.IMPCPR, 0) + IF(NEW.OPEPAG = 'UN', NEW.IMPPAG, 0)
-  WHERE R.DOCCPR = NEW.DOCPAG AND R.TIPCPR = NEW.TIPPAG AND R.CDPCPR = NEW.CDPPAG AND R.NRCCPR = NEW.NRCPAG//
+  WHERE R.DOCCPR = NEW.DOCPAG AND R.TIPCPR = NEW.TIPPAG AND R.CDPCPR = NEW.CDPPAG AND R.NRCCPR = NEW.NRCPAG
+    AND FIND_IN_SET('TR_PAG_INS', IFNULL(@DISPARADORES_APAGADOS, '')) = 0//
 
--- A customer's note or ticket saved with a number of its own (M-CAC proposes the last one plus one)
--- moves its counter up to it, the one the routines that number by counter take from (ACU 2, type 1
--- ACU 12: Cambia_Tipo_*, the scale tickets), so that none of them takes its number again.
+-- A customer's note or ticket saved with the very number its counter would hand out next (M-CAC proposes
+-- the last one plus one) moves the counter on to it, the one the routines that number by counter take
+-- from (ACU 2, type 1 ACU 12: Cambia_Tipo_*, the scale tickets), so that none of them takes its number
+-- again. Numbers of other series (a scale's base, a till's) leave it as it is.
 CREATE TRIGGER TR_CAC_INS AFTER INSERT ON CAC FOR EACH ROW
   UPDATE ACU A SET A.NUMACU = NEW.NUMCAC
-  WHERE A.DRNACU = CASE NEW.TIPCAC WHEN '0' THEN 2 WHEN '1' THEN 12 END AND IFNULL(A.NUMACU, 0) < NEW.NUMCAC//
+  WHERE A.DRNACU = CASE NEW.TIPCAC WHEN '0' THEN 2 WHEN '1' THEN 12 END AND IFNULL(A.NUMACU, 0) + 1 = NEW.NUMCAC
+    AND FIND_IN_SET('TR_CAC_INS', IFNULL(@DISPARADORES_APAGADOS, '')) = 0//
 
 -- The spread of an entry over the cost centres (DASC, PA_GENERA_DASC of fr_inicio.75.vb): each line whose
 -- account has centres (MAECCO) gives one line a centre, of its share of the amount, numbered 10, 20...
@@ -9298,12 +9305,14 @@ INSERT INTO BAL (CODBAL, DESBAL, ACTBAL) VALUES ('P1', 'BASCULA DE PESAJE', 'N')
 
 -- Counters (ACU), as the code numbers with them: 1 customer orders (CPC), 2 customer delivery notes and
 -- tickets (CAC), 3 customer invoices (CFC), 4 supplier invoices (CFP), 7 supplier orders (CPP), 8 supplier
--- delivery notes (CAP); ten more, the documents of type 1 (Cambia_Tipo_*, Enlace_Doc).
+-- delivery notes (CAP), 5 warehouse movements (CMO, the scales' MOV tickets); ten more, the documents of
+-- type 1 (Cambia_Tipo_*, Enlace_Doc).
 INSERT INTO ACU (DRNACU, DESACU, NUMACU) VALUES
 (1, 'PEDIDOS DE CLIENTES', 0),
 (2, 'ALBARANES DE CLIENTES', 0),
 (3, 'FACTURAS DE CLIENTES', 0),
 (4, 'FACTURAS DE PROVEEDORES', 0),
+(5, 'MOVIMIENTOS DE ALMACEN', 0),
 (7, 'PEDIDOS DE PROVEEDORES', 0),
 (8, 'ALBARANES DE PROVEEDORES', 0),
 (11, 'PEDIDOS DE CLIENTES TIPO 1', 0),
@@ -9333,6 +9342,10 @@ INSERT INTO ARA (ARTARA, ALMARA, LOTARA, ENTARA, SALARA) VALUES
 ('0001', 1, '', 100, 10), ('0002', 1, '', 80, 5), ('0003', 1, '', 240, 24), ('0004', 1, '', 60, 6), ('0005', 1, '', 20, 2);
 -- The fruit is sold by weight (KOUART K): on TPV-TAC the POS scale weighs it.
 UPDATE ART SET KOUART = 'K' WHERE CODART IN ('0001', '0002');
+-- The article "-", as the demo data makes it (Comun_Publico.34.vb): the scales' lines of a PLU that is no
+-- article, and the movement tickets' lines, go under it.
+INSERT INTO ART (CODART, DESART, LOCART, FAMART, UNMART, UNCART, UNPART, IVAART, LINART, INVART) VALUES
+('-', '', '*NO BORRAR*', 1, 1, 1, 1, '1', 'T', 'N');
 
 INSERT INTO CLI (CODCLI, NOMCLI, RZSCLI, CIFCLI, DIRCLI, POBCLI, CPOCLI, PROCLI, TELCLI, FPACLI, AGECLI, IVACLI, REQCLI, BLQCLI) VALUES
 (1, 'CLIENTE CONTADO', 'CLIENTE CONTADO', '', '', 'VALENCIA', '46001', 'VALENCIA', '', 1, 1, 'S', 'N', 'N'),
