@@ -1263,8 +1263,8 @@ INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES ('POB', 'Mensajes de los 
 -- M-CO1: collections pending confirmation. ACUMULA holds the SQL condition on the receipts (CAR) to
 -- collect; COBROS loads the pending ones into the user's CO1 rows (FUN-HAZ-COBROS), listed in grid CO1;
 -- the user types under the grid what was collected of each (IMPCO1, bank BDECO1, date FECCO1, saved to
--- its CO1 row); CONFIRMAR collects those with an amount (FUN-ACTUCO1PA1: a COB row each, which TR_COB_INS
--- carries to its receipt) and leaves the rows at 0.
+-- its CO1 row); CONFIRMAR saves the row typed (FUN-GRABAR-LIS), collects those with an amount
+-- (FUN-ACTUCO1PA1: a COB row each, which TR_COB_INS carries to its receipt) and leaves the rows at 0.
 INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 ('CO1', 'Cobros pendientes de confirmar', 'USUCO1,CODCO1'),
 ('PA1', 'Pagos pendientes de confirmar', 'USUPA1,CODPA1'),
@@ -1298,7 +1298,7 @@ INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS,
   'Doc.|Tipo|Número|Recibo|Cliente|Vencimiento|Pendiente|Cobrado|Banco|Fecha|Usuario|Línea', '60|50|90|60|80|110|110|100|100|110|0|0', 'USUCO1|''!USUARIO''', 'CODCO1', 'S', 'N');
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, ACCBOT) VALUES
 ('M-CO1', 'COBROS', 1, 800, 15, 160, 35, 'Cargar recibos', 'Carga los recibos pendientes que cumplen la condición', 'S', '(FUN-HAZ-COBROS=@ACUMULA)(FUN-ACTULISTAS=)'),
-('M-CO1', 'CONFIRMAR', 3, 660, 600, 160, 45, 'Confirmar cobros', 'Cobra los recibos cargados (pasan a COB)', 'S', '(FUN-ACTUCO1PA1=E|01)(FUN-ACTULISTAS=)'),
+('M-CO1', 'CONFIRMAR', 3, 660, 600, 160, 45, 'Confirmar cobros', 'Cobra los recibos cargados (pasan a COB)', 'S', '(FUN-GRABAR-LIS=)(FUN-ACTUCO1PA1=E|01)(FUN-ACTULISTAS=)'),
 ('M-CO1', 'HER-SAL', 2, 840, 600, 120, 45, 'Salir', 'Volver', 'S', '');
 
 -- U-MENSAJE: a message of the program (TITULO, MENSAJE), as the warranties of a customer (Garantias_Cdc).
