@@ -364,9 +364,28 @@ Friend Class Ejecutor
         Next
     End Sub
 
-    ' An INSERT / UPDATE / DELETE writes a table with a constraint switched off: its name (srv.db.dbo.t, db..t, t).
-    Private Function Escribe(l As List(Of Tok)) As Boolean
-        If Apagadas.IsEmpty Then Return False
+    ' ALTER TABLE t DISABLE TRIGGER d (or ALL), as in SQL Server for every session until ENABLE TRIGGER:
+    ' "base.t.d", d as MariaDB names it. MariaDB can't switch one off, so the statements that write t name
+    ' its triggers in @DISPARADORES_APAGADOS, which the triggers of db/empresa.sql read to do nothing (Escribe).
+    Private Shared ReadOnly Disparadores As New Concurrent.ConcurrentDictionary(Of String, String)
+
+    Sub Dispara(tabla As String, nombre As String, activar As Boolean)
+        Dim Nombres = Escalar("SELECT GROUP_CONCAT(TRIGGER_NAME) FROM information_schema.TRIGGERS WHERE TRIGGER_SCHEMA = DATABASE() AND EVENT_OBJECT_TABLE = " &
+                              Literal(tabla) & If(nombre = "", "", " AND TRIGGER_NAME = " & Literal(nombre)))
+        For Each d In Convert.ToString(Nombres).Split(","c).Where(Function(x) x <> "")
+            Dim Clave = (Base & "." & tabla & "." & d).ToLowerInvariant()
+            If activar Then Disparadores.TryRemove(Clave, Nothing) Else Disparadores(Clave) = d
+        Next
+    End Sub
+
+    ' The triggers switched off whose "base.t.d" starts with prefijo, by name ("a,b").
+    Function Apagados(prefijo As String) As String
+        Return String.Join(",", Disparadores.Where(Function(k) k.Key.StartsWith(prefijo.ToLowerInvariant())).Select(Function(k) k.Value))
+    End Function
+
+    ' An INSERT / UPDATE / DELETE (cmdTds) of a table (srv.db.dbo.t, db..t, t): with MariaDB's checks off when
+    ' a constraint of it is switched off, and with its triggers switched off named in @DISPARADORES_APAGADOS.
+    Private Function Escribe(l As List(Of Tok), cmdTds As Integer) As Long
         Dim i = If(l.Count > 2 AndAlso l(1).Es("INTO", "FROM"), 2, 1)
         Dim Partes As New List(Of String)
         Do
@@ -381,8 +400,14 @@ Friend Class Ejecutor
         Loop
         Dim n = Partes.Count
         Dim Bd = If(n >= 3, Partes(n - 3), If(n = 2 AndAlso Not Partes(0).Equals("dbo", StringComparison.OrdinalIgnoreCase), Partes(0), Base))
-        Dim Tabla = ("|" & Bd & "." & Partes(n - 1)).ToLowerInvariant()
-        Return Apagadas.Keys.Any(Function(k) k.EndsWith(Tabla))
+        Dim Tabla = (Bd & "." & Partes(n - 1)).ToLowerInvariant()
+        Dim Triggers = Apagados(Tabla & ".")
+        If Triggers <> "" Then Ejecuta("SET @DISPARADORES_APAGADOS = " & Literal(Triggers), 0, False)
+        Try
+            Return SinComprobacion(l, cmdTds, Apagadas.Keys.Any(Function(k) k.EndsWith("|" & Tabla)))
+        Finally
+            If Triggers <> "" Then Ejecuta("SET @DISPARADORES_APAGADOS = NULL", 0, False)
+        End Try
     End Function
 
     ' The statement, with MariaDB's checks of constraints and foreign keys off when sin.
@@ -575,11 +600,11 @@ Friend Class Ejecutor
             Case "SELECT"
                 Seleccion(l)
             Case "INSERT"
-                Filas = SinComprobacion(l, Respuesta.CMD_INSERT, Escribe(l))
+                Filas = Escribe(l, Respuesta.CMD_INSERT)
             Case "UPDATE"
-                Filas = SinComprobacion(l, Respuesta.CMD_UPDATE, Escribe(l))
+                Filas = Escribe(l, Respuesta.CMD_UPDATE)
             Case "DELETE"
-                Filas = SinComprobacion(l, Respuesta.CMD_DELETE, Escribe(l))
+                Filas = Escribe(l, Respuesta.CMD_DELETE)
             Case "CREATE", "ALTER", "DROP", "TRUNCATE"
                 If l.Count > 1 AndAlso l(1).Es("DEFAULT", "RULE") Then
                     R.FinSentencia(0, 0, False)         ' bound defaults and rules: accepted, no effect here

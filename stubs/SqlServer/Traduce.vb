@@ -453,11 +453,12 @@ Friend Class Traductor
                     Case "OBJECT_NAME"
                         Cambia(l, i, c, Une("(SELECT MIN(O_NAME) FROM (" & Objetos("DATABASE()", "O_") & ") O_ WHERE O_ID =", a(0), ")"))
                     Case "OBJECTPROPERTY"
-                        ' MariaDB triggers can't be disabled; other properties are unknown (NULL), as SQL Server
-                        ' answers for a property that does not apply
+                        ' A trigger is disabled while the stand-in keeps it switched off (Ejecutor.Dispara); other
+                        ' properties are unknown (NULL), as SQL Server answers for a property that does not apply
                         Dim Prop = If(a.Count > 1 AndAlso a(1).Count = 1, a(1)(0).Texto.ToUpperInvariant(), "")
                         If Prop = "EXECISTRIGGERDISABLED" Then
-                            Cambia(l, i, c, Une("(SELECT MIN(0) FROM (" & Objetos("DATABASE()", "O_") & ") O_ WHERE O_XTYPE = 'TR' AND O_ID =", a(0), ")"))
+                            Cambia(l, i, c, Une("(SELECT MIN(IF(FIND_IN_SET(O_NAME, " & Ejecutor.Literal(S.Apagados(S.Base & ".")) & "), 1, 0)) FROM (" &
+                                                Objetos("DATABASE()", "O_") & ") O_ WHERE O_XTYPE = 'TR' AND O_ID =", a(0), ")"))
                         ElseIf Prop = "ISUSERTABLE" Then
                             Cambia(l, i, c, Une("(SELECT MIN(IF(O_XTYPE = 'U',1,0)) FROM (" & Objetos("DATABASE()", "O_") & ") O_ WHERE O_ID =", a(0), ")"))
                         Else
@@ -1102,19 +1103,17 @@ Friend Class Traductor
         Dim Accion = PosTabla + 1
         If Accion >= l.Count Then Return
         If l(Accion).Es("ENABLE", "DISABLE", "CHECK", "NOCHECK") AndAlso Accion + 2 < l.Count Then
-            ' MariaDB can't switch a trigger off: here triggers are always on, so switching on one that exists
-            ' is done, and switching one off can't be. A constraint is switched off as Ejecutor.Comprueba says
-            If l(Accion).Es("DISABLE") Then
-                Throw New ErrorSql(50000, "Este servidor no puede desactivar desencadenadores (MariaDB no lo admite).")
-            End If
+            ' MariaDB can't switch a trigger or a constraint off: the stand-in keeps them switched off, as
+            ' Ejecutor.Dispara and Ejecutor.Comprueba say
             Dim Nombre = l(Accion + 2).Texto
             Dim Todos = l(Accion + 2).Es("ALL")
-            If l(Accion).Es("ENABLE") AndAlso Not S.ExisteDisparador(Tabla, If(Todos, "", Nombre)) AndAlso Not Todos Then
+            If l(Accion).Es("ENABLE", "DISABLE") AndAlso Not S.ExisteDisparador(Tabla, If(Todos, "", Nombre)) AndAlso Not Todos Then
                 Throw New ErrorSql(1088, "No se encuentra el objeto """ & Nombre & """ porque no existe o no tiene permisos.")
             ElseIf l(Accion).Es("CHECK", "NOCHECK") AndAlso Not Todos AndAlso S.ClaseRestriccion(Tabla, Nombre) = "" Then
                 Throw New ErrorSql(4917, "La restricción '" & Nombre & "' no existe.")
             End If
             If l(Accion).Es("CHECK", "NOCHECK") Then S.Comprueba(Tabla, If(Todos, "", Nombre), l(Accion).Es("CHECK"))
+            If l(Accion).Es("ENABLE", "DISABLE") Then S.Dispara(Tabla, If(Todos, "", Nombre), l(Accion).Es("ENABLE"))
             Cambia(l, 0, l.Count - 1, Une("DO 0"))
             Return
         End If

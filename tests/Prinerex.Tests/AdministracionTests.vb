@@ -294,6 +294,8 @@ Public Class AdministracionTests
         If Environment.GetEnvironmentVariable("PRINEREX_FTP") Is Nothing Then Environment.SetEnvironmentVariable("PRINEREX_FTP", "127.0.0.1:2121")
         Dim Ftp As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_FTP_DIR"), "/var/tmp/prinerex-ftp"), "raiz")
         Dim Configcli As String = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433|CONFIGCLI|sa|clave", "")
+        Dim Config As String = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433|CONFIG|sa|clave", "")
+        Dim Sello As Object = Comun_Publico.Sel_Valores(Config, "SELECT DEFTXT FROM TXT WHERE FRMTXT = 'U-ACERCADE' AND NOMTXT = 'MODCONFIG'").Tables(0).Rows(0)(0)
         Directory.CreateDirectory(Carpeta & "/COMPARTIDO/ZACT7")
         File.WriteAllText(Carpeta & "/COMPARTIDO/ZACT7/ZENVAVIK.EXE", "nueva")
         Dim Descargas As String = "C:/SOFYSDAT/ZACT7", Anterior As String = "C:/SOFYSDAT/ZACT7." & Format(Date.Today, "yyMMdd")
@@ -338,6 +340,10 @@ Public Class AdministracionTests
         Finally
             Comun_Publico.Avisa_Error = False
             Comun_Publico.Sql_Valores(Configcli, "DELETE FROM FICH WHERE NOMFICH = 'ZENVAVIK.EXE'")
+            Comun_Publico.Sql_Valores(Config, "UPDATE TXT SET DEFTXT = @P1 WHERE FRMTXT = 'U-ACERCADE' AND NOMTXT = 'MODCONFIG'", Sello)
+            For Each Fichero In Directory.GetFiles(Ftp & "/descargas").Where(Function(I) File.GetLastWriteTime(I) >= Desde)
+                File.Delete(Fichero)
+            Next
             For Each Vieja In {"C:/SOFYSDAT/zact7", Descargas, Anterior, "C:/SOFYSDAT/ZACT7.ANT"}
                 If File.Exists(Vieja) Then File.Delete(Vieja) Else If Directory.Exists(Vieja) Then Directory.Delete(Vieja, True)
             Next
@@ -406,12 +412,15 @@ Public Class AdministracionTests
     ' SQL Server stand-in, this same server): two companies restored from the empty one and logged into (their
     ' foreign keys made, with lines of DAC pointing to articles), ART changed in the first reaches the second,
     ' changed there it comes back, the table identical each time, and the database check that ends the copy
-    ' back says nothing.
+    ' back says nothing. The receipts (CAR) and their collections (COB) go with it: the collections' trigger,
+    ' switched off for the copy, doesn't pay the receipts again on either side, and works again after it.
     <Fact>
     Public Sub Trasvase_De_Una_Tabla_A_Otra_Base_Y_De_Vuelta()
         Dim Servidor As String = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433||sa|clave", "")
         Dim Ok As Boolean
         Dim Tabla = Function(Base As String) Comun_Publico.Sel_Valores(Servidor, "SELECT * FROM " & Base & "..ART ORDER BY CODART").Tables(0).Rows.Cast(Of DataRow).Select(Function(F) String.Join("|", F.ItemArray)).ToArray()
+        Dim Recibos = Function(Base As String) String.Join(";", Comun_Publico.Sel_Valores(Servidor, "SELECT CDCCAR, PAGCAR, ESTCAR FROM " & Base & "..CAR ORDER BY CDCCAR").Tables(0).Rows.Cast(Of DataRow).Select(Function(F) F(0) & "|" & Format(F(1), "0.##") & "|" & F(2)))
+        Dim Cobro = Sub(Base As String, Recibo As Integer, Importe As Integer) Comun_Publico.Sql_Valores(Servidor, "INSERT INTO " & Base & "..COB (DOCCOB, TIPCOB, CDCCOB, NRCCOB, OPECOB, IMPCOB) VALUES ('FAC', '0', @P1, 1, '01', @P2)", Recibo, Importe)
         Try
             For Each Base In {"TRASDESTINO", "TRASORIGEN"}
                 Assert.True(Comun_Publico.Sql_Valores(Servidor, "RESTORE DATABASE " & Base & " FROM DISK = @P1 WITH REPLACE", Path.Combine(ScreensTests.Raiz(), "install", "VACIASQL.bak")))
@@ -424,13 +433,21 @@ Public Class AdministracionTests
                 Comun_Publico.Get_Par(True)
                 Comun_Publico.Avisa_Error = True
                 Comun_Publico.Sql_Valores(Servidor, "UPDATE TRASORIGEN..ART SET DESART = 'DE IDA' WHERE CODART = '0003'")
-                F.Procesa_Funcion("(FUN-TRASLOCDES=SQLSERVER|127.0.0.1,1433|TRASDESTINO|sa|clave|ART)")
+                Comun_Publico.Sql_Valores(Servidor, "INSERT INTO TRASORIGEN..CAR (DOCCAR, TIPCAR, CDCCAR, NRCCAR, IMPCAR, ESTCAR) VALUES ('FAC', '0', 1, 1, 100, 'P'), ('FAC', '0', 2, 1, 50, 'P')")
+                Cobro("TRASORIGEN", 1, 30)
+                Cobro("TRASORIGEN", 2, 50)
+                F.Procesa_Funcion("(FUN-TRASLOCDES=SQLSERVER|127.0.0.1,1433|TRASDESTINO|sa|clave|ART,CAR,COB)")
                 Assert.Equal(Tabla("TRASORIGEN"), Tabla("TRASDESTINO"))
+                Assert.Equal("1|30|P;2|50|X", Recibos("TRASDESTINO"))
                 Comun_Publico.Sql_Valores(Servidor, "UPDATE TRASDESTINO..ART SET DESART = 'DE VUELTA' WHERE CODART = '0003'")
-                F.Procesa_Funcion("(FUN-TRASDESLOC=SQLSERVER|127.0.0.1,1433|TRASDESTINO|sa|clave|ART)")
+                Cobro("TRASDESTINO", 1, 10)
+                F.Procesa_Funcion("(FUN-TRASDESLOC=SQLSERVER|127.0.0.1,1433|TRASDESTINO|sa|clave|ART,CAR,COB)")
             End Using
             Assert.Contains(Tabla("TRASORIGEN"), Function(Fila) Fila.StartsWith("0003|DE VUELTA"))
             Assert.Equal(Tabla("TRASDESTINO"), Tabla("TRASORIGEN"))
+            Assert.Equal("1|40|P;2|50|X", Recibos("TRASORIGEN"))
+            Cobro("TRASORIGEN", 1, 60)
+            Assert.Equal("1|100|X;2|50|X", Recibos("TRASORIGEN"))
             Assert.Empty(Mensajes.Textos)
         Finally
             Comun_Publico.Avisa_Error = False

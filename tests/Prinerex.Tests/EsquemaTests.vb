@@ -24,7 +24,7 @@ Public Class EsquemaTests
 
     ' Comprobacion (types, indexes, defaults, constraints, pending quantities) and the upgrade from
     ' 7.1163 (the columns of its two steps and all the views of Version8.Views) run to their end with
-    ' no SQL error and no message box; the constraints that Main looks for are there.
+    ' no SQL error and no message box; the constraints that Main looks for are there. ESQUEMA goes at the end.
     <Fact>
     Public Sub Comprobacion_Y_Actualizacion_Desde_7_1163_Acaban_Sin_Errores()
         Carga_Base("ESQUEMA")
@@ -59,6 +59,7 @@ Public Class EsquemaTests
             "'VI_CFC_DFC', 'VI_CRP_DRP', 'VI_CPP_DPP', 'VI_CAP_DAP', 'VI_CFP_DFP', 'VI_CES_DES', 'VI_CPAR_DPAR', 'VI_CHO_DHO', 'VI_CAR_COB', " &
             "'VI_CPR_PAG', 'VI_CAS_DAS')").Tables(0).Rows(0)(0))
         Assert.NotEqual(Of Object)(1, Datos.Sel("SELECT ISNULL(OBJECT_ID('CAC_RESTRICCIONES','C'),1)").Tables(0).Rows(0)(0))
+        Comun_Publico.Sql_Valores(Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433||sa|clave", ""), "DROP DATABASE ESQUEMA")
     End Sub
 
 End Class
