@@ -324,7 +324,8 @@ Partial Public Class FR_MANT
         Else
             If Not Nada(Grid_Tab(Tabx)) Then
                 Texto("LISCTR_" & Grid(Gi(Grid_Tab(Tabx))).Nombre).Focus()
-                If Grid(Gi(Grid_Tab(Tabx))).CurrentRowIndex > -1 Then
+                ' Con Mono una rejilla vacía tiene CurrentRowIndex 0: no se selecciona nada en ella.
+                If Grid(Gi(Grid_Tab(Tabx))).CurrentRowIndex > -1 AndAlso GridDs(Gi(Grid_Tab(Tabx))).Tables(0).Rows.Count > 0 Then
                     Grid(Gi(Grid_Tab(Tabx))).Select(Grid(Gi(Grid_Tab(Tabx))).CurrentRowIndex)
                 End If
             End If

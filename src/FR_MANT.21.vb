@@ -123,11 +123,17 @@ Partial Public Class FR_MANT
 
             ' The new row is always appended last. Cancela_Detalle relies on this when it removes
             ' the last row.
+            ' Con Mono, una rejilla enlazada a una tabla vacía se queda en la fila 0 tras añadirle la
+            ' primera: esa se añade con la rejilla desenlazada y, enlazada de nuevo como en Actualiza_Grid,
+            ' ya es la actual.
+            Dim Primera As Boolean = GridDs(GridNum).Tables(0).Rows.Count = 0
+            If Primera Then Grid(GridNum).SetDataBinding(Nothing, Nothing)
             GridDs(GridNum).Tables(0).Rows.Add(GridDs(GridNum).Tables(0).NewRow)
             Version7.QuitarNulos(GridDs(GridNum).Tables(0).Rows(GridDs(GridNum).Tables(0).Rows.Count - 1), True, False, "")
+            If Primera Then Grid(GridNum).SetDataBinding(GridDs(GridNum), "Table")
 
             Grid(GridNum).Refresh()
-            Grid(GridNum).CurrentRowIndex = GridDs(GridNum).Tables(0).Rows.Count - 1
+            If Not Primera Then Grid(GridNum).CurrentRowIndex = GridDs(GridNum).Tables(0).Rows.Count - 1
             Activa_Primer_Campo_Grid(GridNum)
             AccNOut = Grid(GridNum).Aan
             If AccNOut <> "" Then
@@ -379,20 +385,17 @@ Partial Public Class FR_MANT
             Grid_Insert(GridNum) = False
             Nueva_Linea = False
             If GridDs(GridNum).Tables(0).Rows.Count > 0 Then
+                ' Con Mono la rejilla falla si la fila que se quita es la actual: antes se pasa a la anterior,
+                ' y sin filas no se elige ninguna.
+                If GridDs(GridNum).Tables(0).Rows.Count > 1 Then Grid(GridNum).CurrentRowIndex = GridDs(GridNum).Tables(0).Rows.Count - 2
                 GridDs(GridNum).Tables(0).Rows.RemoveAt(GridDs(GridNum).Tables(0).Rows.Count - 1)
                 Grid(GridNum).Refresh()
-                ' After removing the only row this becomes -1.
-                Grid(GridNum).CurrentRowIndex = GridDs(GridNum).Tables(0).Rows.Count - 1
+                If GridDs(GridNum).Tables(0).Rows.Count > 0 Then Grid(GridNum).CurrentRowIndex = GridDs(GridNum).Tables(0).Rows.Count - 1
             End If
             If NlineasViejo > 1 Then
                 If Wopcion <> "NO-EDITA" Then Edita_linea(GridNum)
                 Texto("LISCTR_" & Grid(GridNum).Nombre).Focus()
-                ' Con Mono, una rejilla que se quedó editando al añadirle filas falla al seleccionar
-                ' tras quitar la última; como en Grid_CurrentCellChanged, se sigue sin seleccionar.
-                Try
-                    If Grid(GridNum).CurrentRowIndex <> -1 Then Grid(GridNum).Select(Grid(GridNum).CurrentRowIndex)
-                Catch ex As IndexOutOfRangeException
-                End Try
+                If Grid(GridNum).CurrentRowIndex <> -1 Then Grid(GridNum).Select(Grid(GridNum).CurrentRowIndex)
             Else
                 Campos_Grid_Disable(GridNum, False, False)
                 Vacia_linea(GridNum)
