@@ -594,6 +594,7 @@ OtroFicheros:
                                 Cab_Tic("DOCCAC") = "TIC"
                                 Cab_Tic("TIPCAC") = "0"
                                 Cab_Tic("NUMCAC") = Num_Nuevo
+                                Cab_Tic("ESTCAC") = "P"
                                 Cab_Tic("EMPCAC") = Empleado_Epelsa_All_Tickets(Linea, Fil("CAJBAL"))
                                 Cab_Tic("CLICAC") = Cliente_Epelsa_All_Tickets(Linea)
 
@@ -693,7 +694,7 @@ OtroFicheros:
 
                                 If Mid(Linea, 21, 1) = "1" Then
                                     Lin("KOUDMO") = "K"
-                                    Lin("PESDMO") = Mid(Linea, 22, 9) / 100
+                                    Lin("PESDMO") = Mid(Linea, 22, 9) / 1000
                                 Else
                                     Lin("KOUDMO") = "U"
                                     Lin("CANDMO") = Mid(Linea, 22, 9)

@@ -30,10 +30,13 @@ Public Class TpvTests
     ' A ticket of apples weighed on the scale (1,5 kg at 2,10) and a bottle of water (1 at 0,65): the
     ' first line opens the ticket, each line goes to DAC and the total to CAC; an unknown code typed
     ' is refused with the line check's message; Cobrar writes the collection and leaves the TPV empty.
+    ' Family 1 starts with the article "-" (the scales'), the apples come second. The ticket goes at
+    ' the end and the counter it took from (ACU 2) back to where it was.
     <Fact>
     Public Sub Venta_Tactil_Con_Un_Articulo_Pesado()
         Dim Ticket As String = ""
         Using Mensajes As New Mensajes_Del_Programa, F As FR_MANT = ScreensTests.Abre("TPV-TAC")
+            Dim Contador As Object = Comun_Publico.Sel_Valores("", "SELECT NUMACU FROM ACU WHERE DRNACU = 2").Tables(0).Rows(0)(0)
             Try
                 File.Copy(Path.Combine(ScreensTests.Raiz(), "install", "BpcBot01.png"), Path.Combine(Comun_Publico.WsofysPath, "BpcBot01.png"), True)
                 Environment.SetEnvironmentVariable("PRINEREX_POS_DISPOSITIVOS", "DIBAL SCALE")
@@ -47,7 +50,7 @@ Public Class TpvTests
 
                 Toca(F, "FAM01")
                 Assert.False(F.Controls.Find("ART00000020101", True).OfType(Of PictureBox).First().Visible)
-                Toca(F, "ART00000010101")
+                Toca(F, "ART00000010102")
                 Toca(F, "FAM02")
                 Toca(F, "ART00000020101")
                 Ticket = F.TextoText("NUMCAC")
@@ -70,6 +73,7 @@ Public Class TpvTests
                 For Each Tabla In {"DAC WHERE DOCDAC = 'TIC' AND CDCDAC", "CAC WHERE DOCCAC = 'TIC' AND NUMCAC", "COB WHERE DOCCOB = 'TIC' AND CDCCOB"}
                     Comun_Publico.Sql_Valores("", "DELETE FROM " & Tabla & " = @P1", Comun_Publico.Valor(Ticket))
                 Next
+                Comun_Publico.Sql_Valores("", "UPDATE ACU SET NUMACU = @P1 WHERE DRNACU = 2", Contador)
             End Try
         End Using
     End Sub
