@@ -9,7 +9,7 @@
 #            "FTP_PASSWORD", a local user of this machine made for it (shell /bin/sh: vsftpd's PAM wants
 #            one listed in /etc/shells), chrooted in $PRINEREX_FTP_DIR/raiz, writing in its folders.
 #  Folders   raiz/html/ficheros/zclientes (the transfer steps' remote folder) and raiz/datos; the update
-#            server's (below), with raiz/varios/servact7.bat.
+#            server's (below), with raiz/varios/servact7.bat and the shipped company's raiz/jalmera/archivos/EMP1.
 #  Exported  PRINEREX_FTP=127.0.0.1:<port> (read by stubs/WinInet) and PRINEREX_FTP_DIR.
 # Each step is skipped when it is already done or already running. Needs root.
 
@@ -29,14 +29,15 @@ prinerex_ftp() {
   chown root:root "$datos/raiz"
   chown -R "$usuario" "$datos/raiz/html" "$datos/raiz/datos"
   # The account of the program's own FTP server (FtpBraletro.vb: updates in /wsofys-7 and /varios, the
-  # report of each update in /descargas, a company's data in /datos), with the password the code gives.
+  # report of each update in /descargas, a company's data in /datos, the documents a company exports in
+  # /jalmera/archivos/<company>: FUN-CARPETAFTP), with the password the code gives.
   id jalmera@braletro.example >/dev/null 2>&1 || useradd --badname -M -d "$datos/raiz" -s /bin/sh jalmera@braletro.example
   usermod -d "$datos/raiz" jalmera@braletro.example   # vsftpd enters the home before local_root: this run's
   echo "jalmera@braletro.example:<FTP_PASSWORD>" | chpasswd
-  mkdir -p "$datos/raiz/wsofys-7" "$datos/raiz/varios" "$datos/raiz/descargas"
+  mkdir -p "$datos/raiz/wsofys-7" "$datos/raiz/varios" "$datos/raiz/descargas" "$datos/raiz/jalmera/archivos/EMP1"
   # The batch every update fetches from /varios, which no publish here uploads: a placeholder (install/).
   cp -n "$(dirname "${BASH_SOURCE[0]}")/../install/servact7.bat" "$datos/raiz/varios/"
-  chown -R jalmera@braletro.example "$datos/raiz/datos" "$datos/raiz/wsofys-7" "$datos/raiz/varios" "$datos/raiz/descargas"
+  chown -R jalmera@braletro.example "$datos/raiz/datos" "$datos/raiz/wsofys-7" "$datos/raiz/varios" "$datos/raiz/descargas" "$datos/raiz/jalmera"
 
   if ! (exec 3<>/dev/tcp/127.0.0.1/"$puerto") 2>/dev/null; then
     cat >"$datos/vsftpd.conf" <<EOF

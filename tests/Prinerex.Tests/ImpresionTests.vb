@@ -51,6 +51,9 @@ Public Class ImpresionTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Mensajes.Dispose()
+        ' Note 1 as shipped: not printed and not being edited.
+        Comun_Publico.Sql_Valores("", "UPDATE CAC SET IMSONCAC = @P1, IMFECCAC = NULL, IMUSUCAC = NULL, IMHORCAC = NULL WHERE DOCCAC = @P2 AND TIPCAC = @P3 AND NUMCAC = @P4", "N", "ALB", "0", 1)
+        Comun_Publico.Sql_Valores("", "DELETE FROM BLQ WHERE NUMBLQ = @P1", 1)
     End Sub
 
     ' HER-IM1: the delivery note's card goes to the printer, and the note is marked printed.
@@ -208,26 +211,28 @@ Public Class ImpresionTests
     End Sub
 
     ' With EXPORTDIR "ftp" the exported PDF goes, answered Yes, to the note's folder of the company on
-    ' the FTP server (FUN-CARPETAFTP): the server of scripts/ftp.sh, where the folder of a new note is made.
+    ' the FTP server (FUN-CARPETAFTP): the server of scripts/ftp.sh, with the company's folder, where the
+    ' folder of a new note is made (and removed after, for the next run).
     <Fact>
     Public Sub Exportacion_Se_Sube_A_La_Carpeta_Ftp()
         If Environment.GetEnvironmentVariable("PRINEREX_FTP") Is Nothing Then Environment.SetEnvironmentVariable("PRINEREX_FTP", "127.0.0.1:2121")
-        Dim Ftp As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_FTP_DIR"), "/var/tmp/prinerex-ftp"), "raiz", "jalmera")
-        Directory.CreateDirectory(Path.Combine(Ftp, "archivos", "EMP1"))
-        If Directory.Exists(Path.Combine(Ftp, "archivos", "EMP1", "DOCE-ALB01")) Then Directory.Delete(Path.Combine(Ftp, "archivos", "EMP1", "DOCE-ALB01"), True)
-        Diagnostics.Process.Start("chown", "-R jalmera@braletro.example """ & Ftp & """").WaitForExit()
+        Dim Ftp As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_FTP_DIR"), "/var/tmp/prinerex-ftp"), "raiz", "jalmera", "archivos", "EMP1", "DOCE-ALB01")
         Parametros("EXPORTDIR", "ftp")
         Mensajes.Dispose()
         Comun_Publico.Glo_Catalogo = "EMP1"
         ReDim Comun_Publico.Forms(1)
         Comun_Publico.Forms(1).Panta = New FR_MANT
         Using U As New Mensajes_Del_Programa("¿Desea subir el archivo generado")
-            Using Pantalla As FR_IMPRIMIR = Abre_En_Exportar()
-                Pantalla.Exportar_PDF.PerformClick()
-            End Using
-            Dim Exportado As String = Directory.GetFiles(Path.Combine(Carpeta, "SOFYSDAT", "EMP1", "EXPORT"), "CAC_010_*.PDF").Single()
-            Assert.Equal(File.ReadAllBytes(Exportado), File.ReadAllBytes(Path.Combine(Ftp, "archivos", "EMP1", "DOCE-ALB01", Path.GetFileName(Exportado))))
-            Assert.DoesNotContain(U.Textos, Function(M) M.Contains("Err"))
+            Try
+                Using Pantalla As FR_IMPRIMIR = Abre_En_Exportar()
+                    Pantalla.Exportar_PDF.PerformClick()
+                End Using
+                Dim Exportado As String = Directory.GetFiles(Path.Combine(Carpeta, "SOFYSDAT", "EMP1", "EXPORT"), "CAC_010_*.PDF").Single()
+                Assert.Equal(File.ReadAllBytes(Exportado), File.ReadAllBytes(Path.Combine(Ftp, Path.GetFileName(Exportado))))
+                Assert.DoesNotContain(U.Textos, Function(M) M.Contains("Err"))
+            Finally
+                If Directory.Exists(Ftp) Then Directory.Delete(Ftp, True)
+            End Try
         End Using
     End Sub
 

@@ -32,8 +32,10 @@ Public Class PantallasTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Reloj.Dispose()
-        ' The families of the SQL console's test go, for the other classes' tests.
+        ' The families of the SQL console's test go, for the other classes' tests, and so does its DELETE's
+        ' entry in the control log (CTR).
         If Comun_Publico.SqlServer Then Datos.Sql("DELETE FROM FAM WHERE CODFAM > 97", "", False, True)
+        If Comun_Publico.SqlServer Then Datos.Sql("DELETE FROM CTR WHERE TXTCTR = 'SQL: DELETE FROM FAM WHERE CODFAM = 99'", "", False, True)
     End Sub
 
     Private Shared Function Paso(F As Object, Nombre As String, ParamArray Argumentos() As Object) As Object
@@ -172,7 +174,7 @@ Public Class PantallasTests
                 Assert.Equal("Referencia", F.Controls.Find("LBLL_CODART", True).Single().Text)
             End Using
         Finally
-            Datos.Sql("UPDATE LBL SET TXTLBL = 'Código' WHERE FRMLBL = 'M-ART' AND NOMLBL = 'L_CODART'", Comun_Publico.Config_ConnSql, False, True)
+            Datos.Sql("UPDATE LBL SET TXTLBL = 'Código', VISLBL = '', FNOLBL = '', FTALBL = 0, FTILBL = '', COLLBL = '', COFLBL = '' WHERE FRMLBL = 'M-ART' AND NOMLBL = 'L_CODART'", Comun_Publico.Config_ConnSql, False, True)
             Datos.Sql("DELETE FROM CFGPRE WHERE CLACFGPRE LIKE 'LBL.M-ART.%'", "", False, True)
             Comun_Publico.DiseñoFrm.Close()
             Comun_Publico.Glo_Diseño = False
@@ -192,10 +194,18 @@ Public Class PantallasTests
             F.Procesa_Acciones(F.Boton("COPIARPANT").Acc)
         End Using
         Dim Campos = Function(P As FR_MANT) String.Join(",", CType(GetType(FR_MANT).GetField("MTxt", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(P), MiTextbox()).Where(Function(T) T IsNot Nothing).Select(Function(T) T.Nombre))
-        Using Copia As FR_MANT = ScreensTests.Abre("M-ARTCOPIA"), Original As FR_MANT = ScreensTests.Abre("M-ART")
-            Assert.Contains("CODART", Campos(Original))
-            Assert.Equal(Campos(Original), Campos(Copia))
-        End Using
+        Try
+            Using Copia As FR_MANT = ScreensTests.Abre("M-ARTCOPIA"), Original As FR_MANT = ScreensTests.Abre("M-ART")
+                Assert.Contains("CODART", Campos(Original))
+                Assert.Equal(Campos(Original), Campos(Copia))
+            End Using
+        Finally
+            ' The copy goes from the screens' tables, for the next run's copy.
+            Datos.Sql("DELETE FROM FRM WHERE NOMFRM = 'M-ARTCOPIA'", Comun_Publico.Config_ConnSql, False, True)
+            For Each Tabla In {"LBL", "LIS", "TXT", "BOT", "CUA", "GRA", "DIV", "CSS"}
+                Datos.Sql("DELETE FROM " & Tabla & " WHERE FRM" & Tabla & " = 'M-ARTCOPIA'", Comun_Publico.Config_ConnSql, False, True)
+            Next
+        End Try
     End Sub
 
     ' The SQL console from the technician's console (its ISQL button): a SELECT fills the grid; a DELETE
