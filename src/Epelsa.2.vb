@@ -705,6 +705,7 @@ llega:
                                     rowTot("NUMCAC") = rowTot("NUMCAC") + 1
                                     Vez = rowTot("NUMCAC")
                                 Loop
+                                rowTot("ESTCAC") = "P"
                                 rowTot("EMPCAC") = Empleado_Epelsa(Cab_Tick, rowser("CAJBAL"))
                                 rowTot("CLICAC") = Cliente_Epelsa(Cab_Tick)
                                 If rowTot("CLICAC") = 0 Then
