@@ -760,8 +760,7 @@ llega:
                                 Graba("DAC", RowDacMov, "A", "")
                                 Datos.Sql("UPDATE CAC SET ESTCAC = 'X' WHERE DOCCAC = '" & rowTot("DOCCAC") & "' AND TIPCAC = '" & rowTot("TIPCAC") & "' AND NUMCAC = " & rowTot("NUMCAC"))
 
-                                For Lin = 1 To Cab_Tick.nLines
-                                    Lin_Tick = Cab_Tick.Lines(Lin)
+                                For Lin = 0 To Cab_Tick.nLines - 1
                                     Rowmed = New_row("DMO")
                                     Rowmed("DOCDMO") = Rowdac("DOCCMO")
                                     Rowmed("TIPDMO") = Rowdac("TIPCMO")
@@ -792,9 +791,9 @@ llega:
                                     Rowmed("ADEDMO") = numera(4)
                                     Rowmed("ESTDMO") = "X"
                                     Rowmed("UPCDMO") = Ds_Art.Tables(0).Rows(0)("UPCART")
-                                    If Lin_Tick(Lin).Weighted = 0 Then
+                                    If Lin_Tick(Lin).Weighted = 1 Then
                                         Rowmed("KOUDMO") = "K"
-                                        Rowmed("PESDMO") = Lin_Tick(Lin).Item_Pes / (10 ^ rowser("DECBAL"))
+                                        Rowmed("PESDMO") = Lin_Tick(Lin).Item_Pes / (10 * (10 ^ rowser("DECBAL")))
                                     Else
                                         Rowmed("KOUDMO") = "U"
                                         Rowmed("CANDMO") = Lin_Tick(Lin).Item_Pes

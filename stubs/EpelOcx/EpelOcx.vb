@@ -355,8 +355,6 @@ Namespace Global.EpelOcx
         Dim P2 As Integer
         Dim Task As String
         Dim tipoPago As String
-        ''' <summary>The ticket's lines by number, as the movement tickets read them (Epelsa.2.vb); Nothing until sized.</summary>
-        Dim Lines() As Object
     End Structure
 End Namespace
 
