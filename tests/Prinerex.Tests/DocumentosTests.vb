@@ -34,16 +34,24 @@ Public Class DocumentosTests
         Deshacer.Add(Borrar)
     End Sub
 
-    ' The document Numero (Doc, type Tip) of the header table Cab and its lines Det, deleted at the
-    ' test's end.
+    ' The document Numero (Doc, type Tip) of the header table Cab and its lines Det (a supplier's
+    ' lines, of a header table ending in P, hold the number in CDP), deleted at the test's end.
     Private Sub Documento_Hecho(Cab As String, Det As String, Doc As String, Tip As String, Numero As String)
-        Deshacer.Add("DELETE FROM " & Det & " WHERE DOC" & Det & " = '" & Doc & "' AND TIP" & Det & " = '" & Tip & "' AND CDC" & Det & " = " & Numero)
+        Deshacer.Add("DELETE FROM " & Det & " WHERE DOC" & Det & " = '" & Doc & "' AND TIP" & Det & " = '" & Tip & "' AND " & If(Cab.EndsWith("P"), "CDP", "CDC") & Det & " = " & Numero)
         Deshacer.Add("DELETE FROM " & Cab & " WHERE DOC" & Cab & " = '" & Doc & "' AND TIP" & Cab & " = '" & Tip & "' AND NUM" & Cab & " = " & Numero)
     End Sub
 
     ' The delivery notes' counter (ACU 2), put back at the test's end where the test found it.
     Private Sub Contador_De_Albaranes()
         Deshacer.Add("UPDATE ACU SET NUMACU = " & CStr(Comun_Publico.Sel_Valores("", "SELECT NUMACU FROM ACU WHERE DRNACU = 2").Tables(0).Rows(0)(0)) & " WHERE DRNACU = 2")
+    End Sub
+
+    ' Every counter (ACU: the orders', notes' and invoices' of customers and suppliers), put back at the
+    ' test's end where the test found it.
+    Private Sub Contadores()
+        For Each R As DataRow In Comun_Publico.Sel_Valores("", "SELECT DRNACU, NUMACU FROM ACU").Tables(0).Rows
+            Deshacer.Add("UPDATE ACU SET NUMACU = " & CStr(R(1)) & " WHERE DRNACU = " & CStr(R(0)))
+        Next
     End Sub
 
     Private Shared Function Codigos(F As FR_MANT, Columna As String) As String
@@ -226,7 +234,7 @@ Public Class DocumentosTests
         Dim Pedido, Albaran, Factura As String
         Using M As New Mensajes_Del_Programa
             Using F As FR_MANT = ScreensTests.Abre("M-CPC")
-                Contador_De_Albaranes()
+                Contadores()
                 ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
                 ScreensTests.Paso(F, "Altas")
                 Pedido = F.Texto("NUMCPC").Text
@@ -262,6 +270,7 @@ Public Class DocumentosTests
 
     ' Each of the other document screens saves a new document of its own with a line, numbered and
     ' priced by its scripts, and totals it (10 x 0,50 at 10 %); its button passes it on to the next.
+    ' The documents and the counters they moved (ACU) go back at the test's end.
     <Theory>
     <InlineData("M-CRC", "CRC", "DRC", "CLI", "PRE", "CPC|DPC|PED")>
     <InlineData("M-CFC", "CFC", "DFC", "CLI", "FAC", "")>
@@ -272,15 +281,21 @@ Public Class DocumentosTests
     Public Sub Pantalla_De_Documento_Graba_Uno_Y_Lo_Pasa_Al_Siguiente(Pantalla As String, Cab As String, Det As String, Tercero As String, Doc As String, Siguiente As String)
         Dim Documentos As New List(Of String)
         Using F As FR_MANT = ScreensTests.Abre(Pantalla), M As New Mensajes_Del_Programa
+            Contadores()
             ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
             ScreensTests.Paso(F, "Altas")
             Documentos.Add(Cab & "|" & Det & "|" & Doc & "|" & F.Texto("NUM" & Cab).Text)
+            Documento_Hecho(Cab, Det, Doc, "0", F.Texto("NUM" & Cab).Text)
             F.Texto(Tercero & Cab).Text = "2"
             ScreensTests.Paso(F, "Inserta_Linea", F.Gi(Det))
             F.Texto("COD" & Det).Text = "0003" : F.Texto("DES" & Det).Text = "AGUA MINERAL 1,5 L" : F.Texto("CAN" & Det).Text = "10" : F.Texto("PRE" & Det).Text = "0,50"
             ScreensTests.Paso(F, "Graba_Detalle", F.Gi(Det), True, True)
             Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
-            If Siguiente <> "" Then Documentos.Add(Siguiente & "|" & Pasa_Al_Siguiente(F, Cab, Doc, Split(Documentos(0), "|")(3)))
+            If Siguiente <> "" Then
+                Documentos.Add(Siguiente & "|" & Pasa_Al_Siguiente(F, Cab, Doc, Split(Documentos(0), "|")(3)))
+                Dim S() As String = Documentos(1).Split("|"c)
+                Documento_Hecho(S(0), S(1), S(2), "0", S(3))
+            End If
             Assert.Empty(M.Textos)
         End Using
         For Each Documento In Documentos
@@ -373,6 +388,7 @@ Public Class DocumentosTests
     <Fact>
     Public Sub Enlace_Con_Impresion_Ofrece_Imprimir_Lo_Creado()
         Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa, I As New Impresion_Cerrada
+            Contadores()
             Filas("DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 990101")
             Filas("DELETE FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 990101")
             Comun_Publico.Sql_Valores("", "INSERT INTO CAC (DOCCAC, TIPCAC, NUMCAC, CLICAC, FECCAC, ESTCAC, FPACAC, AGECAC, DIECAC) VALUES ('ALB', '0', 990101, 2, @P1, 'P', 1, 1, 1)", Date.Today)
