@@ -200,6 +200,15 @@ Friend Class Ejecutor
                 End If
             End Using
             Return Total
+        Catch ex As MySqlException When ex.Number = 1292 AndAlso Regex.IsMatch(ex.Message, "^Truncated incorrect (DECIMAL|DOUBLE|INTEGER) value: ' *'$")
+            ' SQL Server takes a blank string for 0 where it wants a number; MariaDB's strict mode refuses it
+            ' in a write: the statement again without it.
+            Ejecuta("SET SESSION sql_mode = REPLACE(@@sql_mode, 'STRICT_TRANS_TABLES', '')", 0, False)
+            Try
+                Return Ejecuta(sql, cmdTds, enviar)
+            Finally
+                Ejecuta("SET SESSION sql_mode = CONCAT(@@sql_mode, ',STRICT_TRANS_TABLES')", 0, False)
+            End Try
         Catch ex As MySqlException
             If Cancelado Then Throw New Cancelacion
             Throw TraduceError(ex, sql)
