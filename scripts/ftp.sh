@@ -24,6 +24,7 @@ prinerex_ftp() {
     useradd --badname -M -d "$datos/raiz" -s /bin/sh "$usuario" || {
       echo "ftp.sh: no se pudo crear el usuario $usuario" >&2; return 1; }
   fi
+  usermod -d "$datos/raiz" "$usuario"   # an account made by a run on another folder (CI's) gets this run's
   echo "$usuario:FTP_PASSWORD" | chpasswd
   # The chroot itself stays root's (vsftpd refuses a writable chroot unless told); its folders are the user's.
   chown root:root "$datos/raiz"
