@@ -41,11 +41,6 @@ Public Class DocumentosTests
         Deshacer.Add("DELETE FROM " & Cab & " WHERE DOC" & Cab & " = '" & Doc & "' AND TIP" & Cab & " = '" & Tip & "' AND NUM" & Cab & " = " & Numero)
     End Sub
 
-    ' The delivery notes' counter (ACU 2), put back at the test's end where the test found it.
-    Private Sub Contador_De_Albaranes()
-        Deshacer.Add("UPDATE ACU SET NUMACU = " & CStr(Comun_Publico.Sel_Valores("", "SELECT NUMACU FROM ACU WHERE DRNACU = 2").Tables(0).Rows(0)(0)) & " WHERE DRNACU = 2")
-    End Sub
-
     ' Every counter (ACU: the orders', notes' and invoices' of customers and suppliers), put back at the
     ' test's end where the test found it.
     Private Sub Contadores()
@@ -84,7 +79,7 @@ Public Class DocumentosTests
     <Fact>
     Public Sub Albaran_Nuevo_Con_Dos_Lineas()
         Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
-            Contador_De_Albaranes()
+            Contadores()
             ScreensTests.Paso(F, "Tb_Consulta")
             ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
             ScreensTests.Paso(F, "Boton_Click", F.Boton("HER-ALT"), EventArgs.Empty)
@@ -167,7 +162,7 @@ Public Class DocumentosTests
     <Fact>
     Public Sub Albaran_De_Pantalla_Y_Los_Numerados_Por_Contador_No_Comparten_Numero()
         Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
-            Contador_De_Albaranes()
+            Contadores()
             Comun_Publico.Sql_Valores("", "UPDATE ACU SET NUMACU = (SELECT MAX(NUMCAC) FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0') WHERE DRNACU = 2")
             ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
             ScreensTests.Paso(F, "Altas")
