@@ -283,6 +283,9 @@ Partial Public Class FR_MANT
             Registro()
             Fas_Bot(IBot("HER-GRA")) = 1
         ElseIf Es_Alta Then
+            ' A header already written in this insert (past phase 1) goes, with the lines written
+            ' under it, as an emptied document: no question, the list left as it is.
+            If Fas_Bot(IBot("HER-GRA")) > 1 Then Bajas("", True, True)
             Scr_Init(True, False)
             Tb_Normal()
             Es_Alta = False

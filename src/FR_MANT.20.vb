@@ -253,6 +253,8 @@ Partial Public Class FR_MANT
                     End If
                 End If
             Next
+            ' With every line gone the grid has no row to unselect when it is read again (Actualiza_Grid).
+            If Not Ha_Fallado_Linea Then Ultima_Row_Grid(GridNum) = -1
             Borrando_Grid = False
         End If
     End Sub
@@ -576,6 +578,8 @@ Partial Public Class FR_MANT
 
             Dim WAFAFRM As String
             If Es_Alta Then
+                ' The insert is finished: the next one starts at phase 1 again.
+                Fas_Bot(IBot("HER-GRA")) = 1
                 WAFAFRM = Cadena(Fila_Frm(0)!AFAFRM)
                 If WAFAFRM <> "" Then
                     Depura("     #### PROCESA ACCIONES AL FINALIZAR UN ALTA AFAFRM ####", False)

@@ -134,6 +134,8 @@ Partial Public Class FR_MANT
 
             Grid(GridNum).Refresh()
             If Not Primera Then Grid(GridNum).CurrentRowIndex = GridDs(GridNum).Tables(0).Rows.Count - 1
+            ' The grid has a line now: the status line no longer says it has none.
+            If Primera AndAlso InStr(Msg2.Text, "No hay líneas") > 0 Then Msg2.Text = ""
             Activa_Primer_Campo_Grid(GridNum)
             AccNOut = Grid(GridNum).Aan
             If AccNOut <> "" Then
@@ -292,6 +294,13 @@ Partial Public Class FR_MANT
                         End If
                     End If
                     If Not Sin_Codigo Then
+                        ' A new document's lines need their header: it is written before its first line, and
+                        ' from then on the save only updates it, as in a later phase of HER-GRA.
+                        If Es_Alta AndAlso Fas_Bot(IBot("HER-GRA")) = 1 Then
+                            Llena_Campos()
+                            Graba(Fic, Campos.Rows(0), "A", Cnn, Error_Grabando, "", "", Fic_Logicos, "", "")
+                            If Error_Grabando Then Fas_Bot(IBot("HER-GRA")) = 2
+                        End If
                         Graba(Grid(GridNum).Fic, Campos_Grid(GridNum).Rows(0), Valores, Cnn, Error_Grabando, dss, "", Fic_Logicos, "", "")
                     End If
                     If Pantalla = "U-CFG" Then
@@ -385,11 +394,13 @@ Partial Public Class FR_MANT
             Grid_Insert(GridNum) = False
             Nueva_Linea = False
             If GridDs(GridNum).Tables(0).Rows.Count > 0 Then
-                ' Con Mono la rejilla falla si la fila que se quita es la actual: antes se pasa a la anterior,
-                ' y sin filas no se elige ninguna.
-                If GridDs(GridNum).Tables(0).Rows.Count > 1 Then Grid(GridNum).CurrentRowIndex = GridDs(GridNum).Tables(0).Rows.Count - 2
+                ' Con Mono la rejilla falla si la fila que se quita es la actual: se quita con la rejilla desenlazada,
+                ' como en Inserta_Linea, y la rejilla pasa a la última después; sin filas no se elige ninguna.
+                Grid(GridNum).SetDataBinding(Nothing, Nothing)
                 GridDs(GridNum).Tables(0).Rows.RemoveAt(GridDs(GridNum).Tables(0).Rows.Count - 1)
+                Grid(GridNum).SetDataBinding(GridDs(GridNum), "Table")
                 Grid(GridNum).Refresh()
+                ' After removing the only row this becomes -1.
                 If GridDs(GridNum).Tables(0).Rows.Count > 0 Then Grid(GridNum).CurrentRowIndex = GridDs(GridNum).Tables(0).Rows.Count - 1
             End If
             If NlineasViejo > 1 Then
