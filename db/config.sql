@@ -590,7 +590,7 @@ INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT,
 ('M-CAC', 'CLIENTE', 2, 18, 205, 55, 90, 25, 'Clientes', 'Elegir el cliente en la lista de clientes (F12 lo devuelve)', 'S', 'M-CLI', 'CLICAC|CODCLI');
 
 -- TPV-TAC: the point of sale, by touch (TpvTac_Inicio builds its buttons from the grids FAM, ART and USU
--- and the TPVTACnnn parameters: families, their articles and the employees). An article's button
+-- and the TPVTACnnn parameters: families, their articles but "-" and the employees). An article's button
 -- fills the line texts and adds the line (FUN-TAC-LINDAC); a code typed in CODDAC does the same on
 -- Enter, and must be an article (EN1TXT). The first line opens the ticket (TIC, counter 2); Cobrar
 -- collects it (FUN-TAC-COBCAC). The hidden texts are those the buttons' scripts fill.
@@ -661,7 +661,7 @@ INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS,
   '40|140|0|0|0|0|0|0', '', 'CODFAM', 'S', 'N'),
 ('TPV-TAC', 'ART', 'ART', 3, 240, 430, 460, 125, 1,
   'CODART|DESART|FAMART|PV1ART|PV2ART|PV3ART|PV4ART|PV5ART|PV6ART|KOUART|PESART|PE1ART|GLOART|TE1ART|AGRSNART|ISNART|IMAART|0 AS IBOT',
-  'Código|Artículo|Fam.|Precio|P2|P3|P4|P5|P6|K/U|Peso|Peso 1|Lotes|Texto|Agrupa|Img.|Imagen|Botón', '70|200|40|70|0|0|0|0|0|40|0|0|0|0|0|0|0|0', '', 'FAMART,CODART', 'S', 'N'),
+  'Código|Artículo|Fam.|Precio|P2|P3|P4|P5|P6|K/U|Peso|Peso 1|Lotes|Texto|Agrupa|Img.|Imagen|Botón', '70|200|40|70|0|0|0|0|0|40|0|0|0|0|0|0|0|0', 'WHERE CODART <> ''-''', 'FAMART,CODART', 'S', 'N'),
 ('TPV-TAC', 'USU', 'USU', 4, 710, 430, 265, 125, 1, 'CODUSU|NOMUSU|0 AS IBOT', 'Empleado|Nombre|Botón', '60|180|0', '', 'CODUSU', 'S', 'N');
 INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT, VISBOT, ACCBOT) VALUES
 ('TPV-TAC', 'IMPYCOB', 1, 21, 850, 375, 125, 45, 'Cobrar', 'Cobrar el ticket y empezar otro', 'S', '', '(FUN-TAC-COBCAC=)'),
@@ -1173,7 +1173,8 @@ INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT,
 ('M-CAP', 'TERMINAL', 2, 20, 760, 15, 140, 30, 'Terminal', 'Recoge las entradas del terminal portátil', 'S', '(FUN-RECOGE-ENT=DAP)'),
 ('M-CPC', 'TERMINAL', 2, 20, 760, 15, 140, 30, 'Terminal', 'Pasa a un albarán lo servido según el terminal portátil', 'S', '(FUN-RECOGE-ENL=DPC)');
 -- A line without article is no line (a new one left empty is dropped when the document is saved).
-UPDATE TXT SET MIVTXT = '-' WHERE (FRMTXT, NOMTXT) IN (('M-CAC', 'CODDAC'), ('M-CAP', 'CODDAP'), ('M-CPC', 'CODDPC'));
+UPDATE TXT SET MIVTXT = '-' WHERE (FRMTXT, NOMTXT) IN (('M-CAC', 'CODDAC'), ('M-CAP', 'CODDAP'), ('M-CPC', 'CODDPC'), ('M-CPP', 'CODDPP'),
+  ('M-CRC', 'CODDRC'), ('M-CFC', 'CODDFC'), ('M-CRP', 'CODDRP'), ('M-CFP', 'CODDFP'));
 
 -- M-CMO: moves between warehouses (CMO), their lines (grid DMO) from the warehouse of origin to the
 -- destination one; the button TERMINAL reads them from the hand-held terminal (FUN-RECOGE-MOV).

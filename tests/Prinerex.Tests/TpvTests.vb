@@ -30,7 +30,7 @@ Public Class TpvTests
     ' A ticket of apples weighed on the scale (1,5 kg at 2,10) and a bottle of water (1 at 0,65): the
     ' first line opens the ticket, each line goes to DAC and the total to CAC; an unknown code typed
     ' is refused with the line check's message; Cobrar writes the collection and leaves the TPV empty.
-    ' Family 1 starts with the article "-" (the scales'), the apples come second. The ticket goes at
+    ' The article "-" (the scales') has no button: family 1 starts with the apples. The ticket goes at
     ' the end and the counter it took from (ACU 2) back to where it was.
     <Fact>
     Public Sub Venta_Tactil_Con_Un_Articulo_Pesado()
@@ -50,7 +50,7 @@ Public Class TpvTests
 
                 Toca(F, "FAM01")
                 Assert.False(F.Controls.Find("ART00000020101", True).OfType(Of PictureBox).First().Visible)
-                Toca(F, "ART00000010102")
+                Toca(F, "ART00000010101")
                 Toca(F, "FAM02")
                 Toca(F, "ART00000020101")
                 Ticket = F.TextoText("NUMCAC")
@@ -75,6 +75,19 @@ Public Class TpvTests
                 Next
                 Comun_Publico.Sql_Valores("", "UPDATE ACU SET NUMACU = @P1 WHERE DRNACU = 2", Contador)
             End Try
+        End Using
+    End Sub
+
+    ' A line with no article is no line on a supplier's order either (CODDPP's lower bound "-", as on
+    ' M-CAC's CODDAC): the line check refuses it with the range's message.
+    <Fact>
+    Public Sub Linea_Sin_Articulo_No_Pasa_En_El_Pedido_A_Proveedor()
+        Using Mensajes As New Mensajes_Del_Programa, F As FR_MANT = ScreensTests.Abre("M-CPP")
+            ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+            ScreensTests.Paso(F, "Altas")
+            ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DPP"))
+            Assert.False(ScreensTests.Paso(F, "Linea_ok", F.Gi("DPP")))
+            Assert.Equal("<< AVISO >>: CODDPP valores entre ""-"" y """"", F.Msg2.Text)
         End Using
     End Sub
 
