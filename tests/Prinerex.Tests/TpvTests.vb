@@ -30,14 +30,17 @@ Public Class TpvTests
     ' A ticket of apples weighed on the scale (1,5 kg at 2,10) and a bottle of water (1 at 0,65): the
     ' first line opens the ticket, each line goes to DAC and the total to CAC; an unknown code typed
     ' is refused with the line check's message; Cobrar writes the collection and leaves the TPV empty.
-    ' The article "-" (the scales') has no button: family 1 starts with the apples. The ticket goes at
-    ' the end and the counter it took from (ACU 2) back to where it was.
+    ' The article "-" (the scales') has no button: family 1 starts with the apples. The ticket takes
+    ' the customer's address (DIXCLI of customer 1, 2 here). The ticket goes at the end, and the
+    ' counter it took from (ACU 2) and the customer's address back to where they were.
     <Fact>
     Public Sub Venta_Tactil_Con_Un_Articulo_Pesado()
         Dim Ticket As String = ""
         Using Mensajes As New Mensajes_Del_Programa, F As FR_MANT = ScreensTests.Abre("TPV-TAC")
             Dim Contador As Object = Comun_Publico.Sel_Valores("", "SELECT NUMACU FROM ACU WHERE DRNACU = 2").Tables(0).Rows(0)(0)
+            Dim Direccion As Object = Comun_Publico.Sel_Valores("", "SELECT DIXCLI FROM CLI WHERE CODCLI = 1").Tables(0).Rows(0)(0)
             Try
+                Comun_Publico.Sql_Valores("", "UPDATE CLI SET DIXCLI = 2 WHERE CODCLI = 1")
                 File.Copy(Path.Combine(ScreensTests.Raiz(), "install", "BpcBot01.png"), Path.Combine(Comun_Publico.WsofysPath, "BpcBot01.png"), True)
                 Environment.SetEnvironmentVariable("PRINEREX_POS_DISPOSITIVOS", "DIBAL SCALE")
                 Environment.SetEnvironmentVariable("PRINEREX_POS_PESO", "1.500")
@@ -65,6 +68,7 @@ Public Class TpvTests
                 Dim Lineas As DataTable = Comun_Publico.Sel_Valores("", "SELECT CODDAC, CANDAC, PESDAC, TOTDAC FROM DAC WHERE DOCDAC = 'TIC' AND CDCDAC = @P1 ORDER BY LINDAC", Ticket).Tables(0)
                 Assert.Equal({"0001|0|1,5|3,15", "0003|1|0|0,65"}, Lineas.Rows.Cast(Of DataRow).Select(Function(L) Trim(L(0)) & "|" & CDbl(L(1)) & "|" & CDbl(L(2)) & "|" & CDbl(L(3))).ToArray())
                 Assert.Equal(3.8, CDbl(Comun_Publico.Sel_Valores("", "SELECT TOTCAC FROM CAC WHERE DOCCAC = 'TIC' AND NUMCAC = @P1", Ticket).Tables(0).Rows(0)(0)))
+                Assert.Equal(2, CInt(Comun_Publico.Sel_Valores("", "SELECT DIECAC FROM CAC WHERE DOCCAC = 'TIC' AND NUMCAC = @P1", Ticket).Tables(0).Rows(0)(0)))
                 Assert.Equal(3.8, CDbl(Comun_Publico.Sel_Valores("", "SELECT IMPCOB FROM COB WHERE DOCCOB = 'TIC' AND CDCCOB = @P1", Ticket).Tables(0).Rows(0)(0)))
             Finally
                 Dibal.Dibal_Cierra_Dispositivos()
@@ -74,6 +78,7 @@ Public Class TpvTests
                     Comun_Publico.Sql_Valores("", "DELETE FROM " & Tabla & " = @P1", Comun_Publico.Valor(Ticket))
                 Next
                 Comun_Publico.Sql_Valores("", "UPDATE ACU SET NUMACU = @P1 WHERE DRNACU = 2", Contador)
+                Comun_Publico.Sql_Valores("", "UPDATE CLI SET DIXCLI = @P1 WHERE CODCLI = 1", Direccion)
             End Try
         End Using
     End Sub
