@@ -387,15 +387,22 @@ Partial Module Datos
 
     End Function
 
-    ' Guarda en Ds_Fic la tabla Fic sin filas, con sus columnas.
+    ' Guarda en Ds_Fic la tabla Fic sin filas, con sus columnas y los valores por defecto que tienen en la
+    ' base de datos (los que Graba escribe en las columnas que la fila no trae); las fechas sin él.
     Public Sub Carga_Row_Vacia(ByVal Fic As String)
         Dim Ds As DataSet = Sel("SELECT * FROM " & Fic & " WHERE 1=0")
         Dim Tabla As DataTable
+        Dim Fila As DataRow
+        Dim Col As DataColumn
 
         If Ds.Tables.Count = 0 Then Exit Sub
         Tabla = Ds.Tables(0)
         Ds.Tables.Remove(Tabla)
         Tabla.TableName = Fic
+        Fila = Version7.Valores_Defecto_Fic(Tabla.NewRow)
+        For Each Col In Tabla.Columns
+            If Col.DataType IsNot GetType(Date) Then Col.DefaultValue = Fila(Col)
+        Next
         If Ds_Fic.Tables.IndexOf(Fic) <> -1 Then Ds_Fic.Tables.Remove(Fic)
         Ds_Fic.Tables.Add(Tabla)
 

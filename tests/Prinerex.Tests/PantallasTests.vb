@@ -235,4 +235,42 @@ Public Class PantallasTests
         End Using
     End Sub
 
+    ' A customer made on M-CLI gets its address 1 (DIE, a copy of its own: TR_CLI_INS), the one its
+    ' documents point at (DIXCLI, DIECAC). The customer and its address go at the end.
+    <Fact>
+    Public Sub Cliente_Nuevo_Tiene_La_Direccion_De_Sus_Documentos()
+        Try
+            Using F As FR_MANT = ScreensTests.Abre("M-CLI")
+                Paso(F, "Selecciona", False, "", "", "", "")
+                Paso(F, "Altas")
+                F.Texto("CODCLI").Text = "9701" : F.Texto("NOMCLI").Text = "CLIENTE NUEVO" : F.Texto("DIRCLI").Text = "CALLE MAYOR, 1"
+                Assert.True(Paso(F, "Graba_Datos", ""))
+            End Using
+            Assert.Equal(1, CInt(Dato("SELECT DIXCLI FROM CLI WHERE CODCLI = 9701")))
+            Assert.Equal("CALLE MAYOR, 1", Trim(Dato("SELECT DIEDIE FROM CLI INNER JOIN DIE ON CLIDIE = CODCLI AND CODDIE = DIXCLI WHERE CODCLI = 9701")))
+        Finally
+            Datos.Sql("DELETE FROM CLI WHERE CODCLI = 9701", "", False, True)
+            Datos.Sql("DELETE FROM DIE WHERE CLIDIE = 9701", "", False, True)
+        End Try
+    End Sub
+
+    ' A line written with no units and no warehouse (M-CAC has no field for them) takes the database's
+    ' (Graba, from Ds_Fic): 1 unit and warehouse 1 (WAL), which the program's constraints ask for
+    ' (DAC_RESTRICCIONES, FK_DAC_ARA). The line goes at the end.
+    <Fact>
+    Public Sub Linea_Sin_Unidades_Ni_Almacen_Se_Graba_Con_1_Y_1()
+        ScreensTests.Inicia()
+        Dim Lineas As New DataTable("DAC")
+        For Each Columna In {"DOCDAC", "TIPDAC", "CODDAC"} : Lineas.Columns.Add(Columna) : Next
+        For Each Columna In {"CDCDAC", "LINDAC", "CANDAC"} : Lineas.Columns.Add(Columna, GetType(Decimal)) : Next
+        Lineas.Rows.Add("ALB", "0", "0001", 1, 90, 2)
+        Try
+            Datos.Graba("DAC", Lineas.Rows(0), "A")
+            Assert.Equal(1D, CDec(Dato("SELECT UNIDAC FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 1 AND LINDAC = 90")))
+            Assert.Equal(1, CInt(Dato("SELECT ALMDAC FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 1 AND LINDAC = 90")))
+        Finally
+            Datos.Sql("DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 1 AND LINDAC = 90", "", False, True)
+        End Try
+    End Sub
+
 End Class
