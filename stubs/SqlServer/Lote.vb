@@ -936,13 +936,13 @@ Friend Class Ejecutor
             Case 1406
                 Return New ErrorSql(8152, "Los datos de cadena o binarios se truncarían.", 16, Fin)
             Case 1452
-                Dim f = Regex.Match(m, "CONSTRAINT `([^`]*)` FOREIGN KEY \(`([^`]*)`\) REFERENCES `([^`]*)` \(`([^`]*)`\)")
+                Dim f = Regex.Match(m, "CONSTRAINT `([^`]*)` FOREIGN KEY \(([^)]*)\) REFERENCES `([^`]*)` \(([^)]*)\)")
                 Return New ErrorSql(547, "Instrucción " & If(Primera = "UPDATE", "UPDATE", "INSERT") & " en conflicto con la restricción FOREIGN KEY """ & f.Groups(1).Value &
-                    """. El conflicto ha aparecido en la base de datos """ & Base & """, tabla ""dbo." & f.Groups(3).Value.ToUpperInvariant() & """, column '" & f.Groups(4).Value & "'.", 16, Fin)
+                    """. El conflicto ha aparecido en la base de datos """ & Base & """, tabla ""dbo." & f.Groups(3).Value.ToUpperInvariant() & """" & Columna(f.Groups(4).Value) & ".", 16, Fin)
             Case 1451
-                Dim f = Regex.Match(m, "\(`[^`]*`\.`([^`]*)`, CONSTRAINT `([^`]*)` FOREIGN KEY \(`([^`]*)`\)")
+                Dim f = Regex.Match(m, "\(`[^`]*`\.`([^`]*)`, CONSTRAINT `([^`]*)` FOREIGN KEY \(([^)]*)\)")
                 Return New ErrorSql(547, "Instrucción " & If(Primera = "UPDATE", "UPDATE", "DELETE") & " en conflicto con la restricción REFERENCE """ & f.Groups(2).Value &
-                    """. El conflicto ha aparecido en la base de datos """ & Base & """, tabla ""dbo." & f.Groups(1).Value.ToUpperInvariant() & """, column '" & f.Groups(3).Value & "'.", 16, Fin)
+                    """. El conflicto ha aparecido en la base de datos """ & Base & """, tabla ""dbo." & f.Groups(1).Value.ToUpperInvariant() & """" & Columna(f.Groups(3).Value) & ".", 16, Fin)
             Case 4025
                 Dim f = Regex.Match(m, "CONSTRAINT `([^`]*)` failed for `[^`]*`\.`([^`]*)`")
                 Return New ErrorSql(547, "Instrucción " & If(Primera = "UPDATE", "UPDATE", "INSERT") & " en conflicto con la restricción CHECK """ & f.Groups(1).Value &
@@ -988,5 +988,10 @@ Friend Class Ejecutor
                 Return New ErrorSql(208, "El nombre de objeto no es válido: la conexión está en master, que no tiene tablas de usuario.")
         End Select
         Return New ErrorSql(50000, m & " (MariaDB " & ex.Number & ")")
+    End Function
+
+    ' The column a foreign key's message names: SQL Server names it for a key of one column only.
+    Private Shared Function Columna(columnas As String) As String
+        Return If(columnas.Contains(","), "", ", column '" & columnas.Trim("`"c) & "'")
     End Function
 End Class

@@ -1,0 +1,156 @@
+Imports System.Diagnostics
+Imports System.Windows.Forms
+Imports Prinerex
+
+' A company with the program's own constraints in force (Version8.Crea_Restricciones, as the first
+' login of a new company and each database check lay them): RESTRIC, loaded anew from db/empresa.sql
+' for the class (by the MariaDB client, as EsquemaTests loads its base) and dropped at its end. The
+' screens are opened and driven as DocumentosTests and TpvTests drive them, on that company.
+Public Class RestriccionesTests
+    Implements IClassFixture(Of RestriccionesTests.Empresa_Restringida), IDisposable
+
+    Public Class Empresa_Restringida
+        Implements IDisposable
+
+        Public Sub New()
+            Dim Socket As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_DB"), "/var/tmp/prinerex-db"), "mysqld.sock")
+            Dim Info As New ProcessStartInfo("mariadb", "--no-defaults --default-character-set=utf8mb4 --socket=" & Socket & " -u " & Environment.UserName & " -e ""DROP DATABASE IF EXISTS RESTRIC; " &
+                "CREATE DATABASE RESTRIC; USE RESTRIC;" & vbLf & "source " & Path.Combine(ScreensTests.Raiz(), "db", "empresa.sql") & """") With {.UseShellExecute = False}
+            Using P As Process = Process.Start(Info)
+                P.WaitForExit()
+            End Using
+            Environment.SetEnvironmentVariable("PRINEREX_EMPRESA", "SQLSERVER|127.0.0.1,1433|RESTRIC|sa|clave")
+            Conecta_Empresa()
+            Comun_Publico.Get_Par(True)
+            Version8.Crea_Restricciones()
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Environment.SetEnvironmentVariable("PRINEREX_EMPRESA", Nothing)
+            Comun_Publico.Sql_Valores(Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433||sa|clave", ""), "DROP DATABASE RESTRIC")
+        End Sub
+    End Class
+
+    Public Sub New()
+        ScreensTests.Iniciado = False
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each Orden As String In Deshacer
+            Comun_Publico.Sql_Valores("", Orden)
+        Next
+        ScreensTests.Iniciado = False
+        Comun_Publico.Avisa_Error = False
+    End Sub
+
+    ' The rows a test made and the note counter (ACU 2) it moved, put back at its end.
+    Private ReadOnly Deshacer As New List(Of String)
+
+    ' The screen, opened as ScreensTests opens it, on the company RESTRIC, the SQL errors shown to
+    ' the user as Main leaves them (Avisa_Error).
+    Private Function Abre(Pantalla As String) As FR_MANT
+        Dim F As FR_MANT = ScreensTests.Abre(Pantalla)
+        Conecta_Empresa()
+        Comun_Publico.Get_Par(True)
+        Comun_Publico.Avisa_Error = True
+        Deshacer.Add("UPDATE ACU SET NUMACU = " & CStr(Comun_Publico.Sel_Valores("", "SELECT NUMACU FROM ACU WHERE DRNACU = 2").Tables(0).Rows(0)(0)) & " WHERE DRNACU = 2")
+        Return F
+    End Function
+
+    ' A new note of customer 2 (HER-ALT) with the lines 0001 2 x 1,20 and 0003 3 x 0,65, each
+    ' entered as the user enters it; its number is the one the screen proposes.
+    Private Function Albaran_Nuevo(F As FR_MANT) As String
+        ScreensTests.Paso(F, "Tb_Consulta")
+        ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+        ScreensTests.Paso(F, "Boton_Click", F.Boton("HER-ALT"), EventArgs.Empty)
+        Dim Numero As String = F.Texto("NUMCAC").Text
+        Deshacer.Insert(0, "DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = " & Numero)
+        Deshacer.Insert(1, "DELETE FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = " & Numero)
+        F.Texto("CLICAC").Text = "2"
+        For Each Linea In {"0001|MANZANA GOLDEN KG|2|1,20", "0003|AGUA MINERAL 1,5 L|3|0,65"}
+            Dim V() As String = Linea.Split("|"c)
+            ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DAC"))
+            F.Texto("CODDAC").Text = V(0) : F.Texto("DESDAC").Text = V(1) : F.Texto("CANDAC").Text = V(2) : F.Texto("PREDAC").Text = V(3)
+            ScreensTests.Paso(F, "Graba_Detalle", F.Gi("DAC"), True, True)
+        Next
+        Return Numero
+    End Function
+
+    ' The note is saved (HER-GRA) with its two lines and its totals, and nothing is said to the user:
+    ' bases 2,40 at 4 % and 1,95 at 10 %, 4,35 + 0,10 + 0,20.
+    <Fact>
+    Public Sub Albaran_Nuevo_Se_Graba_Con_Sus_Lineas()
+        Using F As FR_MANT = Abre("M-CAC"), M As New Mensajes_Del_Programa
+            Dim Numero As String = Albaran_Nuevo(F)
+            Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+            Assert.Empty(M.Textos)
+            Dim C As DataRow = Comun_Publico.Sel_Valores("", "SELECT CLICAC, BAICAC, IIVCAC, TOTCAC FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = @P1", Numero).Tables(0).Rows(0)
+            Assert.Equal("2 4,35 0,3 4,65", String.Join(" ", C(0), CDbl(C(1)), CDbl(C(2)), CDbl(C(3))))
+            Dim L As DataTable = Comun_Publico.Sel_Valores("", "SELECT LINDAC, CODDAC, TOTDAC FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = @P1 ORDER BY LINDAC", Numero).Tables(0)
+            Assert.Equal("1 0001 2,4|2 0003 1,95", String.Join("|", L.Rows.Cast(Of DataRow).Select(Function(R) String.Join(" ", R(0), Trim(R(1)), CDbl(R(2))))))
+        End Using
+    End Sub
+
+    ' The new note cancelled (HER-CAN) after its two lines leaves neither its header nor a line.
+    <Fact>
+    Public Sub Albaran_Nuevo_Cancelado_No_Deja_Filas()
+        Using F As FR_MANT = Abre("M-CAC"), M As New Mensajes_Del_Programa
+            Dim Numero As String = Albaran_Nuevo(F)
+            ScreensTests.Paso(F, "Cancelar")
+            Assert.Empty(M.Textos)
+            Assert.Equal("0 0", String.Join(" ", Comun_Publico.Sel_Valores("", "SELECT (SELECT COUNT(*) FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = @P1), " &
+                "(SELECT COUNT(*) FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = @P1)", Numero).Tables(0).Rows(0).ItemArray))
+        End Using
+    End Sub
+
+    ' A sale on TPV-TAC (the water of family 2, then Cobrar) is saved: the ticket's line, its total
+    ' and its collection.
+    <Fact>
+    Public Sub Venta_Tactil_Se_Graba()
+        Dim Ticket As String = ""
+        Using M As New Mensajes_Del_Programa, F As FR_MANT = Abre("TPV-TAC")
+            Try
+                File.Copy(Path.Combine(ScreensTests.Raiz(), "install", "BpcBot01.png"), Path.Combine(Comun_Publico.WsofysPath, "BpcBot01.png"), True)
+                ScreensTests.Paso(F, "Mk_Normal")
+                ScreensTests.Paso(F, "Mk_Enabled", True)
+                ScreensTests.Paso(F, "Scr_Init", True, False)
+                ScreensTests.Paso(F, "TpvTac_Inicio")
+                ScreensTests.Paso(F, "PictureBox_Click", F.Controls.Find("FAM02", True).OfType(Of PictureBox).First(), EventArgs.Empty)
+                ScreensTests.Paso(F, "PictureBox_Click", F.Controls.Find("ART00000020101", True).OfType(Of PictureBox).First(), EventArgs.Empty)
+                Ticket = F.TextoText("NUMCAC")
+                F.Procesa_Funcion(F.Boton("IMPYCOB").Acc)
+                Assert.Empty(M.Textos)
+                Assert.Equal("0003 0,65 0,65 0,65", String.Join(" ", Comun_Publico.Sel_Valores("", "SELECT CODDAC, TOTDAC, TOTCAC, IMPCOB FROM DAC, CAC, COB WHERE DOCDAC = 'TIC' AND CDCDAC = @P1 " &
+                    "AND DOCCAC = 'TIC' AND NUMCAC = CDCDAC AND DOCCOB = 'TIC' AND CDCCOB = CDCDAC", Ticket).Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(CStr(If(TypeOf V Is Decimal, CDbl(V), V))))))
+            Finally
+                For Each Tabla In {"COB WHERE DOCCOB = 'TIC' AND CDCCOB", "DAC WHERE DOCDAC = 'TIC' AND CDCDAC", "CAC WHERE DOCCAC = 'TIC' AND NUMCAC"}
+                    Comun_Publico.Sql_Valores("", "DELETE FROM " & Tabla & " = @P1", Comun_Publico.Valor(Ticket))
+                Next
+            End Try
+        End Using
+    End Sub
+
+    ' A line added to a note of one line that another station deleted meanwhile is refused by
+    ' FK_DAC_CAC, with the program's own message for it. The note has no address (DIECAC NULL), which
+    ' its constraints let pass.
+    <Fact>
+    Public Sub Linea_De_Un_Albaran_Que_No_Existe_Tiene_Su_Mensaje()
+        Using F As FR_MANT = Abre("M-CAC"), M As New Mensajes_Del_Programa
+            Dim Borra() As String = {"DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 990501", "DELETE FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 990501"}
+            Deshacer.InsertRange(0, Borra)
+            Comun_Publico.Sql_Valores("", "INSERT INTO CAC (DOCCAC, TIPCAC, NUMCAC, CLICAC, FECCAC, ESTCAC, FPACAC, AGECAC, DIECAC) VALUES ('ALB', '0', 990501, 2, @P1, 'P', 1, 1, NULL)", Date.Today)
+            Comun_Publico.Sql_Valores("", "INSERT INTO DAC (DOCDAC, TIPDAC, CDCDAC, LINDAC, CODDAC, DESDAC, CANDAC, PREDAC, TOTDAC, ALMDAC) VALUES ('ALB', '0', 990501, 1, '0003', 'AGUA MINERAL 1,5 L', 2, 0.65, 1.30, 1)")
+            ScreensTests.Paso(F, "Selecciona", False, "DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 990501", "", "", "")
+            F.Tab.SelectedIndex = 1
+            ScreensTests.Paso(F, "Modifica")
+            For Each Orden In Borra
+                Comun_Publico.Sql_Valores("", Orden)
+            Next
+            F.Procesa_Funcion("(FUN-AÑADELINEA=DAC)")
+            F.Texto("CODDAC").Text = "0004" : F.Texto("DESDAC").Text = "ZUMO DE NARANJA 1 L" : F.Texto("CANDAC").Text = "1" : F.Texto("PREDAC").Text = "1,95"
+            ScreensTests.Paso(F, "Graba_Detalle", F.Gi("DAC"), True, True)
+            Assert.Contains(M.Textos, Function(T) T.Contains("SE INTENTA INSERTAR UNA LÍNEA DE UN ALBARÁN QUE NO EXISTE"))
+        End Using
+    End Sub
+
+End Class
