@@ -306,6 +306,8 @@ Public Class AdministracionTests
         File.WriteAllText(Descargas & "/wsofys-7/zenvavik.exe", "anterior")
         Diagnostics.Process.Start("ln", "-s ZACT7 C:/SOFYSDAT/zact7").WaitForExit()
         Dim Desde As Date = Date.Now.AddSeconds(-1)
+        ' The reports already on the FTP server stay.
+        Dim Informes() As String = Directory.GetFiles(Ftp & "/descargas")
         Comun_Publico.Avisa_Error = True
         Try
             Using F As FR_MANT = ScreensTests.Abre("U-ACERCADE")
@@ -341,7 +343,7 @@ Public Class AdministracionTests
             Comun_Publico.Avisa_Error = False
             Comun_Publico.Sql_Valores(Configcli, "DELETE FROM FICH WHERE NOMFICH = 'ZENVAVIK.EXE'")
             Comun_Publico.Sql_Valores(Config, "UPDATE TXT SET DEFTXT = @P1 WHERE FRMTXT = 'U-ACERCADE' AND NOMTXT = 'MODCONFIG'", Sello)
-            For Each Fichero In Directory.GetFiles(Ftp & "/descargas").Where(Function(I) File.GetLastWriteTime(I) >= Desde)
+            For Each Fichero In Directory.GetFiles(Ftp & "/descargas").Except(Informes)
                 File.Delete(Fichero)
             Next
             For Each Vieja In {"C:/SOFYSDAT/zact7", Descargas, Anterior, "C:/SOFYSDAT/ZACT7.ANT"}

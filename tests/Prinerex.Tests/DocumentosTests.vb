@@ -309,8 +309,10 @@ Public Class DocumentosTests
         Dim F As FR_MANT = ScreensTests.Abre("M-CAC")
         Filas("DELETE FROM MODE WHERE CODMODE = 'CAMISA" & Numero & "'")
         Filas("DELETE FROM ARACO WHERE MODARACO = 'CAMISA" & Numero & "'")
-        Filas("DELETE FROM DDCTC WHERE DOCDDCTC = 'ALB' AND NUMDDCTC IN (SELECT NUMCDCTC FROM CDCTC WHERE DOCCDCTC = 'ALB' AND CLICDCTC = " & Cliente & ")")
-        Filas("DELETE FROM CDCTC WHERE DOCCDCTC = 'ALB' AND CLICDCTC = " & Cliente)
+        ' The note made from the order: the one whose lines hold the model (the header first, found by them).
+        Dim Del_Modelo As String = " IN (SELECT TIPDDCTC, SERDDCTC, NUMDDCTC FROM DDCTC WHERE DOCDDCTC = 'ALB' AND MODDDCTC = 'CAMISA" & Numero & "')"
+        Filas("DELETE FROM CDCTC WHERE DOCCDCTC = 'ALB' AND (TIPCDCTC, SERCDCTC, NUMCDCTC)" & Del_Modelo)
+        Filas("DELETE FROM DDCTC WHERE DOCDDCTC = 'ALB' AND (TIPDDCTC, SERDDCTC, NUMDDCTC)" & Del_Modelo)
         Filas("DELETE FROM DDCTC WHERE DOCDDCTC = 'PED' AND NUMDDCTC = " & Numero)
         Filas("DELETE FROM CDCTC WHERE DOCCDCTC = 'PED' AND NUMCDCTC = " & Numero)
         Datos.Sql("INSERT INTO MODE (CODMODE, DESMODE, PV1MODE, INVMODE) VALUES ('CAMISA" & Numero & "', 'CAMISA DE ALGODON', 20, 'N')", Comun_Publico.SqlDatos)

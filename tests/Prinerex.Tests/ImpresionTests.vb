@@ -18,6 +18,7 @@ Public Class ImpresionTests
     Private Const Seleccion_Sql As String = "DOCCAC = ""ALB"" AND TIPCAC = ""0"" AND NUMCAC = 1"
     Private ReadOnly Mensajes As New Mensajes_Del_Programa
     Private ReadOnly Carpeta As String
+    Private ReadOnly Impresion As DataRow
     Private ReadOnly Cola As String = If(Environment.GetEnvironmentVariable("PRINEREX_IMPRESORA"), "PRINEREX")
     Private ReadOnly Salida As String = If(Environment.GetEnvironmentVariable("PRINEREX_IMPRESION"), "/var/tmp/prinerex-cups/salida/PRINEREX.ps")
 
@@ -43,17 +44,19 @@ Public Class ImpresionTests
         ReDim Comun_Publico.Rpts(0) : ReDim Comun_Publico.RptsCondicionFija(0) : ReDim Comun_Publico.RptsCopias(0)
         Conecta_Empresa()
         Parametros("EXPORTDIR", Carpeta & "\EXPORT", "EMAEMAIL", "tienda@ejemplo.test", "ENLIMPRIND", "S")
-        ' Not printed yet and not being edited by anyone.
-        Comun_Publico.Sql_Valores("", "UPDATE CAC SET IMSONCAC = @P1", "N")
-        Comun_Publico.Sql_Valores("", "DELETE FROM BLQ WHERE NUMBLQ = @P1", 1)
+        ' Not printed yet and not being edited by anyone (its print marks go back at the end).
+        Impresion = Comun_Publico.Sel_Valores("", "SELECT IMSONCAC, IMFECCAC, IMUSUCAC, IMHORCAC FROM CAC WHERE DOCCAC = @P1 AND TIPCAC = @P2 AND NUMCAC = @P3", "ALB", "0", 1).Tables(0).Rows(0)
+        Comun_Publico.Sql_Valores("", "UPDATE CAC SET IMSONCAC = @P1 WHERE DOCCAC = @P2 AND TIPCAC = @P3 AND NUMCAC = @P4", "N", "ALB", "0", 1)
+        Comun_Publico.Sql_Valores("", "DELETE FROM BLQ WHERE DOCBLQ = @P1 AND TIPBLQ = @P2 AND NUMBLQ = @P3", "ALB", "0", 1)
         If File.Exists(Salida) Then File.Delete(Salida)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Mensajes.Dispose()
-        ' Note 1 as shipped: not printed and not being edited.
-        Comun_Publico.Sql_Valores("", "UPDATE CAC SET IMSONCAC = @P1, IMFECCAC = NULL, IMUSUCAC = NULL, IMHORCAC = NULL WHERE DOCCAC = @P2 AND TIPCAC = @P3 AND NUMCAC = @P4", "N", "ALB", "0", 1)
-        Comun_Publico.Sql_Valores("", "DELETE FROM BLQ WHERE NUMBLQ = @P1", 1)
+        ' Note 1 as the test found it, and not being edited.
+        Comun_Publico.Sql_Valores("", "UPDATE CAC SET IMSONCAC = @P1, IMFECCAC = @P2, IMUSUCAC = @P3, IMHORCAC = @P4 WHERE DOCCAC = @P5 AND TIPCAC = @P6 AND NUMCAC = @P7",
+                                  Impresion(0), Impresion(1), Impresion(2), Impresion(3), "ALB", "0", 1)
+        Comun_Publico.Sql_Valores("", "DELETE FROM BLQ WHERE DOCBLQ = @P1 AND TIPBLQ = @P2 AND NUMBLQ = @P3", "ALB", "0", 1)
     End Sub
 
     ' HER-IM1: the delivery note's card goes to the printer, and the note is marked printed.
@@ -255,13 +258,15 @@ Public Class ImpresionTests
         Comun_Publico.Exportar_Listado("PDF", "CAC_010.RPT", Fichero, "N", Seleccion, "", "", "", "", Hay_Error)
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Programas.exe"), Path.Combine(Carpeta, "AcroRd32.exe"))
         Dim Registro As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\AcroRd32.exe"
+        ' The start's own registration, if any, goes back after.
+        Dim Registrado As Object = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\" & Registro, "", Nothing)
         Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Registro).SetValue("", Path.Combine(Carpeta, "AcroRd32.exe"))
         Try
             Using F As New FR_MANT
                 F.Procesa_Funcion("(FUN-PRINTPDF--=" & Fichero & ")")
             End Using
         Finally
-            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(Registro)
+            If Registrado Is Nothing Then Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(Registro) Else Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Registro).SetValue("", Registrado)
         End Try
         Espera_Trabajo()
         Assert.Empty(Mensajes.Textos)
