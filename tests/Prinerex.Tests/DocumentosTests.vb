@@ -119,6 +119,7 @@ Public Class DocumentosTests
     <Fact>
     Public Sub Albaran_Existente_Suma_Una_Linea()
         Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
+            Dim Cabecera As DataTable = Comun_Publico.Sel_Valores("", "SELECT * FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 1").Tables(0)
             ScreensTests.Paso(F, "Selecciona", False, "DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 1", "", "", "")
             F.Tab.SelectedIndex = 1
             ScreensTests.Paso(F, "Modifica")
@@ -148,10 +149,11 @@ Public Class DocumentosTests
             Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
             Assert.Equal("2", CStr(Comun_Publico.Sel_Valores("", "SELECT COUNT(*) FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 990201").Tables(0).Rows(0)(0)))
             Assert.Empty(M.Textos)
-            ' The note is left as shipped, and the second one goes, for the other tests that read them.
+            ' The note is left as the test found it (its header too), and the second one goes, for the other tests that read them.
             Datos.Sql("DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND (CDCDAC = 1 AND LINDAC = 4 OR CDCDAC = 990201)", Comun_Publico.SqlDatos)
             Datos.Sql("DELETE FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 990201", Comun_Publico.SqlDatos)
-            Version7.Actualiza_Totales_Doc("E", "ALB", "0", "1")
+            Comun_Publico.Sql_Valores("", "UPDATE CAC SET " & String.Join(", ", Cabecera.Columns.Cast(Of DataColumn).Select(Function(C, I) C.ColumnName & " = @P" & (I + 1))) &
+                                      " WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 1", Cabecera.Rows(0).ItemArray)
         End Using
     End Sub
 

@@ -177,7 +177,8 @@ Public Class ImpresionTests
         ScreensTests.Inicia()
         Parametros("EXPORTDIR", Carpeta & "\EXPORT")
         Mensajes.Dispose()
-        Comun_Publico.Sql_Valores("", "DELETE FROM CFGEXP WHERE CODCFGEXP = @P1", "CAC")
+        ' A definition of the user's is set aside (~CAC) and put back.
+        Comun_Publico.Sql_Valores("", "UPDATE CFGEXP SET CODCFGEXP = @P1 WHERE CODCFGEXP = @P2", "~CAC", "CAC")
         ' The user fills M-CFGEXP once it shows.
         Dim Cfgexp As New System.Windows.Forms.Timer With {.Interval = 100}
         AddHandler Cfgexp.Tick, Sub()
@@ -209,6 +210,7 @@ Public Class ImpresionTests
             Finally
                 Cfgexp.Dispose()
                 Comun_Publico.Sql_Valores("", "DELETE FROM CFGEXP WHERE CODCFGEXP = @P1", "CAC")
+                Comun_Publico.Sql_Valores("", "UPDATE CFGEXP SET CODCFGEXP = @P1 WHERE CODCFGEXP = @P2", "CAC", "~CAC")
             End Try
         End Using
     End Sub
