@@ -111,6 +111,8 @@ Public Class AdministracionTests
         Comun_Publico.Glo_PathSin = Carpeta
         Parametros("COP1", "1", "BRALETRO-COP3", "")
         Dim Ok As Boolean
+        ' The notes of the company's own last backup are set aside (~) and put back.
+        Datos.Sql("UPDATE PAR SET CODPAR = CONCAT('~', CODPAR) WHERE CODPAR IN ('BRALETRO-COP2', 'BRALETRO-COP3')", "", Ok, False)
         Try
             Comun_Publico.Haz_Copia_Automatica()
             Dim Copia As String = Comun_Publico.Par("BRALETRO-COP2")
@@ -124,6 +126,7 @@ Public Class AdministracionTests
         Finally
             Datos.Sql("DROP DATABASE COPIAEMP1", "", Ok, False)
             Datos.Sql("DELETE FROM PAR WHERE CODPAR IN ('BRALETRO-COP2', 'BRALETRO-COP3')", "", Ok, False)
+            Datos.Sql("UPDATE PAR SET CODPAR = SUBSTRING(CODPAR, 2, 20) WHERE CODPAR IN ('~BRALETRO-COP2', '~BRALETRO-COP3')", "", Ok, False)
         End Try
     End Sub
 

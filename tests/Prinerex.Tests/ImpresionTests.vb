@@ -224,6 +224,8 @@ Public Class ImpresionTests
         Dim Ftp As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_FTP_DIR"), "/var/tmp/prinerex-ftp"), "raiz", "jalmera", "archivos", "EMP1", "DOCE-ALB01")
         Parametros("EXPORTDIR", "ftp")
         Mensajes.Dispose()
+        ' A folder already there keeps its files: only the upload goes.
+        Dim Habia() As String = If(Directory.Exists(Ftp), Directory.GetFiles(Ftp), Nothing)
         Comun_Publico.Glo_Catalogo = "EMP1"
         ReDim Comun_Publico.Forms(1)
         Comun_Publico.Forms(1).Panta = New FR_MANT
@@ -236,7 +238,13 @@ Public Class ImpresionTests
                 Assert.Equal(File.ReadAllBytes(Exportado), File.ReadAllBytes(Path.Combine(Ftp, Path.GetFileName(Exportado))))
                 Assert.DoesNotContain(U.Textos, Function(M) M.Contains("Err"))
             Finally
-                If Directory.Exists(Ftp) Then Directory.Delete(Ftp, True)
+                If Habia IsNot Nothing Then
+                    For Each Subido In Directory.GetFiles(Ftp).Except(Habia)
+                        File.Delete(Subido)
+                    Next
+                ElseIf Directory.Exists(Ftp) Then
+                    Directory.Delete(Ftp, True)
+                End If
             End Try
         End Using
     End Sub
