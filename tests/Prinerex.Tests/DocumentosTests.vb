@@ -328,13 +328,14 @@ Public Class DocumentosTests
         Return F
     End Function
 
-    ' The delivery note of the customer made from the order: its size line and total (100 + 21 %),
-    ' and the order left served (X).
+    ' The delivery note of the customer made from the order (the one with the model): its size line
+    ' and total (100 + 21 %), and the order left served (X).
     Private Shared Sub Albaran_De_Tallas_Del_Pedido(Numero As Integer, Cliente As Integer)
         Comun_Publico.Glo_Tallas = False
-        Assert.Equal("121", CStr(CDbl(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT TOTCDCTC FROM CDCTC WHERE DOCCDCTC = 'ALB' AND CLICDCTC = @P1", Cliente).Tables(0).Rows(0)(0))))
+        Assert.Equal("121", CStr(CDbl(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT TOTCDCTC FROM CDCTC WHERE DOCCDCTC = 'ALB' AND CLICDCTC = @P1 " &
+            "AND (TIPCDCTC, SERCDCTC, NUMCDCTC) IN (SELECT TIPDDCTC, SERDDCTC, NUMDDCTC FROM DDCTC WHERE DOCDDCTC = 'ALB' AND MODDDCTC = @P2)", Cliente, "CAMISA" & Numero).Tables(0).Rows(0)(0))))
         Assert.Equal("CAMISA" & Numero & " 2 3", String.Join(" ", Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT MODDDCTC, C01DDCTC, C02DDCTC FROM DDCTC INNER JOIN CDCTC ON " &
-            "DOCDDCTC = DOCCDCTC AND TIPDDCTC = TIPCDCTC AND SERDDCTC = SERCDCTC AND NUMDDCTC = NUMCDCTC WHERE DOCCDCTC = 'ALB' AND CLICDCTC = @P1 AND MODDDCTC <> '-'", Cliente).Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(CStr(V)))))
+            "DOCDDCTC = DOCCDCTC AND TIPDDCTC = TIPCDCTC AND SERDDCTC = SERCDCTC AND NUMDDCTC = NUMCDCTC WHERE DOCCDCTC = 'ALB' AND CLICDCTC = @P1 AND MODDDCTC = @P2", Cliente, "CAMISA" & Numero).Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(CStr(V)))))
         Assert.Equal("X", CStr(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT ESTCDCTC FROM CDCTC WHERE DOCCDCTC = 'PED' AND NUMCDCTC = @P1", Numero).Tables(0).Rows(0)(0)))
     End Sub
 
