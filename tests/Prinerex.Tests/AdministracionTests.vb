@@ -111,6 +111,8 @@ Public Class AdministracionTests
         Comun_Publico.Glo_PathSin = Carpeta
         Parametros("COP1", "1", "BRALETRO-COP3", "")
         Dim Ok As Boolean
+        ' The notes of the company's own last backup are set aside (~) and put back.
+        Datos.Sql("UPDATE PAR SET CODPAR = CONCAT('~', CODPAR) WHERE CODPAR IN ('BRALETRO-COP2', 'BRALETRO-COP3')", "", Ok, False)
         Try
             Comun_Publico.Haz_Copia_Automatica()
             Dim Copia As String = Comun_Publico.Par("BRALETRO-COP2")
@@ -124,6 +126,7 @@ Public Class AdministracionTests
         Finally
             Datos.Sql("DROP DATABASE COPIAEMP1", "", Ok, False)
             Datos.Sql("DELETE FROM PAR WHERE CODPAR IN ('BRALETRO-COP2', 'BRALETRO-COP3')", "", Ok, False)
+            Datos.Sql("UPDATE PAR SET CODPAR = SUBSTRING(CODPAR, 2, 20) WHERE CODPAR IN ('~BRALETRO-COP2', '~BRALETRO-COP3')", "", Ok, False)
         End Try
     End Sub
 
@@ -306,6 +309,8 @@ Public Class AdministracionTests
         File.WriteAllText(Descargas & "/wsofys-7/zenvavik.exe", "anterior")
         Diagnostics.Process.Start("ln", "-s ZACT7 C:/SOFYSDAT/zact7").WaitForExit()
         Dim Desde As Date = Date.Now.AddSeconds(-1)
+        ' The reports already on the FTP server stay.
+        Dim Informes() As String = Directory.GetFiles(Ftp & "/descargas")
         Comun_Publico.Avisa_Error = True
         Try
             Using F As FR_MANT = ScreensTests.Abre("U-ACERCADE")
@@ -341,7 +346,7 @@ Public Class AdministracionTests
             Comun_Publico.Avisa_Error = False
             Comun_Publico.Sql_Valores(Configcli, "DELETE FROM FICH WHERE NOMFICH = 'ZENVAVIK.EXE'")
             Comun_Publico.Sql_Valores(Config, "UPDATE TXT SET DEFTXT = @P1 WHERE FRMTXT = 'U-ACERCADE' AND NOMTXT = 'MODCONFIG'", Sello)
-            For Each Fichero In Directory.GetFiles(Ftp & "/descargas").Where(Function(I) File.GetLastWriteTime(I) >= Desde)
+            For Each Fichero In Directory.GetFiles(Ftp & "/descargas").Except(Informes)
                 File.Delete(Fichero)
             Next
             For Each Vieja In {"C:/SOFYSDAT/zact7", Descargas, Anterior, "C:/SOFYSDAT/ZACT7.ANT"}

@@ -119,6 +119,7 @@ Public Class DocumentosTests
     <Fact>
     Public Sub Albaran_Existente_Suma_Una_Linea()
         Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
+            Dim Cabecera As DataTable = Comun_Publico.Sel_Valores("", "SELECT * FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 1").Tables(0)
             ScreensTests.Paso(F, "Selecciona", False, "DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 1", "", "", "")
             F.Tab.SelectedIndex = 1
             ScreensTests.Paso(F, "Modifica")
@@ -148,10 +149,11 @@ Public Class DocumentosTests
             Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
             Assert.Equal("2", CStr(Comun_Publico.Sel_Valores("", "SELECT COUNT(*) FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 990201").Tables(0).Rows(0)(0)))
             Assert.Empty(M.Textos)
-            ' The note is left as shipped, and the second one goes, for the other tests that read them.
+            ' The note is left as the test found it (its header too), and the second one goes, for the other tests that read them.
             Datos.Sql("DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND (CDCDAC = 1 AND LINDAC = 4 OR CDCDAC = 990201)", Comun_Publico.SqlDatos)
             Datos.Sql("DELETE FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 990201", Comun_Publico.SqlDatos)
-            Version7.Actualiza_Totales_Doc("E", "ALB", "0", "1")
+            Comun_Publico.Sql_Valores("", "UPDATE CAC SET " & String.Join(", ", Cabecera.Columns.Cast(Of DataColumn).Select(Function(C, I) C.ColumnName & " = @P" & (I + 1))) &
+                                      " WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 1", Cabecera.Rows(0).ItemArray)
         End Using
     End Sub
 
@@ -309,8 +311,10 @@ Public Class DocumentosTests
         Dim F As FR_MANT = ScreensTests.Abre("M-CAC")
         Filas("DELETE FROM MODE WHERE CODMODE = 'CAMISA" & Numero & "'")
         Filas("DELETE FROM ARACO WHERE MODARACO = 'CAMISA" & Numero & "'")
-        Filas("DELETE FROM DDCTC WHERE DOCDDCTC = 'ALB' AND NUMDDCTC IN (SELECT NUMCDCTC FROM CDCTC WHERE DOCCDCTC = 'ALB' AND CLICDCTC = " & Cliente & ")")
-        Filas("DELETE FROM CDCTC WHERE DOCCDCTC = 'ALB' AND CLICDCTC = " & Cliente)
+        ' The note made from the order: the one whose lines hold the model (the header first, found by them).
+        Dim Del_Modelo As String = " IN (SELECT TIPDDCTC, SERDDCTC, NUMDDCTC FROM DDCTC WHERE DOCDDCTC = 'ALB' AND MODDDCTC = 'CAMISA" & Numero & "')"
+        Filas("DELETE FROM CDCTC WHERE DOCCDCTC = 'ALB' AND (TIPCDCTC, SERCDCTC, NUMCDCTC)" & Del_Modelo)
+        Filas("DELETE FROM DDCTC WHERE DOCDDCTC = 'ALB' AND (TIPDDCTC, SERDDCTC, NUMDDCTC)" & Del_Modelo)
         Filas("DELETE FROM DDCTC WHERE DOCDDCTC = 'PED' AND NUMDDCTC = " & Numero)
         Filas("DELETE FROM CDCTC WHERE DOCCDCTC = 'PED' AND NUMCDCTC = " & Numero)
         Datos.Sql("INSERT INTO MODE (CODMODE, DESMODE, PV1MODE, INVMODE) VALUES ('CAMISA" & Numero & "', 'CAMISA DE ALGODON', 20, 'N')", Comun_Publico.SqlDatos)
@@ -324,13 +328,14 @@ Public Class DocumentosTests
         Return F
     End Function
 
-    ' The delivery note of the customer made from the order: its size line and total (100 + 21 %),
-    ' and the order left served (X).
+    ' The delivery note of the customer made from the order (the one with the model): its size line
+    ' and total (100 + 21 %), and the order left served (X).
     Private Shared Sub Albaran_De_Tallas_Del_Pedido(Numero As Integer, Cliente As Integer)
         Comun_Publico.Glo_Tallas = False
-        Assert.Equal("121", CStr(CDbl(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT TOTCDCTC FROM CDCTC WHERE DOCCDCTC = 'ALB' AND CLICDCTC = @P1", Cliente).Tables(0).Rows(0)(0))))
+        Assert.Equal("121", CStr(CDbl(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT TOTCDCTC FROM CDCTC WHERE DOCCDCTC = 'ALB' AND CLICDCTC = @P1 " &
+            "AND (TIPCDCTC, SERCDCTC, NUMCDCTC) IN (SELECT TIPDDCTC, SERDDCTC, NUMDDCTC FROM DDCTC WHERE DOCDDCTC = 'ALB' AND MODDDCTC = @P2)", Cliente, "CAMISA" & Numero).Tables(0).Rows(0)(0))))
         Assert.Equal("CAMISA" & Numero & " 2 3", String.Join(" ", Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT MODDDCTC, C01DDCTC, C02DDCTC FROM DDCTC INNER JOIN CDCTC ON " &
-            "DOCDDCTC = DOCCDCTC AND TIPDDCTC = TIPCDCTC AND SERDDCTC = SERCDCTC AND NUMDDCTC = NUMCDCTC WHERE DOCCDCTC = 'ALB' AND CLICDCTC = @P1 AND MODDDCTC <> '-'", Cliente).Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(CStr(V)))))
+            "DOCDDCTC = DOCCDCTC AND TIPDDCTC = TIPCDCTC AND SERDDCTC = SERCDCTC AND NUMDDCTC = NUMCDCTC WHERE DOCCDCTC = 'ALB' AND CLICDCTC = @P1 AND MODDDCTC = @P2", Cliente, "CAMISA" & Numero).Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(CStr(V)))))
         Assert.Equal("X", CStr(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT ESTCDCTC FROM CDCTC WHERE DOCCDCTC = 'PED' AND NUMCDCTC = @P1", Numero).Tables(0).Rows(0)(0)))
     End Sub
 
