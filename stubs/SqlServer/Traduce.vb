@@ -364,6 +364,8 @@ Friend Class Traductor
         Select Case tabla.ToUpperInvariant()
             Case "SYSOBJECTS" : Return Objetos(esquema)
             Case "SYSCOLUMNS" : Return Columnas(esquema)
+            Case "COLUMNS"      ' INFORMATION_SCHEMA.COLUMNS: SQL Server's tells of the current database's columns only
+                If esquema.ToUpperInvariant() = "'INFORMATION_SCHEMA'" Then Return "SELECT * FROM information_schema.COLUMNS WHERE TABLE_SCHEMA = DATABASE()"
             Case "SYSINDEXES"
                 Return "SELECT " & Nombre("MIN(INDEX_NAME)") & " AS NAME, " & Id("MIN(TABLE_NAME)", "T") & " AS ID, " &
                     "IF(MIN(INDEX_NAME)='PRIMARY',1,2) AS INDID FROM information_schema.STATISTICS WHERE TABLE_SCHEMA = " & esquema &

@@ -12,7 +12,7 @@ Public Class EsquemaTests
     Private Shared Sub Carga_Base(Nombre As String)
         Dim Raiz As String = ScreensTests.Raiz()
         Dim Socket As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_DB"), "/var/tmp/prinerex-db"), "mysqld.sock")
-        Dim Info As New ProcessStartInfo("mariadb", "--no-defaults --socket=" & Socket & " -u " & Environment.UserName & " -e ""DROP DATABASE IF EXISTS " &
+        Dim Info As New ProcessStartInfo("mariadb", "--no-defaults --default-character-set=utf8mb4 --socket=" & Socket & " -u " & Environment.UserName & " -e ""DROP DATABASE IF EXISTS " &
             Nombre & "; CREATE DATABASE " & Nombre & "; USE " & Nombre & ";" & vbLf & "source " & Path.Combine(Raiz, "db", "empresa.sql") & """") With {
             .UseShellExecute = False, .RedirectStandardError = True}
         Using P As Process = Process.Start(Info)

@@ -249,6 +249,7 @@ Public Class FichajeTests
     Public Sub Pedido_Al_Mayorista_Apunta_Las_Faltas()
         Dim Servidor As String = Path.Combine(Environment.GetEnvironmentVariable("PRINEREX_SERVIDORES"), "pedidos")
         File.WriteAllLines(Path.Combine(Servidor, "EXISTENCIAS.TXT"), {"8400000000017;3", "8400000000031;50"})
+        Filas("DELETE FROM DIP WHERE PRODIP = 90")
         Filas("DELETE FROM PRO WHERE CODPRO = 90", "INSERT INTO PRO (CODPRO, NOMPRO) VALUES (90, 'CENTRO FARMACEUTICO')")
         Filas("DELETE FROM CPP WHERE NUMCPP = 9901", "INSERT INTO CPP (DOCCPP, TIPCPP, NUMCPP, PROCPP, FECCPP, NRECPP, ENVSNCPP) VALUES ('PED', '0', 9901, 90, '2026-05-04', 'CERRADO', 'N')")
         Filas("DELETE FROM DPP WHERE CDPDPP = 9901",
@@ -355,6 +356,7 @@ Public Class FichajeTests
         Environment.SetEnvironmentVariable("PRINEREX_OUTLOOK_INBOX", Bandeja)
         ReDim Comun_Publico.Forms(1)
         Comun_Publico.Forms(1).Panta = New FR_MANT
+        Filas("DELETE FROM DIE WHERE CLIDIE = 50493")
         Filas("DELETE FROM CLI WHERE CODCLI = 50493", "INSERT INTO CLI (CODCLI, NOMCLI, FPACLI, AGECLI, IVACLI, REQCLI, DCOCLI, DPPCLI, DESCLI, DIXCLI) VALUES (50493, 'ASEGURADORA', 2, 1, 'S', 'N', 0, 0, 0, 1)")
         Filas("DELETE FROM CPC WHERE SRECPC = 'ORD-77'")
         ' The order takes the next number of counter 1 (ACU), past the orders other jobs left (the

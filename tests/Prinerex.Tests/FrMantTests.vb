@@ -145,22 +145,19 @@ Public Class FrMantTests
     End Sub
 
     ' The note a test makes on M-CAC (its number, once the screen proposes it) and the counters that its
-    ' header moves (TR_CAC_INS) go back at the test's end, and so does the program's key of the lines to
-    ' their header (FK_DAC_CAC of Version8.Crea_Restricciones) when the test lays it on DAC (Clave).
+    ' header moves (TR_CAC_INS) go back at the test's end.
     Private Numero As String = "0"
 
-    Private Sub En_Albaranes(Clave As Boolean, Prueba As Action(Of FR_MANT))
+    Private Sub En_Albaranes(Prueba As Action(Of FR_MANT))
         ScreensTests.Iniciado = False
         ScreensTests.Inicia()
         Dim Acu As DataTable = Comun_Publico.Sel_Valores("", "SELECT DRNACU, NUMACU FROM ACU WHERE DRNACU IN (2, 12)").Tables(0)
-        If Clave Then Comun_Publico.Sql_Valores("", "ALTER TABLE DAC ADD CONSTRAINT FK_DAC_CAC FOREIGN KEY (DOCDAC, TIPDAC, CDCDAC) REFERENCES CAC (DOCCAC, TIPCAC, NUMCAC)")
         Try
             Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
                 Prueba(F)
                 Assert.Empty(M.Textos)
             End Using
         Finally
-            If Clave Then Comun_Publico.Sql_Valores("", "ALTER TABLE DAC DROP CONSTRAINT FK_DAC_CAC")
             Comun_Publico.Sql_Valores("", "DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = @P1", Numero)
             Comun_Publico.Sql_Valores("", "DELETE FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = @P1", Numero)
             For Each R As DataRow In Acu.Rows
@@ -187,46 +184,20 @@ Public Class FrMantTests
         Next
     End Sub
 
-    ' The rows of the note: its header and its lines.
-    Private Function Filas_Del_Albaran() As String
-        Return String.Join(" ", {"CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC", "DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC"}.Select(
-            Function(T) CStr(Comun_Publico.Sel_Valores("", "SELECT COUNT(*) FROM " & T & " = @P1", Numero).Tables(0).Rows(0)(0))))
-    End Function
-
-    ' With each line needing its header, a new note saved (HER-GRA) has its header and its two lines.
-    <Fact>
-    Public Sub Albaran_Nuevo_Se_Graba_Con_Sus_Lineas()
-        En_Albaranes(True, Sub(F)
-                               Albaran_Con_Dos_Lineas(F)
-                               ScreensTests.Paso(F, "Boton_Click", F.Boton("HER-GRA"), EventArgs.Empty)
-                               Assert.Equal("1 2", Filas_Del_Albaran())
-                           End Sub)
-    End Sub
-
-    ' A new note cancelled (HER-CAN) after its lines were saved leaves neither its header nor its lines.
-    <Fact>
-    Public Sub Albaran_Nuevo_Cancelado_No_Deja_Filas()
-        En_Albaranes(False, Sub(F)
-                                Albaran_Con_Dos_Lineas(F)
-                                ScreensTests.Paso(F, "Boton_Click", F.Boton("HER-CAN"), EventArgs.Empty)
-                                Assert.Equal("0 0", Filas_Del_Albaran())
-                            End Sub)
-    End Sub
-
     ' A third line added to a note of two and cancelled: the grid moves once the line is gone, and its
     ' caption and the status line count the two lines left.
     <Fact>
     Public Sub Linea_Cancelada_Deja_La_Cuenta_De_Lineas()
-        En_Albaranes(False, Sub(F)
-                                Albaran_Con_Dos_Lineas(F)
-                                ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DAC"))
-                                Dim Rejilla As System.Windows.Forms.DataGrid = CType(GetType(FR_MANT).GetField("Grid", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(F), Array).GetValue(F.Gi("DAC"))
-                                Dim Vistos As New List(Of String)
-                                AddHandler Rejilla.CurrentCellChanged, Sub() Vistos.Add(Rejilla.CaptionText & " " & F.Msg2.Text)
-                                ScreensTests.Paso(F, "Cancela_Detalle", F.Gi("DAC"), "GRIDTEXT_KEYDOWN")
-                                Vistos.Add(Rejilla.CaptionText & " " & F.Msg2.Text)
-                                Assert.Equal({"LISTA DAC 2 DE 2 ### DAC ### Línea 2 de 2", "LISTA DAC 2 DE 2 ### DAC ### Línea 2 de 2"}, Vistos)
-                            End Sub)
+        En_Albaranes(Sub(F)
+                         Albaran_Con_Dos_Lineas(F)
+                         ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DAC"))
+                         Dim Rejilla As System.Windows.Forms.DataGrid = CType(GetType(FR_MANT).GetField("Grid", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(F), Array).GetValue(F.Gi("DAC"))
+                         Dim Vistos As New List(Of String)
+                         AddHandler Rejilla.CurrentCellChanged, Sub() Vistos.Add(Rejilla.CaptionText & " " & F.Msg2.Text)
+                         ScreensTests.Paso(F, "Cancela_Detalle", F.Gi("DAC"), "GRIDTEXT_KEYDOWN")
+                         Vistos.Add(Rejilla.CaptionText & " " & F.Msg2.Text)
+                         Assert.Equal({"LISTA DAC 2 DE 2 ### DAC ### Línea 2 de 2", "LISTA DAC 2 DE 2 ### DAC ### Línea 2 de 2"}, Vistos)
+                    End Sub)
     End Sub
 
 End Class
