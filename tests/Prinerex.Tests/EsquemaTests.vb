@@ -9,7 +9,7 @@ Imports Prinerex
 ' Every statement the program sends goes to its log (DEPURA.TXT), a failing one with "----->".
 Public Class EsquemaTests
 
-    Private Shared Sub Carga_Base(Nombre As String)
+    Friend Shared Sub Carga_Base(Nombre As String)
         Dim Raiz As String = ScreensTests.Raiz()
         Dim Socket As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_DB"), "/var/tmp/prinerex-db"), "mysqld.sock")
         Dim Info As New ProcessStartInfo("mariadb", "--no-defaults --default-character-set=utf8mb4 --socket=" & Socket & " -u " & Environment.UserName & " -e ""DROP DATABASE IF EXISTS " &

@@ -1,10 +1,9 @@
-Imports System.Diagnostics
 Imports System.Windows.Forms
 Imports Prinerex
 
 ' A company with the program's own constraints in force (Version8.Crea_Restricciones, as the first
 ' login of a new company and each database check lay them): RESTRIC, loaded anew from db/empresa.sql
-' for the class (by the MariaDB client, as EsquemaTests loads its base) and dropped at its end. The
+' for the class (EsquemaTests.Carga_Base) and dropped at its end. The
 ' screens are opened and driven as DocumentosTests and TpvTests drive them, on that company.
 Public Class RestriccionesTests
     Implements IClassFixture(Of RestriccionesTests.Empresa_Restringida), IDisposable
@@ -13,12 +12,7 @@ Public Class RestriccionesTests
         Implements IDisposable
 
         Public Sub New()
-            Dim Socket As String = Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_DB"), "/var/tmp/prinerex-db"), "mysqld.sock")
-            Dim Info As New ProcessStartInfo("mariadb", "--no-defaults --default-character-set=utf8mb4 --socket=" & Socket & " -u " & Environment.UserName & " -e ""DROP DATABASE IF EXISTS RESTRIC; " &
-                "CREATE DATABASE RESTRIC; USE RESTRIC;" & vbLf & "source " & Path.Combine(ScreensTests.Raiz(), "db", "empresa.sql") & """") With {.UseShellExecute = False}
-            Using P As Process = Process.Start(Info)
-                P.WaitForExit()
-            End Using
+            EsquemaTests.Carga_Base("RESTRIC")
             Environment.SetEnvironmentVariable("PRINEREX_EMPRESA", "SQLSERVER|127.0.0.1,1433|RESTRIC|sa|clave")
             Conecta_Empresa()
             Comun_Publico.Get_Par(True)
