@@ -106,7 +106,8 @@ Partial Public Class FR_MANT
 
         Dg = sender
         nGrid = CShort(Gi.Item(Dg.Nombre))
-        ' Con Mono, la rejilla toma el foco cuando Inserta_Linea cambia su fila: no es el usuario quien entra, y no se graba ni cancela nada (como en Grid_GotFocus).
+        ' Under Mono the grid takes the focus when Inserta_Linea changes its row: that is not the user
+        ' entering it, and nothing is saved or cancelled (as in Grid_GotFocus).
         If Creando_Nueva_linea Then Exit Sub
 
         'Forzado, para que al salir de un grid, SIEMPRE

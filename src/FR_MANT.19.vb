@@ -283,8 +283,8 @@ Partial Public Class FR_MANT
             Registro()
             Fas_Bot(IBot("HER-GRA")) = 1
         ElseIf Es_Alta Then
-            ' A header already written in this insert (past phase 1) goes, with the lines written
-            ' under it, as an emptied document: no question, the list left as it is.
+            ' Una cabecera ya escrita en este alta (pasada la fase 1) se borra, con las líneas escritas
+            ' en ella, como un documento vaciado: sin preguntar, y la lista se queda como está.
             If Fas_Bot(IBot("HER-GRA")) > 1 Then Bajas("", True, True)
             Scr_Init(True, False)
             Tb_Normal()

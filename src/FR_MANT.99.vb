@@ -245,7 +245,7 @@ Partial Public Class FR_MANT
                     For Each LCampo_Num In Split("DOCCAC,TIPCAC,NUMCAC,CLICAC,FPACAC,AGECAC,ESTCAC,IVACAC,EMPCAC,CAJCAC", ",")
                         If TextoText(LCampo_Num) <> "" Then LFila(LCampo_Num) = TextoText(LCampo_Num)
                     Next
-                    ' The ticket goes to the customer's own address (DIXCLI), as the scales' tickets.
+                    ' El ticket va a la dirección propia del cliente (DIXCLI), como los tickets de las balanzas.
                     LDs = Get_Cli(LOk, Valor(TextoText("CLICAC")), "DIXCLI", False)
                     If Not LOk Then LFila("DIECAC") = LDs.Tables(0).Rows(0)("DIXCLI")
                     LFila("FECCAC") = Today
