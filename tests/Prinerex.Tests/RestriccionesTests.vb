@@ -147,4 +147,34 @@ Public Class RestriccionesTests
         End Using
     End Sub
 
+    ' A supplier made on M-PRO (which has no agent field) is saved, with its address 1 (DIP, TR_PRO_INS).
+    <Fact>
+    Public Sub Proveedor_Nuevo_Se_Graba()
+        Using F As FR_MANT = Abre("M-PRO"), M As New Mensajes_Del_Programa
+            Deshacer.InsertRange(0, {"DELETE FROM DIP WHERE PRODIP = 990731", "DELETE FROM PRO WHERE CODPRO = 990731"})
+            ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+            ScreensTests.Paso(F, "Altas")
+            F.Texto("CODPRO").Text = "990731" : F.Texto("NOMPRO").Text = "PROVEEDOR NUEVO" : F.Texto("DIRPRO").Text = "CALLE MAYOR, 1"
+            Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+            Assert.Empty(M.Textos)
+            Assert.Equal("CALLE MAYOR, 1", Trim(Comun_Publico.Sel_Valores("", "SELECT DIEDIP FROM DIP WHERE PRODIP = 990731 AND CODDIP = 1").Tables(0).Rows(0)(0)))
+        End Using
+    End Sub
+
+    ' A customer's address changed on M-CLI reaches its address 1 (DIE, TR_CLI_UPD), the one its new
+    ' documents point at.
+    <Fact>
+    Public Sub Direccion_Cambiada_Del_Cliente_Llega_A_Su_Direccion_1()
+        Using F As FR_MANT = Abre("M-CLI"), M As New Mensajes_Del_Programa
+            Deshacer.InsertRange(0, {"DELETE FROM DIE WHERE CLIDIE = 990741", "DELETE FROM CLI WHERE CODCLI = 990741"})
+            Comun_Publico.Sql_Valores("", "INSERT INTO CLI (CODCLI, NOMCLI, DIRCLI, FPACLI) VALUES (990741, 'CLIENTE QUE SE MUDA', 'CALLE VIEJA, 1', 1)")
+            ScreensTests.Paso(F, "Selecciona", False, "CODCLI = 990741", "", "", "")
+            ScreensTests.Paso(F, "Modifica")
+            F.Texto("DIRCLI").Text = "CALLE NUEVA, 2"
+            Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+            Assert.Empty(M.Textos)
+            Assert.Equal("CALLE NUEVA, 2", Trim(Comun_Publico.Sel_Valores("", "SELECT DIEDIE FROM DIE WHERE CLIDIE = 990741 AND CODDIE = 1").Tables(0).Rows(0)(0)))
+        End Using
+    End Sub
+
 End Class
