@@ -177,4 +177,22 @@ Public Class RestriccionesTests
         End Using
     End Sub
 
+    ' A ticket's receipt written by FUN-NEWCAR-TPV is pending (P) with the customer's agent, and then
+    ' paid on M-CO1: its amount typed and CONFIRMAR (a collection, which the trigger carries to it).
+    <Fact>
+    Public Sub Recibo_De_Un_Ticket_Se_Escribe_Y_Se_Cobra()
+        Using F As FR_MANT = Abre("M-CO1"), M As New Mensajes_Del_Programa
+            Deshacer.InsertRange(0, {"DELETE FROM CO1 WHERE CDCCO1 = 990751", "DELETE FROM COB WHERE CDCCOB = 990751", "DELETE FROM CAR WHERE CDCCAR = 990751"})
+            F.Procesa_Funcion("(FUN-NEWCAR-TPV=TIC|0|990751|2|" & Format(Today, "dd/MM/yyyy") & "|1|" & Format(Today, "dd/MM/yyyy") & "|12|0|)")
+            F.Texto("ACUMULA").Text = "CLICAR = 2 AND ESTCAR < 'X' AND CDCCAR = 990751"
+            F.Procesa_Acciones(F.Boton("COBROS").Acc)
+            ScreensTests.Paso(F, "Edita_linea", F.Gi("CO1"))
+            F.Texto("IMPCO1").Text = "12"
+            F.Boton("CONFIRMAR").Enabled = True ' la licencia lo deja apagado
+            ScreensTests.Paso(F, "Boton_Click", F.Boton("CONFIRMAR"), EventArgs.Empty)
+            Assert.Empty(M.Textos)
+            Assert.Equal("1 12 X", String.Join(" ", Comun_Publico.Sel_Valores("", "SELECT AGECAR, PAGCAR, ESTCAR FROM CAR WHERE CDCCAR = 990751").Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(CStr(If(TypeOf V Is Decimal, CDbl(V), V))))))
+        End Using
+    End Sub
+
 End Class
