@@ -9313,6 +9313,11 @@ INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 -- The cost the scale collections give each line (UPCDAC from ART's <TIPOCOS>ART).
 INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'TIPOCOS', 'Coste de las líneas (UPC: último precio de compra)', 'UPC', 'ART');
 
+-- OBLCLIARA N: the customers' document lines need no stock row (ARA) of their article, warehouse and lot,
+-- which nothing makes for an article made on M-ART or a new lot (Crea_Restricciones leaves FK_DRC_ARA,
+-- FK_DPC_ARA, FK_DAC_ARA and FK_DFC_ARA out).
+INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'OBLCLIARA', 'Líneas de clientes con su lote en ARA (S/N)', 'N', 'LOT');
+
 -- The touch layout of TPV-TAC (TpvTac_Inicio, FR_MANT.89.vb): gaps, the grid and button size of the
 -- articles, the families and the employees, in the screen's design units.
 INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES

@@ -51,9 +51,9 @@ Public Class RestriccionesTests
         Return F
     End Function
 
-    ' A new note of customer 2 (HER-ALT) with the lines 0001 2 x 1,20 and 0003 3 x 0,65, each
-    ' entered as the user enters it; its number is the one the screen proposes.
-    Private Function Albaran_Nuevo(F As FR_MANT) As String
+    ' A new note of customer 2 (HER-ALT) with the lines 0001 2 x 1,20 and 0003 3 x 0,65 (or the
+    ' given ones), each entered as the user enters it; its number is the one the screen proposes.
+    Private Function Albaran_Nuevo(F As FR_MANT, ParamArray Lineas() As String) As String
         ScreensTests.Paso(F, "Tb_Consulta")
         ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
         ScreensTests.Paso(F, "Boton_Click", F.Boton("HER-ALT"), EventArgs.Empty)
@@ -61,7 +61,7 @@ Public Class RestriccionesTests
         Deshacer.Insert(0, "DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = " & Numero)
         Deshacer.Insert(1, "DELETE FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = " & Numero)
         F.Texto("CLICAC").Text = "2"
-        For Each Linea In {"0001|MANZANA GOLDEN KG|2|1,20", "0003|AGUA MINERAL 1,5 L|3|0,65"}
+        For Each Linea In If(Lineas.Length > 0, Lineas, {"0001|MANZANA GOLDEN KG|2|1,20", "0003|AGUA MINERAL 1,5 L|3|0,65"})
             Dim V() As String = Linea.Split("|"c)
             ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DAC"))
             F.Texto("CODDAC").Text = V(0) : F.Texto("DESDAC").Text = V(1) : F.Texto("CANDAC").Text = V(2) : F.Texto("PREDAC").Text = V(3)
@@ -193,6 +193,51 @@ Public Class RestriccionesTests
             Assert.Empty(M.Textos)
             Assert.Equal("1 12 X", String.Join(" ", Comun_Publico.Sel_Valores("", "SELECT AGECAR, PAGCAR, ESTCAR FROM CAR WHERE CDCCAR = 990751").Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(CStr(If(TypeOf V Is Decimal, CDbl(V), V))))))
         End Using
+    End Sub
+
+    ' An article made on M-ART (with no stock row, ARA) is sold on a new note of M-CAC: the note is
+    ' saved with its line and nothing is said to the user.
+    <Fact>
+    Public Sub Albaran_De_Un_Articulo_Nuevo_Se_Graba()
+        Deshacer.InsertRange(0, {"DELETE FROM ARA WHERE ARTARA = '990761'", "DELETE FROM ART WHERE CODART = '990761'"})
+        Using A As FR_MANT = Abre("M-ART")
+            ScreensTests.Paso(A, "Selecciona", False, "", "", "", "")
+            ScreensTests.Paso(A, "Altas")
+            A.Texto("CODART").Text = "990761" : A.Texto("DESART").Text = "QUESO DE PRUEBA" : A.Texto("IVAART").Text = "2"
+            Assert.True(ScreensTests.Paso(A, "Graba_Datos", ""))
+        End Using
+        Using F As FR_MANT = Abre("M-CAC"), M As New Mensajes_Del_Programa
+            Dim Numero As String = Albaran_Nuevo(F, "990761|QUESO DE PRUEBA|1|4,50")
+            Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+            Assert.Empty(M.Textos)
+            Assert.Equal("990761 4,5", String.Join(" ", Comun_Publico.Sel_Valores("", "SELECT CODDAC, TOTDAC FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = @P1", Numero).Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(CStr(If(TypeOf V Is Decimal, CDbl(V), V))))))
+        End Using
+    End Sub
+
+    ' An order line by weight on U-PED-PES in its automatic mode, as its timer runs it, with a fixed
+    ' lot that has no stock row (ARA): the line takes the scale's weight less the tare and the lot.
+    <Fact>
+    Public Sub Linea_De_Pedido_Pesada_Con_Un_Lote_Nuevo()
+        Deshacer.InsertRange(0, {"DELETE FROM DPC WHERE DOCDPC = 'PED' AND CDCDPC = 990771", "DELETE FROM CPC WHERE DOCCPC = 'PED' AND NUMCPC = 990771"})
+        File.WriteAllText(Path.Combine(Environment.GetEnvironmentVariable("PRINEREX_SERVIDORES"), "bascula", "PESO.TXT"), "1.250")
+        Using M As New Mensajes_Del_Programa
+            Dim F As FR_MANT = Abre("U-PED-PES")
+            Comun_Publico.Sql_Valores("", "INSERT INTO CPC (DOCCPC, TIPCPC, NUMCPC, CLICPC, FECCPC, ESTCPC, FPACPC) VALUES ('PED', '0', 990771, 1, @P1, 'P', 1)", Date.Today)
+            Comun_Publico.Sql_Valores("", "INSERT INTO DPC (DOCDPC, TIPDPC, CDCDPC, LINDPC, CODDPC, DESDPC, KOUDPC, CANDPC, PREDPC) VALUES ('PED', '0', 990771, 1, '0001', 'MANZANA GOLDEN KG', 'K', 1, 2.1)")
+            ' La báscula de pesaje de los parámetros, como la toma Empresa_Ok.
+            Comun_Publico.ParPesaje = Comun_Publico.Par("PESAJE") : Comun_Publico.ParPesajecom = ""
+            Comun_Publico.ParPesajeTcpIp = Comun_Publico.Par("PESAJEPAR") : Comun_Publico.ParPesajePuerto = Comun_Publico.Par("PESAJECOM")
+            Comun_Publico.DsTAR = New DataSet : Comun_Publico.DsTAR.Tables.Add()
+            Try
+                F.Actualiza_Grid(F.Gi("DPCPEN"), False, "", False)
+                F.Texto("AUTOMATICO").Text = "S" : F.Texto("TARA").Text = "0,250" : F.Texto("LOTEFIJO").Text = "L990771"
+                Reloj(F)
+            Finally
+                Cierra_Pantalla(F)
+            End Try
+            Assert.Empty(M.Textos)
+        End Using
+        Assert.Equal("1 L990771", String.Join(" ", Comun_Publico.Sel_Valores("", "SELECT PESDPC, LOTDPC FROM DPC WHERE DOCDPC = 'PED' AND CDCDPC = 990771").Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(CStr(If(TypeOf V Is Decimal, CDbl(V), V))))))
     End Sub
 
 End Class
