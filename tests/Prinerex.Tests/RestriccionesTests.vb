@@ -240,4 +240,39 @@ Public Class RestriccionesTests
         Assert.Equal("1 L990771", String.Join(" ", Comun_Publico.Sel_Valores("", "SELECT PESDPC, LOTDPC FROM DPC WHERE DOCDPC = 'PED' AND CDCDPC = 990771").Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(CStr(If(TypeOf V Is Decimal, CDbl(V), V))))))
     End Sub
 
+    ' On a size and colour company (Glo_Tallas, Max_Tallas and the listings' settings as the login sets
+    ' them) an order of customer 2 written with no address (DIECDCTC left to the database), of two lines
+    ' of a shirt at 20 (colour 01: 2 of size 1 and 3 of size 2; colour 02: 1 of size 1), passes to a note
+    ' (FUN-ENLACE-C-A): the note is saved with its reference line (model "-") and the order's two, and
+    ' the order is served (X).
+    <Fact>
+    Public Sub Pedido_De_Tallas_Sin_Direccion_Pasa_A_Albaran()
+        Using F As FR_MANT = Abre("M-CAC"), M As New Mensajes_Del_Programa
+            Deshacer.InsertRange(0, {"DELETE FROM DDCTC WHERE DOCDDCTC = 'PED' AND NUMDDCTC = 990781", "DELETE FROM CDCTC WHERE DOCCDCTC = 'PED' AND NUMCDCTC = 990781",
+                                     "DELETE FROM MODE WHERE CODMODE = 'CAMISA990781'"})
+            Comun_Publico.Sql_Valores("", "INSERT INTO MODE (CODMODE, DESMODE, PV1MODE, INVMODE) VALUES ('CAMISA990781', 'CAMISA DE ALGODON', 20, 'N')")
+            Comun_Publico.Sql_Valores("", "INSERT INTO CDCTC (DOCCDCTC, TIPCDCTC, SERCDCTC, NUMCDCTC, CLICDCTC, FECCDCTC, FEECDCTC, ESTCDCTC, FPACDCTC, AGECDCTC) " &
+                                      "VALUES ('PED', '0', '000', 990781, 2, @P1, @P1, 'P', 1, 1)", Date.Today)
+            For Each Linea In {"1, '01', 100, 2, 3", "2, '02', 20, 1, 0"}
+                Comun_Publico.Sql_Valores("", "INSERT INTO DDCTC (DOCDDCTC, TIPDDCTC, SERDDCTC, NUMDDCTC, LINDDCTC, COLDDCTC, TOTDDCTC, C01DDCTC, C02DDCTC, MODDDCTC, PREDDCTC, DESDDCTC, ALMDDCTC, " &
+                    String.Join(", ", Enumerable.Range(3, 18).Select(Function(T) "C" & T.ToString("00") & "DDCTC").Concat(Enumerable.Range(1, 20).Select(Function(T) "S" & T.ToString("00") & "DDCTC"))) &
+                    ") VALUES ('PED', '0', '000', 990781, " & Linea & ", 'CAMISA990781', 20, 'CAMISA', 1" & String.Concat(Enumerable.Repeat(", 0", 38)) & ")")
+            Next
+            Comun_Publico.Glo_Tallas = True : Comun_Publico.Max_Tallas = 20
+            Comun_Publico.Carga_Lis()
+            Try
+                F.Procesa_Funcion("(FUN-ENLACE-C-A=CPC|PED|0|CAC|ALB|0|990781|990781||||||||||||||E||||N||!HOY|0|0|0|A|0||)")
+            Finally
+                Comun_Publico.Glo_Tallas = False
+            End Try
+            Dim Nota As DataRow = Comun_Publico.Sel_Valores("", "SELECT TIPDDCTC, SERDDCTC, NUMDDCTC FROM DDCTC WHERE DOCDDCTC = 'ALB' AND MODDDCTC = 'CAMISA990781'").Tables(0).Rows(0)
+            Deshacer.InsertRange(0, {"DELETE FROM DDCTC WHERE DOCDDCTC = 'ALB' AND TIPDDCTC = @P1 AND SERDDCTC = @P2 AND NUMDDCTC = @P3",
+                                     "DELETE FROM CDCTC WHERE DOCCDCTC = 'ALB' AND TIPCDCTC = @P1 AND SERCDCTC = @P2 AND NUMCDCTC = @P3"}.Select(Function(B) B.Replace("@P1", "'" & Trim(Nota(0)) & "'").Replace("@P2", "'" & Trim(Nota(1)) & "'").Replace("@P3", CStr(Nota(2)))))
+            Assert.Equal("Proceso finalizado", String.Join(" ## ", M.Textos))
+            Assert.Equal("- 0 0|CAMISA990781 2 3|CAMISA990781 1 0", String.Join("|", Comun_Publico.Sel_Valores("", "SELECT MODDDCTC, C01DDCTC, C02DDCTC FROM DDCTC WHERE DOCDDCTC = 'ALB' AND TIPDDCTC = @P1 " &
+                "AND SERDDCTC = @P2 AND NUMDDCTC = @P3 ORDER BY LINDDCTC", Nota.ItemArray).Tables(0).Rows.Cast(Of DataRow).Select(Function(R) String.Join(" ", Trim(R(0)), Val(CStr(R(1))), Val(CStr(R(2)))))))
+            Assert.Equal("X", CStr(Comun_Publico.Sel_Valores("", "SELECT ESTCDCTC FROM CDCTC WHERE DOCCDCTC = 'PED' AND NUMCDCTC = 990781").Tables(0).Rows(0)(0)))
+        End Using
+    End Sub
+
 End Class
