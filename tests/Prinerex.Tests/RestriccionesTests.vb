@@ -188,7 +188,7 @@ Public Class RestriccionesTests
             F.Procesa_Acciones(F.Boton("COBROS").Acc)
             ScreensTests.Paso(F, "Edita_linea", F.Gi("CO1"))
             F.Texto("IMPCO1").Text = "12"
-            F.Boton("CONFIRMAR").Enabled = True ' la licencia lo deja apagado
+            F.Boton("CONFIRMAR").Enabled = True ' the licence gate leaves it off
             ScreensTests.Paso(F, "Boton_Click", F.Boton("CONFIRMAR"), EventArgs.Empty)
             Assert.Empty(M.Textos)
             Assert.Equal("1 12 X", String.Join(" ", Comun_Publico.Sel_Valores("", "SELECT AGECAR, PAGCAR, ESTCAR FROM CAR WHERE CDCCAR = 990751").Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(CStr(If(TypeOf V Is Decimal, CDbl(V), V))))))
@@ -224,7 +224,7 @@ Public Class RestriccionesTests
             Dim F As FR_MANT = Abre("U-PED-PES")
             Comun_Publico.Sql_Valores("", "INSERT INTO CPC (DOCCPC, TIPCPC, NUMCPC, CLICPC, FECCPC, ESTCPC, FPACPC) VALUES ('PED', '0', 990771, 1, @P1, 'P', 1)", Date.Today)
             Comun_Publico.Sql_Valores("", "INSERT INTO DPC (DOCDPC, TIPDPC, CDCDPC, LINDPC, CODDPC, DESDPC, KOUDPC, CANDPC, PREDPC) VALUES ('PED', '0', 990771, 1, '0001', 'MANZANA GOLDEN KG', 'K', 1, 2.1)")
-            ' La báscula de pesaje de los parámetros, como la toma Empresa_Ok.
+            ' The weighing scale of the parameters, as Empresa_Ok takes it.
             Comun_Publico.ParPesaje = Comun_Publico.Par("PESAJE") : Comun_Publico.ParPesajecom = ""
             Comun_Publico.ParPesajeTcpIp = Comun_Publico.Par("PESAJEPAR") : Comun_Publico.ParPesajePuerto = Comun_Publico.Par("PESAJECOM")
             Comun_Publico.DsTAR = New DataSet : Comun_Publico.DsTAR.Tables.Add()
