@@ -51,9 +51,9 @@ Public Class RestriccionesTests
         Return F
     End Function
 
-    ' A new note of customer 2 (HER-ALT) with the lines 0001 2 x 1,20 and 0003 3 x 0,65, each
-    ' entered as the user enters it; its number is the one the screen proposes.
-    Private Function Albaran_Nuevo(F As FR_MANT) As String
+    ' A new note of customer 2 (HER-ALT) with the lines 0001 2 x 1,20 and 0003 3 x 0,65 (or the
+    ' given ones), each entered as the user enters it; its number is the one the screen proposes.
+    Private Function Albaran_Nuevo(F As FR_MANT, ParamArray Lineas() As String) As String
         ScreensTests.Paso(F, "Tb_Consulta")
         ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
         ScreensTests.Paso(F, "Boton_Click", F.Boton("HER-ALT"), EventArgs.Empty)
@@ -61,7 +61,7 @@ Public Class RestriccionesTests
         Deshacer.Insert(0, "DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = " & Numero)
         Deshacer.Insert(1, "DELETE FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = " & Numero)
         F.Texto("CLICAC").Text = "2"
-        For Each Linea In {"0001|MANZANA GOLDEN KG|2|1,20", "0003|AGUA MINERAL 1,5 L|3|0,65"}
+        For Each Linea In If(Lineas.Length > 0, Lineas, {"0001|MANZANA GOLDEN KG|2|1,20", "0003|AGUA MINERAL 1,5 L|3|0,65"})
             Dim V() As String = Linea.Split("|"c)
             ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DAC"))
             F.Texto("CODDAC").Text = V(0) : F.Texto("DESDAC").Text = V(1) : F.Texto("CANDAC").Text = V(2) : F.Texto("PREDAC").Text = V(3)
@@ -144,6 +144,134 @@ Public Class RestriccionesTests
             F.Texto("CODDAC").Text = "0004" : F.Texto("DESDAC").Text = "ZUMO DE NARANJA 1 L" : F.Texto("CANDAC").Text = "1" : F.Texto("PREDAC").Text = "1,95"
             ScreensTests.Paso(F, "Graba_Detalle", F.Gi("DAC"), True, True)
             Assert.Contains(M.Textos, Function(T) T.Contains("SE INTENTA INSERTAR UNA LÍNEA DE UN ALBARÁN QUE NO EXISTE"))
+        End Using
+    End Sub
+
+    ' A supplier made on M-PRO (which has no agent field) is saved, with its address 1 (DIP, TR_PRO_INS).
+    <Fact>
+    Public Sub Proveedor_Nuevo_Se_Graba()
+        Using F As FR_MANT = Abre("M-PRO"), M As New Mensajes_Del_Programa
+            Deshacer.InsertRange(0, {"DELETE FROM DIP WHERE PRODIP = 990731", "DELETE FROM PRO WHERE CODPRO = 990731"})
+            ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+            ScreensTests.Paso(F, "Altas")
+            F.Texto("CODPRO").Text = "990731" : F.Texto("NOMPRO").Text = "PROVEEDOR NUEVO" : F.Texto("DIRPRO").Text = "CALLE MAYOR, 1"
+            Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+            Assert.Empty(M.Textos)
+            Assert.Equal("CALLE MAYOR, 1", Trim(Comun_Publico.Sel_Valores("", "SELECT DIEDIP FROM DIP WHERE PRODIP = 990731 AND CODDIP = 1").Tables(0).Rows(0)(0)))
+        End Using
+    End Sub
+
+    ' A customer's address changed on M-CLI reaches its address 1 (DIE, TR_CLI_UPD), the one its new
+    ' documents point at.
+    <Fact>
+    Public Sub Direccion_Cambiada_Del_Cliente_Llega_A_Su_Direccion_1()
+        Using F As FR_MANT = Abre("M-CLI"), M As New Mensajes_Del_Programa
+            Deshacer.InsertRange(0, {"DELETE FROM DIE WHERE CLIDIE = 990741", "DELETE FROM CLI WHERE CODCLI = 990741"})
+            Comun_Publico.Sql_Valores("", "INSERT INTO CLI (CODCLI, NOMCLI, DIRCLI, FPACLI) VALUES (990741, 'CLIENTE QUE SE MUDA', 'CALLE VIEJA, 1', 1)")
+            ScreensTests.Paso(F, "Selecciona", False, "CODCLI = 990741", "", "", "")
+            ScreensTests.Paso(F, "Modifica")
+            F.Texto("DIRCLI").Text = "CALLE NUEVA, 2"
+            Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+            Assert.Empty(M.Textos)
+            Assert.Equal("CALLE NUEVA, 2", Trim(Comun_Publico.Sel_Valores("", "SELECT DIEDIE FROM DIE WHERE CLIDIE = 990741 AND CODDIE = 1").Tables(0).Rows(0)(0)))
+        End Using
+    End Sub
+
+    ' A ticket's receipt written by FUN-NEWCAR-TPV is pending (P) with the customer's agent, and then
+    ' paid on M-CO1: its amount typed and CONFIRMAR (a collection, which the trigger carries to it).
+    <Fact>
+    Public Sub Recibo_De_Un_Ticket_Se_Escribe_Y_Se_Cobra()
+        Using F As FR_MANT = Abre("M-CO1"), M As New Mensajes_Del_Programa
+            Deshacer.InsertRange(0, {"DELETE FROM CO1 WHERE CDCCO1 = 990751", "DELETE FROM COB WHERE CDCCOB = 990751", "DELETE FROM CAR WHERE CDCCAR = 990751"})
+            F.Procesa_Funcion("(FUN-NEWCAR-TPV=TIC|0|990751|2|" & Format(Today, "dd/MM/yyyy") & "|1|" & Format(Today, "dd/MM/yyyy") & "|12|0|)")
+            F.Texto("ACUMULA").Text = "CLICAR = 2 AND ESTCAR < 'X' AND CDCCAR = 990751"
+            F.Procesa_Acciones(F.Boton("COBROS").Acc)
+            ScreensTests.Paso(F, "Edita_linea", F.Gi("CO1"))
+            F.Texto("IMPCO1").Text = "12"
+            F.Boton("CONFIRMAR").Enabled = True ' the licence gate leaves it off
+            ScreensTests.Paso(F, "Boton_Click", F.Boton("CONFIRMAR"), EventArgs.Empty)
+            Assert.Empty(M.Textos)
+            Assert.Equal("1 12 X", String.Join(" ", Comun_Publico.Sel_Valores("", "SELECT AGECAR, PAGCAR, ESTCAR FROM CAR WHERE CDCCAR = 990751").Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(CStr(If(TypeOf V Is Decimal, CDbl(V), V))))))
+        End Using
+    End Sub
+
+    ' An article made on M-ART (with no stock row, ARA) is sold on a new note of M-CAC: the note is
+    ' saved with its line and nothing is said to the user.
+    <Fact>
+    Public Sub Albaran_De_Un_Articulo_Nuevo_Se_Graba()
+        Deshacer.InsertRange(0, {"DELETE FROM ARA WHERE ARTARA = '990761'", "DELETE FROM ART WHERE CODART = '990761'"})
+        Using A As FR_MANT = Abre("M-ART")
+            ScreensTests.Paso(A, "Selecciona", False, "", "", "", "")
+            ScreensTests.Paso(A, "Altas")
+            A.Texto("CODART").Text = "990761" : A.Texto("DESART").Text = "QUESO DE PRUEBA" : A.Texto("IVAART").Text = "2"
+            Assert.True(ScreensTests.Paso(A, "Graba_Datos", ""))
+        End Using
+        Using F As FR_MANT = Abre("M-CAC"), M As New Mensajes_Del_Programa
+            Dim Numero As String = Albaran_Nuevo(F, "990761|QUESO DE PRUEBA|1|4,50")
+            Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+            Assert.Empty(M.Textos)
+            Assert.Equal("990761 4,5", String.Join(" ", Comun_Publico.Sel_Valores("", "SELECT CODDAC, TOTDAC FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = @P1", Numero).Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(CStr(If(TypeOf V Is Decimal, CDbl(V), V))))))
+        End Using
+    End Sub
+
+    ' An order line by weight on U-PED-PES in its automatic mode, as its timer runs it, with a fixed
+    ' lot that has no stock row (ARA): the line takes the scale's weight less the tare and the lot.
+    <Fact>
+    Public Sub Linea_De_Pedido_Pesada_Con_Un_Lote_Nuevo()
+        Deshacer.InsertRange(0, {"DELETE FROM DPC WHERE DOCDPC = 'PED' AND CDCDPC = 990771", "DELETE FROM CPC WHERE DOCCPC = 'PED' AND NUMCPC = 990771"})
+        File.WriteAllText(Path.Combine(Environment.GetEnvironmentVariable("PRINEREX_SERVIDORES"), "bascula", "PESO.TXT"), "1.250")
+        Using M As New Mensajes_Del_Programa
+            Dim F As FR_MANT = Abre("U-PED-PES")
+            Comun_Publico.Sql_Valores("", "INSERT INTO CPC (DOCCPC, TIPCPC, NUMCPC, CLICPC, FECCPC, ESTCPC, FPACPC) VALUES ('PED', '0', 990771, 1, @P1, 'P', 1)", Date.Today)
+            Comun_Publico.Sql_Valores("", "INSERT INTO DPC (DOCDPC, TIPDPC, CDCDPC, LINDPC, CODDPC, DESDPC, KOUDPC, CANDPC, PREDPC) VALUES ('PED', '0', 990771, 1, '0001', 'MANZANA GOLDEN KG', 'K', 1, 2.1)")
+            ' The weighing scale of the parameters, as Empresa_Ok takes it.
+            Comun_Publico.ParPesaje = Comun_Publico.Par("PESAJE") : Comun_Publico.ParPesajecom = ""
+            Comun_Publico.ParPesajeTcpIp = Comun_Publico.Par("PESAJEPAR") : Comun_Publico.ParPesajePuerto = Comun_Publico.Par("PESAJECOM")
+            Comun_Publico.DsTAR = New DataSet : Comun_Publico.DsTAR.Tables.Add()
+            Try
+                F.Actualiza_Grid(F.Gi("DPCPEN"), False, "", False)
+                F.Texto("AUTOMATICO").Text = "S" : F.Texto("TARA").Text = "0,250" : F.Texto("LOTEFIJO").Text = "L990771"
+                Reloj(F)
+            Finally
+                Cierra_Pantalla(F)
+            End Try
+            Assert.Empty(M.Textos)
+        End Using
+        Assert.Equal("1 L990771", String.Join(" ", Comun_Publico.Sel_Valores("", "SELECT PESDPC, LOTDPC FROM DPC WHERE DOCDPC = 'PED' AND CDCDPC = 990771").Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(CStr(If(TypeOf V Is Decimal, CDbl(V), V))))))
+    End Sub
+
+    ' On a size and colour company (Glo_Tallas, Max_Tallas and the listings' settings as the login sets
+    ' them) an order of customer 2 written with no address (DIECDCTC left to the database), of two lines
+    ' of a shirt at 20 (colour 01: 2 of size 1 and 3 of size 2; colour 02: 1 of size 1), passes to a note
+    ' (FUN-ENLACE-C-A): the note is saved with its reference line (model "-") and the order's two, and
+    ' the order is served (X).
+    <Fact>
+    Public Sub Pedido_De_Tallas_Sin_Direccion_Pasa_A_Albaran()
+        Using F As FR_MANT = Abre("M-CAC"), M As New Mensajes_Del_Programa
+            Deshacer.InsertRange(0, {"DELETE FROM DDCTC WHERE DOCDDCTC = 'PED' AND NUMDDCTC = 990781", "DELETE FROM CDCTC WHERE DOCCDCTC = 'PED' AND NUMCDCTC = 990781",
+                                     "DELETE FROM MODE WHERE CODMODE = 'CAMISA990781'"})
+            Comun_Publico.Sql_Valores("", "INSERT INTO MODE (CODMODE, DESMODE, PV1MODE, INVMODE) VALUES ('CAMISA990781', 'CAMISA DE ALGODON', 20, 'N')")
+            Comun_Publico.Sql_Valores("", "INSERT INTO CDCTC (DOCCDCTC, TIPCDCTC, SERCDCTC, NUMCDCTC, CLICDCTC, FECCDCTC, FEECDCTC, ESTCDCTC, FPACDCTC, AGECDCTC) " &
+                                      "VALUES ('PED', '0', '000', 990781, 2, @P1, @P1, 'P', 1, 1)", Date.Today)
+            For Each Linea In {"1, '01', 100, 2, 3", "2, '02', 20, 1, 0"}
+                Comun_Publico.Sql_Valores("", "INSERT INTO DDCTC (DOCDDCTC, TIPDDCTC, SERDDCTC, NUMDDCTC, LINDDCTC, COLDDCTC, TOTDDCTC, C01DDCTC, C02DDCTC, MODDDCTC, PREDDCTC, DESDDCTC, ALMDDCTC, " &
+                    String.Join(", ", Enumerable.Range(3, 18).Select(Function(T) "C" & T.ToString("00") & "DDCTC").Concat(Enumerable.Range(1, 20).Select(Function(T) "S" & T.ToString("00") & "DDCTC"))) &
+                    ") VALUES ('PED', '0', '000', 990781, " & Linea & ", 'CAMISA990781', 20, 'CAMISA', 1" & String.Concat(Enumerable.Repeat(", 0", 38)) & ")")
+            Next
+            Comun_Publico.Glo_Tallas = True : Comun_Publico.Max_Tallas = 20
+            Comun_Publico.Carga_Lis()
+            Try
+                F.Procesa_Funcion("(FUN-ENLACE-C-A=CPC|PED|0|CAC|ALB|0|990781|990781||||||||||||||E||||N||!HOY|0|0|0|A|0||)")
+            Finally
+                Comun_Publico.Glo_Tallas = False
+            End Try
+            Dim Nota As DataRow = Comun_Publico.Sel_Valores("", "SELECT TIPDDCTC, SERDDCTC, NUMDDCTC FROM DDCTC WHERE DOCDDCTC = 'ALB' AND MODDDCTC = 'CAMISA990781'").Tables(0).Rows(0)
+            Deshacer.InsertRange(0, {"DELETE FROM DDCTC WHERE DOCDDCTC = 'ALB' AND TIPDDCTC = @P1 AND SERDDCTC = @P2 AND NUMDDCTC = @P3",
+                                     "DELETE FROM CDCTC WHERE DOCCDCTC = 'ALB' AND TIPCDCTC = @P1 AND SERCDCTC = @P2 AND NUMCDCTC = @P3"}.Select(Function(B) B.Replace("@P1", "'" & Trim(Nota(0)) & "'").Replace("@P2", "'" & Trim(Nota(1)) & "'").Replace("@P3", CStr(Nota(2)))))
+            Assert.Equal("Proceso finalizado", String.Join(" ## ", M.Textos))
+            Assert.Equal("- 0 0|CAMISA990781 2 3|CAMISA990781 1 0", String.Join("|", Comun_Publico.Sel_Valores("", "SELECT MODDDCTC, C01DDCTC, C02DDCTC FROM DDCTC WHERE DOCDDCTC = 'ALB' AND TIPDDCTC = @P1 " &
+                "AND SERDDCTC = @P2 AND NUMDDCTC = @P3 ORDER BY LINDDCTC", Nota.ItemArray).Tables(0).Rows.Cast(Of DataRow).Select(Function(R) String.Join(" ", Trim(R(0)), Val(CStr(R(1))), Val(CStr(R(2)))))))
+            Assert.Equal("X", CStr(Comun_Publico.Sel_Valores("", "SELECT ESTCDCTC FROM CDCTC WHERE DOCCDCTC = 'PED' AND NUMCDCTC = 990781").Tables(0).Rows(0)(0)))
         End Using
     End Sub
 
