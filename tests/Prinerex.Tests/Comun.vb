@@ -66,6 +66,83 @@ Friend Class Respuestas_Al_Programa
     End Sub
 End Class
 
+''' <summary>
+''' What a test leaves in the shared databases, put back at its end (Dispose), the last step first, so
+''' that a second run finds them as the first: the rows it made, the counters it moved and the rows it
+''' set aside.
+''' </summary>
+Friend Class Deshacer
+    Implements IDisposable
+
+    Private ReadOnly Pasos As New List(Of Object())
+
+    ''' <summary>Orden (its values Valores, @P1...) run at the test's end.</summary>
+    Public Sub Al_Final(Orden As String, ParamArray Valores() As Object)
+        Pasos.Add({Orden, Valores})
+    End Sub
+
+    ''' <summary>
+    ''' Rows of fixed keys that a test writes: Borrar run before (a run that stopped may have left them)
+    ''' and at its end; then the Altas.
+    ''' </summary>
+    Public Sub Filas(Borrar As String, ParamArray Altas() As String)
+        Al_Final(Borrar)
+        For Each Orden As String In {Borrar}.Concat(Altas)
+            Comun_Publico.Sql_Valores("", Orden)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The document Doc/Tip/Numero of the header table Cab and its lines Det, the lines deleted first at
+    ''' the test's end; with Antes (a number of the test's own, not one just made) also before. Gives the
+    ''' lines' column of the number (CDP where Cab is a supplier's, ending in P).
+    ''' </summary>
+    Public Function Documento_Hecho(Cab As String, Det As String, Doc As String, Tip As String, Numero As Object, Optional Antes As Boolean = False) As String
+        Dim Num As String = If(Cab.EndsWith("P"), "CDP", "CDC")
+        For Each Orden As String In {"DELETE FROM " & Cab & " WHERE DOC" & Cab & " = @P1 AND TIP" & Cab & " = @P2 AND NUM" & Cab & " = @P3",
+                                     "DELETE FROM " & Det & " WHERE DOC" & Det & " = @P1 AND TIP" & Det & " = @P2 AND " & Num & Det & " = @P3"}
+            If Antes Then Comun_Publico.Sql_Valores("", Orden, Doc, Tip, Numero)
+            Al_Final(Orden, Doc, Tip, Numero)
+        Next
+        Return Num
+    End Function
+
+    ''' <summary>Every counter (ACU), put back at the test's end where the test found it.</summary>
+    Public Sub Contadores()
+        For Each R As DataRow In Comun_Publico.Sel_Valores("", "SELECT DRNACU, NUMACU FROM ACU").Tables(0).Rows
+            Al_Final("UPDATE ACU SET NUMACU = @P1 WHERE DRNACU = @P2", R(1), R(0))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Rows already there (shipped or a user's) where a test writes its own: Columna goes from Valor to
+    ''' Apartado (Condicion: " AND ..." of the rows), and at the test's end the rows at Valor, the test's,
+    ''' are deleted and those set aside put back. Rows that a run which stopped set aside are put back
+    ''' first, in place of what that run left at Valor.
+    ''' </summary>
+    Public Sub Aparta(Tabla As String, Columna As String, Valor As Object, Apartado As Object, Optional Condicion As String = "")
+        Dim Mueve As String = "UPDATE " & Tabla & " SET " & Columna & " = @P1 WHERE " & Columna & " = @P2" & Condicion
+        Dim Borra As String = "DELETE FROM " & Tabla & " WHERE " & Columna & " = @P1" & Condicion
+        If CInt(Comun_Publico.Sel_Valores("", "SELECT COUNT(*) FROM " & Tabla & " WHERE " & Columna & " = @P1" & Condicion, Apartado).Tables(0).Rows(0)(0)) > 0 Then
+            Comun_Publico.Sql_Valores("", Borra, Valor)
+            Comun_Publico.Sql_Valores("", Mueve, Valor, Apartado)
+        End If
+        Comun_Publico.Sql_Valores("", Mueve, Apartado, Valor)
+        Al_Final(Mueve, Valor, Apartado)
+        Al_Final(Borra, Valor)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ' What a test did not make (a database it never made, say) is no error here.
+        Dim Avisa As Boolean = Comun_Publico.Avisa_Error
+        Comun_Publico.Avisa_Error = False
+        For Each Paso As Object() In Enumerable.Reverse(Pasos)
+            Comun_Publico.Sql_Valores("", CStr(Paso(0)), CType(Paso(1), Object()))
+        Next
+        Comun_Publico.Avisa_Error = Avisa
+    End Sub
+End Class
+
 Friend Module Comun
 
     ''' <summary>
@@ -124,6 +201,30 @@ Friend Module Comun
         Dim Carpeta As String = Path.Combine(Path.GetTempPath(), Prefijo & "-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Carpeta)
         Return Carpeta
+    End Function
+
+    ''' <summary>
+    ''' A new note (HER-ALT, the buttons as the load leaves them) of Cliente on M-CAC (F) with Lineas
+    ''' (article|description|quantity|price), each entered as the user enters it (Graba_Detalle); once the
+    ''' grid has its first line, the status line no longer says it has none. Gives its number, the one the
+    ''' screen proposes; the note and the counters it moves go at the test's end (Deshacer).
+    ''' </summary>
+    Friend Function Albaran_Nuevo(F As FR_MANT, Deshacer As Deshacer, Cliente As String, ParamArray Lineas() As String) As String
+        Deshacer.Contadores()
+        ScreensTests.Paso(F, "Tb_Consulta")
+        ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+        ScreensTests.Paso(F, "Boton_Click", F.Boton("HER-ALT"), EventArgs.Empty)
+        Dim Numero As String = F.Texto("NUMCAC").Text
+        Deshacer.Documento_Hecho("CAC", "DAC", "ALB", "0", Numero)
+        F.Texto("CLICAC").Text = Cliente
+        For Each Linea As String In Lineas
+            Dim V() As String = Linea.Split("|"c)
+            ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DAC"))
+            Assert.DoesNotContain("No hay líneas", F.Msg2.Text)
+            F.Texto("CODDAC").Text = V(0) : F.Texto("DESDAC").Text = V(1) : F.Texto("CANDAC").Text = V(2) : F.Texto("PREDAC").Text = V(3)
+            ScreensTests.Paso(F, "Graba_Detalle", F.Gi("DAC"), True, True)
+        Next
+        Return Numero
     End Function
 
 End Module

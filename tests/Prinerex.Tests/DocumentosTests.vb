@@ -16,38 +16,13 @@ Public Class DocumentosTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each Orden As String In Deshacer
-            Comun_Publico.Sql_Valores("", Orden)
-        Next
+        Deshacer.Dispose()
         ScreensTests.Iniciado = False
         Comun_Publico.Glo_Tallas = False
     End Sub
 
-    ' What a test leaves in the shared databases, put back at its end (a second run finds them as the
-    ' first): the rows it made and the counters it moved.
-    Private ReadOnly Deshacer As New List(Of String)
-
-    ' Rows of fixed numbers that a test writes: deleted before (a run that stopped may have left them)
-    ' and at its end.
-    Private Sub Filas(Borrar As String)
-        Comun_Publico.Sql_Valores("", Borrar)
-        Deshacer.Add(Borrar)
-    End Sub
-
-    ' The document Numero (Doc, type Tip) of the header table Cab and its lines Det (a supplier's
-    ' lines, of a header table ending in P, hold the number in CDP), deleted at the test's end.
-    Private Sub Documento_Hecho(Cab As String, Det As String, Doc As String, Tip As String, Numero As String)
-        Deshacer.Add("DELETE FROM " & Det & " WHERE DOC" & Det & " = '" & Doc & "' AND TIP" & Det & " = '" & Tip & "' AND " & If(Cab.EndsWith("P"), "CDP", "CDC") & Det & " = " & Numero)
-        Deshacer.Add("DELETE FROM " & Cab & " WHERE DOC" & Cab & " = '" & Doc & "' AND TIP" & Cab & " = '" & Tip & "' AND NUM" & Cab & " = " & Numero)
-    End Sub
-
-    ' Every counter (ACU: the orders', notes' and invoices' of customers and suppliers), put back at the
-    ' test's end where the test found it.
-    Private Sub Contadores()
-        For Each R As DataRow In Comun_Publico.Sel_Valores("", "SELECT DRNACU, NUMACU FROM ACU").Tables(0).Rows
-            Deshacer.Add("UPDATE ACU SET NUMACU = " & CStr(R(1)) & " WHERE DRNACU = " & CStr(R(0)))
-        Next
-    End Sub
+    ' What a test leaves in the shared databases, put back at its end.
+    Private ReadOnly Deshacer As New Deshacer
 
     Private Shared Function Codigos(F As FR_MANT, Columna As String) As String
         Dim Lista As DataSet = GetType(FR_MANT).GetField("ListaDs", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F)
@@ -79,21 +54,8 @@ Public Class DocumentosTests
     <Fact>
     Public Sub Albaran_Nuevo_Con_Dos_Lineas()
         Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
-            Contadores()
-            ScreensTests.Paso(F, "Tb_Consulta")
-            ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
-            ScreensTests.Paso(F, "Boton_Click", F.Boton("HER-ALT"), EventArgs.Empty)
-            Dim Numero As String = F.Texto("NUMCAC").Text ' el siguiente, que la pantalla propone
-            Documento_Hecho("CAC", "DAC", "ALB", "0", Numero)
-            F.Texto("CLICAC").Text = "3"
+            Dim Numero As String = Albaran_Nuevo(F, Deshacer, "3", "0002|NARANJA VALENCIA KG|2|1,80", "0004|ZUMO DE NARANJA 1 L|1|1,95")
             Dim G As Short = F.Gi("DAC")
-            For Each Linea In {"1|0002|NARANJA VALENCIA KG|2|1,80|3,60", "2|0004|ZUMO DE NARANJA 1 L|1|1,95|1,95"}
-                Dim V() As String = Linea.Split("|"c)
-                ScreensTests.Paso(F, "Inserta_Linea", G)
-                F.Texto("LINDAC").Text = V(0) : F.Texto("CODDAC").Text = V(1) : F.Texto("DESDAC").Text = V(2)
-                F.Texto("CANDAC").Text = V(3) : F.Texto("PREDAC").Text = V(4) : F.Texto("TOTDAC").Text = V(5)
-                ScreensTests.Paso(F, "Graba_Detalle", G, True, True)
-            Next
             ' A line picked in the grid: its current row, which a click on the row sets.
             Dim Rejilla As System.Windows.Forms.DataGrid = CType(GetType(FR_MANT).GetField("Grid", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F), Array).GetValue(G)
             Rejilla.CurrentRowIndex = 0
@@ -164,24 +126,23 @@ Public Class DocumentosTests
     <Fact>
     Public Sub Albaran_De_Pantalla_Y_Los_Numerados_Por_Contador_No_Comparten_Numero()
         Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
-            Contadores()
+            Deshacer.Contadores()
             Comun_Publico.Sql_Valores("", "UPDATE ACU SET NUMACU = (SELECT MAX(NUMCAC) FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0') WHERE DRNACU = 2")
             ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
             ScreensTests.Paso(F, "Altas")
             Dim Numero As String = F.Texto("NUMCAC").Text
-            Documento_Hecho("CAC", "DAC", "ALB", "0", Numero)
+            Deshacer.Documento_Hecho("CAC", "DAC", "ALB", "0", Numero)
             F.Texto("CLICAC").Text = "3"
             ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DAC"))
             F.Texto("CODDAC").Text = "0003" : F.Texto("DESDAC").Text = "AGUA MINERAL 1,5 L" : F.Texto("CANDAC").Text = "1" : F.Texto("PREDAC").Text = "0,65"
             ScreensTests.Paso(F, "Graba_Detalle", F.Gi("DAC"), True, True)
             Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
-            Filas("DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '1' AND CDCDAC = 990301")
-            Filas("DELETE FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '1' AND NUMCAC = 990301")
+            Deshacer.Documento_Hecho("CAC", "DAC", "ALB", "1", 990301, True)
             Comun_Publico.Sql_Valores("", "INSERT INTO CAC (DOCCAC, TIPCAC, NUMCAC, CLICAC, FECCAC, ESTCAC, FPACAC, AGECAC, DIECAC) VALUES ('ALB', '1', 990301, 2, @P1, 'P', 1, 1, 1)", Date.Today)
             Comun_Publico.Sql_Valores("", "INSERT INTO DAC (DOCDAC, TIPDAC, CDCDAC, LINDAC, CODDAC, DESDAC, CANDAC, PREDAC, TOTDAC) VALUES ('ALB', '1', 990301, 1, '0004', 'ZUMO DE NARANJA 1 L', 1, 1.95, 1.95)")
             F.Procesa_Funcion("(FUN-CAMBALBC10=|ALB|1|990301)")
             Dim Pasado As String = Trim(CStr(Comun_Publico.Sel_Valores("", "SELECT NRECAC FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '1' AND NUMCAC = 990301").Tables(0).Rows(0)(0)))
-            Documento_Hecho("CAC", "DAC", "ALB", "0", Pasado)
+            Deshacer.Documento_Hecho("CAC", "DAC", "ALB", "0", Pasado)
             Assert.Equal("1", CStr(Comun_Publico.Sel_Valores("", "SELECT COUNT(*) FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = @P1", Numero).Tables(0).Rows(0)(0)))
             Assert.Equal(3, New HashSet(Of String)({Numero, Pasado, CStr(Dibal.Numero_Ticket_Dibal())}).Count)
             Assert.Equal("Se ha convertido 1 albaranes", String.Join(" ## ", M.Textos))
@@ -231,11 +192,11 @@ Public Class DocumentosTests
         Dim Pedido, Albaran, Factura As String
         Using M As New Mensajes_Del_Programa
             Using F As FR_MANT = ScreensTests.Abre("M-CPC")
-                Contadores()
+                Deshacer.Contadores()
                 ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
                 ScreensTests.Paso(F, "Altas")
                 Pedido = F.Texto("NUMCPC").Text
-                Documento_Hecho("CPC", "DPC", "PED", "0", Pedido)
+                Deshacer.Documento_Hecho("CPC", "DPC", "PED", "0", Pedido)
                 F.Texto("CLICPC").Text = "2"
                 For Each Linea In {"0002|NARANJA VALENCIA KG|2|1,80", "0004|ZUMO DE NARANJA 1 L|1|1,95"}
                     Dim V() As String = Linea.Split("|"c)
@@ -245,12 +206,12 @@ Public Class DocumentosTests
                 Next
                 Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
                 Albaran = Pasa_Al_Siguiente(F, "CPC", "PED", Pedido)
-                Documento_Hecho("CAC", "DAC", "ALB", "0", Albaran)
+                Deshacer.Documento_Hecho("CAC", "DAC", "ALB", "0", Albaran)
             End Using
             Using F As FR_MANT = ScreensTests.Abre("M-CAC")
                 ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
                 Factura = Pasa_Al_Siguiente(F, "CAC", "ALB", Albaran)
-                Documento_Hecho("CFC", "DFC", "FAC", "0", Factura)
+                Deshacer.Documento_Hecho("CFC", "DFC", "FAC", "0", Factura)
             End Using
             Assert.Empty(M.Textos)
         End Using
@@ -278,11 +239,11 @@ Public Class DocumentosTests
     Public Sub Pantalla_De_Documento_Graba_Uno_Y_Lo_Pasa_Al_Siguiente(Pantalla As String, Cab As String, Det As String, Tercero As String, Doc As String, Siguiente As String)
         Dim Documentos As New List(Of String)
         Using F As FR_MANT = ScreensTests.Abre(Pantalla), M As New Mensajes_Del_Programa
-            Contadores()
+            Deshacer.Contadores()
             ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
             ScreensTests.Paso(F, "Altas")
             Documentos.Add(Cab & "|" & Det & "|" & Doc & "|" & F.Texto("NUM" & Cab).Text)
-            Documento_Hecho(Cab, Det, Doc, "0", F.Texto("NUM" & Cab).Text)
+            Deshacer.Documento_Hecho(Cab, Det, Doc, "0", F.Texto("NUM" & Cab).Text)
             F.Texto(Tercero & Cab).Text = "2"
             ScreensTests.Paso(F, "Inserta_Linea", F.Gi(Det))
             F.Texto("COD" & Det).Text = "0003" : F.Texto("DES" & Det).Text = "AGUA MINERAL 1,5 L" : F.Texto("CAN" & Det).Text = "10" : F.Texto("PRE" & Det).Text = "0,50"
@@ -291,7 +252,7 @@ Public Class DocumentosTests
             If Siguiente <> "" Then
                 Documentos.Add(Siguiente & "|" & Pasa_Al_Siguiente(F, Cab, Doc, Split(Documentos(0), "|")(3)))
                 Dim S() As String = Documentos(1).Split("|"c)
-                Documento_Hecho(S(0), S(1), S(2), "0", S(3))
+                Deshacer.Documento_Hecho(S(0), S(1), S(2), "0", S(3))
             End If
             Assert.Empty(M.Textos)
         End Using
@@ -309,14 +270,13 @@ Public Class DocumentosTests
     ' The model, the order, the note made from it and the model's stock go at the test's end.
     Private Function Pedido_De_Tallas(Numero As Integer, Cliente As Integer) As FR_MANT
         Dim F As FR_MANT = ScreensTests.Abre("M-CAC")
-        Filas("DELETE FROM MODE WHERE CODMODE = 'CAMISA" & Numero & "'")
-        Filas("DELETE FROM ARACO WHERE MODARACO = 'CAMISA" & Numero & "'")
-        ' The note made from the order: the one whose lines hold the model (the header first, found by them).
+        Deshacer.Filas("DELETE FROM MODE WHERE CODMODE = 'CAMISA" & Numero & "'")
+        Deshacer.Filas("DELETE FROM ARACO WHERE MODARACO = 'CAMISA" & Numero & "'")
+        ' The note made from the order: the one whose lines hold the model (the header first, found by them, in one batch).
         Dim Del_Modelo As String = " IN (SELECT TIPDDCTC, SERDDCTC, NUMDDCTC FROM DDCTC WHERE DOCDDCTC = 'ALB' AND MODDDCTC = 'CAMISA" & Numero & "')"
-        Filas("DELETE FROM CDCTC WHERE DOCCDCTC = 'ALB' AND (TIPCDCTC, SERCDCTC, NUMCDCTC)" & Del_Modelo)
-        Filas("DELETE FROM DDCTC WHERE DOCDDCTC = 'ALB' AND (TIPDDCTC, SERDDCTC, NUMDDCTC)" & Del_Modelo)
-        Filas("DELETE FROM DDCTC WHERE DOCDDCTC = 'PED' AND NUMDDCTC = " & Numero)
-        Filas("DELETE FROM CDCTC WHERE DOCCDCTC = 'PED' AND NUMCDCTC = " & Numero)
+        Deshacer.Filas("DELETE FROM CDCTC WHERE DOCCDCTC = 'ALB' AND (TIPCDCTC, SERCDCTC, NUMCDCTC)" & Del_Modelo & " DELETE FROM DDCTC WHERE DOCDDCTC = 'ALB' AND (TIPDDCTC, SERDDCTC, NUMDDCTC)" & Del_Modelo)
+        Deshacer.Filas("DELETE FROM DDCTC WHERE DOCDDCTC = 'PED' AND NUMDDCTC = " & Numero)
+        Deshacer.Filas("DELETE FROM CDCTC WHERE DOCCDCTC = 'PED' AND NUMCDCTC = " & Numero)
         Datos.Sql("INSERT INTO MODE (CODMODE, DESMODE, PV1MODE, INVMODE) VALUES ('CAMISA" & Numero & "', 'CAMISA DE ALGODON', 20, 'N')", Comun_Publico.SqlDatos)
         Datos.Sql("INSERT INTO CDCTC (DOCCDCTC, TIPCDCTC, SERCDCTC, NUMCDCTC, CLICDCTC, FECCDCTC, FEECDCTC, ESTCDCTC, FPACDCTC, AGECDCTC, DIECDCTC) " &
                   "VALUES ('PED', '0', '', " & Numero & ", " & Cliente & ", '2026-12-01', '2026-12-02', 'P', 1, 1, 1)", Comun_Publico.SqlDatos)
@@ -388,13 +348,12 @@ Public Class DocumentosTests
     <Fact>
     Public Sub Enlace_Con_Impresion_Ofrece_Imprimir_Lo_Creado()
         Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa, I As New Impresion_Cerrada
-            Contadores()
-            Filas("DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 990101")
-            Filas("DELETE FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 990101")
+            Deshacer.Contadores()
+            Deshacer.Documento_Hecho("CAC", "DAC", "ALB", "0", 990101, True)
             Comun_Publico.Sql_Valores("", "INSERT INTO CAC (DOCCAC, TIPCAC, NUMCAC, CLICAC, FECCAC, ESTCAC, FPACAC, AGECAC, DIECAC) VALUES ('ALB', '0', 990101, 2, @P1, 'P', 1, 1, 1)", Date.Today)
             Comun_Publico.Sql_Valores("", "INSERT INTO DAC (DOCDAC, TIPDAC, CDCDAC, LINDAC, CODDAC, DESDAC, CANDAC, PREDAC, TOTDAC) VALUES ('ALB', '0', 990101, 1, '0003', 'AGUA MINERAL 1,5 L', 2, 0.65, 1.30)")
             Dim Factura As String = F.Procesa_Funcion("(FUN-ENLACE-C-A=CAC|ALB|0|CFC|FAC|0|990101|990101||||||||||||||E||||S||!HOY|0|0|0|A|0||)")
-            Documento_Hecho("CFC", "DFC", "FAC", "0", Factura)
+            Deshacer.Documento_Hecho("CFC", "DFC", "FAC", "0", Factura)
             Assert.True(I.Abierta)
             Assert.Equal("2", CStr(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT CLICFC FROM CFC WHERE DOCCFC = 'FAC' AND NUMCFC = @P1", Factura).Tables(0).Rows(0)(0)))
             Assert.Empty(M.Textos)
