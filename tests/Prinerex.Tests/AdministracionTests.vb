@@ -110,10 +110,12 @@ Public Class AdministracionTests
         Comun_Publico.Glo_Catalogo = "EMP1"
         Comun_Publico.Glo_PathSin = Carpeta
         Parametros("COP1", "1", "BRALETRO-COP3", "")
-        Dim Ok As Boolean
         ' The notes of the company's own last backup are set aside (~) and put back.
-        Datos.Sql("UPDATE PAR SET CODPAR = CONCAT('~', CODPAR) WHERE CODPAR IN ('BRALETRO-COP2', 'BRALETRO-COP3')", "", Ok, False)
-        Try
+        Using Deshacer As New Deshacer
+            For Each Codigo As String In {"BRALETRO-COP2", "BRALETRO-COP3"}
+                Deshacer.Aparta("PAR", "CODPAR", Codigo, "~" & Codigo)
+            Next
+            Deshacer.Al_Final("DROP DATABASE COPIAEMP1")
             Comun_Publico.Haz_Copia_Automatica()
             Dim Copia As String = Comun_Publico.Par("BRALETRO-COP2")
             Assert.StartsWith(Carpeta & "\EMP1_" & Format(Now, "yyyyMMdd"), Copia)
@@ -123,11 +125,7 @@ Public Class AdministracionTests
             Assert.NotEqual(0, Articulos("EMP1"))
             Assert.Equal(Articulos("EMP1"), Articulos("COPIAEMP1"))
             Assert.Empty(Mensajes.Textos)
-        Finally
-            Datos.Sql("DROP DATABASE COPIAEMP1", "", Ok, False)
-            Datos.Sql("DELETE FROM PAR WHERE CODPAR IN ('BRALETRO-COP2', 'BRALETRO-COP3')", "", Ok, False)
-            Datos.Sql("UPDATE PAR SET CODPAR = SUBSTRING(CODPAR, 2, 20) WHERE CODPAR IN ('~BRALETRO-COP2', '~BRALETRO-COP3')", "", Ok, False)
-        End Try
+        End Using
     End Sub
 
     ' COP4 at the start: Borra_Copias_Seg deletes from the company's folder (named as CONFIG.TXT

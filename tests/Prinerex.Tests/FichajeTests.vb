@@ -14,7 +14,7 @@ Public Class FichajeTests
 
     Private ReadOnly Mensajes As New Mensajes_Del_Programa
     Private ReadOnly Carpeta As String
-    Private ReadOnly Deshacer As New List(Of String)
+    Private ReadOnly Deshacer As New Deshacer
 
     Public Sub New()
         Carpeta = Carpeta_Nueva("fichaje")
@@ -36,18 +36,7 @@ Public Class FichajeTests
             Cierra_Pantalla(Abierta.Panta)
         Next
         Mensajes.Dispose()
-        For Each Orden As String In Enumerable.Reverse(Deshacer)
-            Datos.Sql(Orden, "", False, True)
-        Next
-    End Sub
-
-    ' Rows of a test, deleted again at its end.
-    Private Sub Filas(Borrar As String, ParamArray Altas() As String)
-        Datos.Sql(Borrar, "", False, True)
-        Deshacer.Add(Borrar)
-        For Each Alta As String In Altas
-            Datos.Sql(Alta, "", False, True)
-        Next
+        Deshacer.Dispose()
     End Sub
 
     Private Shared Function Dato(Consulta As String) As Object
@@ -73,7 +62,7 @@ Public Class FichajeTests
     <Fact>
     Public Sub Fichaje_Entrada_Y_Salida_Desde_El_Inicio()
         Carga_Configuracion()
-        Filas("DELETE FROM CTR WHERE USUCTR = 'ADMIN' AND TXTCTR LIKE 'FICHAJE%'")
+        Deshacer.Filas("DELETE FROM CTR WHERE USUCTR = 'ADMIN' AND TXTCTR LIKE 'FICHAJE%'")
         Assert.False(Version7.Fichado_Inicio())
         Dim Vistos As New List(Of String)
         Dim Espera As New Timer With {.Interval = 200}
@@ -112,7 +101,7 @@ Public Class FichajeTests
     <Fact>
     Public Sub Marcha_Da_Puestos_Y_El_Cronometro_Los_Cuenta()
         Carga_Configuracion()
-        Filas("DELETE FROM M_CLA WHERE MARM_CLA = 'PRUEBA'",
+        Deshacer.Filas("DELETE FROM M_CLA WHERE MARM_CLA = 'PRUEBA'",
               "INSERT INTO M_CLA (MARM_CLA, DORM_CLA, CORM_CLA, CATM_CLA, LLEM_CLA, POSM_CLA) VALUES ('PRUEBA', 11, 1, 'SENIOR', '2026-05-01 10:42:00', 0)",
               "INSERT INTO M_CLA (MARM_CLA, DORM_CLA, CORM_CLA, CATM_CLA, LLEM_CLA, POSM_CLA) VALUES ('PRUEBA', 12, 2, 'SENIOR', '2026-05-01 10:31:00', 0)",
               "INSERT INTO M_CLA (MARM_CLA, DORM_CLA, CORM_CLA, CATM_CLA, LLEM_CLA, POSM_CLA) VALUES ('PRUEBA', 13, 3, 'VETERANO', NULL, 0)")
@@ -221,8 +210,8 @@ Public Class FichajeTests
     ' description and takes the new price. The families of the wholesaler are created.
     <Fact>
     Public Sub Catalogo_Del_Mayorista_Crea_Y_Actualiza_Articulos()
-        Filas("DELETE FROM ART WHERE CODART IN ('700001', '700002')")
-        Filas("DELETE FROM FAM WHERE CODFAM IN (4, 5, 10, 11, 12, 13, 14, 15, 16, 20, 21, 22, 23, 24, 25, 26, 27, 28, 29, 30, 31, 32, 40, 41, 42, 50, 55, 60, 70, 72, 73, 74)")
+        Deshacer.Filas("DELETE FROM ART WHERE CODART IN ('700001', '700002')")
+        Deshacer.Filas("DELETE FROM FAM WHERE CODFAM IN (4, 5, 10, 11, 12, 13, 14, 15, 16, 20, 21, 22, 23, 24, 25, 26, 27, 28, 29, 30, 31, 32, 40, 41, 42, 50, 55, 60, 70, 72, 73, 74)")
         Dim Linea = Function(Codigo As String, Descripcion As String, Familia As String, Pvp As String, Pvl As String, Ean As String)
                         Return "1" & "00000000" & Codigo & "6" & Descripcion.PadRight(40) & " " & Familia & "ENVLOT001" & Pvp & Pvl & "2" & "CN0001" & " " & Ean & Space(6) & Space(19)
                     End Function
@@ -249,10 +238,10 @@ Public Class FichajeTests
     Public Sub Pedido_Al_Mayorista_Apunta_Las_Faltas()
         Dim Servidor As String = Path.Combine(Environment.GetEnvironmentVariable("PRINEREX_SERVIDORES"), "pedidos")
         File.WriteAllLines(Path.Combine(Servidor, "EXISTENCIAS.TXT"), {"8400000000017;3", "8400000000031;50"})
-        Filas("DELETE FROM DIP WHERE PRODIP = 90")
-        Filas("DELETE FROM PRO WHERE CODPRO = 90", "INSERT INTO PRO (CODPRO, NOMPRO) VALUES (90, 'CENTRO FARMACEUTICO')")
-        Filas("DELETE FROM CPP WHERE NUMCPP = 9901", "INSERT INTO CPP (DOCCPP, TIPCPP, NUMCPP, PROCPP, FECCPP, NRECPP, ENVSNCPP) VALUES ('PED', '0', 9901, 90, '2026-05-04', 'CERRADO', 'N')")
-        Filas("DELETE FROM DPP WHERE CDPDPP = 9901",
+        Deshacer.Filas("DELETE FROM DIP WHERE PRODIP = 90")
+        Deshacer.Filas("DELETE FROM PRO WHERE CODPRO = 90", "INSERT INTO PRO (CODPRO, NOMPRO) VALUES (90, 'CENTRO FARMACEUTICO')")
+        Deshacer.Filas("DELETE FROM CPP WHERE NUMCPP = 9901", "INSERT INTO CPP (DOCCPP, TIPCPP, NUMCPP, PROCPP, FECCPP, NRECPP, ENVSNCPP) VALUES ('PED', '0', 9901, 90, '2026-05-04', 'CERRADO', 'N')")
+        Deshacer.Filas("DELETE FROM DPP WHERE CDPDPP = 9901",
               "INSERT INTO DPP (DOCDPP, TIPDPP, CDPDPP, LINDPP, CODDPP, CANDPP, ALMDPP) VALUES ('PED', '0', 9901, 1, '0001', 5, 1), ('PED', '0', 9901, 2, '0003', 12, 1)")
 
         Dim Respuesta As String = New FR_MANT().Procesa_Funcion("(FUN-PEDIDOFARM=PED|0|9901)")
@@ -306,7 +295,7 @@ Public Class FichajeTests
     ' the photo's name, and the mail is marked read.
     <Fact>
     Public Sub Fotos_Del_Correo_Van_A_La_Carpeta_Del_Pedido()
-        Filas("DELETE FROM CPC WHERE NUMCPC = 2056951", "INSERT INTO CPC (DOCCPC, TIPCPC, NUMCPC, CLICPC) VALUES ('PED', '0', 2056951, 2)")
+        Deshacer.Filas("DELETE FROM CPC WHERE NUMCPC = 2056951", "INSERT INTO CPC (DOCCPC, TIPCPC, NUMCPC, CLICPC) VALUES ('PED', '0', 2056951, 2)")
         Dim Foto() As Byte
         Using Imagen As New Drawing.Bitmap(16, 16), Memoria As New MemoryStream
             Imagen.Save(Memoria, Drawing.Imaging.ImageFormat.Jpeg)
@@ -356,13 +345,13 @@ Public Class FichajeTests
         Environment.SetEnvironmentVariable("PRINEREX_OUTLOOK_INBOX", Bandeja)
         ReDim Comun_Publico.Forms(1)
         Comun_Publico.Forms(1).Panta = New FR_MANT
-        Filas("DELETE FROM DIE WHERE CLIDIE = 50493")
-        Filas("DELETE FROM CLI WHERE CODCLI = 50493", "INSERT INTO CLI (CODCLI, NOMCLI, FPACLI, AGECLI, IVACLI, REQCLI, DCOCLI, DPPCLI, DESCLI, DIXCLI) VALUES (50493, 'ASEGURADORA', 2, 1, 'S', 'N', 0, 0, 0, 1)")
-        Filas("DELETE FROM CPC WHERE SRECPC = 'ORD-77'")
+        Deshacer.Filas("DELETE FROM DIE WHERE CLIDIE = 50493")
+        Deshacer.Filas("DELETE FROM CLI WHERE CODCLI = 50493", "INSERT INTO CLI (CODCLI, NOMCLI, FPACLI, AGECLI, IVACLI, REQCLI, DCOCLI, DPPCLI, DESCLI, DIXCLI) VALUES (50493, 'ASEGURADORA', 2, 1, 'S', 'N', 0, 0, 0, 1)")
+        Deshacer.Filas("DELETE FROM CPC WHERE SRECPC = 'ORD-77'")
         ' The order takes the next number of counter 1 (ACU), past the orders other jobs left (the
         ' screens number theirs after the last one, outside the counter); put back at the end.
-        Filas("UPDATE ACU SET NUMACU = " & CStr(Dato("SELECT IFNULL(MAX(NUMACU), 0) FROM ACU WHERE DRNACU = 1")) & " WHERE DRNACU = 1",
-              "UPDATE ACU SET NUMACU = GREATEST(IFNULL(NUMACU, 0), (SELECT IFNULL(MAX(NUMCPC), 0) FROM CPC WHERE DOCCPC = 'PED' AND TIPCPC = '0')) WHERE DRNACU = 1")
+        Deshacer.Contadores()
+        Datos.Sql("UPDATE ACU SET NUMACU = GREATEST(IFNULL(NUMACU, 0), (SELECT IFNULL(MAX(NUMCPC), 0) FROM CPC WHERE DOCCPC = 'PED' AND TIPCPC = '0')) WHERE DRNACU = 1", "", False, True)
         File.WriteAllText(Path.Combine(Bandeja, "1.eml"), "From: avisos@ejemplo.test" & vbCrLf & "Subject: Nuevo encargo" & vbCrLf & vbCrLf &
                           "<ORDER><ID_ORDER>ORD-77</ID_ORDER><ID_CLAIM>G-1234</ID_CLAIM><OPERATION_DATE>03/05/2026</OPERATION_DATE><COMPANY>K</COMPANY></ORDER>" & vbCrLf)
         File.WriteAllText(Path.Combine(Bandeja, "2.eml"), "From: avisos@ejemplo.test" & vbCrLf & "Subject: Nuevo diálogo" & vbCrLf & vbCrLf &

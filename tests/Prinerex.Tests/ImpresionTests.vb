@@ -177,8 +177,6 @@ Public Class ImpresionTests
         ScreensTests.Inicia()
         Parametros("EXPORTDIR", Carpeta & "\EXPORT")
         Mensajes.Dispose()
-        ' A definition of the user's is set aside (~CAC) and put back.
-        Comun_Publico.Sql_Valores("", "UPDATE CFGEXP SET CODCFGEXP = @P1 WHERE CODCFGEXP = @P2", "~CAC", "CAC")
         ' The user fills M-CFGEXP once it shows.
         Dim Cfgexp As New System.Windows.Forms.Timer With {.Interval = 100}
         AddHandler Cfgexp.Tick, Sub()
@@ -197,7 +195,9 @@ Public Class ImpresionTests
                                                       Cierra_Pantalla(F)
                                                   End Sub)
                                 End Sub
-        Using New Mensajes_Del_Programa("¿Desea crearla ahora?")
+        ' A definition of the user's is set aside (~CAC) and put back.
+        Using Pregunta As New Mensajes_Del_Programa("¿Desea crearla ahora?"), Deshacer As New Deshacer
+            Deshacer.Aparta("CFGEXP", "CODCFGEXP", "CAC", "~CAC")
             Try
                 Cfgexp.Start()
                 Using Pantalla As FR_IMPRIMIR = Abre_En_Exportar()
@@ -209,8 +209,6 @@ Public Class ImpresionTests
                 Assert.Equal(4, Lineas.Length)
             Finally
                 Cfgexp.Dispose()
-                Comun_Publico.Sql_Valores("", "DELETE FROM CFGEXP WHERE CODCFGEXP = @P1", "CAC")
-                Comun_Publico.Sql_Valores("", "UPDATE CFGEXP SET CODCFGEXP = @P1 WHERE CODCFGEXP = @P2", "CAC", "~CAC")
             End Try
         End Using
     End Sub

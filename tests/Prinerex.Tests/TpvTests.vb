@@ -36,8 +36,8 @@ Public Class TpvTests
     <Fact>
     Public Sub Venta_Tactil_Con_Un_Articulo_Pesado()
         Dim Ticket As String = ""
-        Using Mensajes As New Mensajes_Del_Programa, F As FR_MANT = ScreensTests.Abre("TPV-TAC")
-            Dim Contador As Object = Comun_Publico.Sel_Valores("", "SELECT NUMACU FROM ACU WHERE DRNACU = 2").Tables(0).Rows(0)(0)
+        Using Mensajes As New Mensajes_Del_Programa, F As FR_MANT = ScreensTests.Abre("TPV-TAC"), Deshacer As New Deshacer
+            Deshacer.Contadores()
             Dim Direccion As Object = Comun_Publico.Sel_Valores("", "SELECT DIXCLI FROM CLI WHERE CODCLI = 1").Tables(0).Rows(0)(0)
             Try
                 Comun_Publico.Sql_Valores("", "UPDATE CLI SET DIXCLI = 2 WHERE CODCLI = 1")
@@ -77,7 +77,6 @@ Public Class TpvTests
                 For Each Tabla In {"DAC WHERE DOCDAC = 'TIC' AND CDCDAC", "CAC WHERE DOCCAC = 'TIC' AND NUMCAC", "COB WHERE DOCCOB = 'TIC' AND CDCCOB"}
                     Comun_Publico.Sql_Valores("", "DELETE FROM " & Tabla & " = @P1", Comun_Publico.Valor(Ticket))
                 Next
-                Comun_Publico.Sql_Valores("", "UPDATE ACU SET NUMACU = @P1 WHERE DRNACU = 2", Contador)
                 Comun_Publico.Sql_Valores("", "UPDATE CLI SET DIXCLI = @P1 WHERE CODCLI = 1", Direccion)
             End Try
         End Using
