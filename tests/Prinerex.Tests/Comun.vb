@@ -93,16 +93,17 @@ Friend Class Deshacer
     End Sub
 
     ''' <summary>
-    ''' The document Doc/Tip/Numero of the header table Cab and its lines Det, the lines deleted first at
-    ''' the test's end; with Antes (a number of the test's own, not one just made) also before. Gives the
-    ''' lines' column of the number (CDP where Cab is a supplier's, ending in P).
+    ''' The document Doc/Tip/Numero of the header table Cab and its lines Det, deleted (the lines first)
+    ''' at the test's end; with Antes (a number of the test's own, not one just made) also before. Gives
+    ''' the lines' column of the number (CDP where Cab is a supplier's, ending in P).
     ''' </summary>
     Public Function Documento_Hecho(Cab As String, Det As String, Doc As String, Tip As String, Numero As Object, Optional Antes As Boolean = False) As String
         Dim Num As String = If(Cab.EndsWith("P"), "CDP", "CDC")
-        For Each Orden As String In {"DELETE FROM " & Cab & " WHERE DOC" & Cab & " = @P1 AND TIP" & Cab & " = @P2 AND NUM" & Cab & " = @P3",
-                                     "DELETE FROM " & Det & " WHERE DOC" & Det & " = @P1 AND TIP" & Det & " = @P2 AND " & Num & Det & " = @P3"}
+        Dim Sitio As Integer = Pasos.Count
+        For Each Orden As String In {"DELETE FROM " & Det & " WHERE DOC" & Det & " = @P1 AND TIP" & Det & " = @P2 AND " & Num & Det & " = @P3",
+                                     "DELETE FROM " & Cab & " WHERE DOC" & Cab & " = @P1 AND TIP" & Cab & " = @P2 AND NUM" & Cab & " = @P3"}
             If Antes Then Comun_Publico.Sql_Valores("", Orden, Doc, Tip, Numero)
-            Al_Final(Orden, Doc, Tip, Numero)
+            Pasos.Insert(Sitio, {Orden, New Object() {Doc, Tip, Numero}})
         Next
         Return Num
     End Function
