@@ -30,15 +30,13 @@ Public Class RestriccionesTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each Orden As String In Deshacer
-            Comun_Publico.Sql_Valores("", Orden)
-        Next
+        Deshacer.Dispose()
         ScreensTests.Iniciado = False
         Comun_Publico.Avisa_Error = False
     End Sub
 
-    ' The rows a test made and the note counter (ACU 2) it moved, put back at its end.
-    Private ReadOnly Deshacer As New List(Of String)
+    ' The rows a test made and the counters it moved, put back at its end.
+    Private ReadOnly Deshacer As New Deshacer
 
     ' The screen, opened as ScreensTests opens it, on the company RESTRIC, the SQL errors shown to
     ' the user as Main leaves them (Avisa_Error).
@@ -47,27 +45,8 @@ Public Class RestriccionesTests
         Conecta_Empresa()
         Comun_Publico.Get_Par(True)
         Comun_Publico.Avisa_Error = True
-        Deshacer.Add("UPDATE ACU SET NUMACU = " & CStr(Comun_Publico.Sel_Valores("", "SELECT NUMACU FROM ACU WHERE DRNACU = 2").Tables(0).Rows(0)(0)) & " WHERE DRNACU = 2")
+        Deshacer.Contadores()
         Return F
-    End Function
-
-    ' A new note of customer 2 (HER-ALT) with the lines 0001 2 x 1,20 and 0003 3 x 0,65 (or the
-    ' given ones), each entered as the user enters it; its number is the one the screen proposes.
-    Private Function Albaran_Nuevo(F As FR_MANT, ParamArray Lineas() As String) As String
-        ScreensTests.Paso(F, "Tb_Consulta")
-        ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
-        ScreensTests.Paso(F, "Boton_Click", F.Boton("HER-ALT"), EventArgs.Empty)
-        Dim Numero As String = F.Texto("NUMCAC").Text
-        Deshacer.Insert(0, "DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = " & Numero)
-        Deshacer.Insert(1, "DELETE FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = " & Numero)
-        F.Texto("CLICAC").Text = "2"
-        For Each Linea In If(Lineas.Length > 0, Lineas, {"0001|MANZANA GOLDEN KG|2|1,20", "0003|AGUA MINERAL 1,5 L|3|0,65"})
-            Dim V() As String = Linea.Split("|"c)
-            ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DAC"))
-            F.Texto("CODDAC").Text = V(0) : F.Texto("DESDAC").Text = V(1) : F.Texto("CANDAC").Text = V(2) : F.Texto("PREDAC").Text = V(3)
-            ScreensTests.Paso(F, "Graba_Detalle", F.Gi("DAC"), True, True)
-        Next
-        Return Numero
     End Function
 
     ' The note is saved (HER-GRA) with its two lines and its totals, and nothing is said to the user:
@@ -75,7 +54,7 @@ Public Class RestriccionesTests
     <Fact>
     Public Sub Albaran_Nuevo_Se_Graba_Con_Sus_Lineas()
         Using F As FR_MANT = Abre("M-CAC"), M As New Mensajes_Del_Programa
-            Dim Numero As String = Albaran_Nuevo(F)
+            Dim Numero As String = Albaran_Nuevo(F, Deshacer, "2", "0001|MANZANA GOLDEN KG|2|1,20", "0003|AGUA MINERAL 1,5 L|3|0,65")
             Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
             Assert.Empty(M.Textos)
             Dim C As DataRow = Comun_Publico.Sel_Valores("", "SELECT CLICAC, BAICAC, IIVCAC, TOTCAC FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = @P1", Numero).Tables(0).Rows(0)
@@ -89,7 +68,7 @@ Public Class RestriccionesTests
     <Fact>
     Public Sub Albaran_Nuevo_Cancelado_No_Deja_Filas()
         Using F As FR_MANT = Abre("M-CAC"), M As New Mensajes_Del_Programa
-            Dim Numero As String = Albaran_Nuevo(F)
+            Dim Numero As String = Albaran_Nuevo(F, Deshacer, "2", "0001|MANZANA GOLDEN KG|2|1,20", "0003|AGUA MINERAL 1,5 L|3|0,65")
             ScreensTests.Paso(F, "Cancelar")
             Assert.Empty(M.Textos)
             Assert.Equal("0 0", String.Join(" ", Comun_Publico.Sel_Valores("", "SELECT (SELECT COUNT(*) FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = @P1), " &
@@ -131,7 +110,7 @@ Public Class RestriccionesTests
     Public Sub Linea_De_Un_Albaran_Que_No_Existe_Tiene_Su_Mensaje()
         Using F As FR_MANT = Abre("M-CAC"), M As New Mensajes_Del_Programa
             Dim Borra() As String = {"DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 990501", "DELETE FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 990501"}
-            Deshacer.InsertRange(0, Borra)
+            Deshacer.Documento_Hecho("CAC", "DAC", "ALB", "0", 990501, True)
             Comun_Publico.Sql_Valores("", "INSERT INTO CAC (DOCCAC, TIPCAC, NUMCAC, CLICAC, FECCAC, ESTCAC, FPACAC, AGECAC, DIECAC) VALUES ('ALB', '0', 990501, 2, @P1, 'P', 1, 1, NULL)", Date.Today)
             Comun_Publico.Sql_Valores("", "INSERT INTO DAC (DOCDAC, TIPDAC, CDCDAC, LINDAC, CODDAC, DESDAC, CANDAC, PREDAC, TOTDAC, ALMDAC) VALUES ('ALB', '0', 990501, 1, '0003', 'AGUA MINERAL 1,5 L', 2, 0.65, 1.30, 1)")
             ScreensTests.Paso(F, "Selecciona", False, "DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 990501", "", "", "")
@@ -151,7 +130,7 @@ Public Class RestriccionesTests
     <Fact>
     Public Sub Proveedor_Nuevo_Se_Graba()
         Using F As FR_MANT = Abre("M-PRO"), M As New Mensajes_Del_Programa
-            Deshacer.InsertRange(0, {"DELETE FROM DIP WHERE PRODIP = 990731", "DELETE FROM PRO WHERE CODPRO = 990731"})
+            Deshacer.Filas("DELETE FROM DIP WHERE PRODIP = 990731; DELETE FROM PRO WHERE CODPRO = 990731")
             ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
             ScreensTests.Paso(F, "Altas")
             F.Texto("CODPRO").Text = "990731" : F.Texto("NOMPRO").Text = "PROVEEDOR NUEVO" : F.Texto("DIRPRO").Text = "CALLE MAYOR, 1"
@@ -166,7 +145,7 @@ Public Class RestriccionesTests
     <Fact>
     Public Sub Direccion_Cambiada_Del_Cliente_Llega_A_Su_Direccion_1()
         Using F As FR_MANT = Abre("M-CLI"), M As New Mensajes_Del_Programa
-            Deshacer.InsertRange(0, {"DELETE FROM DIE WHERE CLIDIE = 990741", "DELETE FROM CLI WHERE CODCLI = 990741"})
+            Deshacer.Filas("DELETE FROM DIE WHERE CLIDIE = 990741; DELETE FROM CLI WHERE CODCLI = 990741")
             Comun_Publico.Sql_Valores("", "INSERT INTO CLI (CODCLI, NOMCLI, DIRCLI, FPACLI) VALUES (990741, 'CLIENTE QUE SE MUDA', 'CALLE VIEJA, 1', 1)")
             ScreensTests.Paso(F, "Selecciona", False, "CODCLI = 990741", "", "", "")
             ScreensTests.Paso(F, "Modifica")
@@ -182,7 +161,7 @@ Public Class RestriccionesTests
     <Fact>
     Public Sub Recibo_De_Un_Ticket_Se_Escribe_Y_Se_Cobra()
         Using F As FR_MANT = Abre("M-CO1"), M As New Mensajes_Del_Programa
-            Deshacer.InsertRange(0, {"DELETE FROM CO1 WHERE CDCCO1 = 990751", "DELETE FROM COB WHERE CDCCOB = 990751", "DELETE FROM CAR WHERE CDCCAR = 990751"})
+            Deshacer.Filas("DELETE FROM CO1 WHERE CDCCO1 = 990751; DELETE FROM COB WHERE CDCCOB = 990751; DELETE FROM CAR WHERE CDCCAR = 990751")
             F.Procesa_Funcion("(FUN-NEWCAR-TPV=TIC|0|990751|2|" & Format(Today, "dd/MM/yyyy") & "|1|" & Format(Today, "dd/MM/yyyy") & "|12|0|)")
             F.Texto("ACUMULA").Text = "CLICAR = 2 AND ESTCAR < 'X' AND CDCCAR = 990751"
             F.Procesa_Acciones(F.Boton("COBROS").Acc)
@@ -199,15 +178,15 @@ Public Class RestriccionesTests
     ' saved with its line and nothing is said to the user.
     <Fact>
     Public Sub Albaran_De_Un_Articulo_Nuevo_Se_Graba()
-        Deshacer.InsertRange(0, {"DELETE FROM ARA WHERE ARTARA = '990761'", "DELETE FROM ART WHERE CODART = '990761'"})
         Using A As FR_MANT = Abre("M-ART")
+            Deshacer.Filas("DELETE FROM ARA WHERE ARTARA = '990761'; DELETE FROM ART WHERE CODART = '990761'")
             ScreensTests.Paso(A, "Selecciona", False, "", "", "", "")
             ScreensTests.Paso(A, "Altas")
             A.Texto("CODART").Text = "990761" : A.Texto("DESART").Text = "QUESO DE PRUEBA" : A.Texto("IVAART").Text = "2"
             Assert.True(ScreensTests.Paso(A, "Graba_Datos", ""))
         End Using
         Using F As FR_MANT = Abre("M-CAC"), M As New Mensajes_Del_Programa
-            Dim Numero As String = Albaran_Nuevo(F, "990761|QUESO DE PRUEBA|1|4,50")
+            Dim Numero As String = Albaran_Nuevo(F, Deshacer, "2", "990761|QUESO DE PRUEBA|1|4,50")
             Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
             Assert.Empty(M.Textos)
             Assert.Equal("990761 4,5", String.Join(" ", Comun_Publico.Sel_Valores("", "SELECT CODDAC, TOTDAC FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = @P1", Numero).Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(CStr(If(TypeOf V Is Decimal, CDbl(V), V))))))
@@ -218,10 +197,10 @@ Public Class RestriccionesTests
     ' lot that has no stock row (ARA): the line takes the scale's weight less the tare and the lot.
     <Fact>
     Public Sub Linea_De_Pedido_Pesada_Con_Un_Lote_Nuevo()
-        Deshacer.InsertRange(0, {"DELETE FROM DPC WHERE DOCDPC = 'PED' AND CDCDPC = 990771", "DELETE FROM CPC WHERE DOCCPC = 'PED' AND NUMCPC = 990771"})
         File.WriteAllText(Path.Combine(Environment.GetEnvironmentVariable("PRINEREX_SERVIDORES"), "bascula", "PESO.TXT"), "1.250")
         Using M As New Mensajes_Del_Programa
             Dim F As FR_MANT = Abre("U-PED-PES")
+            Deshacer.Filas("DELETE FROM DPC WHERE DOCDPC = 'PED' AND CDCDPC = 990771; DELETE FROM CPC WHERE DOCCPC = 'PED' AND NUMCPC = 990771")
             Comun_Publico.Sql_Valores("", "INSERT INTO CPC (DOCCPC, TIPCPC, NUMCPC, CLICPC, FECCPC, ESTCPC, FPACPC) VALUES ('PED', '0', 990771, 1, @P1, 'P', 1)", Date.Today)
             Comun_Publico.Sql_Valores("", "INSERT INTO DPC (DOCDPC, TIPDPC, CDCDPC, LINDPC, CODDPC, DESDPC, KOUDPC, CANDPC, PREDPC) VALUES ('PED', '0', 990771, 1, '0001', 'MANZANA GOLDEN KG', 'K', 1, 2.1)")
             ' The weighing scale of the parameters, as Empresa_Ok takes it.
@@ -248,8 +227,7 @@ Public Class RestriccionesTests
     <Fact>
     Public Sub Pedido_De_Tallas_Sin_Direccion_Pasa_A_Albaran()
         Using F As FR_MANT = Abre("M-CAC"), M As New Mensajes_Del_Programa
-            Deshacer.InsertRange(0, {"DELETE FROM DDCTC WHERE DOCDDCTC = 'PED' AND NUMDDCTC = 990781", "DELETE FROM CDCTC WHERE DOCCDCTC = 'PED' AND NUMCDCTC = 990781",
-                                     "DELETE FROM MODE WHERE CODMODE = 'CAMISA990781'"})
+            Deshacer.Filas("DELETE FROM DDCTC WHERE DOCDDCTC = 'PED' AND NUMDDCTC = 990781; DELETE FROM CDCTC WHERE DOCCDCTC = 'PED' AND NUMCDCTC = 990781; DELETE FROM MODE WHERE CODMODE = 'CAMISA990781'")
             Comun_Publico.Sql_Valores("", "INSERT INTO MODE (CODMODE, DESMODE, PV1MODE, INVMODE) VALUES ('CAMISA990781', 'CAMISA DE ALGODON', 20, 'N')")
             Comun_Publico.Sql_Valores("", "INSERT INTO CDCTC (DOCCDCTC, TIPCDCTC, SERCDCTC, NUMCDCTC, CLICDCTC, FECCDCTC, FEECDCTC, ESTCDCTC, FPACDCTC, AGECDCTC) " &
                                       "VALUES ('PED', '0', '000', 990781, 2, @P1, @P1, 'P', 1, 1)", Date.Today)
@@ -266,8 +244,10 @@ Public Class RestriccionesTests
                 Comun_Publico.Glo_Tallas = False
             End Try
             Dim Nota As DataRow = Comun_Publico.Sel_Valores("", "SELECT TIPDDCTC, SERDDCTC, NUMDDCTC FROM DDCTC WHERE DOCDDCTC = 'ALB' AND MODDDCTC = 'CAMISA990781'").Tables(0).Rows(0)
-            Deshacer.InsertRange(0, {"DELETE FROM DDCTC WHERE DOCDDCTC = 'ALB' AND TIPDDCTC = @P1 AND SERDDCTC = @P2 AND NUMDDCTC = @P3",
-                                     "DELETE FROM CDCTC WHERE DOCCDCTC = 'ALB' AND TIPCDCTC = @P1 AND SERCDCTC = @P2 AND NUMCDCTC = @P3"}.Select(Function(B) B.Replace("@P1", "'" & Trim(Nota(0)) & "'").Replace("@P2", "'" & Trim(Nota(1)) & "'").Replace("@P3", CStr(Nota(2)))))
+            For Each Orden As String In {"DELETE FROM CDCTC WHERE DOCCDCTC = 'ALB' AND TIPCDCTC = @P1 AND SERCDCTC = @P2 AND NUMCDCTC = @P3",
+                                         "DELETE FROM DDCTC WHERE DOCDDCTC = 'ALB' AND TIPDDCTC = @P1 AND SERDDCTC = @P2 AND NUMDDCTC = @P3"}
+                Deshacer.Al_Final(Orden, Nota.ItemArray)
+            Next
             Assert.Equal("Proceso finalizado", String.Join(" ## ", M.Textos))
             Assert.Equal("- 0 0|CAMISA990781 2 3|CAMISA990781 1 0", String.Join("|", Comun_Publico.Sel_Valores("", "SELECT MODDDCTC, C01DDCTC, C02DDCTC FROM DDCTC WHERE DOCDDCTC = 'ALB' AND TIPDDCTC = @P1 " &
                 "AND SERDDCTC = @P2 AND NUMDDCTC = @P3 ORDER BY LINDDCTC", Nota.ItemArray).Tables(0).Rows.Cast(Of DataRow).Select(Function(R) String.Join(" ", Trim(R(0)), Val(CStr(R(1))), Val(CStr(R(2)))))))
