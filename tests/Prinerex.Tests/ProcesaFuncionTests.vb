@@ -85,23 +85,18 @@ Public Class ProcesaFuncionTests
     ' is written, no blank line 0 with no article.
     <Fact>
     Public Sub Anadelinea_En_Albaran_Sin_Lineas_Graba_Solo_La_Linea()
-        Dim Borra() As String = {"DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 990202", "DELETE FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 990202"}
-        Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
-            Try
-                Array.ForEach(Borra, Sub(B) Comun_Publico.Sql_Valores("", B))
-                Comun_Publico.Sql_Valores("", "INSERT INTO CAC (DOCCAC, TIPCAC, NUMCAC, CLICAC, FECCAC, ESTCAC, FPACAC, AGECAC, DIECAC) VALUES ('ALB', '0', 990202, 2, @P1, 'P', 1, 1, 1)", Date.Today)
-                ScreensTests.Paso(F, "Selecciona", False, "DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 990202", "", "", "")
-                F.Tab.SelectedIndex = 1
-                ScreensTests.Paso(F, "Modifica")
-                F.Procesa_Funcion("(FUN-AÑADELINEA=DAC)")
-                F.Texto("CODDAC").Text = "0004" : F.Texto("DESDAC").Text = "ZUMO DE NARANJA 1 L" : F.Texto("CANDAC").Text = "1" : F.Texto("PREDAC").Text = "1,95"
-                ScreensTests.Paso(F, "Graba_Detalle", F.Gi("DAC"), True, True)
-                Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
-                Assert.Equal("1 0004", String.Join(",", Comun_Publico.Sel_Valores("", "SELECT LINDAC, CODDAC FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 990202 ORDER BY LINDAC").Tables(0).Rows.Cast(Of DataRow).Select(Function(R) R(0) & " " & Trim(R(1) & ""))))
-                Assert.Empty(M.Textos)
-            Finally
-                Array.ForEach(Borra, Sub(B) Comun_Publico.Sql_Valores("", B))
-            End Try
+        Using D As New Deshacer, F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
+            D.Documento_Hecho("CAC", "DAC", "ALB", "0", 990202, True)
+            Comun_Publico.Sql_Valores("", "INSERT INTO CAC (DOCCAC, TIPCAC, NUMCAC, CLICAC, FECCAC, ESTCAC, FPACAC, AGECAC, DIECAC) VALUES ('ALB', '0', 990202, 2, @P1, 'P', 1, 1, 1)", Date.Today)
+            ScreensTests.Paso(F, "Selecciona", False, "DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = 990202", "", "", "")
+            F.Tab.SelectedIndex = 1
+            ScreensTests.Paso(F, "Modifica")
+            F.Procesa_Funcion("(FUN-AÑADELINEA=DAC)")
+            F.Texto("CODDAC").Text = "0004" : F.Texto("DESDAC").Text = "ZUMO DE NARANJA 1 L" : F.Texto("CANDAC").Text = "1" : F.Texto("PREDAC").Text = "1,95"
+            ScreensTests.Paso(F, "Graba_Detalle", F.Gi("DAC"), True, True)
+            Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+            Assert.Equal("1 0004", String.Join(",", Comun_Publico.Sel_Valores("", "SELECT LINDAC, CODDAC FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = 990202 ORDER BY LINDAC").Tables(0).Rows.Cast(Of DataRow).Select(Function(R) R(0) & " " & Trim(R(1) & ""))))
+            Assert.Empty(M.Textos)
         End Using
     End Sub
 
@@ -109,21 +104,16 @@ Public Class ProcesaFuncionTests
     ' Modifica) is refused with the range's message, as a line with no article, and nothing is written.
     <Fact>
     Public Sub Grabalinea_Rechaza_El_Apunte_Sin_Cuenta()
-        Dim Borra() As String = {"DELETE FROM DAS WHERE TIPDAS = '8' AND ASIDAS = 990202", "DELETE FROM CAS WHERE TIPCAS = '8' AND ASICAS = 990202"}
-        Using F As FR_MANT = ScreensTests.Abre("M-CAS"), M As New Mensajes_Del_Programa
-            Try
-                Array.ForEach(Borra, Sub(B) Comun_Publico.Sql_Valores("", B))
-                Comun_Publico.Sql_Valores("", "INSERT INTO CAS (TIPCAS, ASICAS, NUMCAS, FECCAS, DIACAS) VALUES ('8', 990202, 0, @P1, 'APU')", Date.Today)
-                ScreensTests.Paso(F, "Selecciona", False, "TIPCAS = '8' AND ASICAS = 990202", "", "", "")
-                ScreensTests.Paso(F, "Modifica")
-                F.Texto("LINDAS").Text = "10" : F.Texto("COADAS").Text = "D" : F.Texto("IMPDAS").Text = "10"
-                F.Procesa_Funcion("(FUN-GRABALINEA=DAS)")
-                Assert.Equal("<< AVISO >>: CUEDAS valores entre ""-"" y """"", F.Msg2.Text)
-                Assert.Equal("0", CStr(Comun_Publico.Sel_Valores("", "SELECT COUNT(*) FROM DAS WHERE TIPDAS = '8' AND ASIDAS = 990202").Tables(0).Rows(0)(0)))
-                Assert.Empty(M.Textos)
-            Finally
-                Array.ForEach(Borra, Sub(B) Comun_Publico.Sql_Valores("", B))
-            End Try
+        Using D As New Deshacer, F As FR_MANT = ScreensTests.Abre("M-CAS"), M As New Mensajes_Del_Programa
+            D.Filas("DELETE FROM DAS WHERE TIPDAS = '8' AND ASIDAS = 990202; DELETE FROM CAS WHERE TIPCAS = '8' AND ASICAS = 990202")
+            Comun_Publico.Sql_Valores("", "INSERT INTO CAS (TIPCAS, ASICAS, NUMCAS, FECCAS, DIACAS) VALUES ('8', 990202, 0, @P1, 'APU')", Date.Today)
+            ScreensTests.Paso(F, "Selecciona", False, "TIPCAS = '8' AND ASICAS = 990202", "", "", "")
+            ScreensTests.Paso(F, "Modifica")
+            F.Texto("LINDAS").Text = "10" : F.Texto("COADAS").Text = "D" : F.Texto("IMPDAS").Text = "10"
+            F.Procesa_Funcion("(FUN-GRABALINEA=DAS)")
+            Assert.Equal("<< AVISO >>: CUEDAS valores entre ""-"" y """"", F.Msg2.Text)
+            Assert.Equal("0", CStr(Comun_Publico.Sel_Valores("", "SELECT COUNT(*) FROM DAS WHERE TIPDAS = '8' AND ASIDAS = 990202").Tables(0).Rows(0)(0)))
+            Assert.Empty(M.Textos)
         End Using
     End Sub
 
