@@ -473,6 +473,8 @@ Partial Public Class FR_MANT
             ' Llena_Campos then reloads the header fields.
             Graba_Grids("")
             Llena_Campos()
+            ' A pending first line has written the header (Graba_Detalle): it is only updated now.
+            If Fas_Bot(IBot("HER-GRA")) > 1 Then Wfase = "S"
             No_Mensaje_Linea_Ok = False
             For i = 1 To Tot_Grids
                 If Ultima_Row_Grid(i) <> -1 And Grid(i).CurrentRowIndex <> -1 Then

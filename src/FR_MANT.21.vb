@@ -294,14 +294,25 @@ Partial Public Class FR_MANT
                         End If
                     End If
                     If Not Sin_Codigo Then
-                        ' A new document's lines need their header: it is written before its first line, and
-                        ' from then on the save only updates it, as in a later phase of HER-GRA.
-                        If Es_Alta AndAlso Fas_Bot(IBot("HER-GRA")) = 1 Then
+                        ' A new document's lines need their header: it is written before its first line when its
+                        ' fields pass Grabar's checks, and from then on the save only updates it, as in a later
+                        ' phase of HER-GRA. A header not written keeps the line from being written, with
+                        ' Grabar's message.
+                        If Es_Alta AndAlso Fas_Bot(IBot("HER-GRA")) = 1 AndAlso Campos_Ok(True) Then
                             Llena_Campos()
                             Graba(Fic, Campos.Rows(0), "A", Cnn, Error_Grabando, "", "", Fic_Logicos, "", "")
-                            If Error_Grabando Then Fas_Bot(IBot("HER-GRA")) = 2
+                            If Error_Grabando Then
+                                Fas_Bot(IBot("HER-GRA")) = 2
+                                ' Once written its key no longer changes: the key texts are locked, as Modifica locks them.
+                                For Each Clave As DataColumn In Clv.Tables(Fic).Columns
+                                    If Existe_Texto(Clave.ColumnName) Then Texto(Clave.ColumnName).ReadOnly = True : Color_Texto(Texto(Clave.ColumnName), False)
+                                Next
+                            Else
+                                Resalta_Msg2()
+                                Msg2.Text = "<< AVISO >> *** " & Fi1Frm & " " & Clave_Txt_Textos() & " no se pudo grabar ***"
+                            End If
                         End If
-                        Graba(Grid(GridNum).Fic, Campos_Grid(GridNum).Rows(0), Valores, Cnn, Error_Grabando, dss, "", Fic_Logicos, "", "")
+                        If Not Es_Alta OrElse Fas_Bot(IBot("HER-GRA")) > 1 Then Graba(Grid(GridNum).Fic, Campos_Grid(GridNum).Rows(0), Valores, Cnn, Error_Grabando, dss, "", Fic_Logicos, "", "")
                     End If
                     If Pantalla = "U-CFG" Then
                         Comun_Publico.Haz_Susti_Tablas = Haz_Susti

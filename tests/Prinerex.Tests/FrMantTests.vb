@@ -167,22 +167,41 @@ Public Class FrMantTests
         End Try
     End Sub
 
-    ' A new note (HER-ALT, the buttons as the load leaves them) of customer 3 with two lines, each saved
-    ' at Enter (Graba_Detalle). Once the grid has its first line, the status line no longer says it has none.
-    Private Sub Albaran_Con_Dos_Lineas(F As FR_MANT)
+    ' A new note (HER-ALT, the buttons as the load leaves them) of the customer given ("" for none).
+    Private Sub Albaran_Nuevo(F As FR_MANT, Cliente As String)
         ScreensTests.Paso(F, "Tb_Consulta")
         ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
         ScreensTests.Paso(F, "Boton_Click", F.Boton("HER-ALT"), EventArgs.Empty)
         Numero = F.Texto("NUMCAC").Text
-        F.Texto("CLICAC").Text = "3"
+        F.Texto("CLICAC").Text = Cliente
+    End Sub
+
+    ' A line added to the note's grid and typed (article|quantity|price), not yet entered. Once the grid
+    ' has its first line, the status line no longer says it has none.
+    Private Sub Linea_Tecleada(F As FR_MANT, Linea As String)
+        Dim V() As String = Linea.Split("|"c)
+        ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DAC"))
+        Assert.DoesNotContain("No hay líneas", F.Msg2.Text)
+        F.Texto("CODDAC").Text = V(0) : F.Texto("CANDAC").Text = V(1) : F.Texto("PREDAC").Text = V(2)
+    End Sub
+
+    ' A new note of customer 3 with two lines, each saved at Enter (Graba_Detalle).
+    Private Sub Albaran_Con_Dos_Lineas(F As FR_MANT)
+        Albaran_Nuevo(F, "3")
         For Each Linea In {"0002|2|1,80", "0004|1|1,95"}
-            Dim V() As String = Linea.Split("|"c)
-            ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DAC"))
-            Assert.DoesNotContain("No hay líneas", F.Msg2.Text)
-            F.Texto("CODDAC").Text = V(0) : F.Texto("CANDAC").Text = V(1) : F.Texto("PREDAC").Text = V(2)
+            Linea_Tecleada(F, Linea)
             ScreensTests.Paso(F, "Graba_Detalle", F.Gi("DAC"), True, True)
         Next
     End Sub
+
+    ' The lines of the test's note as written: line, article and quantity of each.
+    Private Function Lineas_Del_Albaran() As String
+        Return String.Join(",", Comun_Publico.Sel_Valores("", "SELECT LINDAC, CODDAC, CANDAC FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = @P1 ORDER BY LINDAC", Numero).Tables(0).Rows.Cast(Of DataRow).Select(Function(R) R(0) & " " & Trim(R(1)) & " " & CDbl(R(2))))
+    End Function
+
+    Private Shared Function Rejilla(F As FR_MANT) As System.Windows.Forms.DataGrid
+        Return CType(GetType(FR_MANT).GetField("Grid", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(F), Array).GetValue(F.Gi("DAC"))
+    End Function
 
     ' A third line added to a note of two and cancelled: the grid moves once the line is gone, and its
     ' caption and the status line count the two lines left.
@@ -191,13 +210,89 @@ Public Class FrMantTests
         En_Albaranes(Sub(F)
                          Albaran_Con_Dos_Lineas(F)
                          ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DAC"))
-                         Dim Rejilla As System.Windows.Forms.DataGrid = CType(GetType(FR_MANT).GetField("Grid", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(F), Array).GetValue(F.Gi("DAC"))
                          Dim Vistos As New List(Of String)
-                         AddHandler Rejilla.CurrentCellChanged, Sub() Vistos.Add(Rejilla.CaptionText & " " & F.Msg2.Text)
+                         AddHandler Rejilla(F).CurrentCellChanged, Sub() Vistos.Add(Rejilla(F).CaptionText & " " & F.Msg2.Text)
                          ScreensTests.Paso(F, "Cancela_Detalle", F.Gi("DAC"), "GRIDTEXT_KEYDOWN")
-                         Vistos.Add(Rejilla.CaptionText & " " & F.Msg2.Text)
+                         Vistos.Add(Rejilla(F).CaptionText & " " & F.Msg2.Text)
                          Assert.Equal({"LISTA DAC 2 DE 2 ### DAC ### Línea 2 de 2", "LISTA DAC 2 DE 2 ### DAC ### Línea 2 de 2"}, Vistos)
                     End Sub)
+    End Sub
+
+    ' A new note saved with its first line still typed (no Enter): Grabar writes the line and the header.
+    <Fact>
+    Public Sub Albaran_Grabado_Con_La_Primera_Linea_Sin_Entrar()
+        En_Albaranes(Sub(F)
+                         Albaran_Nuevo(F, "3")
+                         Linea_Tecleada(F, "0002|2|1,80")
+                         Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+                         Assert.Equal("1 0002 2", Lineas_Del_Albaran())
+                     End Sub)
+    End Sub
+
+    ' At a new document's first line its header is written only as Grabar writes it: a note with no
+    ' customer (M-CAC), or an entry with the key of one on file (M-CAS), writes neither header nor line,
+    ' and the status line says what Grabar says.
+    <Fact>
+    Public Sub Primera_Linea_Sin_Cabecera_Valida_No_Se_Graba()
+        En_Albaranes(Sub(F)
+                         Albaran_Nuevo(F, "")
+                         Linea_Tecleada(F, "0002|2|1,80")
+                         ScreensTests.Paso(F, "Graba_Detalle", F.Gi("DAC"), True, True)
+                         Dim Mensaje As String = F.Msg2.Text
+                         Assert.Equal("", Lineas_Del_Albaran())
+                         Assert.Equal(0, Comun_Publico.Sel_Valores("", "SELECT NUMCAC FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = @P1", Numero).Tables(0).Rows.Count)
+                         Assert.False(ScreensTests.Paso(F, "Graba_Datos", ""))
+                         Assert.Equal(F.Msg2.Text, Mensaje)
+                         Try
+                             Comun_Publico.Sql_Valores("", "INSERT INTO CAS (TIPCAS, ASICAS, NUMCAS, FECCAS, DIACAS) VALUES ('8', 990531, 0, '2026-01-20', 0)")
+                             Comun_Publico.Sql_Valores("", "INSERT INTO DAS (TIPDAS, ASIDAS, LINDAS, CUEDAS, COADAS, IMPDAS) VALUES ('8', 990531, 10, '430.3', 'D', 121)")
+                             Using A As FR_MANT = ScreensTests.Abre("M-CAS")
+                                 ScreensTests.Paso(A, "Tb_Consulta")
+                                 ScreensTests.Paso(A, "Selecciona", False, "", "", "", "")
+                                 ScreensTests.Paso(A, "Boton_Click", A.Boton("HER-ALT"), EventArgs.Empty)
+                                 A.Texto("TIPCAS").Text = "8" : A.Texto("ASICAS").Text = "990531"
+                                 ScreensTests.Paso(A, "Inserta_Linea", A.Gi("DAS"))
+                                 A.Texto("LINDAS").Text = "20" : A.Texto("CUEDAS").Text = "700.0" : A.Texto("COADAS").Text = "H" : A.Texto("IMPDAS").Text = "121"
+                                 ScreensTests.Paso(A, "Graba_Detalle", A.Gi("DAS"), True, True)
+                                 Assert.Equal("<< AVISO >> *** asiento 8 990531 no se pudo grabar ***", A.Msg2.Text)
+                                 Assert.Equal(1, Comun_Publico.Sel_Valores("", "SELECT LINDAS FROM DAS WHERE TIPDAS = '8' AND ASIDAS = 990531").Tables(0).Rows.Count)
+                             End Using
+                         Finally
+                             Comun_Publico.Sql_Valores("", "DELETE FROM DAS WHERE TIPDAS = '8' AND ASIDAS = 990531")
+                             Comun_Publico.Sql_Valores("", "DELETE FROM CAS WHERE TIPCAS = '8' AND ASICAS = 990531")
+                         End Try
+                     End Sub)
+    End Sub
+
+    ' Once a new note's header is written (at its first line) its key can't be retyped: its key texts are
+    ' locked, as Modifica locks them.
+    <Fact>
+    Public Sub Clave_Bloqueada_Tras_La_Primera_Linea()
+        En_Albaranes(Sub(F)
+                         Albaran_Con_Dos_Lineas(F)
+                         Assert.True({"DOCCAC", "TIPCAC", "NUMCAC"}.All(Function(T) F.Texto(T).ReadOnly))
+                     End Sub)
+    End Sub
+
+    ' After a cancelled line the grid goes on as before: the next line takes the next number, and a line
+    ' picked in the grid is the one edited and the one deleted.
+    <Fact>
+    Public Sub Rejilla_Sigue_Tras_Una_Linea_Cancelada()
+        En_Albaranes(Sub(F)
+                         Dim G As Short = F.Gi("DAC")
+                         Albaran_Con_Dos_Lineas(F)
+                         ScreensTests.Paso(F, "Inserta_Linea", G)
+                         ScreensTests.Paso(F, "Cancela_Detalle", G, "GRIDTEXT_KEYDOWN")
+                         Linea_Tecleada(F, "0003|1|0,65")
+                         Assert.Equal("3", F.Texto("LINDAC").Text)
+                         ScreensTests.Paso(F, "Graba_Detalle", G, True, True)
+                         Rejilla(F).CurrentRowIndex = 0
+                         F.Texto("CANDAC").Text = "5"
+                         ScreensTests.Paso(F, "Graba_Detalle", G, True, True)
+                         Rejilla(F).CurrentRowIndex = 1
+                         ScreensTests.Paso(F, "Bajas_Grid_Linea", "DAC", True)
+                         Assert.Equal("1 0002 5,3 0003 1", Lineas_Del_Albaran())
+                     End Sub)
     End Sub
 
 End Class
