@@ -405,13 +405,11 @@ Partial Public Class FR_MANT
             Grid_Insert(GridNum) = False
             Nueva_Linea = False
             If GridDs(GridNum).Tables(0).Rows.Count > 0 Then
-                ' Con Mono la rejilla falla si la fila que se quita es la actual: se quita con la rejilla desenlazada,
-                ' como en Inserta_Linea, y la rejilla pasa a la última después; sin filas no se elige ninguna.
-                Grid(GridNum).SetDataBinding(Nothing, Nothing)
+                ' Con Mono la rejilla falla si la fila que se quita es la actual: antes se pasa a la anterior,
+                ' y sin filas no se elige ninguna.
+                If GridDs(GridNum).Tables(0).Rows.Count > 1 Then Grid(GridNum).CurrentRowIndex = GridDs(GridNum).Tables(0).Rows.Count - 2
                 GridDs(GridNum).Tables(0).Rows.RemoveAt(GridDs(GridNum).Tables(0).Rows.Count - 1)
-                Grid(GridNum).SetDataBinding(GridDs(GridNum), "Table")
                 Grid(GridNum).Refresh()
-                ' After removing the only row this becomes -1.
                 If GridDs(GridNum).Tables(0).Rows.Count > 0 Then Grid(GridNum).CurrentRowIndex = GridDs(GridNum).Tables(0).Rows.Count - 1
             End If
             If NlineasViejo > 1 Then

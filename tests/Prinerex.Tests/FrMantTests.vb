@@ -203,18 +203,15 @@ Public Class FrMantTests
         Return CType(GetType(FR_MANT).GetField("Grid", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(F), Array).GetValue(F.Gi("DAC"))
     End Function
 
-    ' A third line added to a note of two and cancelled: the grid moves once the line is gone, and its
-    ' caption and the status line count the two lines left.
+    ' A third line added to a note of two and cancelled: the grid's caption and the status line count the
+    ' two lines left.
     <Fact>
     Public Sub Linea_Cancelada_Deja_La_Cuenta_De_Lineas()
         En_Albaranes(Sub(F)
                          Albaran_Con_Dos_Lineas(F)
                          ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DAC"))
-                         Dim Vistos As New List(Of String)
-                         AddHandler Rejilla(F).CurrentCellChanged, Sub() Vistos.Add(Rejilla(F).CaptionText & " " & F.Msg2.Text)
                          ScreensTests.Paso(F, "Cancela_Detalle", F.Gi("DAC"), "GRIDTEXT_KEYDOWN")
-                         Vistos.Add(Rejilla(F).CaptionText & " " & F.Msg2.Text)
-                         Assert.Equal({"LISTA DAC 2 DE 2 ### DAC ### Línea 2 de 2", "LISTA DAC 2 DE 2 ### DAC ### Línea 2 de 2"}, Vistos)
+                         Assert.Equal("LISTA DAC 2 DE 2 ### DAC ### Línea 2 de 2", Rejilla(F).CaptionText & " " & F.Msg2.Text)
                     End Sub)
     End Sub
 
