@@ -227,8 +227,8 @@ Public Class FrMantTests
     End Sub
 
     ' At a new document's first line its header is written only as Grabar writes it: a note with no
-    ' customer (M-CAC), or an entry with the key of one on file (M-CAS), writes neither header nor line,
-    ' and the status line says what Grabar says.
+    ' customer (M-CAC), or an entry with the key of one on file (M-CAS, set up by the test and gone at its
+    ' end), writes neither header nor line, and the status line says what Grabar says.
     <Fact>
     Public Sub Primera_Linea_Sin_Cabecera_Valida_No_Se_Graba()
         En_Albaranes(Sub(F)
@@ -240,6 +240,9 @@ Public Class FrMantTests
                          Assert.Equal(0, Comun_Publico.Sel_Valores("", "SELECT NUMCAC FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = @P1", Numero).Tables(0).Rows.Count)
                          Assert.False(ScreensTests.Paso(F, "Graba_Datos", ""))
                          Assert.Equal(F.Msg2.Text, Mensaje)
+                         Assert.Contains("CLICAC", Mensaje)
+                         Dim Asiento() As String = {"DELETE FROM DAS WHERE TIPDAS = '8' AND ASIDAS = 990531", "DELETE FROM CAS WHERE TIPCAS = '8' AND ASICAS = 990531"}
+                         Array.ForEach(Asiento, Sub(Borra) Comun_Publico.Sql_Valores("", Borra))
                          Try
                              Comun_Publico.Sql_Valores("", "INSERT INTO CAS (TIPCAS, ASICAS, NUMCAS, FECCAS, DIACAS) VALUES ('8', 990531, 0, '2026-01-20', 0)")
                              Comun_Publico.Sql_Valores("", "INSERT INTO DAS (TIPDAS, ASIDAS, LINDAS, CUEDAS, COADAS, IMPDAS) VALUES ('8', 990531, 10, '430.3', 'D', 121)")
@@ -255,8 +258,7 @@ Public Class FrMantTests
                                  Assert.Equal(1, Comun_Publico.Sel_Valores("", "SELECT LINDAS FROM DAS WHERE TIPDAS = '8' AND ASIDAS = 990531").Tables(0).Rows.Count)
                              End Using
                          Finally
-                             Comun_Publico.Sql_Valores("", "DELETE FROM DAS WHERE TIPDAS = '8' AND ASIDAS = 990531")
-                             Comun_Publico.Sql_Valores("", "DELETE FROM CAS WHERE TIPCAS = '8' AND ASICAS = 990531")
+                             Array.ForEach(Asiento, Sub(Borra) Comun_Publico.Sql_Valores("", Borra))
                          End Try
                      End Sub)
     End Sub
