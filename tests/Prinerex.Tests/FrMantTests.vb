@@ -250,7 +250,7 @@ Public Class FrMantTests
                                  ScreensTests.Paso(A, "Tb_Consulta")
                                  ScreensTests.Paso(A, "Selecciona", False, "", "", "", "")
                                  ScreensTests.Paso(A, "Boton_Click", A.Boton("HER-ALT"), EventArgs.Empty)
-                                 A.Texto("TIPCAS").Text = "8" : A.Texto("ASICAS").Text = "990531"
+                                 A.Texto("TIPCAS").Text = "8" : A.Texto("ASICAS").Text = "990531" : A.Texto("NUMCAS").Text = "0"
                                  ScreensTests.Paso(A, "Inserta_Linea", A.Gi("DAS"))
                                  A.Texto("LINDAS").Text = "20" : A.Texto("CUEDAS").Text = "700.0" : A.Texto("COADAS").Text = "H" : A.Texto("IMPDAS").Text = "121"
                                  ScreensTests.Paso(A, "Graba_Detalle", A.Gi("DAS"), True, True)
