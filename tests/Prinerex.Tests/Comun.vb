@@ -219,13 +219,21 @@ Friend Module Comun
         Deshacer.Documento_Hecho("CAC", "DAC", "ALB", "0", Numero)
         F.Texto("CLICAC").Text = Cliente
         For Each Linea As String In Lineas
-            Dim V() As String = Linea.Split("|"c)
-            ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DAC"))
-            Assert.DoesNotContain("No hay líneas", F.Msg2.Text)
-            F.Texto("CODDAC").Text = V(0) : F.Texto("DESDAC").Text = V(1) : F.Texto("CANDAC").Text = V(2) : F.Texto("PREDAC").Text = V(3)
+            Linea_Tecleada(F, Linea)
             ScreensTests.Paso(F, "Graba_Detalle", F.Gi("DAC"), True, True)
         Next
         Return Numero
     End Function
+
+    ''' <summary>
+    ''' A line added to the note's grid on M-CAC (F) and typed (article|description|quantity|price), not yet
+    ''' entered. Once the grid has its first line, the status line no longer says it has none.
+    ''' </summary>
+    Friend Sub Linea_Tecleada(F As FR_MANT, Linea As String)
+        Dim V() As String = Linea.Split("|"c)
+        ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DAC"))
+        Assert.DoesNotContain("No hay líneas", F.Msg2.Text)
+        F.Texto("CODDAC").Text = V(0) : F.Texto("DESDAC").Text = V(1) : F.Texto("CANDAC").Text = V(2) : F.Texto("PREDAC").Text = V(3)
+    End Sub
 
 End Module

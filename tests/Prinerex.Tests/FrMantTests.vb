@@ -144,54 +144,29 @@ Public Class FrMantTests
         End Try
     End Sub
 
-    ' The note a test makes on M-CAC (its number, once the screen proposes it) and the counters that its
-    ' header moves (TR_CAC_INS) go back at the test's end.
+    ' The note a test makes on M-CAC (its number, once the screen proposes it), the rows and the counters
+    ' that its header moves (TR_CAC_INS) go back at the test's end.
     Private Numero As String = "0"
+    Private ReadOnly Deshacer As New Deshacer
 
     Private Sub En_Albaranes(Prueba As Action(Of FR_MANT))
         ScreensTests.Iniciado = False
         ScreensTests.Inicia()
-        Dim Acu As DataTable = Comun_Publico.Sel_Valores("", "SELECT DRNACU, NUMACU FROM ACU WHERE DRNACU IN (2, 12)").Tables(0)
         Try
-            Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
-                Prueba(F)
-                Assert.Empty(M.Textos)
+            Using Deshacer
+                Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
+                    Prueba(F)
+                    Assert.Empty(M.Textos)
+                End Using
             End Using
         Finally
-            Comun_Publico.Sql_Valores("", "DELETE FROM DAC WHERE DOCDAC = 'ALB' AND TIPDAC = '0' AND CDCDAC = @P1", Numero)
-            Comun_Publico.Sql_Valores("", "DELETE FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = @P1", Numero)
-            For Each R As DataRow In Acu.Rows
-                Comun_Publico.Sql_Valores("", "UPDATE ACU SET NUMACU = @P1 WHERE DRNACU = @P2", R(1), R(0))
-            Next
             ScreensTests.Iniciado = False
         End Try
     End Sub
 
-    ' A new note (HER-ALT, the buttons as the load leaves them) of the customer given ("" for none).
-    Private Sub Albaran_Nuevo(F As FR_MANT, Cliente As String)
-        ScreensTests.Paso(F, "Tb_Consulta")
-        ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
-        ScreensTests.Paso(F, "Boton_Click", F.Boton("HER-ALT"), EventArgs.Empty)
-        Numero = F.Texto("NUMCAC").Text
-        F.Texto("CLICAC").Text = Cliente
-    End Sub
-
-    ' A line added to the note's grid and typed (article|quantity|price), not yet entered. Once the grid
-    ' has its first line, the status line no longer says it has none.
-    Private Sub Linea_Tecleada(F As FR_MANT, Linea As String)
-        Dim V() As String = Linea.Split("|"c)
-        ScreensTests.Paso(F, "Inserta_Linea", F.Gi("DAC"))
-        Assert.DoesNotContain("No hay líneas", F.Msg2.Text)
-        F.Texto("CODDAC").Text = V(0) : F.Texto("CANDAC").Text = V(1) : F.Texto("PREDAC").Text = V(2)
-    End Sub
-
     ' A new note of customer 3 with two lines, each saved at Enter (Graba_Detalle).
     Private Sub Albaran_Con_Dos_Lineas(F As FR_MANT)
-        Albaran_Nuevo(F, "3")
-        For Each Linea In {"0002|2|1,80", "0004|1|1,95"}
-            Linea_Tecleada(F, Linea)
-            ScreensTests.Paso(F, "Graba_Detalle", F.Gi("DAC"), True, True)
-        Next
+        Numero = Albaran_Nuevo(F, Deshacer, "3", "0002|NARANJA VALENCIA KG|2|1,80", "0004|ZUMO DE NARANJA 1 L|1|1,95")
     End Sub
 
     ' The lines of the test's note as written: line, article and quantity of each.
@@ -219,8 +194,8 @@ Public Class FrMantTests
     <Fact>
     Public Sub Albaran_Grabado_Con_La_Primera_Linea_Sin_Entrar()
         En_Albaranes(Sub(F)
-                         Albaran_Nuevo(F, "3")
-                         Linea_Tecleada(F, "0002|2|1,80")
+                         Numero = Albaran_Nuevo(F, Deshacer, "3")
+                         Linea_Tecleada(F, "0002|NARANJA VALENCIA KG|2|1,80")
                          Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
                          Assert.Equal("1 0002 2", Lineas_Del_Albaran())
                      End Sub)
@@ -232,8 +207,8 @@ Public Class FrMantTests
     <Fact>
     Public Sub Primera_Linea_Sin_Cabecera_Valida_No_Se_Graba()
         En_Albaranes(Sub(F)
-                         Albaran_Nuevo(F, "")
-                         Linea_Tecleada(F, "0002|2|1,80")
+                         Numero = Albaran_Nuevo(F, Deshacer, "")
+                         Linea_Tecleada(F, "0002|NARANJA VALENCIA KG|2|1,80")
                          ScreensTests.Paso(F, "Graba_Detalle", F.Gi("DAC"), True, True)
                          Dim Mensaje As String = F.Msg2.Text
                          Assert.Equal("", Lineas_Del_Albaran())
@@ -241,25 +216,20 @@ Public Class FrMantTests
                          Assert.False(ScreensTests.Paso(F, "Graba_Datos", ""))
                          Assert.Equal(F.Msg2.Text, Mensaje)
                          Assert.Contains("CLICAC", Mensaje)
-                         Dim Asiento() As String = {"DELETE FROM DAS WHERE TIPDAS = '8' AND ASIDAS = 990531", "DELETE FROM CAS WHERE TIPCAS = '8' AND ASICAS = 990531"}
-                         Array.ForEach(Asiento, Sub(Borra) Comun_Publico.Sql_Valores("", Borra))
-                         Try
-                             Comun_Publico.Sql_Valores("", "INSERT INTO CAS (TIPCAS, ASICAS, NUMCAS, FECCAS, DIACAS) VALUES ('8', 990531, 0, '2026-01-20', 0)")
-                             Comun_Publico.Sql_Valores("", "INSERT INTO DAS (TIPDAS, ASIDAS, LINDAS, CUEDAS, COADAS, IMPDAS) VALUES ('8', 990531, 10, '430.3', 'D', 121)")
-                             Using A As FR_MANT = ScreensTests.Abre("M-CAS")
-                                 ScreensTests.Paso(A, "Tb_Consulta")
-                                 ScreensTests.Paso(A, "Selecciona", False, "", "", "", "")
-                                 ScreensTests.Paso(A, "Boton_Click", A.Boton("HER-ALT"), EventArgs.Empty)
-                                 A.Texto("TIPCAS").Text = "8" : A.Texto("ASICAS").Text = "990531" : A.Texto("NUMCAS").Text = "0"
-                                 ScreensTests.Paso(A, "Inserta_Linea", A.Gi("DAS"))
-                                 A.Texto("LINDAS").Text = "20" : A.Texto("CUEDAS").Text = "700.0" : A.Texto("COADAS").Text = "H" : A.Texto("IMPDAS").Text = "121"
-                                 ScreensTests.Paso(A, "Graba_Detalle", A.Gi("DAS"), True, True)
-                                 Assert.Equal("<< AVISO >> *** asiento 8 990531 no se pudo grabar ***", A.Msg2.Text)
-                                 Assert.Equal(1, Comun_Publico.Sel_Valores("", "SELECT LINDAS FROM DAS WHERE TIPDAS = '8' AND ASIDAS = 990531").Tables(0).Rows.Count)
-                             End Using
-                         Finally
-                             Array.ForEach(Asiento, Sub(Borra) Comun_Publico.Sql_Valores("", Borra))
-                         End Try
+                         Deshacer.Filas("DELETE FROM DAS WHERE TIPDAS = '8' AND ASIDAS = 990531; DELETE FROM CAS WHERE TIPCAS = '8' AND ASICAS = 990531",
+                                        "INSERT INTO CAS (TIPCAS, ASICAS, NUMCAS, FECCAS, DIACAS) VALUES ('8', 990531, 0, '2026-01-20', 0)",
+                                        "INSERT INTO DAS (TIPDAS, ASIDAS, LINDAS, CUEDAS, COADAS, IMPDAS) VALUES ('8', 990531, 10, '430.3', 'D', 121)")
+                         Using A As FR_MANT = ScreensTests.Abre("M-CAS")
+                             ScreensTests.Paso(A, "Tb_Consulta")
+                             ScreensTests.Paso(A, "Selecciona", False, "", "", "", "")
+                             ScreensTests.Paso(A, "Boton_Click", A.Boton("HER-ALT"), EventArgs.Empty)
+                             A.Texto("TIPCAS").Text = "8" : A.Texto("ASICAS").Text = "990531" : A.Texto("NUMCAS").Text = "0"
+                             ScreensTests.Paso(A, "Inserta_Linea", A.Gi("DAS"))
+                             A.Texto("LINDAS").Text = "20" : A.Texto("CUEDAS").Text = "700.0" : A.Texto("COADAS").Text = "H" : A.Texto("IMPDAS").Text = "121"
+                             ScreensTests.Paso(A, "Graba_Detalle", A.Gi("DAS"), True, True)
+                             Assert.Equal("<< AVISO >> *** asiento 8 990531 no se pudo grabar ***", A.Msg2.Text)
+                             Assert.Equal(1, Comun_Publico.Sel_Valores("", "SELECT LINDAS FROM DAS WHERE TIPDAS = '8' AND ASIDAS = 990531").Tables(0).Rows.Count)
+                         End Using
                      End Sub)
     End Sub
 
@@ -282,7 +252,7 @@ Public Class FrMantTests
                          Albaran_Con_Dos_Lineas(F)
                          ScreensTests.Paso(F, "Inserta_Linea", G)
                          ScreensTests.Paso(F, "Cancela_Detalle", G, "GRIDTEXT_KEYDOWN")
-                         Linea_Tecleada(F, "0003|1|0,65")
+                         Linea_Tecleada(F, "0003|AGUA MINERAL 1,5 L|1|0,65")
                          Assert.Equal("3", F.Texto("LINDAC").Text)
                          ScreensTests.Paso(F, "Graba_Detalle", G, True, True)
                          Rejilla(F).CurrentRowIndex = 0
