@@ -303,7 +303,7 @@ Partial Public Class FR_MANT
                             Graba(Fic, Campos.Rows(0), "A", Cnn, Error_Grabando, "", "", Fic_Logicos, "", "")
                             If Error_Grabando Then
                                 Fas_Bot(IBot("HER-GRA")) = 2
-                                ' Once written its key no longer changes: the key texts are locked, as Modifica locks them.
+                                ' Once written its key no longer changes: the texts of the table's key are locked.
                                 For Each Clave As DataColumn In Clv.Tables(Fic).Columns
                                     If Existe_Texto(Clave.ColumnName) Then Texto(Clave.ColumnName).ReadOnly = True : Color_Texto(Texto(Clave.ColumnName), False)
                                 Next

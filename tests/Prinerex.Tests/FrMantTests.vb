@@ -234,7 +234,7 @@ Public Class FrMantTests
     End Sub
 
     ' Once a new note's header is written (at its first line) its key can't be retyped: its key texts are
-    ' locked, as Modifica locks them.
+    ' locked.
     <Fact>
     Public Sub Clave_Bloqueada_Tras_La_Primera_Linea()
         En_Albaranes(Sub(F)
