@@ -82,6 +82,45 @@ Public Class TpvTests
         End Using
     End Sub
 
+    ' An article made on M-ART as sold by weight (K typed in KOUART, family 3 after the detergent)
+    ' is weighed on TPV-TAC (0,735 kg at 16,80): its line is the weight and its total weight x price.
+    <Fact>
+    Public Sub Articulo_Por_Kilos_Hecho_En_M_ART_Se_Pesa()
+        Using Mensajes As New Mensajes_Del_Programa, Deshacer As New Deshacer
+            Using A As FR_MANT = ScreensTests.Abre("M-ART")
+                Deshacer.Contadores()
+                Deshacer.Filas("DELETE FROM ARA WHERE ARTARA = '990771'; DELETE FROM ART WHERE CODART = '990771'")
+                ScreensTests.Paso(A, "Selecciona", False, "", "", "", "")
+                ScreensTests.Paso(A, "Altas")
+                A.Texto("CODART").Text = "990771" : A.Texto("DESART").Text = "JAMON AL CORTE" : A.Texto("FAMART").Text = "3"
+                A.Texto("PV1ART").Text = "16,80" : A.Texto("IVAART").Text = "2" : A.Texto("KOUART").Text = "K"
+                Assert.True(ScreensTests.Paso(A, "Graba_Datos", ""))
+            End Using
+            Using F As FR_MANT = ScreensTests.Abre("TPV-TAC")
+                Try
+                    File.Copy(Path.Combine(ScreensTests.Raiz(), "install", "BpcBot01.png"), Path.Combine(Comun_Publico.WsofysPath, "BpcBot01.png"), True)
+                    Environment.SetEnvironmentVariable("PRINEREX_POS_DISPOSITIVOS", "DIBAL SCALE")
+                    Environment.SetEnvironmentVariable("PRINEREX_POS_PESO", "0.735")
+                    Comun_Publico.Par_Tab.Columns.Add("BALPC").Caption = "DIBAL"
+                    Dibal.DibalPc_Conectar()
+                    ScreensTests.Paso(F, "Mk_Normal")
+                    ScreensTests.Paso(F, "Mk_Enabled", True)
+                    ScreensTests.Paso(F, "Scr_Init", True, False)
+                    ScreensTests.Paso(F, "TpvTac_Inicio")
+                    Toca(F, "FAM03")
+                    Toca(F, "ART00000030102")
+                    Deshacer.Documento_Hecho("CAC", "DAC", "TIC", "0", F.TextoText("NUMCAC"))
+                    Dim Linea As DataRow = Comun_Publico.Sel_Valores("", "SELECT CODDAC, CANDAC, PESDAC, TOTDAC FROM DAC WHERE DOCDAC = 'TIC' AND CDCDAC = @P1", F.TextoText("NUMCAC")).Tables(0).Rows(0)
+                    Assert.Equal("990771|0|0,735|12,35", Trim(Linea(0)) & "|" & CDbl(Linea(1)) & "|" & CDbl(Linea(2)) & "|" & CDbl(Linea(3)))
+                Finally
+                    Dibal.Dibal_Cierra_Dispositivos()
+                    Environment.SetEnvironmentVariable("PRINEREX_POS_DISPOSITIVOS", Nothing)
+                    Environment.SetEnvironmentVariable("PRINEREX_POS_PESO", Nothing)
+                End Try
+            End Using
+        End Using
+    End Sub
+
     ' A line with no article is no line on a supplier's order either (CODDPP's lower bound "-", as on
     ' M-CAC's CODDAC): the line check refuses it with the range's message.
     <Fact>
