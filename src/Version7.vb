@@ -1690,7 +1690,7 @@ Module Version7
     Private Function Redondea(ByVal Importe As Double, ByVal Decimales As Integer) As Double
         If Decimales < 0 Then Decimales = 0
         If Decimales > 15 Then Decimales = 15
-        Return Math.Round(Importe, Decimales, MidpointRounding.AwayFromZero)
+        Return CDbl(Math.Round(CDec(Importe), Decimales, MidpointRounding.AwayFromZero))
     End Function
 
     ' Fecha de un texto dd/mm/yyyy como parámetro de SQL.

@@ -75,6 +75,20 @@ Public Class DocumentosTests
         End Using
     End Sub
 
+    ' A new note of 21,75 at 10 % (article 0004, customer 2 without surcharge), saved: its VAT, 2,175,
+    ' rounds up to 2,18 and its total is 23,93 (the half cent was lost as a Double's 2,17499...).
+    <Fact>
+    Public Sub Albaran_Con_Medio_Centimo_De_Iva_Redondea_Arriba()
+        Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
+            Dim Numero As String = Albaran_Nuevo(F, Deshacer, "2", "0004|ZUMO DE NARANJA 1 L|1|21,75")
+            Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+            Dim Cabecera As DataRow = Comun_Publico.Sel_Valores("", "SELECT IIVCAC, TOTCAC FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = @P1", Numero).Tables(0).Rows(0)
+            Assert.Equal(2.18D, CDec(Cabecera("IIVCAC")))
+            Assert.Equal(23.93D, CDec(Cabecera("TOTCAC")))
+            Assert.Empty(M.Textos)
+        End Using
+    End Sub
+
     ' The shipped note ALB-0-1 (three lines, total 15,82) gets a line while it is modified: the
     ' line takes number 4 and its amount, and the header totals are recomputed from the lines; then a
     ' second note, on the same screen.
