@@ -119,10 +119,12 @@ Friend Class Deshacer
     ''' Rows already there (shipped or a user's) where a test writes its own: Columna goes from Valor to
     ''' Apartado (Condicion: " AND ..." of the rows), and at the test's end the rows at Valor, the test's,
     ''' are deleted and those set aside put back. Rows that a run which stopped set aside are put back
-    ''' first, in place of what that run left at Valor.
+    ''' first, in place of what that run left at Valor. Rows move with the table's triggers off, as the
+    ''' migrations switch them off, so that they come back as they were (PRO's would rewrite an address).
     ''' </summary>
     Public Sub Aparta(Tabla As String, Columna As String, Valor As Object, Apartado As Object, Optional Condicion As String = "")
-        Dim Mueve As String = "UPDATE " & Tabla & " SET " & Columna & " = @P1 WHERE " & Columna & " = @P2" & Condicion
+        Dim Mueve As String = "ALTER TABLE " & Tabla & " DISABLE TRIGGER ALL; UPDATE " & Tabla & " SET " & Columna & " = @P1 WHERE " &
+                              Columna & " = @P2" & Condicion & "; ALTER TABLE " & Tabla & " ENABLE TRIGGER ALL"
         Dim Borra As String = "DELETE FROM " & Tabla & " WHERE " & Columna & " = @P1" & Condicion
         If CInt(Comun_Publico.Sel_Valores("", "SELECT COUNT(*) FROM " & Tabla & " WHERE " & Columna & " = @P1" & Condicion, Apartado).Tables(0).Rows(0)(0)) > 0 Then
             Comun_Publico.Sql_Valores("", Borra, Valor)
