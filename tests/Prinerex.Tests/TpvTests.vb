@@ -23,6 +23,25 @@ Public Class TpvTests
         GetType(FR_MANT).GetField(Campo, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(F, Valor)
     End Sub
 
+    ' The till with the Dibal scale reading Peso (the devices' stand-in), started as the screen starts it.
+    Private Shared Sub Con_Balanza(F As FR_MANT, Peso As String)
+        File.Copy(Path.Combine(ScreensTests.Raiz(), "install", "BpcBot01.png"), Path.Combine(Comun_Publico.WsofysPath, "BpcBot01.png"), True)
+        Environment.SetEnvironmentVariable("PRINEREX_POS_DISPOSITIVOS", "DIBAL SCALE")
+        Environment.SetEnvironmentVariable("PRINEREX_POS_PESO", Peso)
+        Comun_Publico.Par_Tab.Columns.Add("BALPC").Caption = "DIBAL"
+        Dibal.DibalPc_Conectar()
+        ScreensTests.Paso(F, "Mk_Normal")
+        ScreensTests.Paso(F, "Mk_Enabled", True)
+        ScreensTests.Paso(F, "Scr_Init", True, False)
+        ScreensTests.Paso(F, "TpvTac_Inicio")
+    End Sub
+
+    Private Shared Sub Sin_Balanza()
+        Dibal.Dibal_Cierra_Dispositivos()
+        Environment.SetEnvironmentVariable("PRINEREX_POS_DISPOSITIVOS", Nothing)
+        Environment.SetEnvironmentVariable("PRINEREX_POS_PESO", Nothing)
+    End Sub
+
     Private Shared Sub Toca(F As FR_MANT, Boton As String)
         ScreensTests.Paso(F, "PictureBox_Click", F.Controls.Find(Boton, True).OfType(Of PictureBox).First(), EventArgs.Empty)
     End Sub
@@ -41,15 +60,7 @@ Public Class TpvTests
             Dim Direccion As Object = Comun_Publico.Sel_Valores("", "SELECT DIXCLI FROM CLI WHERE CODCLI = 1").Tables(0).Rows(0)(0)
             Try
                 Comun_Publico.Sql_Valores("", "UPDATE CLI SET DIXCLI = 2 WHERE CODCLI = 1")
-                File.Copy(Path.Combine(ScreensTests.Raiz(), "install", "BpcBot01.png"), Path.Combine(Comun_Publico.WsofysPath, "BpcBot01.png"), True)
-                Environment.SetEnvironmentVariable("PRINEREX_POS_DISPOSITIVOS", "DIBAL SCALE")
-                Environment.SetEnvironmentVariable("PRINEREX_POS_PESO", "1.500")
-                Comun_Publico.Par_Tab.Columns.Add("BALPC").Caption = "DIBAL"
-                Dibal.DibalPc_Conectar()
-                ScreensTests.Paso(F, "Mk_Normal")
-                ScreensTests.Paso(F, "Mk_Enabled", True)
-                ScreensTests.Paso(F, "Scr_Init", True, False)
-                ScreensTests.Paso(F, "TpvTac_Inicio")
+                Con_Balanza(F, "1.500")
 
                 Toca(F, "FAM01")
                 Assert.False(F.Controls.Find("ART00000020101", True).OfType(Of PictureBox).First().Visible)
@@ -71,9 +82,7 @@ Public Class TpvTests
                 Assert.Equal(2, CInt(Comun_Publico.Sel_Valores("", "SELECT DIECAC FROM CAC WHERE DOCCAC = 'TIC' AND NUMCAC = @P1", Ticket).Tables(0).Rows(0)(0)))
                 Assert.Equal(3.8, CDbl(Comun_Publico.Sel_Valores("", "SELECT IMPCOB FROM COB WHERE DOCCOB = 'TIC' AND CDCCOB = @P1", Ticket).Tables(0).Rows(0)(0)))
             Finally
-                Dibal.Dibal_Cierra_Dispositivos()
-                Environment.SetEnvironmentVariable("PRINEREX_POS_DISPOSITIVOS", Nothing)
-                Environment.SetEnvironmentVariable("PRINEREX_POS_PESO", Nothing)
+                Sin_Balanza()
                 For Each Tabla In {"DAC WHERE DOCDAC = 'TIC' AND CDCDAC", "CAC WHERE DOCCAC = 'TIC' AND NUMCAC", "COB WHERE DOCCOB = 'TIC' AND CDCCOB"}
                     Comun_Publico.Sql_Valores("", "DELETE FROM " & Tabla & " = @P1", Comun_Publico.Valor(Ticket))
                 Next
@@ -98,24 +107,14 @@ Public Class TpvTests
             End Using
             Using F As FR_MANT = ScreensTests.Abre("TPV-TAC")
                 Try
-                    File.Copy(Path.Combine(ScreensTests.Raiz(), "install", "BpcBot01.png"), Path.Combine(Comun_Publico.WsofysPath, "BpcBot01.png"), True)
-                    Environment.SetEnvironmentVariable("PRINEREX_POS_DISPOSITIVOS", "DIBAL SCALE")
-                    Environment.SetEnvironmentVariable("PRINEREX_POS_PESO", "0.735")
-                    Comun_Publico.Par_Tab.Columns.Add("BALPC").Caption = "DIBAL"
-                    Dibal.DibalPc_Conectar()
-                    ScreensTests.Paso(F, "Mk_Normal")
-                    ScreensTests.Paso(F, "Mk_Enabled", True)
-                    ScreensTests.Paso(F, "Scr_Init", True, False)
-                    ScreensTests.Paso(F, "TpvTac_Inicio")
+                    Con_Balanza(F, "0.735")
                     Toca(F, "FAM03")
                     Toca(F, "ART00000030102")
                     Deshacer.Documento_Hecho("CAC", "DAC", "TIC", "0", F.TextoText("NUMCAC"))
                     Dim Linea As DataRow = Comun_Publico.Sel_Valores("", "SELECT CODDAC, CANDAC, PESDAC, TOTDAC FROM DAC WHERE DOCDAC = 'TIC' AND CDCDAC = @P1", F.TextoText("NUMCAC")).Tables(0).Rows(0)
                     Assert.Equal("990771|0|0,735|12,35", Trim(Linea(0)) & "|" & CDbl(Linea(1)) & "|" & CDbl(Linea(2)) & "|" & CDbl(Linea(3)))
                 Finally
-                    Dibal.Dibal_Cierra_Dispositivos()
-                    Environment.SetEnvironmentVariable("PRINEREX_POS_DISPOSITIVOS", Nothing)
-                    Environment.SetEnvironmentVariable("PRINEREX_POS_PESO", Nothing)
+                    Sin_Balanza()
                 End Try
             End Using
         End Using
