@@ -340,7 +340,8 @@ Partial Module Comun_Publico
 
     ''' <summary>
     ''' Rehace las líneas de consumo (DF2) de la orden de fabricación con el escandallo de cada
-    ''' producto a fabricar (DF1): cada material del escandallo (DES) por la cantidad fabricada.
+    ''' producto a fabricar (DF1): cada material del escandallo (DES) por la cantidad fabricada, a su
+    ''' coste (PREDF2: UPCART o PMCART, según el parámetro COSTE-ESC).
     ''' Se usa el escandallo del cliente y, si no tiene, el general. Sin Tipo, el tipo 0.
     ''' </summary>
     Public Sub Df1_Df2_Carga_Escandallo(ByVal Doc As Object, ByVal Tip As Object, ByVal Num As Object, ByVal Almacen As Object,
@@ -372,8 +373,8 @@ Partial Module Comun_Publico
                 Df2("CFADF2") = Num
                 Df2("LINDF2") = Valor(Df1("LINDF1")) * 1000 + N
                 Df2("CODDF2") = Des("MATDES")
-                Art = Datos.Get_Art(No_Existe, Des("MATDES"), "DESART", False)
-                If Not No_Existe Then Df2("DESDF2") = Cadena(Art.Tables(0).Rows(0)("DESART"))
+                Art = Datos.Get_Art(No_Existe, Des("MATDES"), "DESART," & Par("COSTE-ESC") & "ART", False)
+                If Not No_Existe Then Df2("DESDF2") = Cadena(Art.Tables(0).Rows(0)("DESART")) : Df2("PREDF2") = Art.Tables(0).Rows(0)(Par("COSTE-ESC") & "ART")
                 Df2("DF1DF2") = Df1("CODDF1")
                 If Not Nada(Des("ALMDES"), True) Then Df2("ALMDF2") = Des("ALMDES") Else Df2("ALMDF2") = Almacen
                 Df2("FECDF2") = Date.Today
