@@ -9312,6 +9312,8 @@ INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 
 -- The cost the scale collections give each line (UPCDAC from ART's <TIPOCOS>ART).
 INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'TIPOCOS', 'Coste de las líneas (UPC: último precio de compra)', 'UPC', 'ART');
+-- The cost of the pieces' breakdown lines (FUN-GENCFAFANI, FR_MANT.77.vb: <COSTE-ESC>ART, UPC or PMC).
+INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'COSTE-ESC', 'Coste de los escandallos (UPC: último precio de compra, PMC: precio medio de compra)', 'UPC', 'COS');
 
 -- OBLCLIARA N: the customers' document lines need no stock row (ARA) of their article, warehouse and lot,
 -- which nothing makes for an article made on M-ART or a new lot (Crea_Restricciones leaves FK_DRC_ARA,
