@@ -9312,7 +9312,8 @@ INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 
 -- The cost the scale collections give each line (UPCDAC from ART's <TIPOCOS>ART).
 INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'TIPOCOS', 'Coste de las líneas (UPC: último precio de compra)', 'UPC', 'ART');
--- The cost of the pieces' breakdown lines (FUN-GENCFAFANI, FR_MANT.77.vb: <COSTE-ESC>ART, UPC or PMC).
+-- The cost of the pieces' breakdown lines (FUN-GENCFAFANI, FR_MANT.77.vb) and of the materials a production
+-- order consumes (Df1_Df2_Carga_Escandallo): <COSTE-ESC>ART, UPC or PMC.
 INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'COSTE-ESC', 'Coste de los escandallos (UPC: último precio de compra, PMC: precio medio de compra)', 'UPC', 'COS');
 
 -- OBLCLIARA N: the customers' document lines need no stock row (ARA) of their article, warehouse and lot,
@@ -9490,7 +9491,7 @@ INSERT IGNORE INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 ('XTODOS', 'ORDWDF4', 'Orden de los pasos de fabricación por cambiar', 'CFADF4, LINDF4', 'FAB');
 INSERT IGNORE INTO ACU (DRNACU, DESACU, NUMACU) VALUES (96, 'ORDENES DE FABRICACION', 0);
 INSERT INTO CES (ARTCES, CLICES, TIPCES, OBSCES) VALUES ('0004', 0, '0', 'Zumo recién exprimido');
-INSERT INTO DES (ARTDES, CLIDES, TIPDES, LINDES, MATDES, DESDES, CANDES) VALUES ('0004', 0, '0', 1, '0002', 'NARANJA VALENCIA KG', 2);
+INSERT INTO DES (ARTDES, CLIDES, TIPDES, LINDES, MATDES, DESDES, CANDES, PESDES) VALUES ('0004', 0, '0', 1, '0002', 'NARANJA VALENCIA KG', 2, 2);
 -- The hand-held terminal's transfer program is ptcomm3 (CAPTIP 1; stubs/PtComm3); ST0, the stock
 -- warning that its imports of lines hold off while they run.
 INSERT IGNORE INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
