@@ -64,7 +64,9 @@ EOF
     base=${base%%:*}
     if [ -z "$($sql -N -e "SELECT SCHEMA_NAME FROM information_schema.SCHEMATA WHERE SCHEMA_NAME = '$base'")" ]; then
       $sql -e "CREATE DATABASE $base"
-      if ! $sql "$base" <"$fichero"; then
+      # The files are UTF-8 whatever the locale; utf8mb3, as a UTF-8 locale gives: with utf8mb4 the texts take
+      # utf8mb4_general_ci and clash with the columns' collation (db/config.sql's REPLACE ... 'CFC|FAC').
+      if ! $sql --default-character-set=utf8mb3 "$base" <"$fichero"; then
         $sql -e "DROP DATABASE $base"
         echo "services.sh: $fichero no se pudo cargar" >&2
         return 1
