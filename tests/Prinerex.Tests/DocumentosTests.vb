@@ -75,16 +75,39 @@ Public Class DocumentosTests
         End Using
     End Sub
 
-    ' A new note of 21,75 at 10 % (article 0004, customer 2 without surcharge), saved: its VAT, 2,175,
-    ' rounds up to 2,18 and its total is 23,93 (the half cent was lost as a Double's 2,17499...).
+    ' A new note of Cliente, keyed in as the user keys it (its key, the text, leaving it), with one line
+    ' of 21,75 at 10 % (article 0004), saved: its header's totals.
+    Private Function Albaran_De_21_75(F As FR_MANT, Cliente As String) As DataRow
+        Dim Numero As String = Albaran_Nuevo(F, Deshacer, "")
+        ScreensTests.Paso(F, "Text_KeyDown", F.Texto("CLICAC"), New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.D0 + CInt(Cliente)))
+        F.Texto("CLICAC").Text = Cliente
+        ScreensTests.Paso(F, "Text_LostFocus", F.Texto("CLICAC"), EventArgs.Empty)
+        Linea_Tecleada(F, "0004|ZUMO DE NARANJA 1 L|1|21,75")
+        ScreensTests.Paso(F, "Graba_Detalle", F.Gi("DAC"), True, True)
+        Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
+        Return Comun_Publico.Sel_Valores("", "SELECT IIVCAC, IRECAC, TOTCAC FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = @P1", Numero).Tables(0).Rows(0)
+    End Function
+
+    ' The note of 21,75 at 10 % of customer 2, without surcharge: its VAT, 2,175, rounds up to 2,18
+    ' and its total is 23,93 (the half cent was lost as a Double's 2,17499...).
     <Fact>
     Public Sub Albaran_Con_Medio_Centimo_De_Iva_Redondea_Arriba()
         Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
-            Dim Numero As String = Albaran_Nuevo(F, Deshacer, "2", "0004|ZUMO DE NARANJA 1 L|1|21,75")
-            Assert.True(ScreensTests.Paso(F, "Graba_Datos", ""))
-            Dim Cabecera As DataRow = Comun_Publico.Sel_Valores("", "SELECT IIVCAC, TOTCAC FROM CAC WHERE DOCCAC = 'ALB' AND TIPCAC = '0' AND NUMCAC = @P1", Numero).Tables(0).Rows(0)
+            Dim Cabecera As DataRow = Albaran_De_21_75(F, "2")
             Assert.Equal(2.18D, CDec(Cabecera("IIVCAC")))
             Assert.Equal(23.93D, CDec(Cabecera("TOTCAC")))
+            Assert.Empty(M.Textos)
+        End Using
+    End Sub
+
+    ' The same note of customer 3, with surcharge (REQCLI S): the note takes it from the customer
+    ' keyed in (CLICAC's link fills REQCAC), so 1,4 % of 21,75 (0,30) goes on the VAT: 24,23.
+    <Fact>
+    Public Sub Albaran_De_Cliente_Con_Recargo_Lleva_El_Recargo()
+        Using F As FR_MANT = ScreensTests.Abre("M-CAC"), M As New Mensajes_Del_Programa
+            Dim Cabecera As DataRow = Albaran_De_21_75(F, "3")
+            Assert.Equal(0.3D, CDec(Cabecera("IRECAC")))
+            Assert.Equal(24.23D, CDec(Cabecera("TOTCAC")))
             Assert.Empty(M.Textos)
         End Using
     End Sub
