@@ -209,7 +209,6 @@ Partial Public Class FR_MANT
     ''' valen lo indicado (@campos de la pantalla). La parte de En3 añade una condición (su primer
     ''' campo). El texto oculto ENL_ de la parte queda en 1 si existe y en 0 si no. Sin Solo_Marca, los
     ''' textos que pide la parte de En2 (TEXTO o TEXTO=COLUMNA) toman los datos de la fila.
-    ''' Sin Forzado, un texto que no ha cambiado desde el último enlace no se vuelve a buscar.
     ''' </summary>
     Private Sub Haz_Enlazas(ByVal Txt As MiTextbox, Optional ByVal Forzado As Boolean = True, Optional ByVal Solo_Marca As Boolean = False)
         Dim Partes1(), Partes2(), Partes3() As String
@@ -223,7 +222,6 @@ Partial Public Class FR_MANT
         If Txt Is Nothing Then Exit Sub
         If Nada(Txt.En1, False) Or Buscando Then Exit Sub
         If wilcard(Txt.Text) Then Exit Sub
-        If Not Forzado And Not Solo_Marca And Txt.Text = Txt.LastValue Then Exit Sub
 
         Partes1 = Get_Partes(Txt.En1)
         Partes2 = Get_Partes(Txt.En2)
@@ -279,7 +277,6 @@ Partial Public Class FR_MANT
                 End If
             Next
         Next
-        Txt.LastValue = Txt.Text
     End Sub
 
     ' Pone el dato enlazado en el texto o label Destino de la pantalla.

@@ -32,7 +32,8 @@ Partial Friend Class Ejecutor
             If Not File.Exists(Fichero) Then Throw New ErrorSql(3201, "No se puede abrir el dispositivo de copia de seguridad '" & Fichero & "'. Error del sistema operativo 2(El sistema no puede encontrar el archivo especificado.).")
             Ejecuta("DROP DATABASE IF EXISTS `" & Nombre & "`", 0, False)
             Ejecuta("CREATE DATABASE `" & Nombre & "`", 0, False)
-            Cliente("mariadb", Nothing, Fichero, Nombre)
+            ' The file is UTF-8 whatever the locale (utf8mb3, as scripts/services.sh loads db/*.sql).
+            Cliente("mariadb", Nothing, Fichero, "--default-character-set=utf8mb3", Nombre)
             If Base.Equals(Nombre, StringComparison.OrdinalIgnoreCase) Then Db.ChangeDatabase(Nombre)
         End If
         R.ErrorTds(0, 0, Orden & " DATABASE procesó correctamente la base de datos " & Nombre & ".")
