@@ -6,10 +6,14 @@ Imports Prinerex
 
 ''' <summary>
 ''' The text of each message box the program shows while it lives; a question that holds one of Si is
-''' answered Yes, each other box is closed at once.
+''' answered Yes, each other box is closed at once. A box that another live watcher answers (its text
+''' holds one of that watcher's texts in Atendidos) is left to it: neither closed nor recorded here.
 ''' </summary>
 Friend Class Mensajes_Del_Programa
     Implements IDisposable
+
+    ''' <summary>The texts that each live watcher answers (itself the key), so that one watcher handles each box.</summary>
+    Friend Shared ReadOnly Atendidos As New Dictionary(Of Object, String())
 
     Public ReadOnly Textos As New List(Of String)
     Private ReadOnly Si() As String
@@ -17,6 +21,7 @@ Friend Class Mensajes_Del_Programa
 
     Public Sub New(ParamArray Si() As String)
         Me.Si = Si
+        Atendidos(Me) = Si
         Reloj.Start()
     End Sub
 
@@ -24,13 +29,16 @@ Friend Class Mensajes_Del_Programa
         For Each F As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form)())
             If F.GetType().Name.Contains("MessageBox") Then
                 Dim Texto As String = CStr(F.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F))
+                Dim Mia As Boolean = Si.Any(Function(P) Texto.Contains(P))
+                If Not Mia AndAlso Atendidos.Values.Any(Function(A) A.Any(Function(P) Texto.Contains(P))) Then Continue For
                 Textos.Add(Texto)
-                If Si.Any(Function(P) Texto.Contains(P)) Then F.DialogResult = DialogResult.Yes Else F.Close()
+                If Mia Then F.DialogResult = DialogResult.Yes Else F.Close()
             End If
         Next
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Atendidos.Remove(Me)
         Reloj.Dispose()
     End Sub
 End Class
