@@ -594,8 +594,8 @@ INSERT INTO BOT (FRMBOT, NOMBOT, TABBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT,
 
 -- TPV-TAC: the point of sale, by touch (TpvTac_Inicio builds its buttons from the grids FAM, ART and USU
 -- and the TPVTACnnn parameters: families, their articles but "-" and the employees). An article's button
--- fills the line texts and adds the line (FUN-TAC-LINDAC); a code typed in CODDAC does the same on
--- Enter, and must be an article (EN1TXT). The first line opens the ticket (TIC, counter 2); Cobrar
+-- fills the line texts and adds the line (FUN-TAC-LINDAC; CODDAC's link, EN1TXT, checks its article);
+-- the screen takes no typed code. The first line opens the ticket (TIC, counter 2); Cobrar
 -- collects it (FUN-TAC-COBCAC). The hidden texts are those the buttons' scripts fill.
 INSERT INTO FRM (NOMFRM, TITFRM, FICFRM, FI1FRM, FI2FRM, TAXFRM, TAYFRM, TABFRM, TAAFRM, PTXFRM, PTYFRM, TTXFRM, TTYFRM,
   TIPFRM, T00FRM, T01FRM, LISFRM, POSFRM) VALUES
@@ -648,11 +648,10 @@ INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT,
 ('TPV-TAC', 'NOMFAM', 1, 47, 'Nombre de la familia', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', 'FAM', 'N'),
 ('TPV-TAC', 'CODART', 1, 48, 'Artículo', 10, 10, 10, 10, 15, 'A', 'M', 'S', '', 'ART', 'N'),
 ('TPV-TAC', 'DESART', 1, 49, 'Descripción del artículo', 10, 10, 10, 10, 50, 'A', 'M', 'S', '', 'ART', 'N');
-INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, LISTXT, EN1TXT, EN2TXT, ACDTXT) VALUES
-('TPV-TAC', 'CODDAC', 1, 2, 'Código de artículo', 240, 380, 150, 40, 15, 'A', 'M', 'S', 'DAC', '(CODART)', '(DESDAC=DESART|PREDAC=PV1ART|KOUDAC=KOUART)', '(FUN-TAC-LINDAC=)');
+INSERT INTO TXT (FRMTXT, NOMTXT, TABTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, LISTXT, VISTXT, EN1TXT, EN2TXT) VALUES
+('TPV-TAC', 'CODDAC', 1, 39, 'Código de artículo', 10, 10, 10, 10, 15, 'A', 'M', 'S', 'DAC', 'N', '(CODART)', '(DESDAC=DESART|PREDAC=PV1ART|KOUDAC=KOUART)');
 INSERT INTO LBL (FRMLBL, NOMLBL, TABLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
 ('TPV-TAC', 'L_NUMCAC', 1, 1, 10, 355, 100, 25, 'Ticket', 'S'),
-('TPV-TAC', 'L_CODDAC', 1, 2, 240, 355, 150, 25, 'Código', 'S'),
 ('TPV-TAC', 'L_CANTIDAD', 1, 3, 400, 355, 100, 25, 'Cantidad', 'S'),
 ('TPV-TAC', 'L_TOTCAC', 1, 4, 520, 355, 150, 25, 'Total', 'S');
 INSERT INTO LIS (FRMLIS, NOMLIS, FICLIS, ORDLIS, POXLIS, POYLIS, TAXLIS, TAYLIS, TABLIS, SELLIS, NSELIS, TSELIS, CONLIS, CORLIS, CARLIS, INSLIS) VALUES
@@ -696,11 +695,12 @@ INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT,
 ('TAC-TEC', 'HER-SAL', 14, 150, 290, 60, 55, 'Cerrar', 'Cerrar el teclado', 'S', '');
 
 -- U-USUPAS: the employee's password, asked after BLQAUT seconds without use (Pide_Empleado_Password):
--- the password finds its user (EN1TXT, EN2TXT) and Aceptar sends the user's code back (DATO).
+-- the password finds its user (EN1TXT, EN2TXT) when the text is left, and Aceptar sends the user's
+-- code back (DATO).
 INSERT INTO FRM (NOMFRM, TITFRM, TAXFRM, TAYFRM, TABFRM, TIPFRM, LISFRM, POSFRM) VALUES ('U-USUPAS', 'Clave del empleado', 400, 200, 0, 'U', 'N', '1');
-INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, VISTXT, EN1TXT, EN2TXT, ACDTXT) VALUES
-('U-USUPAS', 'PASUSU', 1, 'Clave del empleado', 150, 30, 200, 30, 20, 'A', 'P', 'S', '', '(PASUSU)', '(DATO=CODUSU)', '(BOT-HER-ENV)'),
-('U-USUPAS', 'DATO', 2, 'Empleado', 10, 10, 10, 10, 10, 'A', '', 'S', 'N', '', '', '');
+INSERT INTO TXT (FRMTXT, NOMTXT, ORDTXT, TXTTXT, POXTXT, POYTXT, TAXTXT, TAYTXT, MAXTXT, TIPTXT, FORTXT, CARTXT, VISTXT, EN1TXT, EN2TXT) VALUES
+('U-USUPAS', 'PASUSU', 1, 'Clave del empleado', 150, 30, 200, 30, 20, 'A', 'P', 'S', '', '(PASUSU)', '(DATO=CODUSU)'),
+('U-USUPAS', 'DATO', 2, 'Empleado', 10, 10, 10, 10, 10, 'A', '', 'S', 'N', '', '');
 INSERT INTO LBL (FRMLBL, NOMLBL, ORDLBL, POXLBL, POYLBL, TAXLBL, TAYLBL, TXTLBL, CARLBL) VALUES
 ('U-USUPAS', 'L_PASUSU', 1, 20, 30, 120, 30, 'Clave', 'S');
 INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT, DEFBOT, CARBOT) VALUES

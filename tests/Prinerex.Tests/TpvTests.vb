@@ -19,10 +19,6 @@ Public Class TpvTests
         Comun_Publico.Glo_PantaTacTec = 0
     End Sub
 
-    Private Shared Sub Pon(F As FR_MANT, Campo As String, Valor As Object)
-        GetType(FR_MANT).GetField(Campo, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(F, Valor)
-    End Sub
-
     ' The till with the Dibal scale reading Peso (the devices' stand-in), started as the screen starts it.
     Private Shared Sub Con_Balanza(F As FR_MANT, Peso As String)
         File.Copy(Path.Combine(ScreensTests.Raiz(), "install", "BpcBot01.png"), Path.Combine(Comun_Publico.WsofysPath, "BpcBot01.png"), True)
@@ -47,8 +43,8 @@ Public Class TpvTests
     End Sub
 
     ' A ticket of apples weighed on the scale (1,5 kg at 2,10) and a bottle of water (1 at 0,65): the
-    ' first line opens the ticket, each line goes to DAC and the total to CAC; an unknown code typed
-    ' is refused with the line check's message; Cobrar writes the collection and leaves the TPV empty.
+    ' first line opens the ticket, each line goes to DAC and the total to CAC; Cobrar writes the
+    ' collection and leaves the TPV empty.
     ' The article "-" (the scales') has no button: family 1 starts with the apples. The ticket takes
     ' the customer's address (DIXCLI of customer 1, 2 here). The ticket goes at the end, and the
     ' counter it took from (ACU 2) and the customer's address back to where they were.
@@ -69,10 +65,6 @@ Public Class TpvTests
                 Toca(F, "ART00000020101")
                 Ticket = F.TextoText("NUMCAC")
                 Assert.Equal("3,80", F.TextoText("TOTCAC"))
-
-                F.Texto("CODDAC").Text = "9999"
-                F.Procesa_Funcion(F.Texto("CODDAC").Acd)
-                Assert.Contains("<< AVISO >>: CODDAC ""9999"" debe existir en : CODART", Mensajes.Textos)
 
                 F.Procesa_Funcion(F.Boton("IMPYCOB").Acc)
                 Assert.Equal("", F.TextoText("NUMCAC"))
@@ -134,8 +126,10 @@ Public Class TpvTests
     End Sub
 
     ' The idle lock: a button touched after BLQAUT seconds without use asks for an employee's password
-    ' (U-USUPAS) until one is right, and the session goes on as that employee. Past the gate the
-    ' prompt takes the send its paint would take, finds the user on Enter and sends as Aceptar does.
+    ' (U-USUPAS) until one is right, and the session goes on as that employee. The password is typed
+    ' and Aceptar clicked: the click first takes the focus from the text, and a prompt that is still
+    ' open then takes it. Past the gate the prompt takes the send its paint would take. A prompt
+    ' asked once too often gets "DE MAS" in its hidden DATO, to end the lock.
     <Fact>
     Public Sub Bloqueo_Pide_La_Clave_Del_Empleado()
         Dim Claves As New Queue(Of String)({"MALA", "ADMIN"})
@@ -145,11 +139,13 @@ Public Class TpvTests
                                        Dim Pide As FR_MANT = Comun_Publico.Forms.Where(Function(P) P.Nombre = "U-USUPAS" AndAlso P.Panta IsNot Nothing AndAlso P.Panta.Visible).Select(Function(P) P.Panta).LastOrDefault()
                                        If Pide Is Nothing OrElse Pide Is Atendida Then Exit Sub
                                        Atendida = Pide
-                                       Atendida.Texto("PASUSU").Text = Claves.Dequeue()
-                                       ScreensTests.Paso(Atendida, "Haz_Enlazas", Atendida.Texto("PASUSU"), True, False)
-                                       Pon(Atendida, "Loc_Envio", "TPV-TAC|U-USUPAS|0|Comm_UCFGACC|DATO")
-                                       Pon(Atendida, "Saliendo", True)
-                                       ScreensTests.Paso(Atendida, "Envia")
+                                       Atendida.Procesa_Funcion("(FUN-PREP-ENVIO=TPV-TAC|U-USUPAS|0|Comm_UCFGACC|DATO)")
+                                       Dim Clave As MiTextbox = Atendida.Texto("PASUSU")
+                                       If Claves.Count = 0 Then Claves.Enqueue("DE MAS") : Clave = Atendida.Texto("DATO")
+                                       ScreensTests.Paso(Atendida, "Text_KeyDown", Clave, New KeyEventArgs(Keys.A))
+                                       Clave.Text = Claves.Dequeue()
+                                       ScreensTests.Paso(Atendida, "Text_LostFocus", Clave, EventArgs.Empty)
+                                       If Atendida.Visible Then ScreensTests.Paso(Atendida, "Boton_Click", Atendida.Boton("HER-ENV"), EventArgs.Empty)
                                    End Sub
             Reloj.Start()
             Comun_Publico.Glo_Usu = "OTRO"
@@ -171,7 +167,7 @@ Public Class TpvTests
     Public Sub Teclado_Tactil_Se_Abre_Sobre_La_Pantalla()
         Using Mensajes As New Mensajes_Del_Programa, F As FR_MANT = ScreensTests.Abre("TPV-TAC")
             Comun_Publico.Par_Tab.Columns.Add("TECTAC").Caption = "S"
-            ScreensTests.Paso(F, "Text_DoubleClick", F.Texto("CODDAC"), EventArgs.Empty)
+            ScreensTests.Paso(F, "Text_DoubleClick", F.Texto("CANTIDAD"), EventArgs.Empty)
             Assert.Equal("TAC-TEC", Comun_Publico.Forms(Comun_Publico.Glo_PantaTacTec).Nombre)
             Using Teclado As FR_MANT = Comun_Publico.Forms(Comun_Publico.Glo_PantaTacTec).Panta
                 Assert.True(Teclado.TopMost)
