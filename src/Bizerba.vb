@@ -15,6 +15,7 @@ Module Bizerba
         Dim WCadena As String, WResumen As String, R_Art As Data.DataRow, WPreArt As Double
         Dim WPreArt1 As Double, WPreArt2 As Double, WPreArt3 As Double, WPreArt4 As Double
         Dim WPre_Exp As Boolean
+        Dim WEnvioOk As Boolean = True
         Dim WDatosArticulos As Data.DataSet, WSel As String
         Dim WDatosCliente As Data.DataSet, WCli As Double
 
@@ -195,6 +196,8 @@ Module Bizerba
             If Existe_fic(WDirPath & "TO BIZERBA\enviar.txt") Or Existe_fic(WDirPath & "TO BIZERBA\Product_enviar.txt") Then
                 Depura("No pudo enviar el fichero de Productos. " & WDirPath & "TO BIZERBA\Product_enviar.txt   IP:" & R_Bal("DNSBAL"))
                 WResumen = WResumen & "No pudo enviar el fichero de Productos."
+                P.CloseMainWindow()
+                WEnvioOk = False
             Else
 
                 ' This only asks the window to close and does not wait for it.
@@ -209,7 +212,7 @@ Module Bizerba
             Graba("BAL", R_Bal, "S")
         Next
 
-        If BorraEstados = "S" Then
+        If BorraEstados = "S" And WEnvioOk Then
             ' These rows come from the selection for the last scale processed. Every scale uses
             ' the same filter, so they are the articles sent.
             For Each R_Borrar As Object In WDatosArticulos.Tables(0).Rows
@@ -277,6 +280,12 @@ Module Bizerba
                 End Try
                 FileClose(1)
 
+                If Not Existe_fic("C:\BIZERBA\BALANZAS\BIZERBASOFYS.BAT") Then
+                    FileOpen(1, "C:\BIZERBA\BALANZAS\BIZERBASOFYS.BAT", OpenMode.Output)
+                    PrintLine(1, "C:\BIZERBA\BALANZAS\bizerba.exe -config %1")
+                    FileClose(1)
+                End If
+
                 Dim P As New System.Diagnostics.Process()
                 P.StartInfo.FileName = "C:\BIZERBA\BALANZAS\BIZERBASOFYS.BAT"
                 P.StartInfo.Arguments = """C:\BIZERBA\BALANZAS\BIZERBA" & R_Bal("CODBAL") & ".XML"""
@@ -312,6 +321,8 @@ Module Bizerba
                         Next
                     Next
                 Next
+                Depura("No pudo abrir el fichero de Productos. " & WDirPath & "TO HOST\Product_.txt   IP:" & R_Bal("DNSBAL"))
+                Continue For
             End Try
 
             Informe("*** RECOGER ARTÍCULOS", True, True)
@@ -451,6 +462,7 @@ Module Bizerba
 
         TotalTicketBalanza = 0
         Dim Venta_No_Cobrada As Boolean = False
+        Dim Duplicado As Boolean = False
 
         WSel = "SELECT ARTCES, MATDES, CFACES FROM VI_CES_DES"
         W_Artes = sel(WSel)
@@ -610,20 +622,27 @@ Module Bizerba
                             Next
                         Next
                     Next
+                    Depura("No se pudo abrir el fichero de tickets " & Fichero(D))
+                    Continue For
                 End Try
 
-                ' The flag is reset per file, not per ticket. Once a "NO COBRADO" article appears,
-                ' every later ticket in the same file also skips its collection at 965.
+                ' The flag is reset per file and again at each header, so a "NO COBRADO" article
+                ' only skips the collection of its own ticket at 965.
                 Venta_No_Cobrada = False
+                Duplicado = False
 
                 While Not EOF(1)
 
                     WLineaArray = Get_Campos(LineInput(1))
+                    ' Lines of a rejected duplicate ticket are ignored until the next header.
+                    If Duplicado AndAlso WLineaArray(1) <> "1" Then Continue While
 
                     Select Case WLineaArray(1)
 
                         Case "1" 'Cabecera
 
+                            Venta_No_Cobrada = False
+                            Duplicado = False
                             R_CAC = New_row("CAC")
 
                             R_CAC("DOCCAC") = "TIC"
@@ -693,10 +712,10 @@ Module Bizerba
                                 Forms(IdPantalla).Panta.Msg2.Text = "Rechazando duplicado ..." & R_CAC("SRECAC")
                                 Application.DoEvents()
                                 Cursor.Current = Cursors.WaitCursor
-                                ' Exit While leaves the rest of this file unread, not just the
-                                ' duplicate ticket. The file is still renamed afterwards, so
-                                ' tickets after the duplicate are not listed by later runs either.
-                                Exit While
+                                ' Only the duplicate ticket is skipped; its lines are ignored
+                                ' until the next header in this file.
+                                Duplicado = True
+                                Exit Select
 
                             End If
 
