@@ -101,7 +101,9 @@ VUELVE:
         Catch ex As Exception
             If InStr(ex.ToString, "siendo utilizado") Then Retardo(1) : GoTo VUELVE
             If InStr(ex.ToString, "No se pudo encontrar") Or InStr(ex.ToString, "not find") Then Crea_Config() : GoTo VUELVE
+            Throw
         End Try
+        Try
         While Not EOF(1)
             Linea = LineInput(1)
             ' Lines starting with "-" are skipped in every mode.
@@ -231,7 +233,9 @@ VUELVE:
                 End If
             End If
         End While
-        FileClose(1)
+        Finally
+            FileClose(1)
+        End Try
     End Function
     Sub Cambia_Config(ByVal Tira_A_Buscar As String, ByVal Tira_Nueva As String)
         Dim Linea, Fecha_Cnf As String
@@ -245,7 +249,7 @@ VUELVE:
             FileOpen(1, (WsofysPath & "\CONFIG.TXT"), OpenMode.Input)
         Catch ex As Exception
             If InStr(ex.ToString, "siendo utilizado") Then Retardo(1) : GoTo VUELVE
-            If InStr(ex.ToString, "No se pudo encontrar") Then Crea_Config() : GoTo VUELVE
+            If InStr(ex.ToString, "No se pudo encontrar") Or InStr(ex.ToString, "not find") Then Crea_Config() : GoTo VUELVE
         Finally
             FileClose(1)
         End Try
@@ -295,8 +299,9 @@ VUELVE:
                 PrintLine(11, Texto)
                 FileClose(11)
             Catch ex As Exception
-                ' Retries at once, with no delay, until the append succeeds.
-                If Err.Number <> 0 Then GoTo VUELVE
+                ' Retries once a second while the log is in use. Other errors drop the line.
+                FileClose(11)
+                If Err.Number <> 0 And InStr(ex.ToString, "siendo utilizado") > 0 Then Retardo(1) : GoTo VUELVE
             End Try
         End If
     End Sub
