@@ -49,7 +49,7 @@ Partial Module Comun_Publico
             Dim Donde As String
             ' Underscores become "*", and Mid keeps the "*" itself. So "VENTAS_2" gives Pos 7 and
             ' ListadoSinExt "VENTAS*", which DataTable.Select treats as a prefix wildcard.
-            Dim Listado1 As String = Replace(Listado, "_", "*")
+            Dim Listado1 As String = Replace(Nombre_Listado, "_", "*")
             Dim Pos As Short = InStr(Listado1, "*")
             Dim ListadoSinExt As String
             If Pos > 0 Then
@@ -120,8 +120,12 @@ Partial Module Comun_Publico
                     ' When the database has no row, a default entry is built with one copy and
                     ' "Sin Descripción". The other columns keep the new row's defaults.
                     If Ds_Cfg.Tables(0).Rows.Count > 0 Then
+                        Dim Fila_Cfg As DataRow = Ds_Cfg.Tables(0).Rows(0)
+                        For Each F As DataRow In Ds_Cfg.Tables(0).Rows
+                            If RTrim(F("USUCFGLIS").ToString) <> "XTODOS" Then Fila_Cfg = F
+                        Next
                         For i2 As Short = 0 To Ds_Cfg.Tables(0).Columns.Count - 1
-                            NewFila(i2) = Ds_Cfg.Tables(0).Rows(0).Item(i2)
+                            NewFila(i2) = Fila_Cfg.Item(i2)
                         Next
                     Else
                         NewFila("NOMCFGLIS") = Nombre_Listado
