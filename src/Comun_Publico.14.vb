@@ -133,14 +133,14 @@ Partial Module Comun_Publico
               If MsgBoxResult.Yes = MsgBox("¿IMPRIMIR " & Rpts(i).FileName & "?", MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2) Then
 
                 If CTSTiempos <> 0 Then
-                  ' TA and TB are milliseconds within the current minute, e.g. second 12 and 250
-                  ' ms give 12250. A job is logged when the gap is over CTSTiempos.
-                  TA = (1000 * Date.Now.Second) + Date.Now.Millisecond
+                  ' TA and TB are millisecond tick counts, so the gap holds across minute changes.
+                  ' A job is logged when the gap is over CTSTiempos.
+                  TA = Environment.TickCount
                 End If
                 Rpts(i).PrintToPrinter(Copias, False, PI, PF)
                 If CTSTiempos <> 0 Then
-                  TB = (1000 * Date.Now.Second) + Date.Now.Millisecond
-                  If TB - TA > CTSTiempos Then
+                  TB = Environment.TickCount
+                  If CLng(TB) - TA > CTSTiempos Then
                     Controla_Braletro("LISTADO:" & Rpts(i).FilePath & " Impresora :" & Rpts(i).PrintOptions.PrinterName &
                                    ": Papel:" & Rpts(i).PrintOptions.PaperSize.ToString, "TIEMPOS")
                   End If
@@ -148,12 +148,12 @@ Partial Module Comun_Publico
               End If
             Else
               If CTSTiempos <> 0 Then
-                TA = (1000 * Date.Now.Second) + Date.Now.Millisecond
+                TA = Environment.TickCount
               End If
               Rpts(i).PrintToPrinter(Copias, False, PI, PF)
               If CTSTiempos <> 0 Then
-                TB = (1000 * Date.Now.Second) + Date.Now.Millisecond
-                If TB - TA > CTSTiempos Then
+                TB = Environment.TickCount
+                If CLng(TB) - TA > CTSTiempos Then
                   Controla_Braletro("LISTADO:" & Rpts(i).FilePath & " Impresora :" & Rpts(i).PrintOptions.PrinterName &
                                  ": Papel:" & Rpts(i).PrintOptions.PaperSize.ToString, "TIEMPOS")
                 End If
