@@ -65,9 +65,9 @@ Partial Module Comun_Publico
                         Dim Datos3 As DataSet = Sel(Condiciones_SQL_Documento)
                         If Datos3.Tables(0).Rows.Count > 0 Then
                             If InStr(Path_Listado, "CPC_15") > 0 Then
-                                MsgBox("ADVERTENCIA: El documento " & Datos3.Tables(0).Rows(0)("NUMBLQ") & " está siendo editado por el usuario " & Datos3.Tables(0).Rows(0)("USUBLQ") & Chr(13) & Chr(13) & "               *** El listado puede que no se imprima correctamente ***", MsgBoxStyle.Exclamation, "IMPRESIÓN DE RESUMEN DE PEDIDOS")
+                                If Not Ejecutando_Tarea Then MsgBox("ADVERTENCIA: El documento " & Datos3.Tables(0).Rows(0)("NUMBLQ") & " está siendo editado por el usuario " & Datos3.Tables(0).Rows(0)("USUBLQ") & Chr(13) & Chr(13) & "               *** El listado puede que no se imprima correctamente ***", MsgBoxStyle.Exclamation, "IMPRESIÓN DE RESUMEN DE PEDIDOS")
                             Else
-                                MsgBox("ADVERTENCIA: El documento " & Datos3.Tables(0).Rows(0)("NUMBLQ") & " está siendo editado por el usuario " & Datos3.Tables(0).Rows(0)("USUBLQ") & Chr(13) & Chr(13) & "               *** El listado no se imprimiría correctamente ***", MsgBoxStyle.Exclamation, "IMPRESIÓN DE DOCUMENTOS")
+                                If Not Ejecutando_Tarea Then MsgBox("ADVERTENCIA: El documento " & Datos3.Tables(0).Rows(0)("NUMBLQ") & " está siendo editado por el usuario " & Datos3.Tables(0).Rows(0)("USUBLQ") & Chr(13) & Chr(13) & "               *** El listado no se imprimiría correctamente ***", MsgBoxStyle.Exclamation, "IMPRESIÓN DE DOCUMENTOS")
                                 Listado_Impreso = False
                             End If
                         End If
@@ -190,7 +190,7 @@ Partial Module Comun_Publico
                 Next
             End If
         End If
-        If Len(Condiciones) > 0 And InStr(Condiciones, "CFC.") > 0 And InStr(UCase(Path_Listado), "CFC_") > 0 Then
+        If Listado_Impreso = True And Len(Condiciones) > 0 And InStr(Condiciones, "CFC.") > 0 And InStr(UCase(Path_Listado), "CFC_") > 0 Then
             If InStr(UCase(Path_Listado), "CFC_XXX") > 0 Then
                 MsgBox("AVISO: No se marcarán las facturas como IMPRESAS por ser " & Path_Listado & " un resumen de facturas")
             Else
