@@ -171,6 +171,7 @@ Partial Module Comun_Publico
         End If
         If Encontrado Then
             Call Imprime(Listado, Condiciones_Crystal, Condiciones_Sql, Impresora, Formulas, "", Copias, Modal)
+            W_Fr_Imprimir.Dispose()
         Else
             Comm_Listado = Listado
             Comm_Par1 = Condiciones_Crystal
@@ -180,6 +181,7 @@ Partial Module Comun_Publico
             Comm_Par4 = Copias
             If Modal Then
                 W_Fr_Imprimir.ShowDialog()
+                W_Fr_Imprimir.Dispose()
             Else
                 W_Fr_Imprimir.Show()
             End If
@@ -199,6 +201,7 @@ Partial Module Comun_Publico
         End If
 
         FileOpen(1, Fichero, OpenMode.Output)
+        Try
         If Titulos_Columnas <> "" Then
             Lin = ""
             Campos = Get_Campos_Coma(Titulos_Columnas)
@@ -252,7 +255,9 @@ Partial Module Comun_Publico
             Next
             PrintLine(1, Lin)
         Next
-        FileClose(1)
+        Finally
+            FileClose(1)
+        End Try
         If Abrir_Fic = "S" Then
             If MsgBoxResult.Yes = MsgBox("El fichero " & Fichero & " con formato separación por tabulaciones ha sido generado" & vbCr & "¿Desea abrirlo con Microsoft Excel?", MsgBoxStyle.YesNo) Then
                 Call Abre_Fichero(Fichero, "EXCEL")
