@@ -40,14 +40,19 @@ Partial Module Comun_Publico
             Hay_Error = True : Exit Sub
         End If
         ' An existing output file is deleted first. In an unattended task a failed delete is
-        ' retried with no prompt and no limit. Interactively the user chooses between retrying and
+        ' retried with no prompt up to 10 more times, with Retardo(30) between tries, and then
+        ' gives up with Hay_Error set. Interactively the user chooses between retrying and
         ' giving up with Hay_Error set.
+        Dim Int_Borrado As Short = 0
         Do
             If Existe_fic(Ubicacion) Then
                 Try
                     Kill(Ubicacion)
                 Catch ex As Exception
-                    If Ejecutando_Tarea Then Continue Do
+                    If Ejecutando_Tarea Then
+                        If Int_Borrado < 10 Then Int_Borrado += 1 : Retardo(30) : Continue Do
+                        Hay_Error = True : Exit Sub
+                    End If
                     If vbYes = MsgBox(ex.ToString + vbCrLf + vbCrLf + vbCrLf + "¿Desea reintentar?", vbYesNo) Then
                         Continue Do
                     Else
@@ -88,14 +93,19 @@ Partial Module Comun_Publico
             If Not Ejecutando_Tarea Then
                 MsgBox("Listado no encontrado. No se pudo generar el archivo " + Nombre_Fichero(Ubicacion))
             End If
-            Exit Sub
+            Hay_Error = True : Exit Sub
         End If
         Cursor.Current = Cursors.WaitCursor
         If Not SqlServer Then
             Listado_Objeto.Load(Listado, OpenReportMethod.OpenReportByTempCopy)
             Carga_Formulas_RPT(Listado_Objeto, Formulas, Cond_Adic)
             If Listado_Es_Xml(Listado) Then
-                If Ds_Comun Is Nothing Then MsgBox("No hay datos para mostrar. Vuelva a obtener el listado.") : Exit Sub
+                If Ds_Comun Is Nothing Then
+                    MsgBox("No hay datos para mostrar. Vuelva a obtener el listado.")
+                    Listado_Objeto.Close() : Listado_Objeto.Dispose()
+                    If Not Comun_Publico.Procesando_Bucle Then Cursor.Current = Cursors.Arrow
+                    Hay_Error = True : Exit Sub
+                End If
                 Listado_Objeto.SetDataSource(Ds_Comun)
                 Dim ReportDocument As New ReportDocument
                 For Each Seccion As Section In Listado_Objeto.ReportDefinition.Sections
@@ -140,7 +150,7 @@ Partial Module Comun_Publico
                             If Not IsNothing(Campo) Then Exit For
                         Next J
                         If Not IsNothing(Campo) Then
-                            If Listado_Objeto.DataDefinition.SortFields.Count = 0 Then
+                            If Listado_Objeto.DataDefinition.SortFields.Count < I Then
                                 MsgBox("AVISO: No existe una ordenación por defecto. Los registros no se ordenarán")
                             Else
                                 Listado_Objeto.DataDefinition.SortFields(I - 1).Field = Campo
@@ -153,7 +163,12 @@ Partial Module Comun_Publico
             End If
             Carga_Formulas_RPT(Listado_Objeto, Formulas, Cond_Adic)
             If Listado_Es_Xml(Listado) Then
-                If Ds_Comun Is Nothing Then MsgBox("No hay datos para mostrar. Vuelva a obtener el listado.") : Exit Sub
+                If Ds_Comun Is Nothing Then
+                    MsgBox("No hay datos para mostrar. Vuelva a obtener el listado.")
+                    Listado_Objeto.Close() : Listado_Objeto.Dispose()
+                    If Not Comun_Publico.Procesando_Bucle Then Cursor.Current = Cursors.Arrow
+                    Hay_Error = True : Exit Sub
+                End If
                 Listado_Objeto.SetDataSource(Ds_Comun)
                 Dim ReportDocument As New ReportDocument
                 For Each Seccion As Section In Listado_Objeto.ReportDefinition.Sections
@@ -236,8 +251,8 @@ Partial Module Comun_Publico
                " Impresora : " + Listado_Objeto.PrintOptions.PrinterName + " Papel : " + Listado_Objeto.PrintOptions.PaperSize.ToString, False)
         If Not Comun_Publico.Procesando_Bucle Then Cursor.Current = Cursors.Arrow
         ' In an unattended task a failed export is retried up to 10 more times, with Retardo(30)
-        ' between tries. After that, or at the first failure when interactive, it gives up without
-        ' raising the error.
+        ' between tries. After that, or at the first failure when interactive, it gives up with
+        ' Hay_Error set, without raising the error.
         Dim Int_Exportado As Short = 0
         Do
             Try
@@ -250,6 +265,7 @@ Partial Module Comun_Publico
                 Else
                     MsgBox(Glo_Catalogo + " " + ex.Message + vbCrLf + "No se pudo generar el archivo " + Nombre_Fichero(Ubicacion))
                 End If
+                Hay_Error = True
             End Try
             Exit Do
         Loop
