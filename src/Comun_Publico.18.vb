@@ -59,9 +59,14 @@ Partial Module Comun_Publico
                 'Seleccion de parametros acorde al grupo y usuario
                 If SqlServer Then
                     'Así los ordenamos y deberíamos tener primeros los grupo.
-                    Ds = Sel("SELECT CODPAR,VALPAR,RTRIM(USUPAR) AS USUPAR FROM PAR WHERE (RTRIM(USUPAR) = 'XTODOS' OR RTRIM(USUPAR) = '" & Replace(Glo_Gru, "'", "''") & "' OR RTRIM(USUPAR) = '" & Replace(Glo_Usu, "'", "''") & "') ORDER BY CASE WHEN RTRIM(USUPAR) = 'XTODOS' THEN 1 ELSE 2 END, RTRIM(USUPAR) DESC")
+                    Ds = Sel("SELECT CODPAR,VALPAR,RTRIM(USUPAR) AS USUPAR FROM PAR WHERE (RTRIM(USUPAR) = 'XTODOS' OR RTRIM(USUPAR) = '" & Replace(Glo_Gru, "'", "''") & "' OR RTRIM(USUPAR) = '" & Replace(Glo_Usu, "'", "''") & "') ORDER BY CASE WHEN RTRIM(USUPAR) = 'XTODOS' THEN 1 WHEN RTRIM(USUPAR) = '" & Replace(Glo_Usu, "'", "''") & "' THEN 3 ELSE 2 END, RTRIM(USUPAR) DESC")
                 Else
                     Ds = Sel("SELECT CODPAR,VALPAR,USUPAR FROM PAR WHERE (USUPAR = 'XTODOS' OR USUPAR = '" & Replace(Glo_Gru, "'", "''") & "' OR USUPAR = '" & Replace(Glo_Usu, "'", "''") & "') ORDER BY USUPAR DESC")
+                    Ds.Tables(0).Columns.Add("ORDPAR", GetType(Integer), "IIF(TRIM(USUPAR) = 'XTODOS', 1, IIF(TRIM(USUPAR) = '" & Replace(Glo_Usu, "'", "''") & "', 3, 2))")
+                    Ds.Tables(0).DefaultView.Sort = "ORDPAR, USUPAR DESC"
+                    Dim Tbl_Ord As DataTable = Ds.Tables(0).DefaultView.ToTable()
+                    Ds = New DataSet
+                    Ds.Tables.Add(Tbl_Ord)
                 End If
             End If
         End If
@@ -167,15 +172,17 @@ Partial Module Comun_Publico
         ' An unknown user returns "", the same as a parameter that has no value.
         Dim Ds_Usu As DataSet = Sel("SELECT GRUUSU FROM USU WHERE CODUSU = '" & Replace(Usuario, "'", "''") & "'")
         If Ds_Usu.Tables(0).Rows.Count = 0 Then Return ""
-        ' The first row returned is the one used. On SQL Server, XTODOS is sorted last, so a row
-        ' for the user or the group comes before the default.
+        ' The first row returned is the one used. The user's row is sorted first, then the group's,
+        ' and XTODOS last, so the default is used only when neither has the parameter.
         If SqlServer Then
-            Ds_Par = Sel("SELECT CODPAR,VALPAR,USUPAR FROM PAR WHERE CODPAR = '" & Replace(Parametro, "'", "''") & "' AND (USUPAR = 'XTODOS' OR USUPAR = '" & Replace(Usuario, "'", "''") & "' OR USUPAR = '" & Replace(Cadena(Ds_Usu.Tables(0).Rows(0)("GRUUSU")), "'", "''") & "' OR USUPAR = '" & Replace(Usuario, "'", "''") & "') ORDER BY CASE WHEN USUPAR = 'XTODOS' THEN 2 ELSE 1 END, USUPAR")
+            Ds_Par = Sel("SELECT CODPAR,VALPAR,USUPAR FROM PAR WHERE CODPAR = '" & Replace(Parametro, "'", "''") & "' AND (USUPAR = 'XTODOS' OR USUPAR = '" & Replace(Usuario, "'", "''") & "' OR USUPAR = '" & Replace(Cadena(Ds_Usu.Tables(0).Rows(0)("GRUUSU")), "'", "''") & "' OR USUPAR = '" & Replace(Usuario, "'", "''") & "') ORDER BY CASE WHEN USUPAR = 'XTODOS' THEN 3 WHEN USUPAR = '" & Replace(Usuario, "'", "''") & "' THEN 1 ELSE 2 END, USUPAR")
         Else
             Ds_Par = Sel("SELECT CODPAR,VALPAR,USUPAR FROM PAR WHERE CODPAR = '" & Replace(Parametro, "'", "''") & "' AND (USUPAR = 'XTODOS' OR USUPAR = '" & Replace(Usuario, "'", "''") & "' OR USUPAR = '" & Replace(Cadena(Ds_Usu.Tables(0).Rows(0)("GRUUSU")), "'", "''") & "' OR USUPAR = '" & Replace(Usuario, "'", "''") & "') ORDER BY USUPAR")
+            Ds_Par.Tables(0).Columns.Add("ORDPAR", GetType(Integer), "IIF(TRIM(USUPAR) = 'XTODOS', 3, IIF(TRIM(USUPAR) = '" & Replace(Usuario, "'", "''") & "', 1, 2))")
+            Ds_Par.Tables(0).DefaultView.Sort = "ORDPAR, USUPAR"
         End If
         If Ds_Par.Tables(0).Rows.Count > 0 Then
-            Resultado = Cadena(Ds_Par.Tables(0).Rows(0)("VALPAR"))
+            Resultado = Cadena(Ds_Par.Tables(0).DefaultView(0)("VALPAR"))
         End If
         Return Resultado
     End Function
