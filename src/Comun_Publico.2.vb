@@ -141,7 +141,7 @@ Salida:
 
             If Not Abre_Internet(True) Then
                 MsgBox("Es necesario el archivo " & AppDrive & "\Zenvavik.exe" & vbCrLf & vbCrLf & "No ha podido descargarse de internet. Contacte con el servicio técnico.")
-                GoTo Salida
+                GoTo SalidaExe
             End If
 
             ConectaFtp("ftp.descargas.example", UsuWeb, PassWeb, Ok, False)
@@ -152,6 +152,7 @@ Salida:
                 Desconecta()
             End If
         End If
+SalidaExe:
 
         If Not Glo_Desarrollo And UCase(Mid$(WsofysPath, 4, 8)) <> "WSOFYS-7" Then
 
@@ -446,6 +447,11 @@ Salida:
                     Rw1.Item("AVICLI") = Rw1.Item("AVICLI") & Chr(13) & Chr(10) & Des
                     Comando = "UPDATE CLI SET BLQCLI = 'S', AVICLI = '" & Replace(CStr(Rw1.Item("AVICLI")), "'", "''") & "' WHERE CODCLI = " & Rw1.Item("CLICAR")
                     Datos.Sql(Comando, "", False, True)
+                    For Each Rw2 As DataRow In DsSQL.Tables(0).Rows
+                        If Rw2.Item("CLICAR").Equals(Rw1.Item("CLICAR")) Then
+                            Rw2.Item("AVICLI") = Rw1.Item("AVICLI")
+                        End If
+                    Next
                 End If
             Next
         End If
