@@ -175,7 +175,7 @@ Partial Module Comun_Publico
         Select Case UCase(Cdc_o_Doc)
             Case "CRC"
                 Set_Fic_Det = "DRC"
-            Case "CPC"
+            Case "CPC", "PDCAB"
                 If Empresa("WINCE") Then
                     Set_Fic_Det = "PDDET"
                 Else
