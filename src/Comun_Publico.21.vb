@@ -113,9 +113,8 @@ Partial Module Comun_Publico
         Select Case Val(Mes)
             Case 1, 3, 5, 7, 8, 10, 12 : Dia = 31
             Case 4, 6, 9, 11 : Dia = 30
-            ' February has 29 days only for the years in this list, every fourth year from 2000 to
-            ' 2048; any other year gives 28.
-            Case 2 : If Ano = 2000 Or Ano = 2004 Or Ano = 2008 Or Ano = 2012 Or Ano = 2016 Or Ano = 2020 Or Ano = 2024 Or Ano = 2028 Or Ano = 2032 Or Ano = 2036 Or Ano = 2040 Or Ano = 2044 Or Ano = 2048 Then Dia = 29 Else Dia = 28
+            ' February has 29 days in leap years under the Gregorian rule; any other year gives 28.
+            Case 2 : If (Ano Mod 4 = 0 And Ano Mod 100 <> 0) Or Ano Mod 400 = 0 Then Dia = 29 Else Dia = 28
         End Select
         Ultimo_dia = Val(Dia)
     End Function
