@@ -243,7 +243,7 @@ Margen_Aceptado:
 
         ultimo = Ultimo_dia(Mes, Ejercicio)
 
-        Return Format(ultimo, "00") & "/" & Mes & "/" & Ejercicio
+        Return Format(ultimo, "00") & "/" & Format(Mes, "00") & "/" & Ejercicio
 
     End Function
     Function Fecha_Ini_Ejercicio_Anterior() As String
