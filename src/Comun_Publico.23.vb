@@ -49,7 +49,7 @@ Partial Module Comun_Publico
                     Case "CT"
                         Mes = "10"
                     Case "OV"
-                        Mes = VersionEXE
+                        Mes = "11"
                     Case "EC"
                         Mes = "12"
                 End Select
@@ -84,7 +84,7 @@ Partial Module Comun_Publico
                     Case "OCT"
                         Mes = "10"
                     Case "NOV"
-                        Mes = VersionEXE
+                        Mes = "11"
                     Case "DEC"
                         Mes = "12"
                 End Select
