@@ -1,4 +1,5 @@
 Imports Microsoft.Win32
+Imports System.Globalization
 
 
 Partial Module Comun_Publico
@@ -243,6 +244,15 @@ Partial Module Comun_Publico
                 Else
                     ' Empty non-text values compare as 0, so a missing number matches rows holding
                     ' zero.
+                    If Tab.Columns(i).DataType Is GetType(Date) Then
+                        If SqlServer Then
+                            Valor = "'" & CDate(Row(i)).ToString("yyyyMMdd HH:mm:ss", CultureInfo.InvariantCulture) & "'"
+                        Else
+                            Valor = "#" & CDate(Row(i)).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "#"
+                        End If
+                    Else
+                        Valor = Convert.ToString(Row(i), CultureInfo.InvariantCulture)
+                    End If
                     If Nada(Valor, False) Then Valor = "0"
                     Cadena = Cadena & " AND " & Tab.Columns(i).ColumnName & " = " & Valor
                 End If
@@ -303,14 +313,17 @@ Partial Module Comun_Publico
             MsgBox("Error Creando ODBC")
             End
         End If
+        Clave.Close()
         Clave = Registry.CurrentUser.OpenSubKey("Software\ODBC\ODBC.INI", True)
         If Clave Is Nothing Then Clave = Registry.CurrentUser.CreateSubKey("Software\ODBC\ODBC.INI")
         If Clave Is Nothing Then
             MsgBox("Error Creando ODBC\ODBC.INI")
             End
         End If
+        Clave.Close()
         Clave = Registry.CurrentUser.OpenSubKey("Software\ODBC\ODBC.INI\BRALETRO", True)
         If Clave Is Nothing Then Clave = Registry.CurrentUser.CreateSubKey("Software\ODBC\ODBC.INI\BRALETRO")
+        If Not Clave Is Nothing Then Clave.Close()
         Clave = Registry.CurrentUser.OpenSubKey("Software\ODBC\ODBC.INI\BRALETRO", True)
         If Clave Is Nothing Then
             MsgBox("Error Creando ODBC\ODBC.INI\BRALETRO")
@@ -319,22 +332,24 @@ Partial Module Comun_Publico
         ' From here on Clave points at the BRALETRO key, which the ClaveBraletro value below also
         ' uses.
         Clave.SetValue("DBQ", Glo_Path & "BRALETRO.MDB")
-        If Err.Number = 91 Then
+        If Clave.GetValue("Driver") Is Nothing Then
             Err.Clear()
             ' Clones the "Ms Access Database" source: its values and subkey names, then its
             ' Engines\Jet values. BRALETRO is then listed under the Access driver name.
-            Clave = Registry.CurrentUser.OpenSubKey("Software\ODBC\ODBC.INI\ODBC Data Sources", True)
+            Clave.Close()
+            Clave = Registry.CurrentUser.CreateSubKey("Software\ODBC\ODBC.INI\ODBC Data Sources")
             Clave.SetValue("BRALETRO", "Microsoft Access Driver (*.mdb)")
+            Clave.Close()
             Clave = Registry.CurrentUser.OpenSubKey("Software\ODBC\ODBC.INI", True)
             Dim Origen As RegistryKey = Clave.OpenSubKey("Ms Access Database")
             Dim Destino As RegistryKey = Clave.CreateSubKey("BRALETRO")
-            Dim Nombres() As String = Origen.GetValueNames()
+            Dim Nombres() As String = If(Origen Is Nothing, New String() {}, Origen.GetValueNames())
             Dim n As Int16
             For n = 0 To UBound(Nombres, 1)
                 Destino.SetValue(Nombres(n), Origen.GetValue(Nombres(n), ""))
             Next
             Destino.SetValue("FIL", "MS Access;")
-            Nombres = Origen.GetSubKeyNames()
+            Nombres = If(Origen Is Nothing, New String() {}, Origen.GetSubKeyNames())
             For n = 0 To UBound(Nombres, 1)
                 Destino.CreateSubKey(Nombres(n))
             Next
@@ -344,15 +359,16 @@ Partial Module Comun_Publico
             Destino.SetValue("DriverId", "25")
             Destino.Flush()
             Destino.Close()
+            If Not Origen Is Nothing Then Origen.Close()
             Origen = Clave.OpenSubKey("Ms Access Database\Engines\Jet")
             Destino = Clave.CreateSubKey("BRALETRO\Engines\Jet")
-            Nombres = Origen.GetValueNames()
+            Nombres = If(Origen Is Nothing, New String() {}, Origen.GetValueNames())
             For n = 0 To UBound(Nombres, 1)
                 Destino.SetValue(Nombres(n), Origen.GetValue(Nombres(n), ""))
             Next
             Destino.Flush()
             Destino.Close()
-            Origen.Close()
+            If Not Origen Is Nothing Then Origen.Close()
             Clave.Close()
             Clave = Registry.CurrentUser.OpenSubKey("Software\ODBC\ODBC.INI\BRALETRO", True)
             Clave.SetValue("DBQ", Glo_Path & "BRALETRO.MDB")
