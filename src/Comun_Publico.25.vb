@@ -371,7 +371,7 @@ Partial Module Comun_Publico
 
     Public Function Nombre_Libro_Excel(Nom As String) As String
         '; */ \ | “ < > ? [ ]
-        Nombre_Libro_Excel = Mid(Replace(Replace(UCase(Nom), "*", " "), "/", " "), 1, 20)
+        Nombre_Libro_Excel = Mid(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(UCase(Nom), "*", " "), "/", " "), "\", " "), "|", " "), Chr(34), " "), ChrW(&H201C), " "), "<", " "), ">", " "), "?", " "), ";", " "), "[", " "), "]", " "), 1, 20)
     End Function
 
     Public Function Arr_Nom_AEAT(Nom As String) As String
