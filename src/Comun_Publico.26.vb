@@ -250,12 +250,12 @@ Repite:
                                             For Each Dr_Con In Ds_Vi.Tables(0).Rows
                                                 Dr_Con!VALCFGPRE = RTrim(Dr_Con!VALCFGPRE) & "|" & Vec(2)
                                                 Graba("CFGPRE", Dr_Con, "S", "", False, "", "", "", "", "")
-                                                Ds_Aux = Sel("SELECT * FROM CFGPRE WHERE CLACFGPRE LIKE 'LIS.%" & Vec(1) & ".NSELIS'", "", "", False, False, "", "", False)
+                                                Ds_Aux = Sel("SELECT * FROM CFGPRE WHERE USUCFGPRE = '" & RTrim(Cadena(Dr_Con!USUCFGPRE)) & "' AND CLACFGPRE = '" & Mid(RTrim(Cadena(Dr_Con!CLACFGPRE)), 1, Len(RTrim(Cadena(Dr_Con!CLACFGPRE))) - 6) & "NSELIS'", "", "", False, False, "", "", False)
                                                 For Each Dr_Sel In Ds_Aux.Tables(0).Rows
                                                     Dr_Sel!VALCFGPRE = RTrim(Dr_Sel!VALCFGPRE) & "|"
                                                     Graba("CFGPRE", Dr_Sel, "S", "", False, "", "", "", "", "")
                                                 Next
-                                                Ds_Aux = Sel("SELECT * FROM CFGPRE WHERE CLACFGPRE LIKE 'LIS.%" & Vec(1) & ".TSELIS'", "", "", False, False, "", "", False)
+                                                Ds_Aux = Sel("SELECT * FROM CFGPRE WHERE USUCFGPRE = '" & RTrim(Cadena(Dr_Con!USUCFGPRE)) & "' AND CLACFGPRE = '" & Mid(RTrim(Cadena(Dr_Con!CLACFGPRE)), 1, Len(RTrim(Cadena(Dr_Con!CLACFGPRE))) - 6) & "TSELIS'", "", "", False, False, "", "", False)
                                                 For Each Dr_Sel In Ds_Aux.Tables(0).Rows
                                                     Dr_Sel!VALCFGPRE = RTrim(Dr_Sel!VALCFGPRE) & "|0"
                                                     Graba("CFGPRE", Dr_Sel, "S", "", False, "", "", "", "", "")
