@@ -65,9 +65,9 @@ Partial Module Comun_Publico
                     Case "EMP_RE1"
                         ' EMP_RE1 and EMP_RE2 are set only when non-empty. When empty, the formula
                         ' keeps the text designed in the report.
-                        If Not Nada(Glo_Emp_re1, False) Then Report.DataDefinition.FormulaFields(k).Text = """" & Glo_Emp_re1 & """"
+                        If Not Nada(Glo_Emp_re1, False) Then Report.DataDefinition.FormulaFields(k).Text = """" & Replace(Glo_Emp_re1, """", "'") & """"
                     Case "EMP_RE2"
-                        If Not Nada(Glo_Emp_re2, False) Then Report.DataDefinition.FormulaFields(k).Text = """" & Glo_Emp_re2 & """"
+                        If Not Nada(Glo_Emp_re2, False) Then Report.DataDefinition.FormulaFields(k).Text = """" & Replace(Glo_Emp_re2, """", "'") & """"
 
                     Case "HORA"
                         ' Any comma in the Hora() result is turned into a colon.
@@ -179,9 +179,9 @@ Partial Module Comun_Publico
                                 Case "EMP_WEB"
                                     rsubreporte.DataDefinition.FormulaFields(k).Text = """" & Replace(Glo_Emp_web, """", "'") & """"
                                 Case "EMP_RE1"
-                                    If Not Nada(Glo_Emp_re1, False) Then rsubreporte.DataDefinition.FormulaFields(k).Text = """" & Glo_Emp_re1 & """"
+                                    If Not Nada(Glo_Emp_re1, False) Then rsubreporte.DataDefinition.FormulaFields(k).Text = """" & Replace(Glo_Emp_re1, """", "'") & """"
                                 Case "EMP_RE2"
-                                    If Not Nada(Glo_Emp_re2, False) Then rsubreporte.DataDefinition.FormulaFields(k).Text = """" & Glo_Emp_re2 & """"
+                                    If Not Nada(Glo_Emp_re2, False) Then rsubreporte.DataDefinition.FormulaFields(k).Text = """" & Replace(Glo_Emp_re2, """", "'") & """"
 
                                 Case "HORA"
                                     rsubreporte.DataDefinition.FormulaFields(k).Text = """" & Replace(Hora(), ",", ":") & """"
