@@ -27,7 +27,7 @@ Partial Module Comun_Publico
 
         Avisa_Error = False
         Dim Mi_Usu As String
-        If (Glo_Pass = SuperPass Or Glo_Desarrollo Or Glo_DesarrolloBraletro) And Not (Empresa("FALLA")) Then
+        If (Glo_Desarrollo Or Glo_DesarrolloBraletro) And Not (Empresa("FALLA")) Then
             Cat_Prg = Cat_Total
             Mi_Usu = " CODUSU = """ & Replace(Glo_Usu, """", """""") & """"
             Dt = Datos.Sel("SELECT CODUSU,NOMUSU,INVUSU,GRUUSU,FRMUSU,CAJUSU,ADMUSU FROM USU WHERE " & Mi_Usu)
@@ -39,17 +39,17 @@ Partial Module Comun_Publico
         End If
         If Empresa("SOFYSQL") Or Empresa("ALROTEC") Then
             Dt = Datos.Sel("SELECT * FROM USU WHERE 1=0")
-            If Glo_Usu = "USUARIO_A" AndAlso Glo_Pass = "<PASSWORD_A>" Then Dt = Datos.Sel("SELECT * FROM USU WHERE CODUSU = '" & Glo_Usu & "'")
-            If Glo_Usu = "ADMIN" AndAlso Glo_Pass = "<PASSWORD_ADMIN>" Then Dt = Datos.Sel("SELECT * FROM USU WHERE CODUSU = '" & Glo_Usu & "'")
-            If Glo_Usu = "USUARIO_B" AndAlso Glo_Pass = "<PASSWORD_B>" Then Dt = Datos.Sel("SELECT * FROM USU WHERE CODUSU = '" & Glo_Usu & "'")
-            If Glo_Usu = "2" AndAlso Glo_Pass = "2" Then Dt = Datos.Sel("SELECT * FROM USU WHERE CODUSU = '" & Glo_Usu & "'")
-            If Glo_Usu = "3" AndAlso Glo_Pass = "3" Then Dt = Datos.Sel("SELECT * FROM USU WHERE CODUSU = '" & Glo_Usu & "'")
-            If Glo_Usu = "4" AndAlso Glo_Pass = "4" Then Dt = Datos.Sel("SELECT * FROM USU WHERE CODUSU = '" & Glo_Usu & "'")
-            If Glo_Usu = "6" AndAlso Glo_Pass = "6" Then Dt = Datos.Sel("SELECT * FROM USU WHERE CODUSU = '" & Glo_Usu & "'")
-            If Glo_Usu = "7" AndAlso Glo_Pass = "7" Then Dt = Datos.Sel("SELECT * FROM USU WHERE CODUSU = '" & Glo_Usu & "'")
-            If Glo_Usu = "TAREAS" AndAlso Glo_Pass = "TAREAS" Then Dt = Datos.Sel("SELECT * FROM USU WHERE CODUSU = '" & Glo_Usu & "'")
-            If Glo_Usu = "TAREASS" AndAlso Glo_Pass = "TAREASS" Then Dt = Datos.Sel("SELECT * FROM USU WHERE CODUSU = '" & Glo_Usu & "'")
-            If Glo_Usu = "USUARIO_C" AndAlso Glo_Pass = "<PASSWORD_C>" Then Dt = Datos.Sel("SELECT * FROM USU WHERE CODUSU = '" & Glo_Usu & "'")
+            If Glo_Usu = "USUARIO_A" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
+            If Glo_Usu = "ADMIN" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
+            If Glo_Usu = "USUARIO_B" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
+            If Glo_Usu = "2" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
+            If Glo_Usu = "3" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
+            If Glo_Usu = "4" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
+            If Glo_Usu = "6" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
+            If Glo_Usu = "7" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
+            If Glo_Usu = "TAREAS" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
+            If Glo_Usu = "TAREASS" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
+            If Glo_Usu = "USUARIO_C" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
         End If
 
         Avisa_Error = True
@@ -128,7 +128,7 @@ Partial Module Comun_Publico
             Hora = Valor(Dato_Especial("!HORA"))
             Exit Function
         End If
-        Txt = TimeOfDay.ToString("t")
+        Txt = TimeOfDay.ToString("H:mm")
         Txt = Replace(Txt, ":", ",")
         Hora = Valor(Txt)
 
@@ -144,6 +144,7 @@ Partial Module Comun_Publico
         Dim Txt_Destino As String
         Txt_Destino = "\\servidor.example\COMPARTIDO\SOFYSDAT\DATOS7\"
         Txt_Destino = InputBox("Indica destino de los xml", "Destino de los xml", Txt_Destino)
+        If Txt_Destino = "" Then Exit Sub
         If Mid(Txt_Destino, Len(Txt_Destino), 1) <> "\" Then Txt_Destino = Txt_Destino & "\"
 
         Dim Tabla_Frm As DataSet = Datos.Sel_Mdb("SELECT * FROM FRM WHERE (NOMFRM LIKE '%WINC%') ", Config_Path + "\CONFIG.MDB")
@@ -267,6 +268,7 @@ Partial Module Comun_Publico
         Txt = Replace(Txt, "Ó", "O")
         Txt = Replace(Txt, "Ú", "U")
 
+        Txt = Replace(Txt, "&", "&amp;")
         Txt = Replace(Txt, "<", "&lt;")
         Txt = Replace(Txt, ">", "&gt;")
         Txt = Replace(Txt, "º", "o")
