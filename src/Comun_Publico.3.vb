@@ -27,7 +27,7 @@ Partial Module Comun_Publico
         shortcut.TargetPath = AppDrive + "\WSOFYS-7\ZENVAVIK.EXE"
         ' In Windows Script Host, 1 means a normal window.
         shortcut.WindowStyle = 1
-        shortcut.WorkingDirectory = "C:\WSOFYS-7"
+        shortcut.WorkingDirectory = AppDrive + "\WSOFYS-7"
 
         ' Guarda el acceso directo
         shortcut.Save()
