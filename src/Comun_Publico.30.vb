@@ -130,7 +130,8 @@ Partial Module Comun_Publico
                 End If
             End If
             '---------------------------------------------------------------------------------
-            Campos_Seli = Get_Campos(Fila.Item("VALCFGPRE"))
+            If Fila Is Nothing Then Return
+            Campos_Seli = Get_Campos(Quita_Parentesis(Fila.Item("VALCFGPRE")))
             ' These arrays are read from index 1, so element 0 is never used.
             For i = 1 To UBound(Campos_Seli)
                 If Campos_Seli(i) = SelCampo Then
