@@ -68,11 +68,10 @@ Partial Module Comun_Publico
                     Query = Replace(Query, ", ALREDES..CATART,", ", CATART,")
                 End If
 
-                Dim t2 As Int16
+                Dim t2 As Integer
                 ' Substitute names found after VALUES are turned back into the original names, so
                 ' literal data is not renamed. This reverts any occurrence of the substitute text
-                ' there. t2 is Int16, so a VALUES position beyond 32767 raises an
-                ' OverflowException.
+                ' there. t2 is Integer, so a VALUES position beyond 32767 is held as well.
                 t2 = InStr(Query, "INSERT INTO")
                 If t2 > 0 Then
                     t2 = InStr(Query, "VALUES")
@@ -319,15 +318,18 @@ Otros:
                     End If
                 Next
             Catch ex As Exception
-                ' A listing error is shown, and the walk still continues into subfolders. Errors
-                ' from GetDirectories are not caught here.
+                ' A listing error is shown, and the walk still continues into subfolders. Subfolders
+                ' that cannot be accessed are skipped.
                 MsgBox(ex.ToString)
             End Try
         End If
 
-        For Each Dir In System.IO.Directory.GetDirectories(Ubicacion, "*.*")
-            Lista_Ficheros_Recursiva(Dir, Patron, Ficheros, IdPanta, CarpetasExcluidas, SoloCarpetas)
-        Next
+        Try
+            For Each Dir In System.IO.Directory.GetDirectories(Ubicacion, "*.*")
+                Lista_Ficheros_Recursiva(Dir, Patron, Ficheros, IdPanta, CarpetasExcluidas, SoloCarpetas)
+            Next
+        Catch ex As UnauthorizedAccessException
+        End Try
 
     End Sub
 
