@@ -69,8 +69,8 @@ Partial Module Comun_Publico
 
         Version7.Reduce_Log_Mdf(True)
 
-        ' Triggers and constraints are switched off before any delete or insert. This routine
-        ' makes no later call switching them back.
+        ' Triggers and constraints are switched off before any delete or insert. They are
+        ' switched back on at the end of the routine.
         Version7.Triggers(False, "")
 
         Version7.Restricciones(False, False, "")
@@ -569,7 +569,7 @@ Partial Module Comun_Publico
             DrTab("CODART") = "H01"
             DrTab("DESART") = "HORAS FABRICA"
             DrTab("UPCART") = "8"
-            DrTab("PV1ART") = VersionEXE
+            DrTab("PV1ART") = "10"
             DrTab("INVART") = "N"
             Version7.QuitarNulos(DrTab)
             Datos.Graba("ART", DrTab)
@@ -2224,6 +2224,10 @@ Partial Module Comun_Publico
                   "SET UPCDFC = UPCART " & _
                   "FROM DFC INNER JOIN ART ON CODDFC = CODART " & _
                   "WHERE UPCART <> ISNULL(UPCDFC,0)")
+
+        Version7.Restricciones(True, False, "")
+
+        Version7.Triggers(True, "")
 
         Cursor.Current = Cursors.Arrow
 
