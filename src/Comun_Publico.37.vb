@@ -143,9 +143,8 @@ Partial Module Comun_Publico
 
         For i = 1 To UBound(Rdls)
 
-            ' The lookup is a substring match on the stored path, so a shorter name can match a
-            ' longer cached path.
-            If InStr(Rdls(i).FilePath, Listado) > 0 Then
+            ' The lookup compares the whole stored path with the requested one.
+            If Rdls(i).FilePath = Listado Then
                 Return i
 
             End If
@@ -162,10 +161,15 @@ Partial Module Comun_Publico
         Listado = Replace(Listado, " #", "")
 
         Dim strXml As String
-        Dim objStreamReader As New StreamReader(Listado)
+        Try
+            Dim objStreamReader As New StreamReader(Listado)
 
-        strXml = objStreamReader.ReadToEnd()
-        objStreamReader.Close()
+            strXml = objStreamReader.ReadToEnd()
+            objStreamReader.Close()
+        Catch
+            ReDim Preserve Rdls(x - 1)
+            Throw
+        End Try
 
         Dim tag_ini, tag_fi, Valor_tag As String
 
@@ -249,7 +253,12 @@ Partial Module Comun_Publico
 
 
         Rdls(x).XmlRdl = New XmlDocument()
-        Rdls(x).XmlRdl.Load(New XmlTextReader(New StringReader(strXml)))
+        Try
+            Rdls(x).XmlRdl.Load(New XmlTextReader(New StringReader(strXml)))
+        Catch
+            ReDim Preserve Rdls(x - 1)
+            Throw
+        End Try
 
         ' These arrays are used from index 1; slot 0 stays empty.
         ReDim Rdls(x).TablasRdl(0)
