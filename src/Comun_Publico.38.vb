@@ -97,9 +97,8 @@ Partial Module Comun_Publico
                             End If
 
                             If WPath_Hijo = "Report/DataSets/DataSet/Fields" Then
-                                ' The match looks for "," plus the name. Campos_A_Quitar must
-                                ' therefore put a comma before each name.
-                                If InStr(Campos_A_Quitar, "," & XChN.Attributes(0).Value) > 0 Then
+                                ' The match looks for the whole name in the comma-separated list.
+                                If InStr("," & Campos_A_Quitar & ",", "," & XChN.Attributes(0).Value & ",") > 0 Then
                                     XCh.RemoveChild(XChN)
                                     Tabla_Bien = True
                                     Exit For
@@ -169,9 +168,9 @@ Partial Module Comun_Publico
                                         For j = Len(Rdls(iRdl).TablasRdl(iDs)) To 1 Step -1
                                             If Mid(Rdls(iRdl).TablasRdl(iDs), j, 5) = "WHERE" Then
                                                 Where_Rdl = Mid(Rdls(iRdl).TablasRdl(iDs), j + 5, Len(Rdls(iRdl).TablasRdl(iDs)))
-                                                vFinWhere = InStr(UCase(Rdls(iRdl).WhereRdl(iDs)), "GROUP BY")
+                                                vFinWhere = InStr(UCase(Where_Rdl), "GROUP BY")
                                                 If vFinWhere > 0 Then
-                                                    Where_Rdl = Mid(Rdls(iRdl).WhereRdl(iDs), 1, vFinWhere - 1)
+                                                    Where_Rdl = Mid(Where_Rdl, 1, vFinWhere - 1)
                                                 End If
                                                 Tabla_Rdl = Mid(Rdls(iRdl).TablasRdl(iDs), 1, j - 1)
                                             End If
