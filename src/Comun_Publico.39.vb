@@ -179,6 +179,7 @@ Partial Module Comun_Publico
         For Num = 0 To 9
             Fichero_FileStreamm = New System.IO.FileInfo(WsofysPath & "\" & Num & ".WAV")
             Dm1 = Fichero_FileStreamm.OpenRead
+            Try
 
             Long_Fichero = Dm1.Length
             ' This resets the array so that an empty file stores Nothing and not the previous
@@ -188,8 +189,10 @@ Partial Module Comun_Publico
             If Long_Fichero > 0 Then
                 ReDim Matriz(Long_Fichero - 1)
                 Dm1.Read(Matriz, 0, Long_Fichero)
-                Dm1.Close()
             End If
+            Finally
+                Dm1.Close()
+            End Try
 
             ' The key becomes the string "0" to "9". Calling this twice on the same collection
             ' fails on a duplicate key. NumerosWav must already be created.
