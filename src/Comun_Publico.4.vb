@@ -9,7 +9,7 @@ Partial Module Comun_Publico
         Dim I As Short, J As Short
         Dim Ok_Version As Boolean
         Dim Sufijo As String, Hay_Licencia As Boolean
-        Dim CopySql As Boolean, SiempreAbieraSql As Boolean
+        Dim CopySql As Boolean, SiempreAbieraSql As Boolean, Reintento As Boolean
 
         Dim Consulta As String
         Dim Clave_Pan As String
@@ -360,6 +360,18 @@ Fin_SqlServer:
         ' failure.
         J = 0
 Lee_Ficheros_Config:
+        ' Reintento is True when the previous pass failed without a download, so the user decides.
+        If Reintento Then
+            If MsgBox("Error al leer las tablas de configuración. ¿Desea reintentar?", MsgBoxStyle.YesNo) = MsgBoxResult.No Then
+                If Not Config_Sql Then
+                    Siempre_Abierta = SiempreAbieraSql
+                    SqlServer = CopySql
+                End If
+                Todo_Ok = False
+                Exit Sub
+            End If
+        End If
+        Reintento = True
         Comm_Par5 = ""
         ' WHERE 1=0 returns no rows, only the column schema. The datasets start as empty tables
         ' with the right columns.
@@ -381,7 +393,14 @@ Lee_Ficheros_Config:
                     "NO INTERRUMPA EL PROCESO", vbCritical)
                 Conexion_Cierra()
                 'Carga Config desde internet
-                If Not Abre_Internet(True) Then Exit Sub
+                If Not Abre_Internet(True) Then
+                    If Not Config_Sql Then
+                        Siempre_Abierta = SiempreAbieraSql
+                        SqlServer = CopySql
+                    End If
+                    Todo_Ok = False
+                    Exit Sub
+                End If
                 ConectaFtp("ftp.proveedor.example", UsuWeb, PassWeb)
                 Get_Fic("config.mdb", AppDrive & "\WSOFYS-7\CONFIG.MDB", "ftp.proveedor.example", "/wsofys-7", Hay_Licencia)
                 Dim Fichero As String
@@ -395,14 +414,14 @@ Lee_Ficheros_Config:
                 FileClose(1)
                 Put_Fic(WsofysPath & "\" & Fichero, Fichero, "ftp.proveedor.example", "/activacionauto", Hay_Licencia, True)
                 J += 1
+                Reintento = False
                 Conexion_Abre(True)
                 GoTo Lee_Ficheros_Config
             End If
         End If
 
 
-        ' Any failed read jumps back and repeats every read. After the single download there is no
-        ' retry limit.
+        ' Any failed read jumps back and repeats every read once the user agrees to retry.
         If DsFRM.Tables.Count = 0 Then
             GoTo Lee_Ficheros_Config
         End If
