@@ -190,6 +190,9 @@ Partial Module Comun_Publico
 
         If Nada(UltimasActualizaciones, True) Then Exit Sub
 
+        Dim IndiceActualizacion As Integer
+        If Not Integer.TryParse(UltimasActualizaciones, IndiceActualizacion) OrElse IndiceActualizacion < 1 OrElse IndiceActualizacion > UBound(VectorActualizacion) Then Exit Sub
+
         If Existe_fic(VectorActualizacion(CInt(UltimasActualizaciones)) & "\wsofys-7\zenvavik.exe", False) Then
             ' Uses file number 1, which must not be open elsewhere at this point.
             FileOpen(1, WsofysPath & "\ACTEXEOK.BAT", OpenMode.Output)
@@ -231,9 +234,9 @@ Partial Module Comun_Publico
 
         FechaPedidoModificada = CDate(FechaPedido)
 
-        ' A single character that is not a day letter, including an empty string, returns the
+        ' A value holding no day letter, including an empty string, returns the
         ' order date itself. Letters L M X J V S D mean Monday to Sunday.
-        If DiaSem <> "L" And DiaSem <> "M" And DiaSem <> "X" And DiaSem <> "J" And DiaSem <> "V" And DiaSem <> "S" And DiaSem <> "D" And Len(DiaSem) <= 1 Then
+        If InStr(DiaSem, "L") = 0 And InStr(DiaSem, "M") = 0 And InStr(DiaSem, "X") = 0 And InStr(DiaSem, "J") = 0 And InStr(DiaSem, "V") = 0 And InStr(DiaSem, "S") = 0 And InStr(DiaSem, "D") = 0 Then
             ' Takes the first 10 characters of the date's text, which is the date part when the
             ' culture writes dd/MM/yyyy.
             Prox_Reparto = Mid(FechaPedidoModificada.ToString, 1, 10)
