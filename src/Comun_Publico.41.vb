@@ -286,6 +286,7 @@ Partial Module Comun_Publico
                                             ' proposed as the default answer.
                                             BrvCant2 = 100 - St_Cant & "%"
                                         End If
+                                        Dim EsPorc As Boolean = False
                                         ' When asked here, PideCant is turned off so the general
                                         ' prompt below does not ask a second time.
                                         If Par("FABDATDF1") <> "N" And Not Empresa("ALMEVIO") Then
@@ -294,6 +295,7 @@ Partial Module Comun_Publico
                                                 BrvCant2 = InputBox("Despiece de: " & Valor(Z.Item("CANDF2")) & " x " & Trim(Z.Item("DESDF2")) & " (" & Valor(Z.Item("PESDF2")) & " Kg)" &
                                                     vbCrLf & vbCrLf & "CANTIDAD o PORCENTAJE(%) obtenido de " & Cadena(Z_Des.Item("MATDES")) & " : " & Cadena(Art_Des.Tables(0).Rows(0).Item("DESART")), , BrvCant2)
                                             Else
+                                                If IdPantalla = -1 Then IdPantalla = 1
                                                 BrvCant2 = Forms(IdPantalla).Panta.Procesa_Funcion("(FUN-PIDE-DATOS=U-PIDE-NUM|" &
                                                     "(FUN-TEXTOLABEL=DATO|Cantidad)" &
                                                     "(FUN-ASIGNACION=TEXTO1|CANTIDAD o PORCENTAJE(%) obtenido de " & Cadena(Z.Item("DESDF2")) & " (" & Valor(Z.Item("PESDF2")) & " Kg))" &
@@ -302,13 +304,16 @@ Partial Module Comun_Publico
                                                 ' it is, without the per-unit multiplication.
                                                 CodDet = True
                                             End If
+                                            EsPorc = InStr(BrvCant2, "%") > 0
                                             BrvCant2 = Replace(BrvCant2, "%", "")
                                             St_Orig = Valor(BrvCant2)
                                         End If
-                                        If InStr(BrvCant2, "%") > 0 Or Empresa("BELDAVO") Then
+                                        If EsPorc Or InStr(BrvCant2, "%") > 0 Or Empresa("BELDAVO") Then
                                             St_Cant = St_Cant + Valor(BrvCant2)
-                                            ' A percentage becomes a fraction, so 40 becomes 0.4.
+                                            ' A percentage becomes a fraction of each source unit, so 40 becomes 0.4,
+                                            ' and is multiplied like any yield, not added as a typed quantity.
                                             St_Orig = Valor(BrvCant2) / 100
+                                            CodDet = False
                                         End If
                                         BrvCant2 = Valor(BrvCant2)
                                         If BrvCant2 <> 0 And St_Cant <> 0 Then
