@@ -165,7 +165,7 @@ Partial Module Comun_Publico
                 ' part is appended. For example, "ABC" with a part replacing "B" by "X" and then a
                 ' plain part "D" gives "AXCD". A plain part placed first can itself be hit by a
                 ' later replacement.
-                If InStr(Fila("VALCFGPRE"), "XSUSTITUYE=") > 0 Then
+                If UBound(Fila_Objetivo) <> -1 AndAlso InStr(Fila("VALCFGPRE"), "XSUSTITUYE=") > 0 Then
                     Partes = Get_Partes(Fila("VALCFGPRE"))
                     CadRef = Fila_Objetivo(0)(Trim(Indices(3)))
                     For Pos = 1 To UBound(Partes)
@@ -224,7 +224,7 @@ Partial Module Comun_Publico
                     Fila_Objetivo(0)("AMED") = True
                     If InStr(Fila("VALCFGPRE"), "XSUSTITUYE=") > 0 Then
                         Partes = Get_Partes(Fila("VALCFGPRE"))
-                        CadRef = Fila_Objetivo(0)(Trim(Indices(3)))
+                        CadRef = Fila_Objetivo(0)(Trim(Indices(4)))
                         For Pos = 1 To UBound(Partes)
                             If InStr(Partes(Pos), "XSUSTITUYE=") > 0 Then
                                 Val_Ant = Get_Campos(Partes(Pos))
@@ -280,7 +280,7 @@ Partial Module Comun_Publico
                     Fila_Objetivo(0)("AMED") = True
                     If InStr(Fila("VALCFGPRE"), "XSUSTITUYE=") > 0 Then
                         Partes = Get_Partes(Fila("VALCFGPRE"))
-                        CadRef = Fila_Objetivo(0)(Trim(Indices(3)))
+                        CadRef = Fila_Objetivo(0)(Trim(Indices(4)))
                         For Pos = 1 To UBound(Partes)
                             If InStr(Partes(Pos), "XSUSTITUYE=") > 0 Then
                                 Val_Ant = Get_Campos(Partes(Pos))
@@ -293,7 +293,7 @@ Partial Module Comun_Publico
                         Fila_Objetivo(0)(Trim(Indices(4))) = CadRef
                     Else
                         ' 20220704
-                        If Fila_Objetivo(0).Table.Columns.IndexOf(Trim(Indices(4))) = -1 Then
+                        If UBound(Indices) < 4 OrElse Fila_Objetivo(0).Table.Columns.IndexOf(Trim(Indices(4))) = -1 Then
                             ' 20240705 sin aviso, son datos antiguos y luego por el programa se quitan
                             Exit Sub
                         End If
@@ -333,7 +333,7 @@ Partial Module Comun_Publico
                     Fila_Objetivo(0)("AMED") = True
                     If InStr(Fila("VALCFGPRE"), "XSUSTITUYE=") > 0 Then
                         Partes = Get_Partes(Fila("VALCFGPRE"))
-                        CadRef = Fila_Objetivo(0)(Trim(Indices(3)))
+                        CadRef = Fila_Objetivo(0)(Trim(Indices(4)))
                         For Pos = 1 To UBound(Partes)
                             If InStr(Partes(Pos), "XSUSTITUYE=") > 0 Then
                                 Val_Ant = Get_Campos(Partes(Pos))
@@ -393,7 +393,7 @@ Partial Module Comun_Publico
                 If UBound(Fila_Objetivo) <> -1 Then
                     If InStr(Fila("VALCFGPRE"), "XSUSTITUYE=") > 0 Then
                         Partes = Get_Partes(Fila("VALCFGPRE"))
-                        CadRef = Fila_Objetivo(0)(Trim(Indices(3)))
+                        CadRef = Fila_Objetivo(0)(Trim(Indices(4)))
                         For Pos = 1 To UBound(Partes)
                             If InStr(Partes(Pos), "XSUSTITUYE=") > 0 Then
                                 Val_Ant = Get_Campos(Partes(Pos))
@@ -437,9 +437,9 @@ Partial Module Comun_Publico
                     Carga_Panta_Config(Indices(2), Config_Conectado)
                 End If
                 Fila_Objetivo = DsCUA.Tables(0).Select("FRMCUA = '" & Indices(2) & "' AND NOMCUA = '" & Indices(3) & "'")
-                If InStr(Fila("VALCFGPRE"), "XSUSTITUYE=") > 0 Then
+                If UBound(Fila_Objetivo) <> -1 AndAlso InStr(Fila("VALCFGPRE"), "XSUSTITUYE=") > 0 Then
                     Partes = Get_Partes(Fila("VALCFGPRE"))
-                    CadRef = Fila_Objetivo(0)(Trim(Indices(3)))
+                    CadRef = Fila_Objetivo(0)(Trim(Indices(4)))
                     For Pos = 1 To UBound(Partes)
                         If InStr(Partes(Pos), "XSUSTITUYE=") > 0 Then
                             Val_Ant = Get_Campos(Partes(Pos))
@@ -495,7 +495,7 @@ Partial Module Comun_Publico
                 Else
                     If InStr(Fila("VALCFGPRE"), "XSUSTITUYE=") > 0 Then
                         Partes = Get_Partes(Fila("VALCFGPRE"))
-                        CadRef = Fila_Objetivo(0)(Trim(Indices(3)))
+                        CadRef = Fila_Objetivo(0)(Trim(Indices(4)))
                         For Pos = 1 To UBound(Partes)
                             If InStr(Partes(Pos), "XSUSTITUYE=") > 0 Then
                                 Val_Ant = Get_Campos(Partes(Pos))
@@ -548,12 +548,14 @@ Partial Module Comun_Publico
                     ' Pos2 then jumps by four, so with DESDEFRM at 2 the scan goes on from 6.
                     If Indices(Pos2) = "DESDEFRM" Then
                         Fila_Objetivo = DsBOT.Tables(0).Select("FRMBOT = '" & Indices(Pos2 + 1) & "' AND NOMBOT = '" & Indices(Pos2 + 3) & "'")
-                        For Pos = 0 To Fila_Objetivo(0).Table.Columns.Count - 1
-                            Fila_Bot(Pos) = Fila_Objetivo(0)(Pos)
-                        Next
+                        If UBound(Fila_Objetivo) <> -1 Then
+                            For Pos = 0 To Fila_Objetivo(0).Table.Columns.Count - 1
+                                Fila_Bot(Pos) = Fila_Objetivo(0)(Pos)
+                            Next
+                        End If
                         Pos2 = Pos2 + 4
                     End If
-                    If Fila_Bot.Table.Columns.IndexOf(Indices(Pos2) & "BOT") <> -1 Then
+                    If Pos2 < UBound(Indices) AndAlso Fila_Bot.Table.Columns.IndexOf(Indices(Pos2) & "BOT") <> -1 Then
                         Fila_Bot(Indices(Pos2) & "BOT") = Indices(Pos2 + 1)
                     End If
                 Next
