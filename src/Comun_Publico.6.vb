@@ -89,7 +89,8 @@ Partial Module Comun_Publico
             Cuantas = UBound(PaPartes)
             For Ind = 1 To Cuantas
                 If Not Pantalla_Autorizada(PaPartes(Ind)) Then
-                    Panta = Replace(Panta, PaPartes(Ind), "")
+                    Panta = Replace("|" + Panta + "|", "|" + PaPartes(Ind) + "|", "||")
+                    Panta = Mid(Panta, 2, Len(Panta) - 2)
                 End If
             Next
             ' Screens from the allow list are appended only when the request still holds more than
@@ -97,7 +98,10 @@ Partial Module Comun_Publico
             If InStr(Panta, "|") > 0 Then
                 Panta += "|" + Replace(Pantallas_Si, ",", "|")
             End If
-            If Panta = "" Then Exit Sub
+            If Panta = "" Then
+                Cierra_Base_Config(Config_Conectado, Siempre_Abierta_Sv, SqlServer_Sv)
+                Exit Sub
+            End If
         End If
         ' Removing unauthorised screens leaves empty slots between separators, so this collapses
         ' them.
@@ -117,6 +121,7 @@ Partial Module Comun_Publico
         ' Without a result table the rest of the layout is not read.
         If DsPASO.Tables.Count = 0 Then
             MsgBox("No se pudo cargar la pantalla " + Panta)
+            Cierra_Base_Config(Config_Conectado, Siempre_Abierta_Sv, SqlServer_Sv)
             Exit Sub
         End If
         For Each Actual In DsPASO.Tables(0).Rows
@@ -222,6 +227,12 @@ Partial Module Comun_Publico
 
         '**************************************************************************************************
         ' CIERRA BASES DE CONFIG
+
+        Cierra_Base_Config(Config_Conectado, Siempre_Abierta_Sv, SqlServer_Sv)
+
+    End Sub
+
+    Private Sub Cierra_Base_Config(ByVal Config_Conectado As Boolean, ByVal Siempre_Abierta_Sv As Boolean, ByVal SqlServer_Sv As Boolean)
 
         If Not Config_Sql And Not Config_Conectado Then
             Conexion_Cierra(True)
