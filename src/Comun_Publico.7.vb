@@ -157,7 +157,7 @@ Partial Module Comun_Publico
                 Men = Men & F & " valores entre """ & Miv & """ y """ & Mav & """"
                 ' The field is only highlighted while saving, and never on forms whose name starts
                 ' with "M-TPV".
-                If IdPantalla <> -1 AndAlso Forms(IdPantalla).Panta.Grabando_Datos And Mid(Forms(IdPantalla).Nombre, 1, 5) <> "M-TPV" Then
+                If IdPantalla <> -1 AndAlso Forms(IdPantalla).Panta.Grabando_Datos AndAlso Mid(Forms(IdPantalla).Nombre, 1, 5) <> "M-TPV" Then
                     If Forms(IdPantalla).Panta.Existe_Label(Sender.Nombre) Then Forms(IdPantalla).Panta.Animacion_Label(Sender.Nombre)
                     Forms(IdPantalla).Panta.Animacion_Texto(Sender.Nombre)
                 End If
