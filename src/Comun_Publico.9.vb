@@ -78,7 +78,7 @@ Partial Module Comun_Publico
         mk_fec = wrk
     End Function
     ''' <summary>
-    ''' Uses the same splitting as mk_fec, but without # stripping or the "00" year case. An invalid
+    ''' Uses the same splitting as mk_fec, but without # stripping. An invalid
     ''' date is repaired instead of rejected when the month is valid.
     ''' </summary>
     Function mk_fec_ado(Tira As String)
@@ -107,6 +107,7 @@ Partial Module Comun_Publico
         If Len(Wrk1) = 1 Then Wrk1 = "0" & Wrk1
         If Len(Wrk2) = 1 Then Wrk2 = "0" & Wrk2
         If Len(Wrk3) > 4 Then Wrk3 = Mid(Wrk3, 1, 4) Else If Len(Wrk3) = 3 Then Wrk3 = Mid(Wrk3, 1, 2)
+        If Wrk3 = "00" Then Wrk3 = "2000"
         If Len(Wrk3) < 4 And val(Wrk3) Then
             If val(Wrk3) < 50 Then
                 Wrk = "" : For i = 1 To 2 - Len(Wrk3) : Wrk = Wrk & "0" : Next
