@@ -176,7 +176,7 @@ Partial Module Comun_Publico
                     Case "4" : Return "#,##0.0000"
                     Case "5" : Return "###0.00000"
                     Case "6" : Return "##0.000000"
-                    Case Else : Return "##,###,##0"
+                    Case Else : Return "###,##0.00"
                 End Select
             Case "K"
                 Select Case Par("DECC")
@@ -187,7 +187,7 @@ Partial Module Comun_Publico
                     Case "4" : Return "#,###,##0.0000"
                     Case "5" : Return "###,###0.00000"
                     Case "6" : Return "###,##0.000000"
-                    Case Else : Return "##,###,##0"
+                    Case Else : Return "###,###,##0.00"
                 End Select
             ' Codes without an entry get a grouped whole-number pattern.
             Case Else : Return "##,###,##0"
