@@ -51,12 +51,16 @@ Public Class DataGridImageColumn
         Select Case Imagen
             Case "DERECHA"
                 'Meter la descripcion aquí:  Coge su texto y lo pinta a su derecha
-                g.DrawString(imgTxt, New Font("ARIAL", 8, FontStyle.Bold), MiBrocha("501", "", ""), CInt(bounds.X + 30), CInt(bounds.Y + 8))
+                Using fuente As New Font("ARIAL", 8, FontStyle.Bold), brocha As Brush = MiBrocha("501", "", "")
+                    g.DrawString(imgTxt, fuente, brocha, CInt(bounds.X + 30), CInt(bounds.Y + 8))
+                End Using
             Case "NORMAL"
 
 
                 If imgTxt <> "" Then
-                    g.DrawString(imgTxt, New Font("ARIAL", 14, FontStyle.Bold), MiBrocha("501", "", ""), CInt(bounds.X), CInt(bounds.Y))
+                    Using fuente As New Font("ARIAL", 14, FontStyle.Bold), brocha As Brush = MiBrocha("501", "", "")
+                        g.DrawString(imgTxt, fuente, brocha, CInt(bounds.X), CInt(bounds.Y))
+                    End Using
                 End If
 
         End Select
