@@ -47,7 +47,7 @@ Partial Module Datos
 
                         ' An unquoted value ends at the first comma, and that comma is removed
                         ' with the assignment.
-                        While Mid(Sentencia, FINPOSQUITA, 1) <> "'" And Mid(Sentencia, FINPOSQUITA, 1) <> "," And FINPOSQUITA < Len(Sentencia)
+                        While Mid(Sentencia, FINPOSQUITA, 1) <> "'" And Mid(Sentencia, FINPOSQUITA, 1) <> "," And Mid(Sentencia, FINPOSQUITA + 1, 5) <> "WHERE" And FINPOSQUITA < Len(Sentencia)
                             FINPOSQUITA = FINPOSQUITA + 1
                         End While
                         ' A quoted value runs to the next quote, so it must not contain a quote of
@@ -196,8 +196,9 @@ Partial Module Datos
 
             ' A file at the folder root is filed under ZACT7 unless GuardaEnCARFICH names another
             ' folder.
-            If Carpeta = "" Then Carpeta = "ZACT7"
-            If GuardaEnCARFICH <> "" Then Carpeta = GuardaEnCARFICH
+            Dim CarGuarda As String = Carpeta
+            If CarGuarda = "" Then CarGuarda = "ZACT7"
+            If GuardaEnCARFICH <> "" Then CarGuarda = GuardaEnCARFICH
 
             ' A single batch. CARFICH is only written on insert, and an existing row keeps its
             ' folder.
@@ -205,7 +206,7 @@ Partial Module Datos
             MiCommand2.Parameters.Add("@BLOBData", SqlDbType.Image, CurrentDataTable.Length).Value = CurrentDataTable
             MiCommand2.Parameters.AddWithValue("@OBSFICH", MiFecha)
             MiCommand2.Parameters.AddWithValue("@NOMFICH", MiArray(Bucle))
-            MiCommand2.Parameters.AddWithValue("@CARFICH", Carpeta)
+            MiCommand2.Parameters.AddWithValue("@CARFICH", CarGuarda)
             MiCommand2.ExecuteNonQuery()
 
         Next
@@ -228,8 +229,11 @@ Partial Module Datos
         MiComm = New SqlCommand("INSERT INTO IMA(CODIMA, FICIMA, CLVIMA, FECIMA, IMAIMA) VALUES (1, 'FIC', 'FICHERO', '23-11-2021', @BLOBData) ", ConexionSQL)
         MiComm.Parameters.Add("@BLOBData", SqlDbType.Image, CurrentDataTable.Length).Value = CurrentDataTable
         ConexionSQL.Open()
-        MiComm.ExecuteNonQuery()
-        ConexionSQL.Close()
+        Try
+            MiComm.ExecuteNonQuery()
+        Finally
+            ConexionSQL.Close()
+        End Try
 
     End Sub
 
@@ -296,12 +300,12 @@ Partial Module Datos
                 If InStr(UCase(Nom_Fich1), "EXE") > 0 Then
                     ' The name is upper-cased and every "EXE" becomes "EXEOK", so "prog.exe" is
                     ' written as "PROG.EXEOK".
-                    outfile = New FileStream(WsofysPath & "\" & Replace(UCase(Nom_Fich1), "EXE", "EXEOK"), FileMode.OpenOrCreate, FileAccess.Write)
+                    outfile = New FileStream(WsofysPath & "\" & Replace(UCase(Nom_Fich1), "EXE", "EXEOK"), FileMode.Create, FileAccess.Write)
                 Else
-                    outfile = New FileStream(Glo_Unidad & "\WSOFYS-7\" & Nom_Fich1, FileMode.OpenOrCreate, FileAccess.Write)
+                    outfile = New FileStream(Glo_Unidad & "\WSOFYS-7\" & Nom_Fich1, FileMode.Create, FileAccess.Write)
                 End If
             Else
-                outfile = New FileStream(Glo_Unidad & "\" & Car_Fich1 & "\" & Nom_Fich1, FileMode.OpenOrCreate, FileAccess.Write)
+                outfile = New FileStream(Glo_Unidad & "\" & Car_Fich1 & "\" & Nom_Fich1, FileMode.Create, FileAccess.Write)
             End If
             Writer = New BinaryWriter(outfile)
             StartAt = 0
@@ -329,22 +333,16 @@ Partial Module Datos
             Writer.Write(outbuff, 0, outbyte)
             Writer.Flush()
             Writer.Close()
+            Dim RutaFich As String = outfile.Name
             outfile.Close()
+            ' Each written file gets back the time stored in its own row.
+            If ObsFich1 <> "" Then
+                ' A non-numeric or short OBSFICH makes CInt or DateTime throw.
+                My.Computer.FileSystem.GetFileInfo(RutaFich).LastWriteTime = New DateTime(CInt(Mid(ObsFich1, 1, 4)), CInt(Mid(ObsFich1, 5, 2)), CInt(Mid(ObsFich1, 7, 2)), CInt(Mid(ObsFich1, 9, 2)), CInt(Mid(ObsFich1, 11, 2)), CInt(Mid(ObsFich1, 13, 2)))
+            End If
         End While
         MiReader.Close()
         MiConn2.Close()
-        ' This runs after the loop, so it uses the last row read and restores only that file's
-        ' time.
-        If ObsFich1 <> "" Then
-
-            If InStr(UCase(Nom_Fich1), "EXE") > 0 Then
-                ' A non-numeric or short OBSFICH makes CInt or DateTime throw.
-                My.Computer.FileSystem.GetFileInfo(WsofysPath & "\" & Replace(UCase(Nom_Fich1), "EXE", "EXEOK")).LastWriteTime = New DateTime(CInt(Mid(ObsFich1, 1, 4)), CInt(Mid(ObsFich1, 5, 2)), CInt(Mid(ObsFich1, 7, 2)), CInt(Mid(ObsFich1, 9, 2)), CInt(Mid(ObsFich1, 11, 2)), CInt(Mid(ObsFich1, 13, 2)))
-            Else
-                My.Computer.FileSystem.GetFileInfo(Glo_Unidad + "\" & Car_Fich1 & "\" & Nom_Fich1).LastWriteTime = New DateTime(CInt(Mid(ObsFich1, 1, 4)), CInt(Mid(ObsFich1, 5, 2)), CInt(Mid(ObsFich1, 7, 2)), CInt(Mid(ObsFich1, 9, 2)), CInt(Mid(ObsFich1, 11, 2)), CInt(Mid(ObsFich1, 13, 2)))
-            End If
-
-        End If
 
     End Sub
 
@@ -408,7 +406,7 @@ Partial Module Datos
 
             MiReader.GetInt32(0).ToString()
 
-            outfile = New FileStream("c:\BRALETRO-S7\art_000.rpt", FileMode.OpenOrCreate, FileAccess.Write)
+            outfile = New FileStream("c:\BRALETRO-S7\art_000.rpt", FileMode.Create, FileAccess.Write)
             Writer = New BinaryWriter(outfile)
             StartAt = 0
             outbyte = MiReader.GetBytes(1, StartAt, outbuff, 0, buffersize)
