@@ -1,5 +1,6 @@
 Imports System.Data.SqlClient
 Imports System.IO
+Imports System.Diagnostics
 Imports System.Globalization.CultureInfo
 Partial Module Datos
 
@@ -19,13 +20,13 @@ Partial Module Datos
                     If Dato = "" Then
                         Dato = " "
                     End If
-                    Dato = Replace(Dato, "'", "''")
                     If Dc.MaxLength > 0 And Dato.Length > Dc.MaxLength Then
                         Dato = Mid$(Dato, 1, Dc.MaxLength)
                         If Avisa Then
                             MsgBox("AVISO: El texto " + Chr(13) + Dato + Chr(13) + " ha sido truncado por exceso de tamaño")
                         End If
                     End If
+                    Dato = Replace(Dato, "'", "''")
                     Dato = comi + Dato + comi
                 Else 'no sql
                     Dato = Replace(RCadena(Campos.Item(Dc.ColumnName)), Chr(34), "''")
@@ -199,9 +200,10 @@ Partial Module Datos
         Dim Inicio, i, KC As Integer
         Dim CampoABCDE() As String
         Dim j As Short
+        Dim Reloj As New Stopwatch
 
         'acceso a MDB
-        If Not (SqlServer And InStr(ConnStr, ".MDB") = 0) Then 'ACCESO OLE
+        If Not (SqlServer And InStr(UCase(ConnStr), ".MDB") = 0) Then 'ACCESO OLE
             Call Access_Borra(Fic, Campos, Claves, ConnStr, Ha_Borrado, Fic_Logicos)
             Exit Sub
         End If
@@ -245,7 +247,7 @@ Partial Module Datos
 
         Ha_Borrado = True
 
-        If CTSTiempos <> 0 Then : Inicio = 1000 * Date.Now.Second + Date.Now.Millisecond : End If
+        If CTSTiempos <> 0 Then : Reloj.Start() : End If
 
         If ConnStr <> "" Then 'instruc variable
             Dim ConexionSQL_Parcial As New SqlConnection(ConnStr)
@@ -261,9 +263,14 @@ Partial Module Datos
                     If InStr(ex.ToString, "tiempo de espera") > 0 AndAlso j < 5 Then
                         Continue Do
                     End If
+                    Ha_Borrado = False
+                    Depura("### Error sub Borra ### " + Dml, False)
+                Finally
+                    ConexionSQL_Parcial.Close()
                 End Try
                 Exit Do
             Loop
+            ConexionSQL_Parcial.Dispose()
         Else
             Comando = New SqlCommand(Dml, ConexionSQL) : Comando.CommandTimeout = 0
             Err.Clear()
@@ -314,7 +321,7 @@ Partial Module Datos
         End If
 
         If CTSTiempos <> 0 Then
-            KC = 1000 * Date.Now.Second + Date.Now.Millisecond
+            KC = CInt(Reloj.ElapsedMilliseconds)
             If KC - Inicio > CTSTiempos Then
                 Controla_Braletro("Segundos-" + CStr(KC - Inicio) + vbCrLf + Dml, "TIEMPOS")
             End If
@@ -330,6 +337,7 @@ Partial Module Datos
         Dim Comando As SqlCommand
         Dim Dml As String
         Dim Inicio, Kc As Integer
+        Dim Reloj As New Stopwatch
         Dim Daux As New DataSet
 
         Werr = False
@@ -344,7 +352,7 @@ Partial Module Datos
         Depura("AccesoDatos: " + Dml, False)
 
 again:
-        If CTSTiempos <> 0 Then : Inicio = 1000 * Date.Now.Second + Date.Now.Millisecond : End If
+        If CTSTiempos <> 0 Then : Reloj.Restart() : End If
 
         'instruc variable
         Comando = New SqlCommand(Dml, ConexionSQL) : Comando.CommandTimeout = 0
@@ -368,7 +376,7 @@ again:
         ConexionSQL.Close()
 
         If CTSTiempos <> 0 Then
-            Kc = 1000 * Date.Now.Second + Date.Now.Millisecond
+            Kc = CInt(Reloj.ElapsedMilliseconds)
             If Kc - Inicio > CTSTiempos Then
                 Controla_Braletro("Segundos-" + CStr(Kc - Inicio) + vbCrLf + Dml, "TIEMPOS")
             End If
