@@ -12,6 +12,7 @@ Partial Module Datos
         Dim ComandoSQL As SqlCommand = Nothing
         Dim ms As Integer
         Dim ms2 As Integer
+        Dim Cronometro As System.Diagnostics.Stopwatch = Nothing
         Dim erroresconsecutivos As Short
         Dim p1 As Integer
         Dim p2 As Integer
@@ -52,8 +53,8 @@ Partial Module Datos
 
             If Par("PORTA") = "S" Then
                 If InStr(UCase(Sentencia), ".DBO.ART") > 0 Then
-                    Sentencia = Replace(UCase(Sentencia), ".CELDA.DBO.ART", ".CCH0.DBO.ART")
-                    Sentencia = Replace(UCase(Sentencia), ".PROFESA.DBO.ART", ".CCH0.DBO.ART")
+                    Sentencia = Replace(Sentencia, ".CELDA.DBO.ART", ".CCH0.DBO.ART", 1, -1, CompareMethod.Text)
+                    Sentencia = Replace(Sentencia, ".PROFESA.DBO.ART", ".CCH0.DBO.ART", 1, -1, CompareMethod.Text)
                 End If
             End If
 
@@ -66,6 +67,7 @@ Partial Module Datos
                             'NO TOCAR SI ES UNA INSTRUCCION UPDATE TIPO "UPDATE,1433"
                         Else
                             w1 = InStr(UCase(Sentencia), "WHERE")
+                            If w1 = 0 Then w1 = Len(Sentencia) + 2
                             If InStr(Sentencia, ".dbo.") > 0 Then
                                 'SI TIENE NOMBRE DE BD: NO CONSIDERAMOS ( ej: UPDATE CELDACH0..EPEDIN SET )
                             Else
@@ -97,16 +99,17 @@ Partial Module Datos
             Sentencia = Replace(Sentencia, "_pd_", ")")
 
             If CTSTiempos Then
-                ms2 = (1000 * Now.Second) + Now.Millisecond
+                Cronometro = System.Diagnostics.Stopwatch.StartNew()
             End If
 
             If ConnStr <> "" Then
+                Dim scn As SqlConnection = Nothing
 1:
                 Depura("AccesoDatos: " + Sentencia, False)
                 erroresconsecutivos = 0
 3:
                 Try
-                    Dim scn As New SqlConnection(ConnStr)
+                    scn = New SqlConnection(ConnStr)
                     ComandoSQL = New SqlCommand(Sentencia, scn)
                     If InStr(Sentencia, "BACKUP") > 0 Then
                         ComandoSQL.CommandTimeout = 30000
@@ -120,6 +123,10 @@ Partial Module Datos
                     scn.Dispose()
                     scn = Nothing
                 Catch ex As Exception
+                    If scn IsNot Nothing Then
+                        scn.Dispose()
+                        scn = Nothing
+                    End If
                     Ok = False
                     erroresconsecutivos = erroresconsecutivos + 1
                     Depura(Space(11) + "-----> " + ex.ToString, False)
@@ -246,13 +253,13 @@ Partial Module Datos
             End If
 
             If CTSTiempos Then
-                ms = (1000 * Now.Second) + Now.Millisecond
+                ms = CInt(Cronometro.ElapsedMilliseconds)
                 If ms - ms2 > CTSTiempos Then
                     Controla_Braletro("Segundos-" + CStr(ms - ms2) + vbCrLf + Sentencia, "TIEMPOS")
                 End If
             End If
 
-            ComandoSQL.Dispose()
+            If ComandoSQL IsNot Nothing Then ComandoSQL.Dispose()
 
         End If
 
