@@ -222,12 +222,13 @@ Partial Module Datos
 ErrorSql1:
                         Try
                             If Cnn_Str <> "" Then
-                                Dim Connexio_t As New SqlConnection(Cnn_Str)
+                                Using Connexio_t As New SqlConnection(Cnn_Str)
                                 Cmd0 = New SqlCommand(Sentencia, Connexio_t)
                                 Cmd0.CommandTimeout = 0
                                 Connexio_t.Open()
                                 Cmd0.ExecuteNonQuery()
                                 Connexio_t.Close()
+                                End Using
                             Else
                                 Cmd0 = New SqlCommand(Sentencia, ConexionSQL)
                                 Cmd0.CommandTimeout = 0
@@ -370,12 +371,13 @@ ErrorSql1:
 ErrorSql2:
                                 If Cnn_Str <> "" Then
                                     Try
-                                        Dim Connexio_t As New SqlConnection(Cnn_Str)
+                                        Using Connexio_t As New SqlConnection(Cnn_Str)
                                         Cmd0 = New SqlCommand(Sentencia, Connexio_t)
                                         Cmd0.CommandTimeout = 0
                                         Connexio_t.Open()
                                         Cmd0.ExecuteNonQuery()
                                         Connexio_t.Close()
+                                        End Using
                                         Ha_grabado = True
                                     Catch vEx As System.Exception
                                         Ha_grabado = False
@@ -518,12 +520,13 @@ Reinstru14:
 ErrorSql:
                                     Try
                                         If Cnn_Str <> "" Then
-                                            Dim Connexio_t As New SqlConnection(Cnn_Str)
+                                            Using Connexio_t As New SqlConnection(Cnn_Str)
                                             Cmd0 = New SqlCommand(Sentencia, Connexio_t)
                                             Cmd0.CommandTimeout = 0
                                             Connexio_t.Open()
                                             Cmd0.ExecuteNonQuery()
                                             Connexio_t.Close()
+                                            End Using
                                         Else
                                             Cmd0 = New SqlCommand(Sentencia, ConexionSQL)
                                             Cmd0.CommandTimeout = 0
