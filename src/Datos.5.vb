@@ -41,7 +41,7 @@ Partial Module Datos
                     cm = New SqlClient.SqlCommand("INSERT INTO VERSION ( VER ) VALUES ( '" & Trim(MiVersion) & "')", CnnV) : cm.ExecuteNonQuery()
                 Else
                     If Existe_fic(Glo_Path & "VERSION7.DAT", False) Then Kill(Glo_Path & "VERSION7.DAT") 'Así se sabe fiable 
-                    MiVersion = Trim(Rs.Tables(0).Rows(0)(0))
+                    If Rs.Tables(0).Rows.Count > 0 Then MiVersion = Trim(Rs.Tables(0).Rows(0)(0))
                 End If
             Catch ex As Exception
                 If Err().Number <> 0 Then
@@ -73,7 +73,7 @@ Partial Module Datos
                     MiVersion = Replace(MiVersion, "X", "")
                     Sql("UPDATE VERSION SET VER = '" & MiVersion & "'", "", False, True)
                 Else
-                    Stop
+                    If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
                 End If
             End If
         End If
@@ -91,6 +91,7 @@ Partial Module Datos
         Mi_Byte = DatoCampoImagen
         m = New MemoryStream(Mi_Byte, 0, Mi_Byte.Length)
         m.Write(Mi_Byte, 0, Mi_Byte.Length)
+        m.Position = 0
         Pic.Image = Image.FromStream(m)
         Dim Comando As New SqlCommand("UPDATE " & Tabla & " SET " & CampoImagen & " = @BLOBData WHERE " & Condicion, ConexionSQL)
         Dim MemStream As New MemoryStream
@@ -235,17 +236,18 @@ Partial Module Datos
                 .Parameters.Add(New SqlParameter("@Content", Arc))
             End With
             ConexionSQL.Open()
-            tr = cm.Connection.BeginTransaction()
-            cm.Transaction = tr
             Try
+                tr = cm.Connection.BeginTransaction()
+                cm.Transaction = tr
                 cm.ExecuteNonQuery()
                 tr.Commit()
-            Catch ex As OleDb.OleDbException
-                tr.Rollback()
+            Catch ex As SqlException
+                If tr IsNot Nothing Then tr.Rollback()
+                Werr = True
             Finally
                 tr = Nothing
+                ConexionSQL.Close()
             End Try
-            ConexionSQL.Close()
             cm = Nothing
         End If
     End Sub
