@@ -221,6 +221,7 @@ Partial Module Datos
             Err = False
 
         Catch ex As Exception
+            Err = True
 
             If InStr(ex.ToString, "Jalmera:") Or
                InStr(ex.ToString, "COLUMN REFERENCE") Or
@@ -239,7 +240,7 @@ Partial Module Datos
 
         ConexionSQL.Close()
 
-        If MiCommand.Parameters("@WERR").Value = 0 Then
+        If Not Err AndAlso MiCommand.Parameters("@WERR").Value = 0 Then
 
             PA_Contador_Acu = Valor(MiCommand.Parameters("@RETCONT").Value)
 
@@ -247,7 +248,11 @@ Partial Module Datos
             ' the company flag FRGARCIP is set. For example, 10000000 becomes 1.
             If PA_Contador_Acu > 9999999 And Operacion = "G" And Not Drn_Acu = 35 AndAlso Not Empresa("FRGARCIP") And
                 (Drn_Acu = 80 Or Drn_Acu = 81) Then
-                Sql("UPDATE ACU SET NUMACU = 1 WHERE NUMACU = " + CStr(PA_Contador_Acu), "", False, True)
+                If Not Nada(Serie, False) Then
+                    Sql_Valores("", "UPDATE ACU SET NUMACU = 1 WHERE DESACU = @P1", Cadena(Serie))
+                Else
+                    Sql("UPDATE ACU SET NUMACU = 1 WHERE DRNACU = " + CStr(Drn_Acu), "", False, True)
+                End If
                 PA_Contador_Acu = 1
             End If
 
@@ -570,6 +575,7 @@ Partial Module Datos
         Dim VerConn As SqlConnection
         Dim Cmd As SqlCommand
         Dim i As Short
+        Dim Abierto As Boolean
 
         If ConnStr = "" Then
             VerConn = New SqlConnection(ConexionSQL.ConnectionString)
@@ -588,6 +594,7 @@ Partial Module Datos
             Sql = ""
             ' File number 1 is fixed, so it must not be open elsewhere while the script runs.
             FileOpen(1, Fichero, OpenMode.Input)
+            Abierto = True
 
             Do While Not EOF(1)
                 Ins = LineInput(1)
@@ -656,11 +663,14 @@ ReiSql:
             Loop
 
             FileClose(1)
+            Abierto = False
             VerConn.Close()
 
         Catch ex As Exception
             ' Reached when the connection or the file can't be opened. Errors inside a batch are
             ' handled by the inner Try.
+            If Abierto Then FileClose(1)
+            VerConn.Close()
             MsgBox(ex.ToString, MsgBoxStyle.Critical, "No se ha podido abrir la base de datos")
         End Try
 
