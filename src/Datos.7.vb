@@ -59,7 +59,7 @@ Partial Module Datos
         ' Text after the last CR still becomes a final batch. A trailing GO is removed with the
         ' same four-character rule.
         If Nada(Linea) = False And Len(Linea) > 1 Then
-            If Mid(Linea, Len(Linea) - 1, 2) = "GO" Then Linea = Mid(Linea, 1, Len(Linea) - 4)
+            If Mid(Linea, Len(Linea) - 1, 2) = "GO" AndAlso Len(Linea) > 4 AndAlso ((Mid(Linea, Len(Linea) - 2, 1) = " ") Or (Mid(Linea, Len(Linea) - 2, 1) = vbLf)) Then Linea = Mid(Linea, 1, Len(Linea) - 4)
             ReDim Preserve Instruc(UBound(Instruc) + 1)
             Instruc(UBound(Instruc)) = Linea
         End If
@@ -82,6 +82,7 @@ Partial Module Datos
                     Instruc(I) = Replace(Instruc(I), "#" & "d" & "#", Chr(34))
                 End If
                 Depura("AccesoDatos: " & Instruc(I))
+                intentos = 0
                 Do
                     Try
                         ' A transport or network failure can leave the connection closed, so it is
