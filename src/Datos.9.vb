@@ -200,14 +200,16 @@ Partial Module Datos
                             End If
                         End If
                         ' The listed tables are always copied whole. For other tables the date
-                        ' filter overwrites any TIP filter set just above.
+                        ' filter is added to any TIP filter set just above.
+                        Dim MedTip As String = MedPrm
                         If FecDes IsNot Nothing And Reg("NAME") <> "PAG" And Reg("NAME") <> "CPR" And Reg("NAME") <> "COB" And Reg("NAME") <> "CAR" And Reg("NAME") <> "DOP" And Reg("NAME") <> "DPCL" And Reg("NAME") <> "DTC" And Reg("NAME") <> "DTP" And Reg("NAME") <> "RE1" And Reg("NAME") <> "OPE" And Reg("NAME") <> "INM" And Reg("NAME") <> "HVEI" And Reg("NAME") <> "IMA" And Reg("NAME") <> "BCO" And Reg("NAME") <> "ARA" Then
                             If Ds.Tables(0).Columns.IndexOf("FEC" & Reg("NAME")) <> -1 Then
-                                MedPrm = " WHERE FEC" & Reg("NAME") & " >= '" & FecDes & "'"
+                                MedPrm = " WHERE (FEC" & Reg("NAME") & " >= '" & FecDes & "'"
                                 ' CLN and PRM rows with a SRE value or a nonzero NET are kept
                                 ' whatever their date.
                                 If Reg("NAME") = "CLN" Then MedPrm = MedPrm & " OR ISNULL(SRECLN,'') <> '' OR ISNULL(NETCLN,0) <> 0 "
                                 If Reg("NAME") = "PRM" Then MedPrm = MedPrm & " OR ISNULL(SREPRM,'') <> '' OR ISNULL(NETPRM,0) <> 0 "
+                                MedPrm = MedPrm & ")"
                             ElseIf Ds.Tables(0).Columns.IndexOf("CDC" & Reg("NAME")) <> -1 Or Ds.Tables(0).Columns.IndexOf("CDP" & Reg("NAME")) <> -1 Then
                                 Dim Eor, FicCab, Cdc_Cdp As String
                                 Eor = Set_Eor(Reg("NAME"))
@@ -221,6 +223,7 @@ Partial Module Datos
                                 MedPrm = " WHERE " & Cdc_Cdp & Reg("NAME") & " IN (SELECT NUM" & FicCab & " FROM " & FicCab & " WHERE FEC" & FicCab & " >= '" & FecDes & "') "
                             End If
                         End If
+                        If MedTip <> "" And MedPrm <> MedTip Then MedPrm = MedTip & " AND" & Mid(MedPrm, 7)
                         CmdSql = CmdSql & "(" & Lis_Campos & ") SELECT " & Lis_Campos & " FROM [" & Srv_Orig & "]." & Db_Tv_Ant & ".dbo." & Reg("NAME") & MedPrm
                         If Reg("NAME") = "XXX" And NUM_ROW <> 0 Then
                             CmdSql = Replace(CmdSql, "SELECT ", "SELECT TOP " & NUM_ROW, 1, -1, CompareMethod.Binary)
