@@ -61,7 +61,7 @@ Partial Module Datos
         Dim Fin As Short
         Dim _SqlId As Short
         Dim Tabla_Ram As String
-        Dim i As Integer
+        Dim i As Long
         Dim Str_Error As String
         Dim Avisado As Boolean
 
@@ -120,7 +120,7 @@ Partial Module Datos
                         Query = Replace(Query, "(DOCCAC = 'ALB') and", "")
                         Query = Replace(Query, "(DOCCAC = 'ALB') AND", "")
                     End If
-                    If InStr(Query, "FROM ARA") > 0 Or (InStr(Query, "ARA INNER") > 0 And InStr(Query, " TOP ") = 0) Then
+                    If (InStr(Query, "FROM ARA") > 0 Or InStr(Query, "ARA INNER") > 0) And InStr(Query, " TOP ") = 0 Then
                         If Mid(Query, 1, 7) = "SELECT " Then
                             Query = "SELECT TOP 5000 " & Mid(Query, 8, Len(Query))
                         End If
@@ -146,24 +146,24 @@ Partial Module Datos
                         Query = Replace(Query, "(DOCCFC = 'FAC') AND", "")
                     End If
 
-                    If ((InStr(Query, "FROM DFC") > 0) And (InStr(Query, " TOP 500 ") = 0)) Then
+                    If ((InStr(Query, "FROM DFC") > 0) And (InStr(Query, " TOP ") = 0)) Then
                         If Mid(Query, 1, 7) = "SELECT " Then
                             Query = "SELECT TOP 500 " & Mid(Query, 8, Len(Query))
                         End If
                     End If
 
-                    If ((InStr(Query, "CFC INNER JOIN") > 0) And (InStr(Query, " TOP 500 ") = 0)) Then
+                    If ((InStr(Query, "CFC INNER JOIN") > 0) And (InStr(Query, " TOP ") = 0)) Then
                         If Mid(Query, 1, 7) = "SELECT " Then
                             Query = "SELECT TOP 500 " & Mid(Query, 8, Len(Query))
                         End If
                     End If
-                    If ((InStr(Query, "ORDER BY FECCFC") > 0) And (InStr(Query, " TOP 500 ") = 0)) Then
+                    If ((InStr(Query, "ORDER BY FECCFC") > 0) And (InStr(Query, " TOP ") = 0)) Then
                         If Mid(Query, 1, 7) = "SELECT " Then
                             Query = "SELECT TOP 500 " & Mid(Query, 8, Len(Query))
                         End If
                     End If
 
-                    If ((InStr(Query, "ARA INNER JOIN") > 0) And (InStr(Query, " TOP 5000 ") = 0)) Then
+                    If ((InStr(Query, "ARA INNER JOIN") > 0) And (InStr(Query, " TOP ") = 0)) Then
                         If Mid(Query, 1, 7) = "SELECT " Then
                             Query = "SELECT TOP 5000 " & Mid(Query, 8, Len(Query))
                         End If
@@ -214,7 +214,7 @@ Partial Module Datos
             Depura("AccesoDatos: " & Query)
 
             Do
-                If CTSTiempos Then i = DateTime.Now.Minute * 100000 + DateTime.Now.Second * 1000 + DateTime.Now.Millisecond
+                If CTSTiempos Then i = DateTime.UtcNow.Ticks \ TimeSpan.TicksPerMillisecond
 
                 Fin = 0
                 Str_Error = ""
@@ -302,7 +302,7 @@ Partial Module Datos
             Loop
 
             If CTSTiempos Then
-                Dim j = DateTime.Now.Minute * 100000 + DateTime.Now.Second * 1000 + DateTime.Now.Millisecond
+                Dim j = DateTime.UtcNow.Ticks \ TimeSpan.TicksPerMillisecond
                 If j - i > CTSTiempos Then
                     Controla_Braletro("Segundos-" & j - i & vbCrLf & Query, "TIEMPOS")
                 End If
