@@ -255,7 +255,7 @@ Partial Module Datos
             ' the statement is appended instead.
             Pos = InStr(Mensaje, "Jalmera:")
             If Pos > 0 Then
-                Mensaje = Mid(Mensaje, Pos, Len(Mensaje) - Pos)
+                Mensaje = Mid(Mensaje, Pos, Len(Mensaje) - Pos + 1)
                 If Glo_Desarrollo Or Glo_DesarrolloBraletro Then
                     Mensaje = Mensaje & vbNewLine & vbNewLine & Instruccion
                 Else
@@ -380,7 +380,7 @@ Partial Module Datos
 
     Function Paiani_cod(ByVal DatoPaiAni As String) As Integer
         Dim Rs As DataSet
-        Paiani_cod = 5
+        Paiani_cod = 0
 
         If Nada(DatoPaiAni) = False Then
 
