@@ -56,7 +56,7 @@ Partial Module Dibal
 
         Dim SQL1 As String, Ds1 As DataSet
 
-        SQL1 = "SELECT * FROM BAL WHERE ACTBAL = 'S' AND MODBAL = 'RMS')"
+        SQL1 = "SELECT * FROM BAL WHERE ACTBAL = 'S' AND (MODBAL LIKE 'K%' OR MODBAL LIKE 'L%')"
         Ds1 = Datos.Sel(SQL1, "", "", False, False, "", "", False)
         If Ds1.Tables(0).Rows.Count = 0 Then
             MsgBox("No hay balanzas definidas o están desactivadas")
@@ -92,6 +92,12 @@ Partial Module Dibal
                             Next Err_k
                         Next Err_j
                     Next Err_i
+                    Try
+                        FileOpen(1, DIBAL_Dir & "\TX.TXT", OpenMode.Append)
+                    Catch ex2 As Exception
+                        MsgBox("AVISO IMPORTANTE. No se puede abrir el fichero " & DIBAL_Dir & "\TX.TXT")
+                        Exit Sub
+                    End Try
                 End Try
 
                 Select Case Mid$(CStr(regBAL("MODBAL")), 1, 1)
@@ -174,8 +180,15 @@ Partial Module Dibal
                         Next Err_k
                     Next Err_j
                 Next Err_i
+                Try
+                    FileOpen(1, DIBAL_Dir & "\RX.TXT", OpenMode.Input)
+                Catch ex2 As Exception
+                    MsgBox("AVISO IMPORTANTE. No se puede abrir el fichero " & DIBAL_Dir & "\RX.TXT")
+                    Exit Sub
+                End Try
             End Try
 
+            Try
             Forms(IdPantalla).Panta.Msg1.Text = "Balanza " & regBAL("DESBAL")
             System.Windows.Forms.Application.DoEvents()
             Cursor.Current = Cursors.WaitCursor
@@ -415,7 +428,7 @@ Lineas_Detalle:
                                 ' A "1" at the K slot's sign position makes the line a return.
                                 ' Quantity and weight are negated before the line total is
                                 ' computed.
-                                If Mid$(Linea, 38 + (i * 20), 1) = "1" Then
+                                If Tabla = "78" AndAlso Mid$(Linea, 38 + (i * 20), 1) = "1" Then
                                     Dato3_Unitarios = -Dato3_Unitarios
                                     LAC("CANDAC") = -LAC("CANDAC")
                                     LAC("PESDAC") = -LAC("PESDAC")
@@ -462,7 +475,9 @@ Lineas_Detalle:
                 End If
 
             Loop
+            Finally
             FileClose(1)
+            End Try
             If Glo_TIC_NUM <> "" Then
                 'GRABAR CREDITOS
                 Actualiza_Totales_Doc("E", Glo_TIC_DOC, Glo_TIC_TIP, Glo_TIC_NUM, -1, False, True)
