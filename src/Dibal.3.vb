@@ -340,9 +340,9 @@ Sig_Fam:
                     If Par("DIBALTIC") = "N" Then
                         Crea_Bmp_DibalPC(dss, Glo_Path & "ticket.bmp", "TICKET2.TXT")
                         Crea_Ticket_Bmp_Ok()
-                        Dim x As New Bitmap(Glo_Path & "ticketok.bmp")
-                        DibalTicket.DirectIO(205, 0, x)
-                        x.Dispose()
+                        Using x As New Bitmap(Glo_Path & "ticketok.bmp")
+                            DibalTicket.DirectIO(205, 0, x)
+                        End Using
                     Else
                         Crea_Bmp_DibalPC(dss, Glo_Path & "ticket.bmp", "TICKET1.TXT")
                         Crea_Ticket_Bmp_Ok()
