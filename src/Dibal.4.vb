@@ -7,7 +7,7 @@ Partial Module Dibal
         Dim CodArtMysql As String, Linea As String, Update As String
 
         'Primero actualizamos campo para introducir valor Numero
-        Update = "UPDATE ART SET CO1ART = CAST(CODART AS INT) FROM ART WHERE ISNUMERIC(CODART) = 1 AND CODART <> '-'"
+        Update = "UPDATE ART SET CO1ART = CAST(CODART AS INT) FROM ART WHERE ISNUMERIC(CODART) = 1 AND CODART <> '-' AND CODART NOT LIKE '%[^0-9]%' AND LEN(CODART) <= 9"
         Sql(Update, "", False, True)
 
         Dim Insert As String = "INSERT INTO FAM (CODFAM,NOMFAM) SELECT IdSeccion, NombreSeccion FROM OPENQUERY(" + Servidor + ", 'SELECT * from dat_seccion') LEFT OUTER JOIN FAM ON IdSeccion = CODFAM WHERE IdSeccion > 0 and CODFAM IS NULL"
