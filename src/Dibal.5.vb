@@ -76,6 +76,10 @@ Partial Module Dibal
 
                 MsgBox("Error al acceder a datos de balanzas (tickets)", MsgBoxStyle.Critical)
             End If
+            If Empresa("FENBERA") Then
+                Sql("ALTER TABLE CAC ENABLE TRIGGER TR_CAC_INS", , False, True)
+                Sql("ALTER TABLE DAC ENABLE TRIGGER TR_DAC_INS")
+            End If
             Exit Sub
         End If
         For Each L In Ds.Tables(0).Rows
@@ -248,7 +252,8 @@ Partial Module Dibal
                     Datos = Nothing
                     ' Totals are recalculated from the saved lines before the cash payment is
                     ' created from the header.
-                    Actualiza_Totales_Doc("E", D("DOCCAC"), D("TIPCAC"), D("NUMCAC"), -1, False)
+                    Dim Totales As DataRow = Actualiza_Totales_Doc("E", D("DOCCAC"), D("TIPCAC"), D("NUMCAC"), -1, False)
+                    If Totales IsNot Nothing Then D("TOTCAC") = Totales("TOTCAC")
                     Nuevo_Cob_Pag("COB", D("DOCCAC"), D("TIPCAC"), D("NUMCAC"), "1", D("CLICAC"), D("FECCAC"), D("TOTCAC"), "C", D("AGECAC"), Cadena(D("SRECAC")), "", 0, D("FECCAC"), "1", "", 0, , , , , , D("CAJCAC"), D("HORCAC"))
                     UltTic = L("idTicket")
                     Forms(IdPantalla).Panta.Msg2.Text = "Creando ticket ..." & D("NUMCAC") & " / " & D("FECCAC")
