@@ -60,6 +60,7 @@ Partial Module Dibal
             ' The same file is rewritten for each scale, so the wait below must finish before the
             ' next scale's list overwrites it.
             FileOpen(1, glo_Path_Balanza & "\Articulos.txt", OpenMode.Output)
+            Try
             For Each MiRow2 In _Mis_Arts.Tables(0).Rows
 
                 QuitarNulos(MiRow2)
@@ -120,7 +121,9 @@ Partial Module Dibal
                 System.Windows.Forms.Application.DoEvents()
                 System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
             Next MiRow2
-            FileClose(1)
+            Finally
+                FileClose(1)
+            End Try
 
             _Num_Linea = 1
             ' The scale software picks the file up by removing it, so its disappearance counts as
