@@ -144,7 +144,10 @@ Partial Module Dibal
                                 Next
                             Next
                         Next
+                        Informe(DirEntrada & Tickets(i) & vbNewLine & ex.Message)
+                        GoTo sig_ticket
                     End Try
+                    Try
                     Retencion_File = False
                     Do While Not EOF(1)
                         Cogido_Ticket = True
@@ -527,6 +530,10 @@ ya_cogido_lot:
                         End If
 
                     Loop
+                    Catch
+                        FileClose(1)
+                        Throw
+                    End Try
 
                     FileClose(1)
 
