@@ -100,9 +100,8 @@ Partial Module Dibal
             Comun_Publico.Informe("*** BALANZA: " & l.Item("DESBAL") & " ***", , True)
 
             Try
-                ' Output mode truncates the file, so each scale's pass starts TX.TXT afresh in the
-                ' same folder.
-                FileOpen(1, Comun_Publico.Par("DIBALDIR") & "\TX.TXT", OpenMode.Output)
+                ' Output truncates TX.TXT once; every scale's records follow in the same file.
+                If RdoEntidades.Tables(0).Rows.IndexOf(l) = 0 Then FileOpen(1, Comun_Publico.Par("DIBALDIR") & "\TX.TXT", OpenMode.Output)
             Catch ex As Exception
                 For i = 1 To 10000
                     For j = 1 To 10000
@@ -110,6 +109,9 @@ Partial Module Dibal
                         Next k
                     Next j
                 Next i
+                MsgBox("No se puede abrir " & Comun_Publico.Par("DIBALDIR") & "\TX.TXT: " & ex.Message)
+                Cursor.Current = Cursors.Arrow
+                Exit Sub
             End Try
             Dim Cont As Integer = 0
 
