@@ -324,7 +324,7 @@ Partial Public Class Diseny
 
     Private Sub Hor_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
 
-        ' Enter (key 13) applies both coordinates only when neither box is blank. Focus then goes
+        ' Enter (key 13) applies both coordinates only when both boxes hold a number. Focus then goes
         ' to the vertical box with its text selected, so typing replaces it; Ver_KeyUp sends focus
         ' back, and Enter alternates between the two.
         If e.KeyValue = 13 Then
@@ -333,7 +333,7 @@ Partial Public Class Diseny
 
                 Case "LBL"
 
-                    If Not Nada(LblHor.Text, True) And Not Nada(LblVer.Text, True) Then
+                    If Not Nada(LblHor.Text, True) And Not Nada(LblVer.Text, True) And IsNumeric(LblHor.Text) And IsNumeric(LblVer.Text) Then
                         Mueve(LblHor.Text, LblVer.Text, True)
                     End If
 
@@ -344,7 +344,7 @@ Partial Public Class Diseny
 
                 Case "TXT"
 
-                    If Not Nada(TxtHor.Text, True) And Not Nada(TxtVer.Text, True) Then
+                    If Not Nada(TxtHor.Text, True) And Not Nada(TxtVer.Text, True) And IsNumeric(TxtHor.Text) And IsNumeric(TxtVer.Text) Then
                         Mueve(TxtHor.Text, TxtVer.Text, True)
                     End If
 
@@ -355,7 +355,7 @@ Partial Public Class Diseny
 
                 Case "BOT"
 
-                    If Not Nada(BotHor.Text, True) And Not Nada(BotVer.Text, True) Then
+                    If Not Nada(BotHor.Text, True) And Not Nada(BotVer.Text, True) And IsNumeric(BotHor.Text) And IsNumeric(BotVer.Text) Then
                         Mueve(BotHor.Text, BotVer.Text, True)
                     End If
 
@@ -378,7 +378,7 @@ Partial Public Class Diseny
             Case "LBL"
 
                 If e.KeyValue = 13 Then
-                    If Not Nada(LblHor.Text, True) And Not Nada(LblVer.Text, True) Then
+                    If Not Nada(LblHor.Text, True) And Not Nada(LblVer.Text, True) And IsNumeric(LblHor.Text) And IsNumeric(LblVer.Text) Then
                         Mueve(LblHor.Text, LblVer.Text, True)
                     End If
 
@@ -393,7 +393,7 @@ Partial Public Class Diseny
             Case "TXT"
 
                 If e.KeyValue = 13 Then
-                    If Not Nada(TxtHor.Text, True) And Not Nada(TxtVer.Text, True) Then
+                    If Not Nada(TxtHor.Text, True) And Not Nada(TxtVer.Text, True) And IsNumeric(TxtHor.Text) And IsNumeric(TxtVer.Text) Then
                         Mueve(TxtHor.Text, TxtVer.Text, True)
                     End If
 
@@ -408,7 +408,7 @@ Partial Public Class Diseny
             Case "BOT"
 
                 If e.KeyValue = 13 Then
-                    If Not Nada(BotHor.Text, True) And Not Nada(BotVer.Text, True) Then
+                    If Not Nada(BotHor.Text, True) And Not Nada(BotVer.Text, True) And IsNumeric(BotHor.Text) And IsNumeric(BotVer.Text) Then
                         Mueve(BotHor.Text, BotVer.Text, True)
                     End If
 
