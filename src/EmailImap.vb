@@ -64,6 +64,7 @@ Module EmailImap
                     'Filtramos por MENSAJES que nos interesen
 
                     b = False
+                    Pr_Error = False
                     If InStr(Mensaje.From.ToString, "fotostecnicos") > 0 Then b = True
                     If InStr(Mensaje.From.ToString, "tecnico.externo") > 0 Then b = True 'para que no pase por la bandeja del correo
                     If InStr(Mensaje.From.ToString, "mellaren") > 0 Then b = True 'viene de SAT
@@ -262,9 +263,9 @@ Module EmailImap
                                                 ' but this runs only after Existe_fic found none.
                                                 memoryStream.Write(ImagenBinaria, 0, ImagenBinaria.Length)
                                                 ' Escribir el array de bytes en un archivo físico
-                                                Dim fileStream As New IO.FileStream(FichText, IO.FileMode.Create, IO.FileAccess.Write)
-                                                memoryStream.WriteTo(fileStream)
-                                                fileStream.Close() 'Envia la imagen al Disco Duro
+                                                Using fileStream As New IO.FileStream(FichText, IO.FileMode.Create, IO.FileAccess.Write)
+                                                    memoryStream.WriteTo(fileStream)
+                                                End Using 'Envia la imagen al Disco Duro
                                                 memoryStream.Close() 'Liberamos la memoria
 
                                                 Contador = Contador + 1
@@ -286,8 +287,7 @@ Module EmailImap
                                     ' message as Seen after its parts.
                                     Pr_Error = True
                                 Else
-                                    'ya existía
-                                    Carga = Carga + 1
+                                    'no se cargó nada
                                 End If
 
                                 'si falló la descarga del attach guardamos cómo fichero de texto
@@ -490,7 +490,6 @@ Module EmailImap
                                     End If
                                     FichText = Ruta & "\" & formato(Mid(Mensaje.Date.ToString, 1, 10), "yyyymmdd") & "_" & Nombre
                                     If Not Existe_fic(FichText) Then
-                                        Contador = Contador + 1
                                         Dato = Base64_de_DatoCompleto(base64)
                                         'Cargamos la imagen
                                         If Dato <> "" Then
@@ -500,9 +499,9 @@ Module EmailImap
                                                 Dim memoryStream As New IO.MemoryStream
                                                 memoryStream.Write(ImagenBinaria, 0, ImagenBinaria.Length)
                                                 ' Escribir el array de bytes en un archivo físico
-                                                Dim fileStream As New IO.FileStream(FichText, IO.FileMode.Create, IO.FileAccess.Write)
-                                                memoryStream.WriteTo(fileStream)
-                                                fileStream.Close() 'Envia la imagen al Disco Duro
+                                                Using fileStream As New IO.FileStream(FichText, IO.FileMode.Create, IO.FileAccess.Write)
+                                                    memoryStream.WriteTo(fileStream)
+                                                End Using 'Envia la imagen al Disco Duro
                                                 memoryStream.Close() 'Liberamos la memoria
 
                                                 Contador = Contador + 1
