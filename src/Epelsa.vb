@@ -289,12 +289,14 @@ Partial Friend Class Epelsa
             Dim net2_ant As Double = 0
             Dim caf2_ant As Double = 0
             Dim Num_Tramos As Int32
+            Dim Cod_Ant As String = ""
+            Dim Col_Cod As String = If(Par("BALCO1ART") = "S", "CO1ART", "CODART")
 
             ' The tier list is read again for each scale. Only rows with CAICLA above -99999 and
             ' CAFCLA below 99999 are taken.
-            Art_Limitados = Datos.Sel("SELECT CLA.*, KOUART FROM CLA " &
+            Art_Limitados = Datos.Sel("SELECT CLA.*, KOUART, " & Col_Cod & " AS COD_ENV FROM CLA " &
                                       "INNER JOIN ART ON ARICLA = CODART " &
-                                      "WHERE LEN(CODART) <= 6 AND ISNUMERIC(CODART) = 1 AND CODART NOT IN ('-')" &
+                                      "WHERE LEN(" & Col_Cod & ") <= 6 AND ISNUMERIC(" & Col_Cod & ") = 1 AND CODART NOT IN ('-')" &
                                       " AND (CAICLA > -99999 AND CAFCLA < 99999) ORDER BY ARICLA, CAICLA")
 
             If Art_Limitados.Tables(0).Rows.Count > 0 Then
@@ -316,7 +318,7 @@ Partial Friend Class Epelsa
                                 caf2_ant = caf1_ant
                             End If
 
-                            Art_Lim.Code = Art_Ant
+                            Art_Lim.Code = Cod_Ant
                             ' Prices go out in hundredths. For example, NETCLA 12.95 gives 1295.
                             Art_Lim.Price1 = net1_ant * 100
                             If kou_ant = "U" Then
@@ -346,6 +348,7 @@ Partial Friend Class Epelsa
                         End If
 
                         Art_Ant = Art_Linea("ARICLA")
+                        Cod_Ant = Cadena(Art_Linea("COD_ENV"))
                         kou_ant = Art_Linea("KOUART")
                         net1_ant = Art_Linea("NETCLA")
                         caf1_ant = Art_Linea("CAICLA")
@@ -373,7 +376,7 @@ Partial Friend Class Epelsa
                             caf2_ant = caf1_ant
                         End If
 
-                        Art_Lim.Code = Art_Ant
+                        Art_Lim.Code = Cod_Ant
                         Art_Lim.Price1 = net1_ant * 100
                         If kou_ant = "U" Then
                             Art_Lim.Weight1 = caf1_ant
@@ -447,11 +450,11 @@ Partial Friend Class Epelsa
                     ' digits are used instead. For example, "125" gives 5 and "130" gives 30.
                     CajUsu = Mid(CodUsu, Len(CodUsu), 1)
                     If CajUsu = 0 Then
-                        CajUsu = Mid(CodUsu, Len(CodUsu) - 1, 2)
+                        CajUsu = Strings.Right("0" & CodUsu, 2)
                     End If
                     ' The vendor number is "01" plus the last two digits of CODUSU. For example,
                     ' "125" gives CInt("0125") = 125.
-                    iRes = EpelTest.Send_Vendor(CInt("01" & Mid(CodUsu, Len(CodUsu) - 1, 2)), Cadena(Mid(Usuario("NOMUSU"), 1, 30)), 1, CajUsu, 1, 0)
+                    iRes = EpelTest.Send_Vendor(CInt("01" & Strings.Right("0" & CodUsu, 2)), Cadena(Mid(Usuario("NOMUSU"), 1, 30)), 1, CajUsu, 1, 0)
 
                     If iRes <> "0" Then
                         Informe("" & vbCrLf & "Error al enviar Empleado " & Usuario("CODUSU") & vbCrLf & Epelsa_Err(iRes), False, True)
@@ -492,6 +495,7 @@ Partial Friend Class Epelsa
                         Card.Number = Fichas_Bancos_Linea("FICFANI") - 1
                     Else
                         Informe("Error: no hay número de ficha disponible para el Crotal " & Fichas_Bancos_Linea("CROFANI"), False, True)
+                        Continue For
                     End If
 
                     Card.Identifier = Fichas_Bancos_Linea("CROFANI")
