@@ -83,7 +83,7 @@ Public Class FR_AYUDA
         Valida = False
         fic = AppDrive & "\Archivos de programa\Windows NT\Accesorios\Wordpad.exe"
         If Existe_fic(fic, False) = True Then
-            Shell(fic & " " & CampoFic.Text, AppWinStyle.MaximizedFocus)
+            Shell(fic & " """ & CampoFic.Text & """", AppWinStyle.MaximizedFocus)
             Valida = True
         End If
         If Valida = False Then MsgBox("Wordpad.exe no encontrado")
@@ -98,7 +98,7 @@ Public Class FR_AYUDA
         Valida = False
         fic = AppDrive & "\Archivos de programa\Windows NT\Accesorios\Wordpad.exe"
         If Existe_fic(fic, False) = True Then
-            Shell(fic & " " & PantallaFic.Text, AppWinStyle.MaximizedFocus)
+            Shell(fic & " """ & PantallaFic.Text & """", AppWinStyle.MaximizedFocus)
             Valida = True
         End If
         If Valida = False Then MsgBox("Wordpad.exe no encontrado")
