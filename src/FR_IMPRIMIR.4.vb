@@ -44,6 +44,7 @@ Partial Public Class FR_IMPRIMIR
             Catch ex As System.Exception
                 Err_ = ex
                 MsgBox(Err_.ToString)
+                Exit Sub
             End Try
             Carga_Formulas_RPT(Rp, Formulas, Cond_Adic)
             Conecta_Servidor(Rp, View_Change_Loc)
@@ -55,20 +56,21 @@ Partial Public Class FR_IMPRIMIR
             Añade_Cfglis(Listado.Text)
             ' Rgos(0) is read with no count check, so a CFGLIS row for this file name must exist
             ' in Ds_Lis.
-            Rgos = Ds_Lis.Tables(0).Select("NOMCFGLIS = '" + Nombre_Fichero(Listado.Text) + "'")
+            Rgos = Ds_Lis.Tables(0).Select("NOMCFGLIS = '" + Replace(Nombre_Fichero(Listado.Text), "'", "''") + "'")
             CFGLIS = ""
 
             ' Leaving here skips Rpts_Ram_Añade, so a hidden listing is never cached and the
             ' viewer keeps its previous source.
             If Cadena(Rgos(0).Item("VISCFGLIS")) = "N" Then
                 MsgBox("Tiene desactivada la visualización de este listado.")
+                Rp.Close()
                 Exit Sub
             End If
             CFGLIS = Cadena(Rgos(0).Item("CONCFGLIS"))
             Dim Papel As Short = Valor(Rgos(0).Item("PAPCFGLIS"))
 
             If Glo_PideImpresora Then
-                Papel = InputBox("TIPO DE PAPEL 0,1,2,3,....", "TIPO DE PAPEL 0,1,2,3,....", Papel)
+                Papel = Valor(InputBox("TIPO DE PAPEL 0,1,2,3,....", "TIPO DE PAPEL 0,1,2,3,....", Papel))
             End If
 
             ' 0 keeps the report's own paper size, -1 uses the printer default, and any other
@@ -207,7 +209,7 @@ Partial Public Class FR_IMPRIMIR
         If Empresa("PELVIVIA") Then
             ' The cached branch never fills Rgos, so the row is selected again here. The zoom is
             ' the 4 characters after "ZOOM" plus one separator. For example, "ZOOM=75" gives "75".
-            Rgos = Ds_Lis.Tables(0).Select("NOMCFGLIS = '" + Nombre_Fichero(Listado.Text) + "'")
+            Rgos = Ds_Lis.Tables(0).Select("NOMCFGLIS = '" + Replace(Nombre_Fichero(Listado.Text), "'", "''") + "'")
             If InStr(Cadena(Rgos(0).Item("DESCFGLIS")), "ZOOM") > 0 Then
                 CrPanta.Zoom(Mid(Cadena(Rgos(0).Item("DESCFGLIS")), InStr(Cadena(Rgos(0).Item("DESCFGLIS")), "ZOOM") + 5, 4))
             End If
@@ -300,6 +302,7 @@ Partial Public Class FR_IMPRIMIR
                                 Next
                             Next
                         End If
+                        Rp.Close()
                         Cursor.Current = Cursors.Arrow
                     End If
                 End If
