@@ -18,15 +18,15 @@ Partial Public Class FR_IMPRIMIR
         MsgBox("ADVERTENCIA: La exportación a excel desde este botón crea celdas combinadas y carácteres de control que pueden dificultar el tratamiento de los datos Si desea hacer una exportación para usar fórmulas, ordenar datos, etc. utilice la exportación a Formato Compatible Excel", MsgBoxStyle.Information)
         Añade_Cfglis(Listado.Text)
         ' The (0) index needs at least one row matching the file name, or it throws.
-        If Cadena(Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Nombre_Fichero(Listado.Text) & "'")(0)("VISCFGLIS")) = "N" Then
+        If Cadena(Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Replace(Nombre_Fichero(Listado.Text), "'", "''") & "'")(0)("VISCFGLIS")) = "N" Then
             MsgBox("Tiene desactivada la visualización de este listado.")
             Exit Sub
         End If
 
         System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
         ' The extension is removed here and added back below, so it is not doubled. Replace
-        ' compares case by case, so only the upper-case ".XLS" is removed.
-        Fic_Exportar.Text = Replace(Fic_Exportar.Text, ".XLS", "")
+        ' ignores case here, so a lower-case ".xls" is removed as well.
+        Fic_Exportar.Text = Replace(Fic_Exportar.Text, ".XLS", "", 1, -1, CompareMethod.Text)
         Dim mAbreFic As String
         If Abre_Fic.Checked Then
             mAbreFic = "S"
@@ -50,7 +50,7 @@ Partial Public Class FR_IMPRIMIR
         If Listado_Autorizado(Listado.Text) = False Then Exit Sub
 
         Añade_Cfglis(Listado.Text)
-        If Cadena(Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Nombre_Fichero(Listado.Text) & "'")(0)("VISCFGLIS")) = "N" Then
+        If Cadena(Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Replace(Nombre_Fichero(Listado.Text), "'", "''") & "'")(0)("VISCFGLIS")) = "N" Then
             MsgBox("Tiene desactivada la visualización de este listado.")
             Exit Sub
         End If
@@ -78,7 +78,7 @@ Partial Public Class FR_IMPRIMIR
         If Listado_Autorizado(Listado.Text) = False Then Exit Sub
 
         Añade_Cfglis(Listado.Text)
-        If Cadena(Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Nombre_Fichero(Listado.Text) & "'")(0)("VISCFGLIS")) = "N" Then
+        If Cadena(Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Replace(Nombre_Fichero(Listado.Text), "'", "''") & "'")(0)("VISCFGLIS")) = "N" Then
             MsgBox("Tiene desactivada la visualización de este listado.")
             Exit Sub
         End If
@@ -339,7 +339,7 @@ Partial Public Class FR_IMPRIMIR
         ' !DIR stands for Glo_Path. The trailing backslash is removed before the folder check and
         ' MkDir.
         Carpeta = Replace(Carpeta, "!DIR", Glo_Path)
-        If Mid(Carpeta, Len(Carpeta), 1) = "\" Then Carpeta = Mid(Carpeta, 1, Len(Carpeta) - 1)
+        If Len(Carpeta) > 0 AndAlso Mid(Carpeta, Len(Carpeta), 1) = "\" Then Carpeta = Mid(Carpeta, 1, Len(Carpeta) - 1)
         If Not Nada(Carpeta) Then
             If Not Existe_dir(Carpeta) Then
                 ' Errors from MkDir are ignored, and the save dialog still opens at that folder.
