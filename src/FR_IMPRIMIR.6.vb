@@ -110,7 +110,7 @@ Prepara:
             Case "CHO"
                 Alias_Tabla = "CHO INNER JOIN DHO ON NUMCHO = NUMDHO "
             Case "DOP"
-                Alias_Tabla = "DOP INNER JOIN DOP ON NUMDOP = NUMDOP "
+                Alias_Tabla = "DOP "
             Case "CPA"
                 Alias_Tabla = "CPA LEFT OUTER JOIN DPA ON DOCCPA = DOCDPA AND TIPCPA = TIPDPA AND NUMCPA = NUMDPA LEFT OUTER JOIN DPD ON DOCCPA = DOCDPD AND TIPCPA = TIPDPD AND NUMCPA = NUMDPD "
             Case "CPK"
@@ -230,7 +230,7 @@ bucle:
                 Exit Do
             Loop
         End If
-        If Mid(Fic_Exportar.Text, Len(Fic_Exportar.Text), 1) = "\" Then Fic_Exportar.Text = Fic_Exportar.Text & "RESULT"
+        If Strings.Right(Fic_Exportar.Text, 1) = "\" Then Fic_Exportar.Text = Fic_Exportar.Text & "RESULT"
         Comun_Publico.Exportar_Tabulaciones(Trim(Fic_Exportar.Text) & ".TXT", Dts, Tipo_Separ, Nombres_Par, Campos)
         Comun_Publico.Ds_Comun = Nothing
         Cursor.Current = Cursors.Arrow
