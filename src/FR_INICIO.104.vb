@@ -181,7 +181,7 @@ Partial Public Class FR_INICIO
                 PAUX = "ALTER TABLE HINM ADD ACUHINM_" & I & " DECIMAL NOT NULL DEFAULT 0"
                 Sql(Arregla_Sql(PAUX))
             Else
-                PAUX = "ALTER TABLE HINM ADD ACUHINM_" & I & " DECIMAL NOT NULL"
+                PAUX = "ALTER TABLE HINM ADD ACUHINM_" & I & " DECIMAL"
                 Sql(Arregla_Sql(PAUX))
             End If
         Next I
