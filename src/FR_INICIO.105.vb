@@ -506,22 +506,25 @@ Partial Public Class FR_INICIO
 
         If Iniciando7 Then On Error Resume Next
         ' 0 To 50 is inclusive, giving 51 columns from ACUINM_0 to ACUINM_50. On SQL Server the
-        ' default fills existing rows with 0; the Access statement gives no default.
+        ' default fills existing rows with 0; on Access the columns are nullable and existing rows
+        ' are set to 0 after each column is added.
         For I = 0 To 50
             If SqlServer Then
                 Sql = "ALTER TABLE INM ADD ACUINM_" & I & " DECIMAL NOT NULL DEFAULT 0"
                 Sql = Arregla_Sql(Sql)
                 Datos.Sql(Sql, "", False, True)
             Else
-                Sql = "ALTER TABLE INM ADD ACUINM_" & I & " DECIMAL NOT NULL"
+                Sql = "ALTER TABLE INM ADD ACUINM_" & I & " DECIMAL"
                 Sql = Arregla_Sql(Sql)
+                Datos.Sql(Sql, "", False, True)
+                Sql = "UPDATE INM SET ACUINM_" & I & " = 0"
                 Datos.Sql(Sql, "", False, True)
             End If
 
         Next
 
-        ' ACUINM_0 is NOT NULL, so NULLs in IMPINM_0 are turned into 0 first. Copying a NULL would
-        ' make the next UPDATE fail.
+        ' On SQL Server ACUINM_0 is NOT NULL, so NULLs in IMPINM_0 are turned into 0 first. Copying
+        ' a NULL would make the next UPDATE fail.
         Sql = "UPDATE INM SET IMPINM_0 = 0 WHERE IMPINM_0 IS NULL"
         Datos.Sql(Sql, "", False, True)
 
