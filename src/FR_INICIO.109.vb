@@ -69,6 +69,10 @@ Partial Public Class FR_INICIO
         If SqlServer Then
 
             Dim Nom_Funcion As String
+            ' Before SQL Server 2005 a function may not call GETDATE(), so only there the date is read
+            ' through OPENROWSET, which writes the login into the function.
+            Dim Hoy As String = "(SELECT GETDATE() AS FECHA) AS A "
+            If Not Sql2005("") Then Hoy = "OPENROWSET('SQLOLEDB','" & Glo_Dns & "';'" & Glo_SqlUser & "';'" & Glo_SqlPass & "', 'SELECT GETDATE() FECHA') AS A "
             Nom_Funcion = "FN_RIESGO_DEV"
             ' Dropping first lets CREATE FUNCTION succeed when the step is rerun.
             Sql("IF EXISTS (SELECT NAME FROM SYSOBJECTS WHERE NAME = '" & Nom_Funcion & "' AND TYPE = 'FN') DROP FUNCTION " & Nom_Funcion)
@@ -79,7 +83,7 @@ Partial Public Class FR_INICIO
                 & "AS " _
                 & "BEGIN " _
                 & "DECLARE @TOT DECIMAL(16,9), @FECHA DATETIME " _
-                & "SELECT @FECHA = A.FECHA FROM OPENROWSET('SQLOLEDB','" & Glo_Dns & "';'" & Glo_SqlUser & "';'" & Glo_SqlPass & "', 'SELECT GETDATE() FECHA') AS a " _
+                & "SELECT @FECHA = A.FECHA FROM " & Hoy _
                 & "SELECT @TOT = ISNULL(SUM(PAGCAR),0) FROM CAR INNER JOIN BCO ON CAR.BDECAR = BCO.CODBCO    WHERE CLICAR = @CLI          AND BCO.RDEVBCO = 'S' AND " _
                 & "( DATEDIFF(DAY,FEVCAR,@FECHA) <= DBO.FN_PAR('RIE') OR                                       DATEDIFF(DAY,UFMCAR,@FECHA) <= DBO.FN_PAR('RIE') )          AND NOT ( ISNULL(CAR.CONCAR,'') = '3' AND CAR.ESTCAR = 'X' ) " _
                 & "RETURN @TOT " _
@@ -128,7 +132,7 @@ Partial Public Class FR_INICIO
                 & "AS " _
                 & "BEGIN " _
                 & "DECLARE @TOT DECIMAL(16,9), @FECHA DATETIME " _
-                & "SELECT @FECHA = a.FECHA FROM OPENROWSET('SQLOLEDB','" & Glo_Dns & "';'" & Glo_SqlUser & "';'" & Glo_SqlPass & "', 'SELECT GETDATE() FECHA') AS a " _
+                & "SELECT @FECHA = A.FECHA FROM " & Hoy _
                 & "SELECT @TOT = SUM(DBO.FN_FAL(CAR.IMPCAR,CAR.PAGCAR,CAR.SGACAR,CAR.GASCAR)) FROM CAR     WHERE CLICAR = @CLI AND DATEDIFF(DAY,FEVCAR,@FECHA) >= @PER1 AND DATEDIFF(DAY,FEVCAR,@FECHA) < @PER2 AND ESTCAR < 'X' " _
                 & "RETURN @TOT " _
                 & "END " _
@@ -212,6 +216,10 @@ Partial Public Class FR_INICIO
         If SqlServer Then
 
             Dim Nom_Funcion As String
+            ' Before SQL Server 2005 a function may not call GETDATE(), so only there the date is read
+            ' through OPENROWSET, which writes the login into the function.
+            Dim Hoy As String = "(SELECT GETDATE() AS FECHA) AS A "
+            If Not Sql2005("") Then Hoy = "OPENROWSET('SQLOLEDB','" & Glo_Dns & "';'" & Glo_SqlUser & "';'" & Glo_SqlPass & "', 'SELECT GETDATE() FECHA') AS A "
             Nom_Funcion = "FN_RIESGO_DEV"
             Sql("IF EXISTS (SELECT NAME FROM SYSOBJECTS WHERE NAME = '" & Nom_Funcion & "' AND TYPE = 'FN') DROP FUNCTION " & Nom_Funcion)
             Sql("CREATE FUNCTION " & Nom_Funcion & "(@CLI INT) " _
@@ -219,7 +227,7 @@ Partial Public Class FR_INICIO
                 & "AS " _
                 & "BEGIN " _
                 & "DECLARE @TOT DECIMAL(16,9), @FECHA DATETIME " _
-                & "SELECT @FECHA = a.FECHA FROM OPENROWSET('SQLOLEDB','" & Glo_Dns & "';'" & Glo_SqlUser & "';'" & Glo_SqlPass & "', 'SELECT GETDATE() FECHA') AS a " _
+                & "SELECT @FECHA = A.FECHA FROM " & Hoy _
                 & "SELECT @TOT = ISNULL(SUM(PAGCAR),0) FROM CAR INNER JOIN BCO ON CAR.BDECAR = BCO.CODBCO    WHERE BCO.RDEVBCO = 'S' AND ( DATEDIFF(DAY,FEVCAR,@FECHA) <= DBO.FN_PAR('RIE') OR DATEDIFF(DAY,UFMCAR,@FECHA) <= DBO.FN_PAR('RIE') )    AND NOT ( ISNULL(CAR.CONCAR,'') = '3' AND CAR.ESTCAR = 'X' )    AND CLICAR = @CLI RETURN @TOT END " _
                 )
 
