@@ -70,7 +70,11 @@ Partial Public Class FR_INICIO
             ' Each oftalmology statement is checked in turn. The first failure ends the step
             ' before the version is recorded.
             If Not ok Then Exit Sub
-            Sql("ALTER TABLE [O_INF] WITH NOCHECK ADD CONSTRAINT [I_O_INF] PRIMARY KEY CLUSTERED ([CLIO_INF],[LINO_INF]) ON [PRIMARY]", "", ok, True) : If Not ok Then Exit Sub
+            If SqlServer Then
+                Sql("ALTER TABLE [O_INF] WITH NOCHECK ADD CONSTRAINT [I_O_INF] PRIMARY KEY CLUSTERED ([CLIO_INF],[LINO_INF]) ON [PRIMARY]", "", ok, True) : If Not ok Then Exit Sub
+            Else
+                Sql("CREATE UNIQUE INDEX [I_O_INF] ON [O_INF]([CLIO_INF],[LINO_INF])", "", ok, True) : If Not ok Then Exit Sub
+            End If
 
             ' Both CLI columns are added without NOT NULL, so existing rows stay valid.
             Sql1 = "ALTER TABLE CLI ADD O_SCLI CHAR(1)"
