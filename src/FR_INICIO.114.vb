@@ -146,6 +146,8 @@ Partial Public Class FR_INICIO
             ' Here the column has no default, so the UPDATE that follows sets existing rows to ''.
             Sql("ALTER TABLE ARA ADD LOTARA CHAR(20) NOT NULL", "", False, True)
             Sql("UPDATE ARA SET LOTARA = ''", "", False, True)
+            Sql("DROP INDEX [I_ARA] ON [ARA]", "", False, True)
+            Sql("CREATE UNIQUE INDEX [I_ARA] ON [ARA]([ARTARA],[ALMARA],[LOTARA])", "", False, True)
             Sql("ALTER TABLE DMO ADD LOTDMO CHAR(20) NOT NULL", "", False, True)
             Sql("UPDATE DMO SET LOTDMO = ''", "", False, True)
         End If
