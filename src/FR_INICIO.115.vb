@@ -237,7 +237,7 @@ Partial Public Class FR_INICIO
         Nuevo_Par("ERDATOSDPP", "DOCDPP,TIPDPP,CDPDPP,LINDPP,CODDPP,DESDPP,ALMDPP,CANDPP,DT1DPP,PREDPP,TOTDPP" & Space(74), "Datos envío-recepción para detalle de pedidos de proveedores" & Space(5), False)
         Nuevo_Par("ERDATOSDRC", "DOCDRC,TIPDRC,CDCDRC,LINDRC,CODDRC,DESDRC,ALMDRC,CANDRC,DT1DRC,PREDRC,TOTDRC" & Space(74), "Datos envío-recepción para detalle de presupuestos de clientes" & Space(3), False)
         Nuevo_Par("ERDATOSDRP", "DOCDRP,TIPDRP,CDPDRP,LINDRP,CODDRP,DESDRP,ALMDRP,CANDRP,DT1DRP,PREDRP,TOTDRP" & Space(74), "Datos envío-recepción para detalle de presupuestos de proveedores", False)
-        Nuevo_Par("ERDATOSPAG", "DOCPAG,TIPPAG,CDPPAG,NRCPAG,ORDPAG,PROPAG,FECPAG,FEVPAG,HOYPAG,OPEPAG,IMPPAG,BDEPAG,AGEPAG,OBSPAG,JUSPAG,FPAPAG,USUPAG,CAJPAG,HORPAG,ESTCPAG" & Space(10), "Datos envío-recepción para cobros" & Space(32), False)
+        Nuevo_Par("ERDATOSPAG", "DOCPAG,TIPPAG,CDPPAG,NRCPAG,ORDPAG,PROPAG,FECPAG,FEVPAG,HOYPAG,OPEPAG,IMPPAG,BDEPAG,AGEPAG,OBSPAG,JUSPAG,FPAPAG,USUPAG,CAJPAG,HORPAG,ESTCPAG" & Space(10), "Datos envío-recepción para pagos" & Space(33), False)
         Nuevo_Par("ERDATOSPRM", "ARTPRM,PROPRM,FECPRM,UPCPRM,NETPRM,DT1PRM,DT2PRM,DT3PRM,SREPRM,PSPPRM,FEIPRM,FEFPRM" & Space(67), "Datos envío-recepción para proveedores-artículos" & Space(17), False)
         Nuevo_Par("ERDATOSPRO", "CODPRO,NOMPRO,CIFPRO,RZSPRO,DIRPRO,CPOPRO,POBPRO,PROPRO,TELPRO,FPAPRO,AGEPRO,IVAPRO,REQPRO,DIXPRO,FP1PRO,DCOPRO,DPPPRO,DESPRO" & Space(25), "Datos envío-recepción para proveedores" & Space(27), False)
 
