@@ -201,7 +201,7 @@ Partial Public Class FR_INICIO
             "TOTPDDET FLOAT NULL) ;"
         Datos.Sql(sSQL, "", False, True)
 
-        sSQL = "CREATE UNIQUE INDEX I_PDDET ON PDDET(DOCPDDET, TIPPDDET, NUMPDDET)"
+        sSQL = "CREATE UNIQUE INDEX I_PDDET ON PDDET(DOCPDDET, TIPPDDET, NUMPDDET, LINPDDET)"
         Datos.Sql(sSQL, "", False, True)
 
         sSQL = "ALTER TABLE ART ADD AODART CHAR(1)"
