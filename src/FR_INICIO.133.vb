@@ -82,7 +82,7 @@ Partial Public Class FR_INICIO
         Ordensqls = "INSERT INTO CLR (CODCLR, NOMCLR, ABRCLR) VALUES ('24', 'MARRON AZUL', 'MA')" : Sql(Ordensqls, "", False, True)
         Ordensqls = "INSERT INTO CLR (CODCLR, NOMCLR, ABRCLR) VALUES ('25', 'MARRON ROJO', 'MR')" : Sql(Ordensqls, "", False, True)
         Ordensqls = "INSERT INTO CLR (CODCLR, NOMCLR, ABRCLR) VALUES ('26', 'MARRON BLANCO', 'MB')" : Sql(Ordensqls, "", False, True)
-        Ordensqls = "INSERT INTO CLR (CODCLR, NOMCLR, ABRCLR) VALUES ('27', 'MARRON BLANCO', 'MB')" : Sql(Ordensqls, "", False, True)
+        Ordensqls = "INSERT INTO CLR (CODCLR, NOMCLR, ABRCLR) VALUES ('27', 'MARRON VERDE', 'MV')" : Sql(Ordensqls, "", False, True)
         Ordensqls = "INSERT INTO CLR (CODCLR, NOMCLR, ABRCLR) VALUES ('28', 'MARRON GRIS', 'MG')" : Sql(Ordensqls, "", False, True)
         Ordensqls = "INSERT INTO CLR (CODCLR, NOMCLR, ABRCLR) VALUES ('29', 'MARRON LILA', 'ML')" : Sql(Ordensqls, "", False, True)
         Ordensqls = "INSERT INTO CLR (CODCLR, NOMCLR, ABRCLR) VALUES ('30', 'BEIG AMARILLO', 'BA')" : Sql(Ordensqls, "", False, True)
