@@ -80,11 +80,17 @@ Partial Public Class FR_INICIO
         ' Actualización de versión
         If Iniciando7 Then On Error Resume Next
         If Not SqlServer Then
-            ' Dropping a column and re-adding it as DECIMAL discards its stored values. Each
-            ' drop/add pair in this block empties the column it retypes.
+            ' Dropping a column and re-adding it as DECIMAL would discard its stored values. Each
+            ' drop/add pair in this block passes the values through a temporary X column.
+            TxtSql = "ALTER TABLE ETX ADD CANETXX DECIMAL"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE ETX SET CANETXX = CANETX", "", False, True)
             TxtSql = "ALTER TABLE ETX DROP COLUMN CANETX"
             Sql(Arregla_Sql(TxtSql), "", False, True)
             TxtSql = "ALTER TABLE ETX ADD CANETX DECIMAL"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE ETX SET CANETX = CANETXX", "", False, True)
+            TxtSql = "ALTER TABLE ETX DROP COLUMN CANETXX"
             Sql(Arregla_Sql(TxtSql), "", False, True)
 
             ' Dropping DCP and DPD discards all their rows before the tables are recreated empty.
@@ -107,53 +113,113 @@ Partial Public Class FR_INICIO
             TxtSql = "ALTER TABLE DPD ADD TOTDPD DECIMAL"
             Sql(Arregla_Sql(TxtSql), "", False, True)
 
+            TxtSql = "ALTER TABLE ART ADD GARARTX DECIMAL"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE ART SET GARARTX = GARART", "", False, True)
             TxtSql = "ALTER TABLE ART DROP COLUMN GARART"
             Sql(Arregla_Sql(TxtSql), "", False, True)
             TxtSql = "ALTER TABLE ART ADD GARART DECIMAL"
             Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE ART SET GARART = GARARTX", "", False, True)
+            TxtSql = "ALTER TABLE ART DROP COLUMN GARARTX"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
 
+            TxtSql = "ALTER TABLE CES ADD TOICESX DECIMAL"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE CES SET TOICESX = TOICES", "", False, True)
             TxtSql = "ALTER TABLE CES DROP COLUMN TOICES"
             Sql(Arregla_Sql(TxtSql), "", False, True)
             TxtSql = "ALTER TABLE CES ADD TOICES DECIMAL"
             Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE CES SET TOICES = TOICESX", "", False, True)
+            TxtSql = "ALTER TABLE CES DROP COLUMN TOICESX"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
 
+            TxtSql = "ALTER TABLE ARA ADD PESARAX DECIMAL"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE ARA SET PESARAX = PESARA", "", False, True)
             TxtSql = "ALTER TABLE ARA DROP COLUMN PESARA"
             Sql(Arregla_Sql(TxtSql), "", False, True)
             TxtSql = "ALTER TABLE ARA ADD PESARA DECIMAL"
             Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE ARA SET PESARA = PESARAX", "", False, True)
+            TxtSql = "ALTER TABLE ARA DROP COLUMN PESARAX"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
+            TxtSql = "ALTER TABLE ARA ADD PEIARAX DECIMAL"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE ARA SET PEIARAX = PEIARA", "", False, True)
             TxtSql = "ALTER TABLE ARA DROP COLUMN PEIARA"
             Sql(Arregla_Sql(TxtSql), "", False, True)
             TxtSql = "ALTER TABLE ARA ADD PEIARA DECIMAL"
             Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE ARA SET PEIARA = PEIARAX", "", False, True)
+            TxtSql = "ALTER TABLE ARA DROP COLUMN PEIARAX"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
+            TxtSql = "ALTER TABLE ARA ADD MAXARAX DECIMAL"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE ARA SET MAXARAX = MAXARA", "", False, True)
             TxtSql = "ALTER TABLE ARA DROP COLUMN MAXARA"
             Sql(Arregla_Sql(TxtSql), "", False, True)
             TxtSql = "ALTER TABLE ARA ADD MAXARA DECIMAL"
             Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE ARA SET MAXARA = MAXARAX", "", False, True)
+            TxtSql = "ALTER TABLE ARA DROP COLUMN MAXARAX"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
+            TxtSql = "ALTER TABLE ARA ADD MINARAX DECIMAL"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE ARA SET MINARAX = MINARA", "", False, True)
             TxtSql = "ALTER TABLE ARA DROP COLUMN MINARA"
             Sql(Arregla_Sql(TxtSql), "", False, True)
             TxtSql = "ALTER TABLE ARA ADD MINARA DECIMAL"
             Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE ARA SET MINARA = MINARAX", "", False, True)
+            TxtSql = "ALTER TABLE ARA DROP COLUMN MINARAX"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
 
+            TxtSql = "ALTER TABLE DAP ADD PCODAPX DECIMAL"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE DAP SET PCODAPX = PCODAP", "", False, True)
             TxtSql = "ALTER TABLE DAP DROP COLUMN PCODAP"
             Sql(Arregla_Sql(TxtSql), "", False, True)
             TxtSql = "ALTER TABLE DAP ADD PCODAP DECIMAL"
             Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE DAP SET PCODAP = PCODAPX", "", False, True)
+            TxtSql = "ALTER TABLE DAP DROP COLUMN PCODAPX"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
+            TxtSql = "ALTER TABLE DAP ADD ICODAPX DECIMAL"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE DAP SET ICODAPX = ICODAP", "", False, True)
             TxtSql = "ALTER TABLE DAP DROP COLUMN ICODAP"
             Sql(Arregla_Sql(TxtSql), "", False, True)
             TxtSql = "ALTER TABLE DAP ADD ICODAP DECIMAL"
             Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE DAP SET ICODAP = ICODAPX", "", False, True)
+            TxtSql = "ALTER TABLE DAP DROP COLUMN ICODAPX"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
 
+            TxtSql = "ALTER TABLE DES ADD TOTDESX DECIMAL"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE DES SET TOTDESX = TOTDES", "", False, True)
             TxtSql = "ALTER TABLE DES DROP COLUMN TOTDES"
             Sql(Arregla_Sql(TxtSql), "", False, True)
             TxtSql = "ALTER TABLE DES ADD TOTDES DECIMAL"
             Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE DES SET TOTDES = TOTDESX", "", False, True)
+            TxtSql = "ALTER TABLE DES DROP COLUMN TOTDESX"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
 
+            TxtSql = "ALTER TABLE DIE ADD IMPDIEX DECIMAL"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE DIE SET IMPDIEX = IMPDIE", "", False, True)
             TxtSql = "ALTER TABLE DIE DROP COLUMN IMPDIE"
             Sql(Arregla_Sql(TxtSql), "", False, True)
             TxtSql = "ALTER TABLE DIE ADD IMPDIE DECIMAL"
             Sql(Arregla_Sql(TxtSql), "", False, True)
+            Sql("UPDATE DIE SET IMPDIE = IMPDIEX", "", False, True)
+            TxtSql = "ALTER TABLE DIE DROP COLUMN IMPDIEX"
+            Sql(Arregla_Sql(TxtSql), "", False, True)
 
-            ' Unlike the other retyped columns, CANDMO keeps its values by passing them through
+            ' Like the other retyped columns, CANDMO keeps its values by passing them through
             ' the temporary CANDMOX column.
             TxtSql = "ALTER TABLE DMO ADD CANDMOX DECIMAL"
             Sql(Arregla_Sql(TxtSql), "", False, True)
