@@ -107,9 +107,9 @@ Partial Public Class FR_INICIO
         ' A lot recorded both as an 'E' movement in VI_XEYS and in DPCPREP gives one row per
         ' article, lot, date and warehouse.
         Sql("CREATE VIEW " & MiV2 & " AS SELECT DISTINCT ARTICULO, LOTE, FECHA, ALMACEN FROM " &
-            " (SELECT ARTICULO, LOTE, FECHA, ALMACEN FROM VI_XEYS WHERE EOR = 'E') X " &
+            " (SELECT ARTICULO, LOTE, FECHA, ALMACEN FROM VI_XEYS WHERE EOR = 'E' " &
             " UNION ALL " &
-            " (SELECT ARTDPCPREP AS ARTICULO, LOTDPCPREP AS LOTE, FECDPCPREP AS FECHA, ALMDPCPREP AS ALMACEN FROM DPCPREP) " &
+            " SELECT ARTDPCPREP AS ARTICULO, LOTDPCPREP AS LOTE, FECDPCPREP AS FECHA, ALMDPCPREP AS ALMACEN FROM DPCPREP) X " &
             " ", "", False, True)
 
         MiVersion = MiNewVer
