@@ -123,13 +123,13 @@ Partial Public Class FR_INICIO
         Dim Ver As String = ""
         Dim I As Integer
 
+        I = Val(Mid(MiVersion, 3, 3)) + 1
+        Ver = Mid(MiVersion, 1, 2) & Format(I, "000")
+
         Me.Abriendo.Text = "(" & Glo_Catalogo & ") Actualizando versión " & MiVersion & " a " & Ver & ". Espere..."
         Cursor.Current = Cursors.WaitCursor : Application.DoEvents()
 
         If Iniciando7 Then : On Error Resume Next : End If
-
-        I = Val(Mid(MiVersion, 3, 3)) + 1
-        Ver = Mid(MiVersion, 1, 2) & Format(I, "000")
 
         'Modifica la versión para que no la vuelva a aplicar
         SQL = "UPDATE VERSION SET VER = 'X" & MiVersion & "'"
@@ -138,9 +138,17 @@ Partial Public Class FR_INICIO
         Depura("Actualizando versión " & MiVersion & " a " & Ver & "(" & Glo_Catalogo & ")", False)
 
         'Acciones especificas de versión
+        SQL = "ALTER TABLE CFGLIS ADD AUXCFGLIS CHAR(50)"
+        Datos.Sql(SQL, "", False, True)
+        SQL = "UPDATE CFGLIS SET AUXCFGLIS = DESCFGLIS"
+        Datos.Sql(SQL, "", False, True)
         SQL = "ALTER TABLE CFGLIS DROP DESCFGLIS"
         Datos.Sql(SQL, "", False, True)
         SQL = "ALTER TABLE CFGLIS ADD DESCFGLIS CHAR(50)"
+        Datos.Sql(SQL, "", False, True)
+        SQL = "UPDATE CFGLIS SET DESCFGLIS = AUXCFGLIS"
+        Datos.Sql(SQL, "", False, True)
+        SQL = "ALTER TABLE CFGLIS DROP COLUMN AUXCFGLIS"
         Datos.Sql(SQL, "", False, True)
 
         'Cambia versión final
