@@ -80,6 +80,7 @@ Partial Public Class FR_INICIO
             Conecta = "SQLSERVER|sofysvirtual.example\sqlexpress2017,1460|DEMOS|userdemos|##CLAVE_CIFRADA_DEMOS"
             Conecta = InputBox("Datos conexión:", "Conexión SqlServer", Conecta)
         End If
+        If Conecta = "" Then Exit Sub
 
         MkDir(Dir)
 
