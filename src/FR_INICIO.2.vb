@@ -458,7 +458,7 @@ Partial Public Class FR_INICIO
                 Try
                     ' Errors are matched on their Spanish message text: a file in use waits and
                     ' retries, a missing file calls Crea_Config and retries, and any other error
-                    ' leaves the loop.
+                    ' leaves one empty entry, as without a config.
                     FileOpen(1, "" & WsofysPath & "\CONFIG.TXT", OpenMode.Input)
                 Catch ex As Exception
 
@@ -470,6 +470,9 @@ Partial Public Class FR_INICIO
                             Crea_Config()
                             Continue Do
                         End If
+                        ReDim Favoritos(1)
+                        Favoritos(1) = ""
+                        Exit Sub
                     End If
                 End Try
                 Exit Do
@@ -673,7 +676,10 @@ Partial Public Class FR_INICIO
         Grosor = 60
         MiLapiz = New Pen(Color.Black, 3)
         ' The separator is drawn just below MarY, so it follows any change to MarY made above.
-        Me.CreateGraphics.DrawLine(MiLapiz, Resolu(CStr(0), "X", PantaOriginalX, PantaOriginalY, "DRAWLINE"), Resolu(CStr(MarY + Grosor), "Y", PantaOriginalX, PantaOriginalY, "DRAWLINE"), Resolu(CStr(Ancho_Pantalla), "X", PantaOriginalX, PantaOriginalY, "DRAWLINE"), Resolu(CStr(MarY + Grosor), "Y", PantaOriginalX, PantaOriginalY, "DRAWLINE"))
+        Using Superficie As Graphics = Me.CreateGraphics
+            Superficie.DrawLine(MiLapiz, Resolu(CStr(0), "X", PantaOriginalX, PantaOriginalY, "DRAWLINE"), Resolu(CStr(MarY + Grosor), "Y", PantaOriginalX, PantaOriginalY, "DRAWLINE"), Resolu(CStr(Ancho_Pantalla), "X", PantaOriginalX, PantaOriginalY, "DRAWLINE"), Resolu(CStr(MarY + Grosor), "Y", PantaOriginalX, PantaOriginalY, "DRAWLINE"))
+        End Using
+        MiLapiz.Dispose()
     End Sub
 
 
