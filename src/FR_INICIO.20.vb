@@ -81,27 +81,27 @@ Partial Public Class FR_INICIO
         Else
             ' On the other engine these columns are added nullable with no default, so existing
             ' rows get NULL in them.
-            elsql = "ALTER TABLE HOPE ADD DOCHEOPE CHAR(3)"
+            elsql = "ALTER TABLE HOPE ADD DOCEHOPE CHAR(3)"
             elsql = Arregla_Sql(elsql)
             Sql(elsql, "", False, True)
 
-            elsql = "ALTER TABLE HOPE ADD TIPHEOPE CHAR(1)"
+            elsql = "ALTER TABLE HOPE ADD TIPEHOPE CHAR(1)"
             elsql = Arregla_Sql(elsql)
             Sql(elsql, "", False, True)
 
-            elsql = "ALTER TABLE HOPE ADD NUMHEOPE INT"
+            elsql = "ALTER TABLE HOPE ADD NUMEHOPE INT"
             elsql = Arregla_Sql(elsql)
             Sql(elsql, "", False, True)
 
-            elsql = "ALTER TABLE HOPE ADD DOCHROPE CHAR(3)"
+            elsql = "ALTER TABLE HOPE ADD DOCRHOPE CHAR(3)"
             elsql = Arregla_Sql(elsql)
             Sql(elsql, "", False, True)
 
-            elsql = "ALTER TABLE HOPE ADD TIPHROPE CHAR(1)"
+            elsql = "ALTER TABLE HOPE ADD TIPRHOPE CHAR(1)"
             elsql = Arregla_Sql(elsql)
             Sql(elsql, "", False, True)
 
-            elsql = "ALTER TABLE HOPE ADD NUMHROPE INT"
+            elsql = "ALTER TABLE HOPE ADD NUMRHOPE INT"
             elsql = Arregla_Sql(elsql)
             Sql(elsql, "", False, True)
 
