@@ -192,6 +192,7 @@ Partial Public Class FR_INICIO
         'FUNCION DE VALIDACION DE NIFS
         Dim NOMBRE As String
         NOMBRE = "FN_ARR_NIF"
+        If SqlServer Then
         ' Dropping any existing function first lets this step be rerun without CREATE failing on
         ' an existing name.
         S = "IF EXISTS (SELECT NAME FROM SYSOBJECTS WHERE NAME = '" & NOMBRE & "' AND TYPE = 'FN') " &
@@ -223,6 +224,7 @@ Partial Public Class FR_INICIO
             "RETURN @RET " &
             "END "
         Sql(S, "", False, True)
+        End If
 
         MiVersion = NewVersion
         Sql("UPDATE VERSION SET VER = '" & NewVersion & "'", "", False, True)
@@ -329,8 +331,13 @@ Partial Public Class FR_INICIO
             Sql(S, "", False, True)
             S = Arregla_Sql("ALTER TABLE MAR ALTER COLUMN CODMAR CHAR(10) NOT NULL")
             Sql(S, "", False, True)
-            S = "ALTER TABLE [MAR] WITH NOCHECK ADD CONSTRAINT [I_MAR] PRIMARY KEY CLUSTERED (" &
-                "[CODMAR]) ON [PRIMARY]"
+            If SqlServer Then
+                S = "ALTER TABLE [MAR] WITH NOCHECK ADD CONSTRAINT [I_MAR] PRIMARY KEY CLUSTERED (" &
+                    "[CODMAR]) ON [PRIMARY]"
+            Else
+                S = "CREATE UNIQUE INDEX [I_MAR] " &
+                    "ON [MAR]([CODMAR])"
+            End If
             Sql(S, "", False, True)
         End If
 
