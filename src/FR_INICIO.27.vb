@@ -151,9 +151,10 @@ Partial Public Class FR_INICIO
         ' Dropping TAR discards every existing row. With errors ignored, a missing TAR does not
         ' stop the step.
         Sql(Arregla_Sql("DROP TABLE TAR"), "", False, True)
-        ' The CREATE uses ACCTAR CHAR(250), so this step resets ACCTAR to 250 characters even
-        ' after Version_1007_1008 has widened it to 1000.
-        Orden = "CREATE TABLE TAR ( CODTAR VARCHAR(30) NOT NULL, " & " FECTAR DATE NOT NULL, " & " HORTAR DECIMAL NOT NULL, " & " USUTAR CHAR(10) NOT NULL, " & " ESTTAR CHAR(1) NOT NULL DEFAULT 'P', " & " ACCTAR CHAR(250) )  "
+        ' On SQL Server the CREATE uses ACCTAR VARCHAR(1000), the same width that Version_1007_1008
+        ' gives it. Other engines keep CHAR(250), as their text columns take no more than 255.
+        Orden = "CREATE TABLE TAR ( CODTAR VARCHAR(30) NOT NULL, " & " FECTAR DATE NOT NULL, " & " HORTAR DECIMAL NOT NULL, " & " USUTAR CHAR(10) NOT NULL, " & " ESTTAR CHAR(1) NOT NULL DEFAULT 'P', " & " ACCTAR VARCHAR(1000) )  "
+        If Not SqlServer Then Orden = Replace(Orden, "VARCHAR(1000)", "CHAR(250)")
         Orden = Arregla_Sql(Orden) : Sql(Orden, "", False, True)
         ' Both branches name the key I_TAR. On SQL Server it is a clustered primary key; otherwise
         ' it is a unique index. In both cases CODTAR must be unique.
@@ -321,8 +322,7 @@ Partial Public Class FR_INICIO
         Application.DoEvents()
         If Iniciando7 Then On Error Resume Next
 
-        ' Version_1013_1014 later drops TAR and recreates ACCTAR as CHAR(250), so this width does
-        ' not last past that step.
+        ' On SQL Server, Version_1013_1014 later drops TAR and recreates ACCTAR with this same width.
         Sql("ALTER TABLE TAR ALTER COLUMN ACCTAR VARCHAR(1000)", "", False, True)
 
         '03/03/2020
