@@ -277,7 +277,6 @@ Partial Public Class FR_INICIO
             Sql("ALTER TABLE ART DROP COLUMN CONSIART", "", False, True)
             Sql("ALTER TABLE ART DROP COLUMN DETITART", "", False, True)
             Sql("ALTER TABLE ART DROP COLUMN CONSFART", "", False, True)
-            Sql("ALTER TABLE ART DROP COLUMN DETIART", "", False, True)
             Sql("ALTER TABLE ART DROP COLUMN DTECOART", "", False, True)
             Sql("ALTER TABLE ART DROP COLUMN DTECIART", "", False, True)
             Sql("ALTER TABLE ART DROP COLUMN DTECFART", "", False, True)
