@@ -227,10 +227,10 @@ Partial Public Class FR_INICIO
         If SqlServer Then
             Sql("ALTER TABLE [COSDES] WITH NOCHECK ADD CONSTRAINT [I_COSDES] PRIMARY KEY CLUSTERED ([ARTCOSDES],[CLICOSDES],[TIPCOSDES],[LINCOSDES]) ON [PRIMARY]", "", False, True)
         Else
-            ' Under Access the unique index covers only ARTCOSDES and LINCOSDES, fewer columns
-            ' than the SQL Server primary key. Rows that differ only in CLICOSDES or TIPCOSDES are
-            ' therefore rejected there.
-            Sql("CREATE UNIQUE INDEX [I_COSDES] ON [COSDES]([ARTCOSDES],[LINCOSDES])", "", False, True)
+            ' Under Access the unique index covers the same four columns as the SQL Server
+            ' primary key. Rows that differ only in CLICOSDES or TIPCOSDES are
+            ' therefore accepted there too.
+            Sql("CREATE UNIQUE INDEX [I_COSDES] ON [COSDES]([ARTCOSDES],[CLICOSDES],[TIPCOSDES],[LINCOSDES])", "", False, True)
         End If
         Mi_Sql = "ALTER TABLE DES ADD LOTAUTDES CHAR(1)"
         Mi_Sql = Arregla_Sql(Mi_Sql)
