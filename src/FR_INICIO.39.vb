@@ -96,7 +96,7 @@ Partial Public Class FR_INICIO
             Datos.Sql(Arregla_Sql(Cadena))
             Cadena = "ALTER TABLE TC1 ADD DTTATC1 INTEGER"
             Datos.Sql(Arregla_Sql(Cadena))
-            Cadena = "ALTER TABLE TC1 ADD HSUBTC1 INTEGER"
+            Cadena = "ALTER TABLE TC1 ADD HTTATC1 INTEGER"
             Datos.Sql(Arregla_Sql(Cadena))
         End If
 
