@@ -1299,9 +1299,9 @@ Partial Public Class FR_INICIO
                 Else
                     If Par("BRALETRO-USU") = "S" Or Par("BRALETRO-USU") = "X" Or Mid(Glo_Usu, 1, 6) = "TAREAS" Then
                         Dim MiFec As Date = Date.Now()
-                        ' The "hh" format is a 12-hour clock with no AM/PM marker, so 15:30:00 and
-                        ' 03:30:00 on the same day give the same stamp ending "033000".
-                        Glo_UltUsu = MiFec.ToString("yyyyMMddhhmmss")
+                        ' The "HH" format is a 24-hour clock, so 15:30:00 gives a stamp ending
+                        ' "153000" and 03:30:00 one ending "033000".
+                        Glo_UltUsu = MiFec.ToString("yyyyMMddHHmmss")
                         ' Single quotes in the user code are doubled so the string literal stays
                         ' intact.
                         Dim Sq As String = "UPDATE USU SET ULTUSU = '" & Glo_UltUsu & "' WHERE CODUSU = '" & Replace(Glo_Usu, "'", "''") & "'"
