@@ -468,6 +468,7 @@ Partial Public Class FR_INICIO
         ' they are trimmed here. This must run after the ALTER, because trimming while the column
         ' is still CHAR would pad the values again.
         Sql(Arregla_Sql("UPDATE DDPTC SET MODDDPTC = RTrim$(MODDDPTC)"), "", False, True)
+        If SqlServer Then Sql(Arregla_Sql("CREATE INDEX I_DDPTC_MODCOL ON DDPTC(MODDDPTC,COLDDPTC)"), "", False, True)
 
         MiVersion = NewVer
 
