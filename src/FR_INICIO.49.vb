@@ -199,7 +199,12 @@ Partial Public Class FR_INICIO
         If Iniciando7 Then On Error Resume Next
 
         Datos.Sql(Arregla_Sql("ALTER TABLE DIEPLA DROP COLUMN FECDIEPLA"))
-        Datos.Sql(Arregla_Sql("ALTER TABLE DIEPLA ADD FECDIEPLA DATE NOT NULL"))
+        ' On SQL Server the default fills the rows already in DIEPLA, as Version_824_825 does.
+        If SqlServer Then
+            Datos.Sql(Arregla_Sql("ALTER TABLE DIEPLA ADD FECDIEPLA DATE NOT NULL DEFAULT '01/01/1900'"))
+        Else
+            Datos.Sql(Arregla_Sql("ALTER TABLE DIEPLA ADD FECDIEPLA DATE NOT NULL"))
+        End If
 
 
         '5- Actualizamos la versión
