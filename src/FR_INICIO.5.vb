@@ -11,6 +11,10 @@ Partial Public Class FR_INICIO
         Dim VacíaNombre As String
 
         DatosCtl = Comun_Publico.Get_Campos(DatosConexion)
+        If UBound(DatosCtl) < 5 Then
+            MsgBox("Datos de Conexión incorrectos")
+            Exit Sub
+        End If
         ' When a catalog is given, the password is passed through Des_Catalogo_Usuario_Password
         ' with it. The connection is then rebuilt with an empty catalog so the checks below run at
         ' server level.
@@ -20,10 +24,6 @@ Partial Public Class FR_INICIO
             End If
             DatosCtl(3) = ""
             DatosConexion = DatosCtl(1) & "|" & DatosCtl(2) & "||" & DatosCtl(4) & "|" & DatosCtl(5)
-        End If
-        If UBound(DatosCtl) < 5 Then
-            MsgBox("Datos de Conexión incorrectos")
-            Exit Sub
         End If
         NombreConexion = AppDrive
         fich = InputBox("Nueva empresa en el servidor " & DatosCtl(2), "CREAR EMPRESA", NombreConexion & "\SOFYSDAT\DEMO")
@@ -51,9 +51,9 @@ Partial Public Class FR_INICIO
                  "    " & NombreConexion & "\SQLDATOS\" & NombreEntrada & "_DATA.mdf_ANT" & vbCrLf & vbCrLf &
                  "3.- Cree la empresa como si fuera una empresa nueva (con el mismo nombre que tenía antes)" & vbCrLf & vbCrLf &
                  "4.- Copie todos los archivos que hay en la carpeta " & vbCrLf &
-                 "     " & NombreConexion & "\SOFYSDAT\" & fich & "_ANT" & vbCrLf &
+                 "     " & fich & "_ANT" & vbCrLf &
                  "             a la carpeta " & vbCrLf &
-                 "     " & NombreConexion & "\SOFYSDAT\" & fich & vbCrLf &
+                 "     " & fich & vbCrLf &
                  "   *** SIN REEMPLAZAR EL ARCHIVO SOFYSSQL.TXT cuando se le pregunte ***" & vbCrLf & vbCrLf &
                  "6.- Entre en la empresa creada y use la opción de restaurar copia de seguridad (de la última copia generada, archivo .bak)"
 
@@ -124,12 +124,15 @@ ExistirAlgo:
         Dim NuevosDatosConexion As String
         NuevosDatosConexion = DatosConexion
         ' "local" is replaced before parentheses are stripped, so "(local)" becomes the bare
-        ' machine name. The company name is put into the empty catalog field that precedes "sa".
+        ' machine name. The company name is put into the catalog field.
         NuevosDatosConexion = Replace(NuevosDatosConexion, "local", System.Environment.MachineName)
         NuevosDatosConexion = Replace(NuevosDatosConexion, "||sa", "|" & NombreEntrada & "|sa")
         NuevosDatosConexion = Replace(NuevosDatosConexion, "||SA", "|" & NombreEntrada & "|sa")
         NuevosDatosConexion = Replace(NuevosDatosConexion, "(", "")
         NuevosDatosConexion = Replace(NuevosDatosConexion, ")", "")
+        DatosCtl = Comun_Publico.Get_Campos(NuevosDatosConexion)
+        DatosCtl(3) = NombreEntrada
+        NuevosDatosConexion = DatosCtl(1) & "|" & DatosCtl(2) & "|" & DatosCtl(3) & "|" & DatosCtl(4) & "|" & DatosCtl(5)
         If InStr(NuevosDatosConexion, "##", vbBinaryCompare) > 0 Then
             DatosCtl = Comun_Publico.Get_Campos(NuevosDatosConexion)
             DatosCtl(5) = Version7.Des_Catalogo_Usuario_Password(DatosCtl(3), DatosCtl(5))
@@ -147,11 +150,9 @@ ExistirAlgo:
         SqlServer = True
         If InStr(UCase(NuevosDatosConexion), "SQLEXPRESS") > 0 Then SqlExpress = True
         ConexionEnEmpresa = NuevosDatosConexion
-        ' The machine name is masked so removing the company name cannot cut into it. With machine
-        ' DEMOPC and company DEMO, an unmasked replace would leave "PC" as the server.
-        ConexionEnEmpresa = Replace(ConexionEnEmpresa, System.Environment.MachineName, "_maquina_")
-        ConexionEnEmpresa = Replace(ConexionEnEmpresa, NombreEntrada, "")
-        ConexionEnEmpresa = Replace(ConexionEnEmpresa, "_maquina_", System.Environment.MachineName)
+        ' The catalog field is emptied so the checks below run at server level.
+        DatosCtl = Comun_Publico.Get_Campos(ConexionEnEmpresa)
+        ConexionEnEmpresa = DatosCtl(1) & "|" & DatosCtl(2) & "||" & DatosCtl(4) & "|" & DatosCtl(5)
 
 
         '17/03/20 COMPROBAR CONEXIÓN
@@ -259,6 +260,17 @@ ExistirAlgo:
             End
         End If
         On Error GoTo 0
+        '17/03/20 COMPROBAR QUE LA EMPRESA HA QUEDADO CREADA CORRECTAMENTE
+        MySelect = "SELECT * FROM MASTER..SYSDATABASES WHERE NAME = '" & Replace(NombreEntrada, "'", "''") & "'"
+        ' If the database does not appear on the server, the empty folder is removed and the
+        ' application ends.
+        xSql = Datos.Sel(MySelect, "", Datos.Genera_Cnn(DatosConexion, ""), False, False, "", "", False)
+        If xSql.Tables(0).Rows.Count = 0 Then
+            Shell("NOTEPAD " & WsofysPath & "\INFORME.TXT", vbMaximizedFocus)
+            MsgBox("ERROR en la creación de la empresa " & NombreEntrada)
+            RmDir(fich)
+            End
+        End If
         ' Field one is forced to SQLSERVER, and the password is passed through
         ' Mod_Catalogo_Usuario_Password before being written to SOFYSSQL.TXT.
         DatosCtl(5) = Version7.Mod_Catalogo_Usuario_Password(DatosCtl(3), DatosCtl(5))
@@ -277,14 +289,6 @@ ExistirAlgo:
         End If
         Glo_No_Hagas_El_1 = True
         Shell("NOTEPAD " & WsofysPath & "\INFORME.TXT", vbMaximizedFocus)
-        '17/03/20 COMPROBAR QUE LA EMPRESA HA QUEDADO CREADA CORRECTAMENTE
-        MySelect = "SELECT * FROM MASTER..SYSDATABASES WHERE NAME = '" & Replace(NombreEntrada, "'", "''") & "'"
-        ' If the database does not appear on the server, the application ends.
-        xSql = Datos.Sel(MySelect, "", Datos.Genera_Cnn(DatosConexion, ""), False, False, "", "", False)
-        If xSql.Tables(0).Rows.Count = 0 Then
-            MsgBox("ERROR en la creación de la empresa " & NombreEntrada)
-            End
-        End If
 
         MsgBox("Empresa creada. Cierre esta ventana y vuelva a entrar a la aplicación." & vbCr & vbCr & "Pulse F1 en la pantalla principal para ver los pasos de configuración")
         Exit Sub
