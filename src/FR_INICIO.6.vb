@@ -55,9 +55,9 @@ Partial Public Class FR_INICIO
                         Else
                             Cadena_2 = Campos(1) & "|" & Campos(2) & "||" & Campos(4) & "|" & Campos(5)
                         End If
-                        ' Duplicates are dropped by substring search on the tab-joined list, so a
-                        ' candidate already contained anywhere in it is skipped.
-                        If InStr(Cadena_1, Cadena_2) = 0 Then
+                        ' Duplicates are dropped by searching the tab-joined list for the whole
+                        ' candidate between tabs, so only an equal entry is skipped.
+                        If InStr(vbTab & Cadena_1, vbTab & Cadena_2 & vbTab) = 0 Then
                             Cadena_1 = Cadena_1 & Cadena_2 & vbTab
                         End If
                     End If
@@ -103,6 +103,7 @@ Partial Public Class FR_INICIO
                             Encontrado_Server1 = True
                             Nueva_Empresa_SqlServer(CADENA)
                             ' Only the first accepted server gets the company.
+                            Avisa_Error = True
                             Exit Sub
                         End If
                     Else
@@ -117,6 +118,7 @@ Partial Public Class FR_INICIO
                     If MsgBoxResult.Yes = MsgBox("¿Desea intentar la conexión con?" & vbCrLf & vbCrLf & CADENA, MsgBoxStyle.YesNo) Then
                         Encontrado_Server1 = True
                         Nueva_Empresa_SqlServer(CADENA)
+                        Avisa_Error = True
                         Exit Sub
                     End If
                 Else
