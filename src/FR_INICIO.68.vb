@@ -84,7 +84,9 @@ Partial Public Class FR_INICIO
 
         If Iniciando7 Then On Error Resume Next
 
-        Call Sql("ALTER TABLE DPY ADD FASDPY CHAR(5) NOT NULL", "")
+        Call Sql("ALTER TABLE DPY ADD FASDPY CHAR(5)", "")
+        Call Sql("UPDATE DPY SET FASDPY = '' WHERE FASDPY IS NULL", "")
+        Call Sql("ALTER TABLE DPY ALTER COLUMN FASDPY CHAR(5) NOT NULL", "")
         Call Sql("ALTER TABLE CLI ADD CYCGRUCLI VARCHAR(10)", "")
 
         ' The old I_DPY must be removed before a key of the same name is created over (CODDPY,
