@@ -31,7 +31,7 @@ Partial Public Class FR_INICIO
         ' before the final version update.
         If Iniciando7 Then On Error Resume Next
 
-        If SqlServer Then Sql("UPDATE ARA SET LOCARA = LOCART FROM ART INNER JOIN ARA ON ARTARA = CODART WHERE ALMARA = 1 AND ISNULL(LOCARA,'') <> ''")
+        If SqlServer AndAlso Not Se_Sustituye_Tabla("ARA") Then Sql("UPDATE ARA SET LOCARA = LOCART FROM ART INNER JOIN ARA ON ARTARA = CODART WHERE ALMARA = 1 AND ISNULL(LOCARA,'') = '' AND ISNULL(LOCART,'') <> ''")
 
         Dim tb_Comando As String
 
