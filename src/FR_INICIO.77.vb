@@ -288,9 +288,6 @@ Partial Public Class FR_INICIO
         CadenaSql = "CREATE UNIQUE INDEX [I_CCO] ON [CCO]([CODCCO])"
         Datos.Sql(CadenaSql, "", False, True)
 
-        CadenaSql = "ALTER TABLE DCO DROP CONSTRAINT I_DCO"
-        Datos.Sql(CadenaSql, "", False, True)
-
         ' The IF OBJECT_ID guard turns the drop into a no-op when the foreign key does not exist.
         ' On other engines the index I_DVCCO is dropped instead.
         If SqlServer Then
@@ -323,6 +320,9 @@ Partial Public Class FR_INICIO
             CadenaSql = "IF EXISTS (SELECT NAME FROM SYSINDEXES WHERE NAME = 'I_DCO_CCOFAS') DROP INDEX DCO.I_DCO_CCOFAS"
             Datos.Sql(CadenaSql, "", False, True)
         End If
+
+        CadenaSql = "ALTER TABLE DCO DROP CONSTRAINT I_DCO"
+        Datos.Sql(CadenaSql, "", False, True)
 
         ' CCODCO is altered only after I_DCO and the dependent keys and indexes above have been
         ' dropped.
