@@ -434,7 +434,7 @@ Partial Public Class FR_INICIO
                     For Conta = 1 To 8
                         Select Case Conta
                             Case 1 : TCont = "DRC"
-                            Case 2 : TCont = "DPP"
+                            Case 2 : TCont = "DPC"
                             Case 3 : TCont = "DAC"
                             Case 4 : TCont = "DFC"
                             Case 5 : TCont = "DRP"
