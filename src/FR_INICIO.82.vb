@@ -55,7 +55,7 @@ Partial Public Class FR_INICIO
         If SqlServer Then
             ' Each old pair of columns becomes one row, with line numbers 10 to 60 for slots 1 to
             ' 6. A slot is copied only when at least one of its two values is not empty. ISNULL is
-            ' SQL Server syntax, so this copy only runs there.
+            ' SQL Server syntax, so other databases use IS NOT NULL tests instead.
             sqlin = "INSERT INTO MAQINM SELECT CODMAQ, 10, INMMAQ, GASMAQ FROM MAQ WHERE ISNULL(INMMAQ,'') <> '' OR ISNULL(GASMAQ,'') <> ''"
             Sql(sqlin)
             sqlin = "INSERT INTO MAQINM SELECT CODMAQ, 20, IN2MAQ, GA2MAQ FROM MAQ WHERE ISNULL(IN2MAQ,'') <> '' OR ISNULL(GA2MAQ,'') <> ''"
@@ -68,10 +68,23 @@ Partial Public Class FR_INICIO
             Sql(sqlin)
             sqlin = "INSERT INTO MAQINM SELECT CODMAQ, 60, IN6MAQ, GA6MAQ FROM MAQ WHERE ISNULL(IN6MAQ,'') <> '' OR ISNULL(GA6MAQ,'') <> ''"
             Sql(sqlin)
+        Else
+            sqlin = "INSERT INTO MAQINM SELECT CODMAQ, 10, INMMAQ, GASMAQ FROM MAQ WHERE (INMMAQ IS NOT NULL AND INMMAQ <> '') OR (GASMAQ IS NOT NULL AND GASMAQ <> '')"
+            Sql(sqlin)
+            sqlin = "INSERT INTO MAQINM SELECT CODMAQ, 20, IN2MAQ, GA2MAQ FROM MAQ WHERE (IN2MAQ IS NOT NULL AND IN2MAQ <> '') OR (GA2MAQ IS NOT NULL AND GA2MAQ <> '')"
+            Sql(sqlin)
+            sqlin = "INSERT INTO MAQINM SELECT CODMAQ, 30, IN3MAQ, GA3MAQ FROM MAQ WHERE (IN3MAQ IS NOT NULL AND IN3MAQ <> '') OR (GA3MAQ IS NOT NULL AND GA3MAQ <> '')"
+            Sql(sqlin)
+            sqlin = "INSERT INTO MAQINM SELECT CODMAQ, 40, IN4MAQ, GA4MAQ FROM MAQ WHERE (IN4MAQ IS NOT NULL AND IN4MAQ <> '') OR (GA4MAQ IS NOT NULL AND GA4MAQ <> '')"
+            Sql(sqlin)
+            sqlin = "INSERT INTO MAQINM SELECT CODMAQ, 50, IN5MAQ, GA5MAQ FROM MAQ WHERE (IN5MAQ IS NOT NULL AND IN5MAQ <> '') OR (GA5MAQ IS NOT NULL AND GA5MAQ <> '')"
+            Sql(sqlin)
+            sqlin = "INSERT INTO MAQINM SELECT CODMAQ, 60, IN6MAQ, GA6MAQ FROM MAQ WHERE (IN6MAQ IS NOT NULL AND IN6MAQ <> '') OR (GA6MAQ IS NOT NULL AND GA6MAQ <> '')"
+            Sql(sqlin)
         End If
 
-        ' The drops must stay after the copy above, or the machine data is lost. On other
-        ' databases nothing is copied before they run.
+        ' The drops must stay after the copy above, or the machine data is lost. This holds on
+        ' every database.
         sqlin = "ALTER TABLE MAQ DROP COLUMN INMMAQ"
         Sql(sqlin)
 
@@ -233,7 +246,7 @@ Partial Public Class FR_INICIO
 
         If SqlServer Then
             ' Chr(39) is the single quote that delimits the names inside the SQL text.
-            sqlin = "IF OBJECT_ID(" & Chr(39) & "FK_DES_CES" & Chr(39) & "," & Chr(39) & "C" & Chr(39) & ") IS NOT NULL ALTER TABLE DES DROP CONSTRAINT FK_DES_CES"
+            sqlin = "IF OBJECT_ID(" & Chr(39) & "FK_DES_CES" & Chr(39) & "," & Chr(39) & "F" & Chr(39) & ") IS NOT NULL ALTER TABLE DES DROP CONSTRAINT FK_DES_CES"
             Sql(sqlin)
         End If
 
