@@ -215,7 +215,7 @@ Partial Public Class FR_INICIO
         If SqlServer Then
             cmd = Arregla_Sql("ALTER TABLE TC1 ADD DCATC1 DECIMAL DEFAULT -99999999")
             Sql(cmd, "", False, True)
-            cmd = Arregla_Sql("ALTER TABLE TC1 ADD HCATC1 DECIMAL DEFAULT 9999999")
+            cmd = Arregla_Sql("ALTER TABLE TC1 ADD HCATC1 DECIMAL DEFAULT 99999999")
             Sql(cmd, "", False, True)
         Else
             ' No default is given here, so rows inserted later get no range unless a value is
@@ -391,12 +391,15 @@ Partial Public Class FR_INICIO
             dt = Sel(cmd, "", "", False, False, "", "", False)
         End If
 
-        ' Extensions are numbered 1, 2, 3 in the order the query returns them. For example,
+        ' Extensions are numbered 1, 2, 3 in the order the query returns them, passing over
+        ' any number that is itself one of the old values. For example,
         ' distinct values 'A' and 'B' become EXT rows 1 and 2, and the OPE rows are rewritten
         ' to '1' and '2'.
         Dim cnt As Integer = 0
         For Each dr In dt.Tables(0).Rows
-            cnt += 1
+            Do
+                cnt += 1
+            Loop While EsExtAntigua(dt, cnt.ToString())
             With dr
                 Dim dr1 As DataRow = New_row("EXT")
                 dr1("CODEXT") = cnt
@@ -421,6 +424,16 @@ Partial Public Class FR_INICIO
         Application.DoEvents() ' permite procesar eventos
 
     End Sub
+
+    ''' <summary>
+    ''' Tells whether a value is one of the old extension values read in Version_481_482.
+    ''' </summary>
+    Private Function EsExtAntigua(ByVal dt As DataSet, ByVal valor As String) As Boolean
+        For Each r As DataRow In dt.Tables(0).Rows
+            If r(0).ToString().TrimEnd() = valor Then Return True
+        Next
+        Return False
+    End Function
 
     ''' <summary>
     ''' Rewrites the three-digit codes in the numeric COF price settings.
