@@ -453,9 +453,9 @@ Partial Public Class FR_INICIO
         'RUTINAS PARA ACTUALIZACIÓN
         If Iniciando7 Then On Error Resume Next
         Dim SqlS As String
-        ' IMPDECLA is DECIMAL with no precision, which SQL Server reads as DECIMAL(18,0), so
-        ' amounts are stored without decimals. Running this again fails because the table already
-        ' exists.
+        ' IMPDECLA is given no precision here: Arregla_Sql makes it DECIMAL(19,6) on SQL Server,
+        ' like the other amount columns, so amounts keep their decimals. Running this again fails
+        ' because the table already exists.
         SqlS = "CREATE TABLE DECLA ( " &
                     "MODDECLA VARCHAR(5) NOT NULL , " &
                     " EJEDECLA CHAR(4) NOT NULL , " &
