@@ -111,7 +111,7 @@ AL1:
             ' matches.
             cADD = "CREATE FUNCTION " & nfn & " (@OPE INT, @CLI INT, @CLV VARCHAR(2), @TUO VARCHAR(1)) RETURNS VARCHAR(15) AS " & _
                     " BEGIN " & _
-                    " DECLARE @ART VARCHAR(15), @ART2 VARCHAR(15) " & _
+                    " DECLARE @ART VARCHAR(15), @ART2 VARCHAR(15), @ART3 VARCHAR(15) " & _
                     "SELECT @ART = ISNULL(ARTARTOPE,''), @ART2 = ISNULL(ART2ARTOPE,'') FROM ARTOPE WHERE OPEARTOPE = @OPE AND CLIARTOPE = @CLI AND CLVARTOPE = @CLV " & _
                     " IF @@ROWCOUNT > 0" & _
                     " BEGIN" & _
