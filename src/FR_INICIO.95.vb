@@ -84,6 +84,7 @@ Partial Public Class FR_INICIO
                 & "     SET @MENJALMERA = 'Jalmera: ### Aviso. No se puede borrar un cobro de una factura enlazada a contabilidad. ###'+CHAR(13)" _
                 & "     RAISERROR (@MENJALMERA, 16, 1)" _
                 & "     ROLLBACK TRANSACTION" _
+                & "     RETURN" _
                 & " END" _
                 & " IF (SELECT DBO.FN_ESADMIN()) = 0 AND (SELECT COUNT(*) FROM DELETED INNER JOIN CAC " _
                 & "     ON DELETED.DOCCOB = CAC.DOCCAC AND DELETED.TIPCOB = CAC.TIPCAC AND DELETED.CDCCOB = CAC.NUMCAC " _
@@ -92,6 +93,7 @@ Partial Public Class FR_INICIO
                 & "     SET @MENJALMERA = 'Jalmera: ### Aviso. No se puede borrar un cobro de un ticket/albarán facturado. ###'+CHAR(13)" _
                 & "     RAISERROR (@MENJALMERA, 16, 1)" _
                 & "     ROLLBACK TRANSACTION" _
+                & "     RETURN" _
                 & " END" _
                 & " /* SI NO ES ADMIN Y ES UN TICKET O ALBARÁN DE CAJA ENTONCES VEAMOS QUE LA CAJA ESTÉ ABIERTA */" _
                 & " IF (SELECT DBO.FN_ESADMIN()) = 0 AND (SELECT COUNT(*) FROM DELETED WHERE ISNULL(CAJCOB,0) > 0 AND (DBO.FN_FECHA(DELETED.FECCOB) <> DBO.FN_FECHA(GETDATE()) " _
@@ -100,6 +102,7 @@ Partial Public Class FR_INICIO
                 & "     SET @MENJALMERA = 'Jalmera: ### Aviso. Caja no abierta. Operación no permitida. ###'+CHAR(13)" _
                 & "     RAISERROR (@MENJALMERA, 16, 1)" _
                 & "     ROLLBACK TRANSACTION" _
+                & "     RETURN" _
                 & " END" _
                 & " DELETE P FROM CAR P INNER JOIN DELETED ON P.TIPCAR = DELETED.TIPCOB AND P.CDCCAR = DELETED.CDCCOB " _
                 & "     WHERE P.DOCCAR = 'COB' AND DELETED.BDECOB = 'T' AND DELETED.CAJCOB > 0 " _
@@ -308,7 +311,7 @@ Partial Public Class FR_INICIO
                 & " UPDATE CAR SET IMPCAR = IMPCAR + INSERTED.VIMPCOB, PAGCAR = PAGCAR + INSERTED.VPAGCOB, GASCAR = GASCAR + INSERTED.VGASCOB, MODCAR = 'S'" _
                 & "     FROM INSERTED INNER JOIN CAR ON INSERTED.DOCCOB = CAR.DOCCAR AND INSERTED.TIPCOB = CAR.TIPCAR" _
                 & "     AND INSERTED.CDCCOB = CAR.CDCCAR AND INSERTED.NRCCOB = CAR.NRCCAR" _
-                & "     WHERE ISNULL(INSERTED.OPECOB,'00') = '77' AND (ISNULL(INSERTED.VIMPCOB,0) <> 0 OR ISNULL(INSERTED.VPAGCOB,0) <> 0) " _
+                & "     WHERE ISNULL(INSERTED.OPECOB,'00') = '77' AND (ISNULL(INSERTED.VIMPCOB,0) <> 0 OR ISNULL(INSERTED.VPAGCOB,0) <> 0 OR ISNULL(INSERTED.VGASCOB,0) <> 0) " _
                 & " UPDATE CAR SET IMPCAR = IMPCAR - DELETED.VIMPCOB, PAGCAR = PAGCAR - DELETED.VPAGCOB, GASCAR = GASCAR - DELETED.VGASCOB, MODCAR = 'S'" _
                 & "     FROM DELETED INNER JOIN CAR ON DELETED.DOCCOB = CAR.DOCCAR AND DELETED.TIPCOB = CAR.TIPCAR" _
                 & "     AND DELETED.CDCCOB = CAR.CDCCAR AND DELETED.NRCCOB = CAR.NRCCAR" _
@@ -446,7 +449,7 @@ Partial Public Class FR_INICIO
                 & " UPDATE CPR SET IMPCPR = IMPCPR + INSERTED.VIMPPAG, PAGCPR = PAGCPR + INSERTED.VPAGPAG, GASCPR = GASCPR + INSERTED.VGASPAG, MODCPR = 'S'" _
                 & "     FROM INSERTED INNER JOIN CPR ON INSERTED.DOCPAG = CPR.DOCCPR AND INSERTED.TIPPAG = CPR.TIPCPR" _
                 & "     AND INSERTED.CDPPAG = CPR.CDPCPR AND INSERTED.NRCPAG = CPR.NRCCPR" _
-                & "     WHERE ISNULL(INSERTED.OPEPAG,'00') = '77' AND (ISNULL(INSERTED.VIMPPAG,0) <> 0 OR ISNULL(INSERTED.VPAGPAG,0) <> 0) " _
+                & "     WHERE ISNULL(INSERTED.OPEPAG,'00') = '77' AND (ISNULL(INSERTED.VIMPPAG,0) <> 0 OR ISNULL(INSERTED.VPAGPAG,0) <> 0 OR ISNULL(INSERTED.VGASPAG,0) <> 0) " _
                 & " UPDATE CPR SET IMPCPR = IMPCPR - DELETED.VIMPPAG, PAGCPR = PAGCPR - DELETED.VPAGPAG, GASCPR = GASCPR - DELETED.VGASPAG, MODCPR = 'S'" _
                 & "     FROM DELETED INNER JOIN CPR ON DELETED.DOCPAG = CPR.DOCCPR AND DELETED.TIPPAG = CPR.TIPCPR" _
                 & "     AND DELETED.CDPPAG = CPR.CDPCPR AND DELETED.NRCPAG = CPR.NRCCPR" _
