@@ -98,8 +98,8 @@ Partial Public Class FR_INICIO
 
         If Iniciando7 Then On Error Resume Next
 
-        ' Rows where BLQDORTC is NULL fail every <> test and keep NULL.
-        Call Sql("UPDATE DORTC SET BLQDORTC = 'N' WHERE BLQDORTC <> 'N' AND BLQDORTC <> 'S' AND BLQDORTC <> 'X'", "", False, True)
+        ' Rows where BLQDORTC is NULL fail every <> test, so IS NULL selects them as well.
+        Call Sql("UPDATE DORTC SET BLQDORTC = 'N' WHERE BLQDORTC IS NULL OR (BLQDORTC <> 'N' AND BLQDORTC <> 'S' AND BLQDORTC <> 'X')", "", False, True)
         Call Sql(Arregla_Sql("ALTER TABLE DHO ADD DESARTDHO VARCHAR(65)"), "", False, True)
         ' ARA rows whose ENTARA and SALARA are both zero are removed first. The next statement
         ' then decides which ALM rows to drop only from ARA rows with a nonzero ENTARA or SALARA.
