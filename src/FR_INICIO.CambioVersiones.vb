@@ -263,12 +263,12 @@ Partial Public Class FR_INICIO
         Sql("INSERT INTO PAR (CODPAR,VALPAR,NOMPAR) VALUES ('DEC','2','Número decimales en precios')", "", False, True)
         Get_Par(False)
         DT = Sel("SELECT * FROM PAR WHERE CODPAR = 'D34'", "", "", False, False, "", "", False)
-        ' Item(0) is whichever column SELECT * returns first for the D34 row.
-        If DT.Tables(0).Rows(0).Item(0) = "S" Then
+        ' VALPAR holds the flag value of the D34 row, when that row exists.
+        If DT.Tables(0).Rows.Count > 0 AndAlso Trim(DT.Tables(0).Rows(0).Item("VALPAR") & "") = "S" Then
             Sql("UPDATE PAR SET VALPAR = '4' WHERE CODPAR = 'DEC'", "", False, True)
         End If
         DT = Sel("SELECT * FROM PAR WHERE CODPAR = 'D56'", "", "", False, False, "", "", False)
-        If DT.Tables(0).Rows(0).Item(0) = "S" Then
+        If DT.Tables(0).Rows.Count > 0 AndAlso Trim(DT.Tables(0).Rows(0).Item("VALPAR") & "") = "S" Then
             Sql("UPDATE PAR SET VALPAR = '6' WHERE CODPAR = 'DEC'", "", False, True)
         End If
         ' The old flag rows are deleted only after both have been read; moving these deletes up
