@@ -55,6 +55,7 @@ Partial Public Class FR_INICIO
                         End If
                         Rep = InputBox("Repita password usuario " & Glo_Usu, "Repita password para " & Glo_Usu)
                         If Nuevo <> Rep Then MsgBox("Passwords no coinciden. Repita la operación") : Continue Do
+                        If Sel_Valores("", "SELECT CODUSU FROM USU WHERE CODUSU = @P1 AND PASUSU = @P2", Glo_Usu, Nuevo).Tables(0).Rows.Count Then MsgBox("El password nuevo debe ser diferente al actual. Repita la operación") : Continue Do
                         Exit Do
                     Loop
                     Consulta = "UPDATE USU SET PASUSU = '" & Replace(Nuevo, "'", "''") & "', FULPASUSU = '" & mk_fec(Date.Today) & "' WHERE CODUSU = '" & Replace(Glo_Usu, "'", "''") & "' AND PASUSU <> '" & Replace(Nuevo, "'", "''") & "'"
