@@ -182,7 +182,7 @@ Partial Public Class FR_MANT
         Filas = DsGRA.Tables(0).Select("FRMGRA = '" & Pantalla & "'")
         For Fia = 0 To UBound(Filas)
             PartesGra = Get_Campos_Coma(Filas(Fia).Item("GRAGRA"))
-            If UBound(PartesGra) > 2 Then
+            If UBound(PartesGra) > 5 Then
                 If PartesGra(1) = "03" Then
                     ' PartesGra(2) is the slot index; the arrays grow to fit it, and an existing
                     ' slot is replaced.
