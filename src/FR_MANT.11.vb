@@ -29,7 +29,7 @@ Partial Public Class FR_MANT
         Dim a As MiTextbox
 
         a = CType(sender, MiTextbox)
-        If a.Tip = "F" AndAlso Boton("C_" & a.Nombre) Is System.DBNull.Value Then
+        If a.Tip = "F" AndAlso Existe_Boton("C_" & a.Nombre) Then
             Boton("C_" & a.Nombre).Visible = a.Visible
         End If
     End Sub
