@@ -448,6 +448,7 @@ Partial Public Class FR_MANT
                 Enfoque_Defecto(False, "")
                 MsgBox("AVISO: Lista " & Grid(Gi(sender.LIS)).Nombre & ". Definición incorrecta de datos. No puede insertar línea", MsgBoxStyle.SystemModal)
                 Enfoque_Defecto(False, "")
+                Cogiendo_Foco_De = ""
                 Exit Sub
             End If
 
