@@ -115,7 +115,7 @@ Partial Public Class FR_MANT
         End If
         ' Tried only if Busca is still empty. A CONS name rewrites to ABRS here, e.g. CONS-CLI
         ' becomes ABRS-CLI.
-        If Busca = "" And Mid(b.Nombre, 1, 4) = "CON" Then
+        If Busca = "" And Mid(b.Nombre, 1, 3) = "CON" Then
             If Existe_Boton(Replace(b.Nombre, "CON", "ABR")) Then
                 Busca = Boton(Replace(b.Nombre, "CON", "ABR")).Cam
             End If
@@ -231,6 +231,7 @@ Partial Public Class FR_MANT
             Case "HER-ACE"
                 If Funciones <> "" Then
                     Procesa_Acciones(Funciones)
+                    Funciones = ""
                 End If
                 Aceptar("", "", "")
             Case "HER-CAN"
@@ -339,10 +340,10 @@ Partial Public Class FR_MANT
                             hab_ENV = True
                         End If
                         If Not hab_ENV Then
-                            Texto2 = "Cancelar (finalizar proceso de altas)"
+                            Texto2 = "Grabar (nuevo " & Fi1Frm & ")"
                             If Existe_Boton("HER-CAN") AndAlso Boton("HER-CAN").Enabled Then
                                 Animacion_Boton("HER-CAN")
-                                Texto2 = Texto2 & " o Grabar (nuevo " & Fi1Frm & ")"
+                                Texto2 = "Cancelar (finalizar proceso de altas) o " & Texto2
                             End If
                             Animacion_Boton("HER-GRA")
                         End If
@@ -361,6 +362,7 @@ Partial Public Class FR_MANT
                         Texto(Ultimo_Txt).Focus()
                     End If
                     Cancela_Bot = True
+                    GoTo Sigue
                 Else
                     If Funciones <> "" Then
                         Procesa_Acciones(Funciones)
