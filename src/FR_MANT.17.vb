@@ -191,7 +191,7 @@ Graba_Reintentado:
         Procesa_AtaFrm()
     End Sub
     Private Sub Registro_Msg2()
-        If Lista.CurrentRowIndex = ListaDs.Tables(0).Rows.Count - 1 Then
+        If ListaDs.Tables(0).Rows.Count > 0 AndAlso Lista.CurrentRowIndex = ListaDs.Tables(0).Rows.Count - 1 Then
             Normal_Msg2()
             Msg2.Text = Fic & " ÚLTIMO REGISTRO " & Lista.CurrentRowIndex + 1 & " DE " & ListaDs.Tables(0).Rows.Count
             Exit Sub
