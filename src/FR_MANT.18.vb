@@ -182,13 +182,13 @@ Public Partial Class FR_MANT
                                 Cond_Tambien = Replace(Cond_Tambien, ") and (", " and ")
                             End If
                             If InStr(UCase(Cond_Tambien), ") AND  AND (") > 0 Then
-                                Cond_Tambien = Replace(UCase(Cond_Tambien), ") AND  AND (", ") AND (")
+                                Cond_Tambien = Replace(Cond_Tambien, ") AND  AND (", ") AND (", 1, -1, CompareMethod.Text)
                             End If
                             If InStr(UCase(Cond_Tambien), "AND AND") > 0 Then
-                                Cond_Tambien = Replace(UCase(Cond_Tambien), "AND AND", "AND")
+                                Cond_Tambien = Replace(Cond_Tambien, "AND AND", "AND", 1, -1, CompareMethod.Text)
                             End If
                             If InStr(UCase(Cond_Tambien), "AND  AND") > 0 Then
-                                Cond_Tambien = Replace(UCase(Cond_Tambien), "AND  AND", "AND")
+                                Cond_Tambien = Replace(Cond_Tambien, "AND  AND", "AND", 1, -1, CompareMethod.Text)
                             End If
                             If Mid(Cond_Tambien, 1, 1) <> "(" And Mid(Cond_Tambien, Len(Cond_Tambien), 1) = ")" Then
                                 Cond_Tambien = Mid(Cond_Tambien, 1, Len(Cond_Tambien) - 1)
@@ -229,11 +229,12 @@ control:
             ci = Cs
             Cond_Total_Sql = Ss
             If Cond_Total_Sql = "" Then Cond_Total_Sql = Condicion_Crystal_Sql(ci)
-        ElseIf Ss = "" Then
+        ElseIf Cs = "" Then
             ci = Cond_Selec
             Cond_Total_Sql = Cond_Selec
         Else
             ci = Cs & " and (" & Cond_Selec & ")"
+            If Ss = "" Then Ss = Condicion_Crystal_Sql(Cs)
             Cond_Total_Sql = Ss & " and (" & Cond_Selec & ")"
         End If
 
@@ -412,6 +413,7 @@ control:
                 If coll.GridColumnStyles(i).MappingName <> "ESTADOLG" Then
 
                     Dim f As FormattableTextBoxColumn = CType(coll.GridColumnStyles.Item(i), FormattableTextBoxColumn)
+                    RemoveHandler f.TextBox.KeyDown, AddressOf Lista_KeyDown
                     AddHandler f.TextBox.KeyDown, AddressOf Lista_KeyDown
 
                 End If
