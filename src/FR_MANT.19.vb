@@ -60,6 +60,8 @@ Partial Public Class FR_MANT
                 ElseIf InStr(W, " IN (SELECT", CompareMethod.Binary) > 0 Then
                     If Mid(W, 1, 5) = "WHERE" Then
                         Wcondicion = Mid(W, 6, Len(W))
+                    Else
+                        Wcondicion = W
                     End If
                 Else
                     Wcondicion = Replace(W, "WHERE", "")
