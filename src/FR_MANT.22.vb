@@ -181,7 +181,7 @@ Partial Public Class FR_MANT
                                 If Act = "N" Then
                                     z.ReadOnly = True
                                 ElseIf Act = "M" Then
-                                    If Me.Grid_Insert(NumGrid) Then
+                                    If Me.Grid_Insert(x) Then
                                         z.ReadOnly = False
                                     Else
                                         z.ReadOnly = True
@@ -204,7 +204,7 @@ Partial Public Class FR_MANT
                                                 Es_Alt_Modi = True
                                             End If
                                         End If
-                                        If Me.Grid(NumGrid).Enabled And Es_Alt_Modi Then
+                                        If Me.Grid(x).Enabled And Es_Alt_Modi Then
                                             z.ReadOnly = False
                                         End If
                                     End If
@@ -468,6 +468,7 @@ Partial Public Class FR_MANT
                         Try
                             Txt = CStr(Me.Grid(Num_Grid).Item(Me.Grid(Num_Grid).CurrentCell.RowNumber, y - 1))
                         Catch ex As Exception
+                            Txt = ""
                         End Try
                         If Me.Campos_Grid(Num_Grid).Columns(M_Val(y)).DataType.ToString = "System.String" Then
                             If Comun_Publico.Nada(Txt, False) Then
