@@ -56,7 +56,11 @@ Partial Public Class FR_MANT
             ' part.
             Traduce_Enlace(Wen1, "", Wen3, "", Que_Parte, Txt)
             Wen1 = Txt.En1
-            P = Get_Campos(Get_Partes(Wen1)(Que_Parte))
+            Dim Q As String() = Get_Partes(Wen1)
+            If UBound(Q) < Que_Parte Then
+                ReDim Preserve Q(Que_Parte)
+            End If
+            P = Get_Campos(Q(Que_Parte))
         End If
 
         ' Link counts as optional when Wen3 holds NO-OBLIGA (NO-OBLIGAB also matches) or the ENL_
