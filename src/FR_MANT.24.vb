@@ -151,6 +151,7 @@ Partial Public Class FR_MANT
                     If InStr(Cal, "(REM-COND-VALOR=)") > 0 Then
                         Dim Partes = Get_Partes(Cal)
                         Dim Tira = "(FUN-ASIGNACION=" & Tx.Nombre & "|" & Partes(1) & ")"
+                        If Campos.Columns.IndexOf(Cod) <> -1 Then
                         ' The InStr check keeps a formula that references a column twice from
                         ' being added twice.
                         If InStr(Acciones_Cambio(Campos.Columns.IndexOf(Cod)), Tira) = 0 Then
@@ -163,6 +164,7 @@ Partial Public Class FR_MANT
                                     Acciones_Cambio(Campos.Columns.IndexOf(Cod)) = Acciones_Cambio(Campos.Columns.IndexOf(Cod)) & Tira
                                 End If
                             Next
+                        End If
                         End If
                     Else
                         If (Glo_Desarrollo Or Glo_DesarrolloBraletro) And Depura_Fic Then
@@ -236,6 +238,7 @@ Partial Public Class FR_MANT
                     Ultimo_Txt_Clickeado = Tx.Nombre
                     Exit For
                 End If
+                Tx = Nothing
             Next
             If Tabs = 0 And Hay_Lista AndAlso Not Buscando AndAlso Not Es_Modi AndAlso Not Es_Alta Then
                 Texto("LISCTR").Focus()
@@ -243,7 +246,7 @@ Partial Public Class FR_MANT
         Else
             Tx = Texto(NomTab)
             If Not No_CambiaTab Then
-                If Tab_Lista <> 0 Then
+                If Tab_Lista <> 0 AndAlso Campos.Columns.IndexOf(Tx.Nombre) <> -1 Then
                     Num_Tab = CShort(Campos_Tab(Campos.Columns(Tx.Nombre).Caption) - 1)
                     If Num_Tab <= 0 Then Num_Tab = 1
                     ' Saving keeps the current tab.
