@@ -106,7 +106,7 @@ Partial Public Class FR_MANT
         End If
 
         If (Glo_Desarrollo Or Glo_DesarrolloBraletro) And Depura_Fic Then
-            If Not (SqlServer And (InStr(LParametros_LLamada, "FUN-ACTLIN-DDP") = 0 Or InStr(LParametros_LLamada, "FUN-ACTLIN-DDC") = 0)) Then
+            If Not (SqlServer And (InStr(LParametros_LLamada, "FUN-ACTLIN-DDP") > 0 Or InStr(LParametros_LLamada, "FUN-ACTLIN-DDC") > 0)) Then
                 Depura("          Función: " & LParametros_LLamada, False)
             End If
         End If
