@@ -125,7 +125,7 @@ Partial Public Class FR_MANT
 
                     ' Overflow handling: non-numeric texts are cut to MaxLength with a warning.
                     ' Numeric texts are cut unless in exponent form, and the warning is dropped
-                    ' when the two parsers agree within 1.
+                    ' when the cut value stays within 1 of the original.
                     If LTexto1.MaxLength > 0 And Len(LCadena) > LTexto1.MaxLength Then
                         Dim LNO_Truncar As Boolean
                         Dim LCadena_Aux As String
@@ -140,7 +140,7 @@ Partial Public Class FR_MANT
                                 Else
                                     LCadena = Mid(LCadena, 1, LTexto1.MaxLength)
                                 End If
-                                If Math.Abs(Valor_00(LCadena) - Valor(LCadena)) < 1 Then
+                                If Math.Abs(Valor(LCadena_Aux) - Valor(LCadena)) < 1 Then
                                     LNO_Truncar = False
                                 End If
                             End If
