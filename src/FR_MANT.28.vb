@@ -48,7 +48,7 @@ Partial Public Class FR_MANT
         End Try
 
         ' Refreshes this screen instead when only it has the ACTUASEM button.
-        If Not Forms(IdForm).Panta.Existe_Boton("ACTUASEM") And Existe_Boton("ACTUASEM") Then
+        If (IdForm = -1 OrElse Not Forms(IdForm).Panta.Existe_Boton("ACTUASEM")) And Existe_Boton("ACTUASEM") Then
             IdForm = IdPantalla
         End If
 
