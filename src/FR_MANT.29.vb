@@ -25,6 +25,7 @@ Partial Public Class FR_MANT
         ' Drawing one pixel beyond the target size makes sure the right and bottom edges are
         ' filled.
         gr_dest.DrawImage(bm_source, 0, 0, bm_dest.Width + 1, bm_dest.Height + 1)
+        gr_dest.Dispose()
         Return bm_dest
     End Function
 End Class
