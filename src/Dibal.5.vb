@@ -35,7 +35,7 @@ Partial Module Dibal
         End If
         Bal = DatosBal.Tables(0).Rows(0)
 
-        If Empresa("FENBERA") Then Sql("UPDATE ART SET CO1ART = CAST(CODART AS INT) FROM ART WHERE ISNUMERIC(CODART) = 1 AND CODART <> '-'")
+        If Empresa("FENBERA") Then Sql("UPDATE ART SET CO1ART = CAST(CODART AS INT) FROM ART WHERE ISNUMERIC(CODART) = 1 AND CODART <> '-' AND CODART NOT LIKE '%[^0-9]%' AND LEN(CODART) <= 9")
         If Empresa("FENBERA") Then
             Sql("ALTER TABLE CAC DISABLE TRIGGER TR_CAC_INS", , False, True)
             Sql("ALTER TABLE DAC DISABLE TRIGGER TR_DAC_INS", , False, True)
