@@ -22,6 +22,7 @@ Partial Module Dibal
         Dim prv_Igual As Boolean
         Dim prv_Coste_Venta As Double
         Dim hay_cli As Boolean
+        Dim EnvioOk As Boolean = True
 
         Dim msgRes As String = ""
 
@@ -140,6 +141,7 @@ Partial Module Dibal
             If Existe_fic(glo_Path_Balanza & "\Articulos.txt") Then
                 Depura("No pudo enviar el fichero de Productos. " & glo_Path_Balanza & "\Articulos.txt   IP:" & MiRow("DNSBAL"))
                 msgRes = msgRes & "No pudo enviar el fichero de Productos."
+                EnvioOk = False
             Else
                 msgRes = msgRes & "Enviados " & _Mis_Arts.Tables(0).Rows.Count & " artículos" & vbCrLf
             End If
@@ -155,11 +157,11 @@ Partial Module Dibal
         Next MiRow
 
 
-        If BorraEstados = "S" Then
+        If BorraEstados = "S" And EnvioOk Then
 
-            ' Uses the article list from the last scale processed, and runs whether or not that
-            ' scale picked the file up. With no matching scales this is still the empty result
-            ' from the initial query, so nothing is cleared.
+            ' Uses the article list from the last scale processed, and runs only when every scale
+            ' picked the file up. With no matching scales this is still the empty result from the
+            ' initial query, so nothing is cleared.
             For Each _MiFila As Object In _Mis_Arts.Tables(0).Rows
                 SQL = "UPDATE ART SET ESTART = '' WHERE CODART = '" & Replace(_MiFila("CODART") & "", "'", "''") & "'"
                 Datos.Sql(SQL)
