@@ -79,6 +79,21 @@ Public Class ImpresionTests
         Assert.Equal("N", Impreso())
     End Sub
 
+    ' An invoice that someone is editing (BLQ) is not printed (Previa_Documentos_Impresion says so),
+    ' and so it is not marked printed either.
+    <Fact>
+    Public Sub Factura_En_Edicion_No_Se_Marca_Impresa()
+        Dim Tablas As String = ""
+        Using Deshacer As New Deshacer
+            Deshacer.Filas("DELETE FROM CFC WHERE DOCCFC = 'FAC' AND TIPCFC = '0' AND NUMCFC = 9901",
+                           "INSERT INTO CFC (DOCCFC, TIPCFC, NUMCFC, IMSONCFC) VALUES ('FAC', '0', 9901, 'N')")
+            Deshacer.Filas("DELETE FROM BLQ WHERE DOCBLQ = 'FAC' AND TIPBLQ = '0' AND NUMBLQ = 9901",
+                           "INSERT INTO BLQ (FICBLQ, DOCBLQ, TIPBLQ, NUMBLQ, USUBLQ) VALUES ('CFC', 'FAC', '0', 9901, 'OTRO')")
+            Assert.False(Comun_Publico.Previa_Documentos_Impresion(Tablas, "{CFC.DOCCFC} = ""FAC"" AND {CFC.TIPCFC} = ""0"" AND {CFC.NUMCFC} = 9901", "CFC_010.RPT"))
+            Assert.Equal(DBNull.Value, Comun_Publico.Sel_Valores("", "SELECT IMFECCFC FROM CFC WHERE DOCCFC = 'FAC' AND TIPCFC = '0' AND NUMCFC = 9901").Tables(0).Rows(0)(0))
+        End Using
+    End Sub
+
     ' HER-IM2: the print screen lists the delivery note's listings, previews the chosen one and
     ' prints the note on its own (ENLIMPRIND).
     <Fact>
@@ -168,6 +183,15 @@ Public Class ImpresionTests
         Comun_Publico.Exportar_Listado("PDF", "VENTAS.RDL", Fichero, "N", "", "", "", "", "", Hay_Error)
         Assert.True(Hay_Error)
         Assert.False(File.Exists(Path.Combine(Carpeta, "VIEJO.PDF")))
+    End Sub
+
+    ' A listing found in none of the folders tells its caller so (Hay_Error), as the e-mail of the
+    ' export (FR_IMPRIMIR.7) sends nothing then.
+    <Fact>
+    Public Sub Exportar_Listado_No_Encontrado_Da_Error()
+        Dim Hay_Error As Boolean
+        Comun_Publico.Exportar_Listado("PDF", "L99.RPT", Carpeta & "\NUEVO.PDF", "N", "", "", "", "", "", Hay_Error)
+        Assert.True(Hay_Error)
     End Sub
 
     ' An export with no definition of its file's fields: answered Yes to "¿Desea crearla ahora?", M-CFGEXP
