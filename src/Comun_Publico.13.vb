@@ -211,7 +211,7 @@ Partial Module Comun_Publico
     End Sub
 
     Public Sub Sql_Imprime_RPT(ByVal Listado As String, ByVal Condiciones_Crystal As String, ByVal Condiciones_Sql As String, ByVal Impresora As String, ByVal Formulas As String, ByVal Condicion_Fija As String, ByVal Ordenacion As String, ByVal Pap As Short, ByVal Ori As Double, ByVal Miz As Double, ByVal Mde As Double, ByVal Msu As Double, ByVal Min As Double, ByVal CopiasManual As String, Optional PagIni As String = "", Optional PagFin As String = "", Optional ByVal View_Change As String = "")
-        Dim T1 As Integer
+        Dim T1 As Integer, Reloj As New Stopwatch
         Dim MyReport As CrystalDecisions.CrystalReports.Engine.ReportDocument
         MyReport = New CrystalDecisions.CrystalReports.Engine.ReportDocument
 
@@ -339,11 +339,11 @@ InicioListado: Previa = "" : Actuales_Copias = CopiasManual : Formula_Sel = ""
 
         For J = 1 To R
             If CTSTiempos Then
-                T1 = 1000 * Now.Second + Now.Millisecond
+                Reloj.Restart()
             End If
             MyReport.PrintToPrinter(Actuales_Copias, False, PagIni_Int, PagFin_int)
             If CTSTiempos Then
-                T2 = 1000 * Now.Second + Now.Millisecond
+                T2 = CInt(Reloj.ElapsedMilliseconds)
                 If (T2 - T1) > CTSTiempos Then
                     Controla_Braletro("LISTADO:" & MyReport.FilePath & " Impresora :" & MyReport.PrintOptions.PrinterName & ": Papel:" & MyReport.PrintOptions.PaperSize.ToString, "TIEMPOS")
                 End If
