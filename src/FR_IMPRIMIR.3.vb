@@ -230,7 +230,7 @@ Partial Public Class FR_IMPRIMIR
 
                         ' Expects a row for this file name, without its path, in Ds_Lis after
                         ' Añade_Cfglis. With no row, Fila(0) throws.
-                        Fila = Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Nombre_Fichero(NFichero) & "'")
+                        Fila = Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Replace(Nombre_Fichero(NFichero), "'", "''") & "'")
 
                         ' A visibility flag of "N" keeps the report out of the list.
                         If Cadena(Fila(0).Item("VISCFGLIS")) <> "N" Then
@@ -539,7 +539,7 @@ Partial Public Class FR_IMPRIMIR
 
             Añade_Cfglis(Listado.Text)
 
-            Fila = Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Nombre_Fichero(Listado.Text) & "'")
+            Fila = Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Replace(Nombre_Fichero(Listado.Text), "'", "''") & "'")
 
             Vista_Condiciones = ""
 
