@@ -138,7 +138,7 @@ Partial Module Comun_Publico
         Dim DrTmp() As DataRow
         Dim Fsuperado As Boolean
 
-        DrTmp = Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Nombre_Listado & "'")
+        DrTmp = Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Replace(Nombre_Listado, "'", "''") & "'")
 
         If Nada(Impresora, False) Then If Not UBound(DrTmp) = -1 Then Impresora = Cadena(DrTmp(0)("IMPCFGLIS"))
         If Condiciones_Sql = "" Then Condiciones_Sql = "1>0"
