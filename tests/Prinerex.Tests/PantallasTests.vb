@@ -254,6 +254,25 @@ Public Class PantallasTests
         End Try
     End Sub
 
+    ' A name with an apostrophe that fills its field (NOMCLI, 50 on M-CLI) is written whole, with no
+    ' warning that it was cut. The customer and its address go at the end.
+    <Fact>
+    Public Sub Nombre_Con_Apostrofo_Que_Llena_El_Campo_Se_Graba_Entero()
+        Dim Nombre As String = "CAFE BAR L'ESCALA DE LA COSTA BRAVA, PASEO DEL MAR"
+        Try
+            Using F As FR_MANT = ScreensTests.Abre("M-CLI")
+                Paso(F, "Selecciona", False, "", "", "", "")
+                Paso(F, "Altas")
+                F.Texto("CODCLI").Text = "9702" : F.Texto("NOMCLI").Text = Nombre
+                Assert.True(Paso(F, "Graba_Datos", ""))
+            End Using
+            Assert.Equal(Nombre, Trim(Dato("SELECT NOMCLI FROM CLI WHERE CODCLI = 9702")))
+        Finally
+            Datos.Sql("DELETE FROM CLI WHERE CODCLI = 9702", "", False, True)
+            Datos.Sql("DELETE FROM DIE WHERE CLIDIE = 9702", "", False, True)
+        End Try
+    End Sub
+
     ' A line written with no units and no warehouse (M-CAC has no field for them) takes the database's
     ' (Graba, from Ds_Fic): 1 unit and warehouse 1 (WAL), which the program's constraints ask for
     ' (DAC_RESTRICCIONES, FK_DAC_ARA). The line goes at the end.
