@@ -137,6 +137,19 @@ Public Class ImpresionTests
         Assert.Contains("'MANZANA GOLDEN KG'", Lineas(1))
     End Sub
 
+    ' Exportar Excel with the file named with its extension in lower case (".xls") writes CAC_010.XLS,
+    ' with no second extension.
+    <Fact>
+    Public Sub Exporta_Excel_Con_La_Extension_En_Minusculas()
+        Using Pantalla As FR_IMPRIMIR = Abre_En_Exportar()
+            Pantalla.Fic_Exportar.Text = Pantalla.Fic_Exportar.Text & ".xls"
+            Pantalla.Exporta_Xls.PerformClick()
+        End Using
+        Dim Nombres() As String = Directory.GetFiles(Path.Combine(Carpeta, "EXPORT")).Select(Function(F) Path.GetFileName(F)).ToArray()
+        Assert.Contains("CAC_010.XLS", Nombres)
+        Assert.DoesNotContain(Nombres, Function(N) N.ToUpper().EndsWith(".XLS.XLS"))
+    End Sub
+
     ' Enviar email exports the PDF and mails it, attached, through the company's SMTP server (a
     ' receiver in the test on 127.0.0.1); with no address nothing is sent and the program says so.
     <Fact>
