@@ -50,6 +50,10 @@ Partial Public Class FR_INICIO
 
         If SqlServer Then
             Dim mNom As String
+            ' Before SQL Server 2005 a function may not call GETDATE(), so only there the date is read
+            ' through OPENROWSET, which writes the login into the function.
+            Dim Hoy As String = "(SELECT GETDATE() AS FECHA) AS A "
+            If Not Sql2005("") Then Hoy = "OPENROWSET('SQLOLEDB','" & Glo_Dns & "';'" & Glo_SqlUser & "';'" & Glo_SqlPass & "', 'SELECT GETDATE() FECHA') AS A "
             mNom = "FN_RIESGO_DEV"
             ' Each function is dropped if it exists and then recreated, so the step can run more
             ' than once.
@@ -61,7 +65,7 @@ Partial Public Class FR_INICIO
                     "DECLARE @TOT DECIMAL(16,9) " & _
                     "DECLARE @FECHA DATETIME " & _
                     "SELECT @FECHA = A.FECHA " & _
-                    "FROM OPENROWSET('SQLOLEDB','" & Glo_Dns & "';'" & Glo_SqlUser & "';'" & Glo_SqlPass & "', 'SELECT GETDATE() FECHA') AS A " & _
+                    "FROM " & Hoy & _
                     "SELECT @TOT = ISNULL(SUM(PAGCAR),0) " & _
                     "FROM CAR INNER JOIN BCO ON CAR.BDECAR = BCO.CODBCO " & _
                     "   WHERE CLICAR = @CLI " & _
@@ -140,7 +144,7 @@ Partial Public Class FR_INICIO
                     "DECLARE @TOT DECIMAL(16,9) " & _
                     "DECLARE @FECHA DATETIME " & _
                     "SELECT @FECHA = A.FECHA " & _
-                    "FROM OPENROWSET('SQLOLEDB','" & Glo_Dns & "';'" & Glo_SqlUser & "';'" & Glo_SqlPass & "', 'SELECT GETDATE() FECHA') AS A " & _
+                    "FROM " & Hoy & _
                     "SELECT @TOT = ISNULL(SUM(DBO.FN_FAL(CAR.IMPCAR,CAR.PAGCAR,CAR.SGACAR,CAR.GASCAR)),0) " & _
                     "FROM CAR " & _
                     "    WHERE CLICAR = @CLI AND DATEDIFF(DAY,FEVCAR,@FECHA) >= @PER1 AND DATEDIFF(DAY,FEVCAR,@FECHA) < @PER2 AND ESTCAR < 'X' " & _
@@ -158,7 +162,7 @@ Partial Public Class FR_INICIO
                     "DECLARE @TOT DECIMAL(16,9) " & _
                     "DECLARE @FECHA DATETIME " & _
                     "SELECT @FECHA = A.FECHA " & _
-                    "FROM OPENROWSET('SQLOLEDB','" & Glo_Dns & "';'" & Glo_SqlUser & "';'" & Glo_SqlPass & "', 'SELECT GETDATE() FECHA') AS A " & _
+                    "FROM " & Hoy & _
                     "SELECT @TOT = ISNULL(SUM(DBO.FN_FAL(CAR.IMPCAR,CAR.PAGCAR,CAR.SGACAR,CAR.GASCAR)),0) " & _
                     "FROM CAR " & _
                     "    WHERE TIPCAR = '1' AND CLICAR = @CLI AND DATEDIFF(DAY,FEVCAR,@FECHA) >= @PER1 AND DATEDIFF(DAY,FEVCAR,@FECHA) < @PER2 AND ESTCAR < 'X' " & _
@@ -176,7 +180,7 @@ Partial Public Class FR_INICIO
                     "DECLARE @TOT DECIMAL(16,9), @ANO INT, @MES INT " & _
                     "DECLARE @FECHA DATETIME " & _
                     "SELECT @ANO = YEAR(A.FECHA), @MES = MONTH(A.FECHA), @FECHA = A.FECHA " & _
-                    "FROM OPENROWSET('SQLOLEDB','" & Glo_Dns & "';'" & Glo_SqlUser & "';'" & Glo_SqlPass & "', 'SELECT GETDATE() FECHA') AS A " & _
+                    "FROM " & Hoy & _
                     "SET @TOT = 0 " & _
                     "SELECT @TOT = @TOT + ISNULL(SUM(IMPCAR),0) FROM CAR WHERE DOCCAR = 'FAC' AND CLICAR = @CLI AND YEAR(FECCAR) = @ANO AND MONTH(FECCAR) < @MES  " & _
                     "SELECT @TOT = @TOT + ISNULL(SUM(IMPCAR),0) FROM CAR WHERE DOCCAR = 'FAC' AND CLICAR = @CLI AND YEAR(FECCAR) = @ANO-1 AND MONTH(FECCAR) >= @MES " & _
@@ -192,7 +196,7 @@ Partial Public Class FR_INICIO
                     "DECLARE @TOT DECIMAL(16,9), @ANO INT, @MES INT " & _
                     "DECLARE @FECHA DATETIME " & _
                     "SELECT @ANO = YEAR(A.FECHA), @MES = MONTH(A.FECHA), @FECHA = A.FECHA " & _
-                    "FROM OPENROWSET('SQLOLEDB','" & Glo_Dns & "';'" & Glo_SqlUser & "';'" & Glo_SqlPass & "', 'SELECT GETDATE() FECHA') AS A " & _
+                    "FROM " & Hoy & _
                     "SET @TOT = 0 " & _
                     "SELECT @TOT = @TOT + ISNULL(SUM(IMPCAR),0) FROM CAR WHERE TIPCAR = '1' AND DOCCAR = 'FAC' AND CLICAR = @CLI AND YEAR(FECCAR) = @ANO AND MONTH(FECCAR) < @MES  " & _
                     "SELECT @TOT = @TOT + ISNULL(SUM(IMPCAR),0) FROM CAR WHERE TIPCAR = '1' AND DOCCAR = 'FAC' AND CLICAR = @CLI AND YEAR(FECCAR) = @ANO-1 AND MONTH(FECCAR) >= @MES " & _
