@@ -240,6 +240,28 @@ Public Class AdministracionTests
         End Try
     End Sub
 
+    ' "Crear Conexión SQL" given up: the user cancels both prompts for the connection, and no folder is
+    ' made nor company listed.
+    <Fact>
+    Public Sub Crear_Conexion_Sql_Cancelada_No_Deja_Carpeta()
+        File.WriteAllLines(Carpeta & "/CONFIG.TXT", {"SIN-INTERNET"})
+        If Directory.Exists("C:/SOFYSDAT/CONVACIA") Then Directory.Delete("C:/SOFYSDAT/CONVACIA", True)
+        Respuestas.Enqueue("C:\SOFYSDAT\CONVACIA")
+        Respuestas.Enqueue("")
+        Respuestas.Enqueue("")
+        Try
+            Using Inicio As New FR_INICIO
+                GetType(FR_INICIO).GetMethod("CreaConn_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Inicio, {Nothing, EventArgs.Empty})
+            End Using
+            Assert.Empty(Respuestas)
+            Assert.False(Directory.Exists("C:/SOFYSDAT/CONVACIA"))
+            Assert.Equal({"SIN-INTERNET"}, File.ReadAllLines(Carpeta & "/CONFIG.TXT"))
+            Assert.DoesNotContain(Mensajes.Textos, Function(M) M.StartsWith("Conexión creada."))
+        Finally
+            If Directory.Exists("C:/SOFYSDAT/CONVACIA") Then Directory.Delete("C:/SOFYSDAT/CONVACIA", True)
+        End Try
+    End Sub
+
     ' The company's data to the technical service and back (Envia_Datos7, Recibe_Datos7; FUN-ENVIADATOS
     ' and FUN-RECIBDATOS on U-ACERCADE): the company's folder goes packed by ARJ to the FTP server's
     ' /datos, and comes back from there unpacked into the folder, as it was sent.
