@@ -409,6 +409,7 @@ Partial Public Class FR_MANT
             Dim aGra() As String
 
             l = New Pen(Color.Black, 1)
+            Dim Superficie As Graphics = Me.CreateGraphics
 
             'Tengo que leer los gráficos de cada pantalla
             dr = DsGRA.Tables(0).Select("FRMGRA = '" & Pantalla & "' AND TABGRA = '00'")
@@ -428,7 +429,7 @@ Partial Public Class FR_MANT
                             De = Val(aGra(3))
                             Ho = Val(aGra(4))
                             Ba = Val(aGra(5))
-                            Me.CreateGraphics.DrawLine(l, Resolu(Iz, "X", PantaOriginalX, PantaOriginalY, "LINESIZE"), Resolu(De, "Y", PantaOriginalX, PantaOriginalY, "LINESIZE"), Resolu(Ho, "X", PantaOriginalX, PantaOriginalY, "LINESIZE"), Resolu(Ba, "Y", PantaOriginalX, PantaOriginalY, "LINESIZE"))
+                            Superficie.DrawLine(l, Resolu(Iz, "X", PantaOriginalX, PantaOriginalY, "LINESIZE"), Resolu(De, "Y", PantaOriginalX, PantaOriginalY, "LINESIZE"), Resolu(Ho, "X", PantaOriginalX, PantaOriginalY, "LINESIZE"), Resolu(Ba, "Y", PantaOriginalX, PantaOriginalY, "LINESIZE"))
 
                         Case "02"       'RECTANGULO
                             l.Color = MiColor(CStr(Fila_Sel("COLGRA")), "GRAFICOS", Pantalla)
@@ -438,12 +439,12 @@ Partial Public Class FR_MANT
                             De = Val(aGra(3))
                             Ho = Val(aGra(4))
                             Ba = Val(aGra(5))
-                            Me.CreateGraphics.DrawRectangle(l, Resolu(Iz, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(De, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(Ho, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(Ba, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"))
+                            Superficie.DrawRectangle(l, Resolu(Iz, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(De, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(Ho, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(Ba, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"))
 
                             ' The fill uses the same scaled bounds and is painted over the outline
                             ' just drawn.
                             If Not Nada(Fila_Sel("CORGRA"), False) Then
-                                Me.CreateGraphics.FillRectangle(New SolidBrush(MiColor(CStr(Fila_Sel("CORGRA")), "GRAFICOS", Pantalla)), Resolu(Iz, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(De, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(Ho, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(Ba, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"))
+                                Superficie.FillRectangle(New SolidBrush(MiColor(CStr(Fila_Sel("CORGRA")), "GRAFICOS", Pantalla)), Resolu(Iz, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(De, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(Ho, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(Ba, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"))
                             End If
                     End Select
                 End If
@@ -455,13 +456,14 @@ Partial Public Class FR_MANT
                     l.Color = MiColor("803", "GRAFICOS", Pantalla)
                     l.Width = 3
 
-                    Me.CreateGraphics.DrawLine(l, 0, MiPanel.Height, 0, Me.Height)
-                    Me.CreateGraphics.DrawLine(l, Me.Width - 2, MiPanel.Height, Me.Width - 2, Me.Height)
-                    Me.CreateGraphics.DrawLine(l, 0, Me.Height - 2, Me.Width, Me.Height - 2)
+                    Superficie.DrawLine(l, 0, MiPanel.Height, 0, Me.Height)
+                    Superficie.DrawLine(l, Me.Width - 2, MiPanel.Height, Me.Width - 2, Me.Height)
+                    Superficie.DrawLine(l, 0, Me.Height - 2, Me.Width, Me.Height - 2)
 
                 End If
             End If
 
+            Superficie.Dispose()
             l.Dispose()
             l = Nothing
         End If
