@@ -220,6 +220,23 @@ Public Class AdministracionTests
         End Try
     End Sub
 
+    ' "Crear Empresa" for a company whose folder is already there (C:\SOFYSDAT\YAEXISTE): the program
+    ' stops, and the steps it gives name that folder and its _ANT copy as typed, not under SOFYSDAT again.
+    <Fact>
+    Public Sub Crear_Empresa_Ya_Existente_Da_Sus_Carpetas()
+        Directory.CreateDirectory("C:/SOFYSDAT/YAEXISTE")
+        Try
+            Respuestas.Enqueue("C:\SOFYSDAT\YAEXISTE")
+            Using Inicio As New FR_INICIO
+                Inicio.Nueva_Empresa_SqlServer("SQLSERVER|127.0.0.1,1433||sa|clave")
+            End Using
+            Assert.StartsWith("AVISO: EMPRESA YA EXISTENTE.", Mensajes.Textos.Single())
+            Assert.DoesNotContain("SOFYSDAT\C:", Mensajes.Textos.Single())
+        Finally
+            Directory.Delete("C:/SOFYSDAT/YAEXISTE", True)
+        End Try
+    End Sub
+
     ' "Crear Conexión SQL": the folder typed, C:\SOFYSDAT\CONNUEVA, is made where C: is (the current
     ' folder here), with the connection given in its SOFYSSQL.TXT, and CONFIG.TXT lists the company.
     <Fact>
