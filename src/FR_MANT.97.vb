@@ -129,14 +129,15 @@ Partial Public Class FR_MANT
                     Mensaje_Funcion("AVISO: " & LTitulo & LCadena & ":" & Cadena(LDs.Tables(0).Rows(0).Item("NOM" & LTabla)) & vbCrLf & LDs.Tables(0).Rows(0).Item("AVI" & LTabla))
                 End If
 
-            '   FUN-DEPURAMEN=       Activa o desactiva los mensajes de depuración
-            Case "DEPURAMEN="
+            '   FUN-DEPURA-MEN=      Activa o desactiva los mensajes de depuración (también
+            '   FUN-DEPURAMEN=)
+            Case "DEPURA-MEN=", "DEPURAMEN="
 
                 Depura_Men = Not Depura_Men
                 Depuracion = Depura_Men Or Depura_Fic
 
-            '   FUN-DEPURA-FIC=      Activa o desactiva la escritura en DEPURA.TXT (el catálogo
-            '   la escribe FUN-DEPURAFIC=)
+            '   FUN-DEPURA-FIC=      Activa o desactiva la escritura en DEPURA.TXT (también
+            '   FUN-DEPURAFIC=)
             Case "DEPURA-FIC=", "DEPURAFIC="
 
                 Depura_Fic = Not Depura_Fic
