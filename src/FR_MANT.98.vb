@@ -159,7 +159,7 @@ Partial Public Class FR_MANT
                 End If
 
             '   FUN-CONSTRUYE-=N|CODCLI|1:10|N|NOMCLI|A*|A|...   Construye un filtro: S o N (si es
-            '   para un listado) y luego campo|valor|tipo. El catálogo lo escribe FUN-CONSTRUYE=N|...
+            '   para un listado) y luego campo|valor|tipo. También FUN-CONSTRUYE=N|...
             Case "CONSTRUYE-=", "CONSTRUYE=N", "CONSTRUYE=S"
 
                 If Mid(Funcion, 10, 1) = "=" Then LCadena = Mid(Funcion, 11, 1) & Parametros Else LCadena = Parametros
