@@ -74,6 +74,31 @@ Public Class StartTests
         Assert.Contains("Usuario no autorizado", Mensajes)
     End Sub
 
+    ' A user whose password has expired and who types the current one again is asked for another
+    ' (Cambia_Password): the other one is saved, so the prompt does not come back at the next login.
+    <Fact>
+    Public Sub Password_Caducado_Igual_Al_Actual_Pide_Otro()
+        Prepara_Inicio()
+        Conecta_Empresa()
+        Comun_Publico.Glo_Usu = "CADUCA"
+        Using Deshacer As New Deshacer, Inicio As New FR_INICIO, Reloj As New Timer With {.Interval = 100}
+            Deshacer.Filas("DELETE FROM USU WHERE CODUSU = 'CADUCA'",
+                           "INSERT INTO USU (CODUSU, PASUSU, CAMPASUSU, FULPASUSU) VALUES ('CADUCA', 'VIEJA', 30, '2020-01-01')")
+            ' Each input box gets the current password until the program asks for a different one.
+            AddHandler Reloj.Tick, Sub()
+                                       For Each F As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                           If F.Controls.OfType(Of Label)().Any(Function(L) L.Text.Contains("password usuario CADUCA")) AndAlso F.Controls.OfType(Of TextBox)().Any() Then
+                                               F.Controls.OfType(Of TextBox)().First().Text = If(Mensajes.Any(Function(M) M.Contains("debe ser diferente")), "NUEVA", "VIEJA")
+                                               F.DialogResult = DialogResult.OK
+                                           End If
+                                       Next
+                                   End Sub
+            Reloj.Start()
+            GetType(FR_INICIO).GetMethod("Cambia_Password", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Inicio, Nothing)
+            Assert.Equal("NUEVA", Trim(Comun_Publico.Sel_Valores("", "SELECT PASUSU FROM USU WHERE CODUSU = 'CADUCA'").Tables(0).Rows(0)(0)))
+        End Using
+    End Sub
+
     ' Keys of the login form: Enter in the user goes to the password, Enter in the password logs in
     ' with the company button, Escape closes the form.
     <Fact>
