@@ -62,4 +62,23 @@ Public Class EsquemaTests
         Comun_Publico.Sql_Valores(Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433||sa|clave", ""), "DROP DATABASE ESQUEMA")
     End Sub
 
+    ' The upgrade from 7.061 to 7.062 turns the old flag D34 set to S (prices with four decimals) into
+    ' DEC = 4 before it deletes the flag. DECIMALES, a company loaded anew, goes at the end.
+    <Fact>
+    Public Sub Actualizacion_61_62_Pasa_D34_A_Decimales()
+        Carga_Base("DECIMALES")
+        Comun_Publico.SqlServer = True
+        Comun_Publico.SqlDatos = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433|DECIMALES|sa|clave", "")
+        Datos.Conecta(Comun_Publico.SqlDatos)
+        Comun_Publico.Glo_Catalogo = "DECIMALES"
+        Comun_Publico.WsofysPath = Carpeta_Nueva("decimales")
+        Datos.Sql("INSERT INTO PAR (USUPAR, CODPAR, VALPAR) VALUES ('XTODOS', 'D34', 'S')")
+        Using Mensajes As New Mensajes_Del_Programa, Inicio As New FR_INICIO
+            Comun_Publico.MiVersion = "7.061"
+            Inicio.Version_61_62()
+        End Using
+        Assert.Equal("4", Trim(Datos.Sel("SELECT VALPAR FROM PAR WHERE CODPAR = 'DEC'").Tables(0).Rows(0)(0)))
+        Comun_Publico.Sql_Valores(Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433||sa|clave", ""), "DROP DATABASE DECIMALES")
+    End Sub
+
 End Class
