@@ -81,6 +81,19 @@ Public Class ProcesaFuncionTests
         End Try
     End Sub
 
+    ' ASIGNACION of a number longer than its field (FAMART of M-ART holds 4 characters) in a new
+    ' article: the cut number is not the same number, so the user is told it was cut.
+    <Fact>
+    Public Sub Asignacion_De_Un_Numero_Que_No_Cabe_Avisa()
+        Using F As FR_MANT = ScreensTests.Abre("M-ART"), M As New Mensajes_Del_Programa
+            ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+            ScreensTests.Paso(F, "Altas")
+            F.Procesa_Funcion("(FUN-ASIGNACION=FAMART|12345678)")
+            ScreensTests.Paso(F, "Cancelar")
+            Assert.Contains(M.Textos, Function(T) T.Contains("12345678") AndAlso T.Contains("ha sido truncado"))
+        End Using
+    End Sub
+
     ' AÑADELINEA on a note with no lines, in Modifica (which opens an empty line): only the line entered
     ' is written, no blank line 0 with no article.
     <Fact>
