@@ -47,6 +47,27 @@ Public Class DocumentosTests
         End Using
     End Sub
 
+    ' HER-ACE with functions of its own (here a row written): they run once, and the search is done.
+    <Fact>
+    Public Sub Aceptar_Con_Funciones_Las_Hace_Una_Vez()
+        Dim Ok As Boolean
+        Using F As FR_MANT = ScreensTests.Abre("M-ART"), M As New Mensajes_Del_Programa
+            Datos.Sql("DROP TABLE ACETEST", "", Ok, False)
+            Datos.Sql("CREATE TABLE ACETEST (CODACE INT)", "", Ok, False)
+            Try
+                ScreensTests.Paso(F, "Selecciona", False, "", "", "", "")
+                ScreensTests.Paso(F, "Buscar")
+                F.Texto("DESART").Text = "*NARANJA*"
+                F.Boton("HER-ACE").Acc = "(FUN-INSTRUCSQL=INSERT INTO ACETEST (CODACE) VALUES (1))"
+                ScreensTests.Paso(F, "Boton_Click", F.Boton("HER-ACE"), EventArgs.Empty)
+                Assert.Equal("1", CStr(Comun_Publico.Sel_Valores("", "SELECT COUNT(*) FROM ACETEST").Tables(0).Rows(0)(0)))
+                Assert.Equal("0002,0004", Codigos(F, "CODART"))
+            Finally
+                Datos.Sql("DROP TABLE ACETEST", "", Ok, False)
+            End Try
+        End Using
+    End Sub
+
     ' A new delivery note with two lines (HER-ALT, the buttons as the load leaves them) is saved (its
     ' grid read again after each step) and found again with its lines. After the first line the grid
     ' changes row (Mono's grid stayed on row 0): line 1 picked shows line 1, and line 2 picked takes a
