@@ -159,6 +159,7 @@ Partial Public Class FR_MANT
                     coll = Grid(Num_Grid).TableStyles(0)
                     For n = 0 To GridDs(Num_Grid).Tables(0).Columns.Count - 1
                         If SqlServer And GridDs(Num_Grid).Tables(0).Columns(n).ColumnName <> "PESHCLI" Then
+                            RemoveHandler DirectCast(coll.GridColumnStyles(n), FormattableTextBoxColumn).TextBox.KeyDown, AddressOf Grid_KeyDown
                             AddHandler DirectCast(coll.GridColumnStyles(n), FormattableTextBoxColumn).TextBox.KeyDown, AddressOf Grid_KeyDown
                         End If
                     Next
@@ -204,6 +205,7 @@ Partial Public Class FR_MANT
         End If
         coll = Grid(Num_Grid).TableStyles(0)
         For n = 0 To GridDs(Num_Grid).Tables(0).Columns.Count - 1
+            RemoveHandler DirectCast(coll.GridColumnStyles(n), FormattableTextBoxColumn).TextBox.KeyDown, AddressOf Grid_KeyDown
             AddHandler DirectCast(coll.GridColumnStyles(n), FormattableTextBoxColumn).TextBox.KeyDown, AddressOf Grid_KeyDown
         Next
         If InStr(Pantalla, "WINC") > 0 Or InStr(Pantalla, "PDAT") > 0 Then
