@@ -87,6 +87,22 @@ Public Class PantallasTests
         End Using
     End Sub
 
+    ' ACTUASEM pressed while the start screen is not open (started from another screen, since closed):
+    ' the lights of the screen whose button it is are read again.
+    <Fact>
+    Public Sub Actuasem_Sin_La_Pantalla_Inicial_Abierta()
+        Using F As FR_MANT = ScreensTests.Abre("PRINCIPAL")
+            Comun_Publico.Pantalla_Inicial = "U-ACERCADE"
+            Try
+                Paso(F, "Actua_Sema")
+                Assert.Equal("verde", Color_Luz(F.Boton("SEM01").Image))
+                Assert.False(F.Boton("SEM03").Visible)
+            Finally
+                Comun_Publico.Pantalla_Inicial = "PRINCIPAL"
+            End Try
+        End Using
+    End Sub
+
     ' F1 opens the help of the screen (FR_AYUDA): the RTF of install/AYUDA-7 on the program's drive C:
     ' (the folder C: of the working folder, as scripts/start.sh runs the program).
     <Fact>
