@@ -197,6 +197,23 @@ Public Class PantallasTests
         End Try
     End Sub
 
+    ' A field's preference whose value holds XSUSTITUYE=old|new (Carga_Cfg_Fila, as at the start)
+    ' replaces that part of the field's own column, here the text (TXTTXT) of M-ART's CODART.
+    <Fact>
+    Public Sub Preferencia_Sustituye_Parte_Del_Texto_De_Un_Campo()
+        ScreensTests.Inicia()
+        Dim Fila As DataRow = Comun_Publico.DsCFGPRE.Tables(0).NewRow
+        Fila("USUCFGPRE") = "ADMIN" : Fila("CLACFGPRE") = "TXT.M-ART.CODART.TXTTXT" : Fila("VALCFGPRE") = "(XSUSTITUYE=del artículo|de la referencia)"
+        Try
+            Comun_Publico.Carga_Cfg_Fila(Fila, True)
+            Assert.Equal("Código de la referencia", Trim(Comun_Publico.DsTXT.Tables(0).Select("FRMTXT = 'M-ART' AND NOMTXT = 'CODART'")(0)("TXTTXT")))
+        Finally
+            For Each Campo As DataRow In Comun_Publico.DsTXT.Tables(0).Select("FRMTXT = 'M-ART' AND NOMTXT = 'CODART'")
+                Campo("TXTTXT") = "Código del artículo" : Campo("AMED") = False
+            Next
+        End Try
+    End Sub
+
     ' U-CONFIG's COPIARPANT (FUN-COPIARPANT) copies a shipped screen under a new name, its rows in every
     ' table of the screens (Graba by the keys of CONFIG's FIC): the copy opens with the same fields. The
     ' message boxes are only closed (Mensajes_Del_Programa), as a Yes to "¿Desea reintentar?" would repeat
