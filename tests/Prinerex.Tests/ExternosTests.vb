@@ -76,7 +76,7 @@ Public Class ExternosTests
 
     ' Main, on a start with no shortcut on the desktop (Comun_Publico.2.vb), calls Crea_Acceso_Directo,
     ' which makes it through CreateObject("WScript.Shell"): a shortcut on the user's desktop to the
-    ' program in <drive>\WSOFYS-7, started in C:\WSOFYS-7.
+    ' program in <drive>\WSOFYS-7, started in that same folder.
     <Fact>
     Public Sub Primer_Arranque_Crea_El_Acceso_Directo()
         ' The user's desktop folder, as a Linux desktop names it (Mono reads it at each call).
@@ -94,7 +94,7 @@ Public Class ExternosTests
         Assert.Equal({Path.Combine(Escritorio, "Prinerex.lnk")}, Directory.GetFiles(Escritorio, "*.lnk"))
         Dim Texto() As String = File.ReadAllLines(Path.Combine(Escritorio, "Prinerex.lnk"))
         Assert.Contains("Exec=D:\WSOFYS-7\ZENVAVIK.EXE", Texto)
-        Assert.Contains("Path=C:\WSOFYS-7", Texto)
+        Assert.Contains("Path=D:\WSOFYS-7", Texto)
         Assert.Contains("Comment=Acceso directo a Prinerex", Texto)
     End Sub
 
