@@ -1,8 +1,8 @@
 Partial Module Comun_Publico
 
   ''' <summary>
-  ''' Applies filter, formulas, sort and copies to the first loaded report whose path contains
-  ''' Listado, then prints it. Returns False only when no loaded report matches, the XML data is
+  ''' Applies filter, formulas, sort and copies to the loaded report whose path is Listado, then
+  ''' prints it. Returns False only when no loaded report matches, the XML data is
   ''' missing or the pre-print check fails.
   ''' </summary>
   Public Function Rpts_Ram_Imprime(ByVal Listado As String, ByVal Condiciones As String, ByVal Formulas As String,
@@ -22,7 +22,7 @@ Partial Module Comun_Publico
     ' Starts at 1, so slot 0 of Rpts is never used. Rpts, RptsCondicionFija and RptsCopias share
     ' the same index for each listing.
     For i = 1 To UBound(Rpts)
-      If InStr(Rpts(i).FilePath, Listado) > 0 Then
+      If Rpts(i).FilePath = Listado Then
         If (Not Nada(Impresora, False)) And InStr(Rpts(i).PrintOptions.PrinterName, Impresora) = 0 Then
           ImpresoraActual = Busca_Impresora(Impresora)
           Rpts(i).PrintOptions.PrinterName = ImpresoraActual
