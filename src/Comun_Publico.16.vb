@@ -84,7 +84,7 @@ Partial Module Comun_Publico
     Public Function Rpts_Ram_Cargado(ByVal Listado As String) As Short
 
         For W_Cont As Int16 = 1 To UBound(Rpts)
-            If InStr(Rpts(W_Cont).FilePath, Listado) > 0 Then
+            If Rpts(W_Cont).FilePath = Listado Then
                 Depura("VISTA PREVIA RAM:" & Rpts(W_Cont).FilePath & " Impresora :" & Rpts(W_Cont).PrintOptions.PrinterName & ": Papel:" & Rpts(W_Cont).PrintOptions.PaperSize.ToString, False)
                 Return (W_Cont)
             End If
