@@ -29,7 +29,7 @@ Partial Module Comun_Publico
         For i As Short = 0 To UBound(D_Im)
             ' Only an XTODOS row for the same report with a non-blank printer is used, and only
             ' the first such row. Rows with no match keep their blank printer.
-            Dim D_Tod() As DataRow = Ds_Lis.Tables(0).Select("USUCFGLIS = 'XTODOS' AND IMPCFGLIS <> '' AND NOMCFGLIS = '" & D_Im(i)("NOMCFGLIS") & "'")
+            Dim D_Tod() As DataRow = Ds_Lis.Tables(0).Select("USUCFGLIS = 'XTODOS' AND IMPCFGLIS <> '' AND NOMCFGLIS = '" & Replace(D_Im(i)("NOMCFGLIS"), "'", "''") & "'")
             If UBound(D_Tod) <> -1 Then
                 D_Im(i)("IMPCFGLIS") = D_Tod(0)("IMPCFGLIS")
             End If
@@ -44,7 +44,7 @@ Partial Module Comun_Publico
     Public Sub Añade_Cfglis(Listado As String)
         Dim Nombre_Listado As String = Nombre_Fichero(Listado)
         'Aquí hay que buscar todos los CFGLIS con extensiones
-        If UBound(Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Nombre_Listado & "'")) = -1 Then
+        If UBound(Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Replace(Nombre_Listado, "'", "''") & "'")) = -1 Then
             'Puede ser que sea un listado con , y al principio
             Dim Donde As String
             ' Underscores become "*", and Mid keeps the "*" itself. So "VENTAS_2" gives Pos 7 and
@@ -54,10 +54,10 @@ Partial Module Comun_Publico
             Dim ListadoSinExt As String
             If Pos > 0 Then
                 ListadoSinExt = Mid(Listado1, 1, Pos)
-                Donde = "NOMCFGLIS LIKE '" & ListadoSinExt & "'"
+                Donde = "NOMCFGLIS LIKE '" & Replace(ListadoSinExt, "'", "''") & "'"
             Else
                 ListadoSinExt = Listado1
-                Donde = "NOMCFGLIS = '" & ListadoSinExt & "'"
+                Donde = "NOMCFGLIS = '" & Replace(ListadoSinExt, "'", "''") & "'"
             End If
             ' The database is only queried when no cached row matches the exact name or the
             ' wildcard prefix.
@@ -96,7 +96,7 @@ Partial Module Comun_Publico
             End If
             ' Names still containing "*" never get a single exact-name entry added.
             If InStr(Nombre_Listado, "*") = 0 Then 'El sin extensiones
-                If UBound(Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Nombre_Listado & "'")) = -1 Then
+                If UBound(Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Replace(Nombre_Listado, "'", "''") & "'")) = -1 Then
                     Dim NewFila As DataRow = Ds_Lis.Tables(0).NewRow
                     Dim Sql_Lis As String = "SELECT " +
                     "CONCFGLIS," +
