@@ -13,7 +13,7 @@ Partial Public Class FR_IMPRIMIR
         Añade_Cfglis(Listado.Text)
         ' Select(...)(0) relies on Añade_Cfglis having added a row for this file name; an empty
         ' match would throw instead of returning.
-        If Cadena(Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Nombre_Fichero(Listado.Text) & "'")(0)("VISCFGLIS")) = "N" Then
+        If Cadena(Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Replace(Nombre_Fichero(Listado.Text), "'", "''") & "'")(0)("VISCFGLIS")) = "N" Then
             MsgBox("Tiene desactivada la visualización de este listado.")
             GoTo Salir
         End If
