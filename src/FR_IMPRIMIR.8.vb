@@ -70,7 +70,7 @@ Partial Public Class FR_IMPRIMIR
 			MsgBox(ex.ToString)
 		End Try
 
-		Rows = Comun_Publico.Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Nombre_Fichero(Archivo) & "'")
+		Rows = Comun_Publico.Ds_Lis.Tables(0).Select("NOMCFGLIS = '" & Replace(Nombre_Fichero(Archivo), "'", "''") & "'")
 		If Impresora_Loc <> "" Then
 			Impresora_Loc = Cadena(Rows(0)("IMPCFGLIS"))
 		End If
