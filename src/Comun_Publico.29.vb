@@ -39,17 +39,7 @@ Partial Module Comun_Publico
         End If
         If Empresa("SOFYSQL") Or Empresa("ALROTEC") Then
             Dt = Datos.Sel("SELECT * FROM USU WHERE 1=0")
-            If Glo_Usu = "USUARIO_A" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
-            If Glo_Usu = "ADMIN" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
-            If Glo_Usu = "USUARIO_B" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
-            If Glo_Usu = "2" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
-            If Glo_Usu = "3" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
-            If Glo_Usu = "4" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
-            If Glo_Usu = "6" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
-            If Glo_Usu = "7" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
-            If Glo_Usu = "TAREAS" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
-            If Glo_Usu = "TAREASS" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
-            If Glo_Usu = "USUARIO_C" Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
+            If Array.IndexOf({"USUARIO_A", "ADMIN", "USUARIO_B", "2", "3", "4", "6", "7", "TAREAS", "TAREASS", "USUARIO_C"}, Glo_Usu) <> -1 Then Dt = Datos.Sel("SELECT * FROM USU WHERE " & Mi_Usu)
         End If
 
         Avisa_Error = True
