@@ -239,7 +239,7 @@ Partial Public Class FR_MANT
                     Texto = MTxt(ITxt(Last_Texto_Tecleado))
                 End If
             Else
-                Texto.Text = Texto_Grd(Gi(Mid(Nombre, 1, Ptoexc - 1)), Mid(Nombre, Ptoexc + 1, 20))
+                Texto.Text = Texto_Grd(Gi(Mid(R, 1, Ptoexc - 1)), Mid(R, Ptoexc + 1, 20))
             End If
 
 
