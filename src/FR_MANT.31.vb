@@ -190,7 +190,7 @@ Sigue_Ean:
                     End If
                 End If
             End If
-            If Existe_Art(CodArt) = True Then : GoTo Sigue : End If
+            If Existe_Art(CodArt) = True Then : Return CodArt : End If
             Ds_Art = Sel("SELECT CODART FROM ART WHERE EANART = '" & Replace(CodArt, "'", "''") & "'", "", "", True, False, "", "", False)
             If Ds_Art.Tables(0).Rows.Count > 0 Then
                 CodArt = Ds_Art.Tables(0).Rows(0).Item("CODART")
