@@ -40,6 +40,7 @@ Partial Public Class FR_MANT
                         Comm_Envio = ""
                         If Not Impar(UBound(Aux)) Then
                             MsgBox("AVISO: Incorrecto número de campos")
+                            Procesando_Envio = False
                             GoTo Fin_Envio
                         Else
                             For I = 4 To UBound(Aux) Step 2
