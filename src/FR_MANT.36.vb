@@ -18,7 +18,7 @@ Partial Public Class FR_MANT
 #Region "WAPPS - Mantenimiento de pantallas"
 
     Private Sub Copiar_Pantalla(Pi As String, Fi As String, Pf As String, Ff As String, Cli_Pro As Boolean, Gen_Cli As Boolean, Automatic As Boolean, Ci1 As String, Cf1 As String, Ci2 As String, Cf2 As String, Ci3 As String, Cf3 As String)
-        If Pi = "M-XXX" Then
+        If Pf = "M-XXX" Then
             MsgBox("Debe especificar la pantalla final")
             Exit Sub
         End If
@@ -319,6 +319,7 @@ Partial Public Class FR_MANT
                 ' is suppressed while a task is executing.
                 If Ds.Tables.Count = 0 Then
                     If Not Ejecutando_Tarea Then MsgBox("ERROR EN DATOS BUCLE")
+                    Rnormal()
                     Exit Sub
                 End If
                 ' The table is renamed from the query so later lookups refer to it by that name.
