@@ -30,11 +30,11 @@ Partial Public Class FR_MANT
                 Ds = Es_Comun
             End If
         End If
-        If Not Ejecutando_Tarea And Not Glo_Automatico Then
-            If Ds.Tables.Count = 0 Then
+        If Ds.Tables.Count = 0 Then
+            If Not Ejecutando_Tarea And Not Glo_Automatico Then
                 MsgBox("Selección de datos incorrecta para bucle")
-                Exit Sub
             End If
+            Exit Sub
         End If
 
         Fila_Comu2 = Nothing
