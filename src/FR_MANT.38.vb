@@ -158,6 +158,7 @@ Partial Public Class FR_MANT
         And Num_ini <> Num_fin Then
             If MsgBox("¿Desea buscar SÓLO PEDIDOS SIN FALTAS?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                 Qso = Qso & " AND NUMCDC NOT IN (SELECT NUMCPC FROM VI_CPC_DPC WHERE ESTCPC <> 'X' AND A_PESOKDPC = 'F' ) "
+                Wor = Wor & " AND NUMCDC NOT IN (SELECT NUMCPC FROM VI_CPC_DPC WHERE ESTCPC <> 'X' AND A_PESOKDPC = 'F' ) "
             End If
         End If
 
@@ -359,7 +360,7 @@ Partial Public Class FR_MANT
         'Estados de forma de pago
         If Not Nada(Estados_fpa, False) Then
             Wor = Wor & " AND EXISTS (SELECT * FROM FPA WHERE CODFPA = FPACDC AND (ESTFPA = '" & Mid(Estados_fpa, 1, 1) & "'"
-            Wsel_Imp = Wsel_Imp & "("
+            Wsel_Imp = Wsel_Imp & " and (" & Quita_and(Construct("'" & Mid(Estados_fpa, 1, 1) & "'", "{CDC.ESTFPA}", "A", True))
             For IPosCli = 2 To Len(Estados_fpa)
                 Wor = Wor & " OR ESTFPA = '" & Mid(Estados_fpa, IPosCli, 1) & "'"
                 Wsel_Imp = Wsel_Imp & " OR " & Quita_and(Construct("'" & Mid(Estados_fpa, IPosCli, 1) & "'", "{CDC.ESTFPA}", "A", True))
@@ -438,10 +439,10 @@ Partial Public Class FR_MANT
         ElseIf Num_ini <> Num_fin Then 'Rango de documentos
             If sel = "E" And Par("ENLCLIORD") = "F" Or sel = "R" And Par("ENLPROORD") = "F" Then
                 Wor = Wor & " ORDER BY TIPCDC, SERCDC, " & PROORDEN
-                If InStr(Wor, "FECCDC") = 0 And InStr(Wor, "NUMCDC") = 0 Then Wor = Wor & "FECCDC,NUMCDC"
+                If InStr(Mid(Wor, InStrRev(Wor, " ORDER BY ")), "FECCDC") = 0 And InStr(Mid(Wor, InStrRev(Wor, " ORDER BY ")), "NUMCDC") = 0 Then Wor = Wor & "FECCDC,NUMCDC"
             Else
                 Wor = Wor & " ORDER BY TIPCDC, SERCDC," & PROORDEN
-                If InStr(Wor, "NUMCDC") = 0 Then Wor = Wor & "NUMCDC"
+                If InStr(Mid(Wor, InStrRev(Wor, " ORDER BY ")), "NUMCDC") = 0 Then Wor = Wor & "NUMCDC"
             End If
             Wor = Cadena(Wor)
             If Mid(Wor, Len(Wor), 1) = "," Then Wor = Mid(Wor, 1, Len(Wor) - 1)
@@ -454,6 +455,9 @@ Partial Public Class FR_MANT
             Wsel_Imp = Replace(Wsel_Imp, "CLI", "PRO")
         End If
 
+        Dim Sin_Orden As Boolean = InStr(Wor, "ORDER BY") = 0
+        If Sin_Orden Then Wor = Wor & " ORDER BY "
+
         If ArtIni <> "" Or ArtFin <> "" Then
             Wor = Replace(Wor, "ORDER BY", " AND NUM" & Cdc_ini & " IN (SELECT DISTINCT " & Art_Nid & Art_Fic & " FROM " & Art_Fic & " WHERE " & Quita_and(Construct(ArtIni & ":" & ArtFin, "COD" & Art_Fic, "A", False)) & ") ORDER BY ")
         End If
@@ -461,6 +465,7 @@ Partial Public Class FR_MANT
         If FamIni <> "" Or FamFin <> "" Then
             Wor = Replace(Wor, "ORDER BY", " AND NUM" & Cdc_ini & " IN (SELECT DISTINCT " & Art_Nid & Art_Fic & " FROM " & Art_Fic & " WHERE COD" & Art_Fic & " IN (SELECT CODART FROM ART WHERE " & Quita_and(Construct(FamIni & ":" & FamFin, "FAMART", "N", False)) & ") ) ORDER BY ")
         End If
+        If Sin_Orden Then Wor = Mid(Wor, 1, InStrRev(Wor, "ORDER BY") - 1)
 
         'Documentos
         '----------------------
@@ -543,6 +548,7 @@ Partial Public Class FR_MANT
         Facturar.ColumnName = "DATOS"
         Facturar.DefaultValue = ""
         DsIni.Tables(0).Columns.Add(Facturar)
+        Dim Quitar As New System.Collections.Generic.List(Of DataRow)
 
 SiguientePrep:
         For Each row In DsIni.Tables(0).Rows
@@ -583,8 +589,8 @@ SiguientePrep:
                                 If Len(Datos_Aux) > 1 Then
                                     Datos_Aux = Datos_Aux & vbCrLf & "***** NO SE PERMITE EL ENLACE *****"
                                     MsgBox(Datos_Aux)
-                                    DsIni.Tables(0).Rows.Remove(row)
-                                    GoTo SiguientePrep
+                                    Quitar.Add(row)
+                                    Continue For
                                 End If
                             End If
 
@@ -607,8 +613,8 @@ SiguientePrep:
                                 If Len(Datos_Aux) > 1 Then
                                     Datos_Aux = Datos_Aux & vbCrLf & "***** NO SE PERMITE EL ENLACE *****"
                                     MsgBox(Datos_Aux)
-                                    DsIni.Tables(0).Rows.Remove(row)
-                                    GoTo SiguientePrep
+                                    Quitar.Add(row)
+                                    Continue For
                                 End If
                             End If
                         End If
@@ -663,8 +669,8 @@ SiguientePrep:
                                     & " en la ubicación " & DsAux2.Tables(0).Rows(0)("UBICAC") & vbCrLf _
                                     & "Debe borrar el albarán para poder servir el pedido" & vbCrLf _
                                     & "Compruebe pesos del pedido después de borrar el albarán de ubicación " & row("UBICPC"))
-                                DsIni.Tables(0).Rows.Remove(row)
-                                GoTo SiguientePrep
+                                Quitar.Add(row)
+                                Continue For
                             End If
                         End If
                     End If
@@ -709,6 +715,9 @@ SiguientePrep:
             If sel = "R" Then
                 row("DATOS") = row("DATOS") & " BI: " & mk_edit("1", row("BAI" & Cdc_ini), False)
             End If
+        Next
+        For Each row In Quitar
+            DsIni.Tables(0).Rows.Remove(row)
         Next
 FinEnlaceDoc_Sel:
     End Sub
