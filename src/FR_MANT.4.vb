@@ -55,9 +55,9 @@ Partial Public Class FR_MANT
         For i = 0 To UBound(drTab)
             drTab0 = drTab(i)
             Trozos = Get_Campos_Coma(drTab0("GRAGRA"))
-            ' Entries with three or fewer comma pieces are skipped. Trozos(1) holds the shape
+            ' Entries with five or fewer comma pieces are skipped. Trozos(1) holds the shape
             ' code: "01" for a line and "02" for a box.
-            If UBound(Trozos) <= 2 Then GoTo sigo
+            If UBound(Trozos) <= 4 Then GoTo sigo
             Select Case Trozos(1)
                 Case "01"
                     MyPen.Color = MiColor(drTab0("COLGRA"), "GRAFICOS", Pantalla)
@@ -66,7 +66,7 @@ Partial Public Class FR_MANT
                     y1 = Val(Trozos(3))
                     x2 = Val(Trozos(4))
                     y2 = Val(Trozos(5))
-                    MiTab.CreateGraphics().DrawLine(MyPen, Resolu(x1, "X", PantaOriginalX, PantaOriginalY, "LINESIZE"), Resolu(y1, "Y", PantaOriginalX, PantaOriginalY, "LINESIZE"), Resolu(x2, "X", PantaOriginalX, PantaOriginalY, "LINESIZE"), Resolu(y2, "Y", PantaOriginalX, PantaOriginalY, "LINESIZE"))
+                    e.Graphics.DrawLine(MyPen, Resolu(x1, "X", PantaOriginalX, PantaOriginalY, "LINESIZE"), Resolu(y1, "Y", PantaOriginalX, PantaOriginalY, "LINESIZE"), Resolu(x2, "X", PantaOriginalX, PantaOriginalY, "LINESIZE"), Resolu(y2, "Y", PantaOriginalX, PantaOriginalY, "LINESIZE"))
                 Case "02"
                     MyPen.Color = MiColor(drTab0("COLGRA"), "GRAFICOS", Pantalla)
                     MyPen.Width = Val(Resolu(drTab0("ANCGRA"), "X", PantaOriginalX, PantaOriginalY, "PENSIZE"))
@@ -77,11 +77,13 @@ Partial Public Class FR_MANT
                     ' DrawRectangle takes x, y, width and height, so for boxes the third and
                     ' fourth numbers are sizes, not a corner. All four values are scaled by Resolu
                     ' from PantaOriginalX and PantaOriginalY.
-                    MiTab.CreateGraphics().DrawRectangle(MyPen, Resolu(x1, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(y1, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(x2, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(y2, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"))
+                    e.Graphics.DrawRectangle(MyPen, Resolu(x1, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(y1, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(x2, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(y2, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"))
                     ' The box is filled only when CORGRA has a value, and the fill uses the same
                     ' scaled area.
                     If Not Nada(drTab0("CORGRA")) Then
-                        MiTab.CreateGraphics().FillRectangle(New System.Drawing.SolidBrush(MiColor(drTab0("CORGRA"), "GRAFICOS", Pantalla)), Resolu(x1, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(y1, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(x2, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(y2, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"))
+                        Using MiBrocha As New System.Drawing.SolidBrush(MiColor(drTab0("CORGRA"), "GRAFICOS", Pantalla))
+                            e.Graphics.FillRectangle(MiBrocha, Resolu(x1, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(y1, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(x2, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(y2, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"))
+                        End Using
                     End If
             End Select
 sigo:
@@ -177,7 +179,8 @@ sigo:
 									Me.WindowState = FormWindowState.Minimized
 								End If
 							Else
-								Me.Finalize()
+								Saliendo = True
+								Me.Close()
 							End If
 						End If
 					End If
