@@ -172,8 +172,8 @@ Partial Public Class FR_MANT
                 Dr("LINDFC") = 1 + Max_Campo("DFC", "LINDFC", "DOCDFC = '" & Doc & "' AND TIPDFC = '" & Tip & "' AND CDCDFC = " & Num, "")
                 Dr("CODDFC") = "-"
                 Dr("DESDFC") = "**** TOTAL KILOS ****"
-                Dr("CANDFC") = DsX.Tables(0).Rows(0)(0) / 100
-                Dr("PREDFC") = Ds_Cab.Tables(0).Rows(0)("BAICFC") / Dr("CANDFC")
+                Dr("CANDFC") = If(IsDBNull(DsX.Tables(0).Rows(0)(0)), 0, DsX.Tables(0).Rows(0)(0) / 100)
+                Dr("PREDFC") = If(Dr("CANDFC") = 0, 0, Ds_Cab.Tables(0).Rows(0)("BAICFC") / Dr("CANDFC"))
                 Dr("TOTDFC") = Ds_Cab.Tables(0).Rows(0)("BAICFC")
                 Dr("ALMDFC") = Par("WAL") 'Patch
                 QuitarNulos(Dr, True, False, "")
@@ -268,7 +268,7 @@ Partial Public Class FR_MANT
                     End If
                 Next
                 If Hay_Cambio_De_Impuesto Then
-                    Graba(Cab, DrTot, "S", "", True, "", "IV1" & Cab & ",IV2" & Cab & ",IV3" & Cab & "RQ1" & Cab & ",RQ2" & Cab & ",RQ3" & Cab, "", "", "")
+                    Graba(Cab, DrTot, "S", "", True, "", "IV1" & Cab & ",IV2" & Cab & ",IV3" & Cab & ",RQ1" & Cab & ",RQ2" & Cab & ",RQ3" & Cab, "", "", "")
                     DrTot = Actualiza_Totales_Doc(Eor_Fac, Doc, Tip, Num, Vd2, No_Hagas_Activated, Menor_90)
                 End If
             End If
