@@ -364,7 +364,7 @@ Partial Public Class FR_MANT
             ' Each character of Estados_fpa is one payment state. For example, "AB" gives ESTFPA =
             ' 'A' OR ESTFPA = 'B'.
             Fs = Fs & " AND EXISTS (SELECT * FROM FPA WHERE CODFPA = FPACDCTC AND (ESTFPA = '" & Replace(Mid(Estados_fpa, 1, 1), "'", "''") & "'"
-            Wsel_Imp = Wsel_Imp & "("
+            Wsel_Imp = Wsel_Imp & " AND (" & Quita_and(Construct("'" & Mid(Estados_fpa, 1, 1) & "'", "{CDCTC.ESTFPA}", "A", TRUE))
             For Lp_1 = 2 To Len(Estados_fpa)
                 Fs = Fs & " OR ESTFPA = '" & Replace(Mid(Estados_fpa, Lp_1, 1), "'", "''") & "'"
                 Wsel_Imp = Wsel_Imp & " OR " & Quita_and(Construct("'" & Mid(Estados_fpa, Lp_1, 1) & "'", "{CDCTC.ESTFPA}", "A", TRUE))
