@@ -133,6 +133,14 @@ Partial Public Class FR_MANT
 
                 If Wparcial_Albaran = True And DsIni.Tables(0).Rows.Count = 0 Then
                     MsgBox("Documento origen no encontrado o no está pendiente", MsgBoxStyle.Critical)
+                    If Wbtn_Aceptar Then
+                        For I_Boto = 1 To UBound(MBot) - 1
+                            MBot(I_Boto).Enabled = Boton1_Estado(I_Boto)
+                        Next I_Boto
+                        For I_Texto = 1 To UBound(MTxt) - 1
+                            MTxt(I_Texto).Enabled = Texto1_Estado(I_Texto)
+                        Next I_Texto
+                    End If
                     Exit Sub
                 End If
 
@@ -353,6 +361,15 @@ Partial Public Class FR_MANT
                                             If CliNOex = False Then
                                                 If Wparcial_Albaran AndAlso Ds.Tables(0).Rows(0)(Whc_Ref_Cli_Pro & Cdc_fin) <> DrCI(Whc_Ref_Cli_Pro & Cdc_ini) Then
                                                     MsgBox("AVISO: El " & WTip_cli_Pro & " no coincide. No se puede realizar el enlace parcial.", MsgBoxStyle.Critical)
+                                                    If Wbtn_Aceptar Then
+                                                        Rnormal()
+                                                        For I_Boto = 1 To UBound(MBot) - 1
+                                                            MBot(I_Boto).Enabled = Boton1_Estado(I_Boto)
+                                                        Next I_Boto
+                                                        For I_Texto = 1 To UBound(MTxt) - 1
+                                                            MTxt(I_Texto).Enabled = Texto1_Estado(I_Texto)
+                                                        Next I_Texto
+                                                    End If
                                                     Exit Sub
                                                 Else
                                                     Dsd = Ds.Tables(0).Rows(0)
@@ -363,6 +380,18 @@ Partial Public Class FR_MANT
                                                         Num_Lin_Ultimo_Des = 0
                                                     End If
                                                 End If
+                                            Else
+                                                If Wbtn_Aceptar Then
+                                                    Rnormal()
+                                                    For I_Boto = 1 To UBound(MBot) - 1
+                                                        MBot(I_Boto).Enabled = Boton1_Estado(I_Boto)
+                                                    Next I_Boto
+                                                    For I_Texto = 1 To UBound(MTxt) - 1
+                                                        MTxt(I_Texto).Enabled = Texto1_Estado(I_Texto)
+                                                    Next I_Texto
+                                                End If
+                                                MsgBox("AVISO: Documento destino no encontrado. No se puede realizar el enlace parcial.", MsgBoxStyle.Critical)
+                                                Exit Sub
                                             End If
                                         Else
 
@@ -556,6 +585,18 @@ GeneraF:
                                                             W_Num_Contador = Contador_Acu(CliNOex, "", "G", 0, "", "", "", "", "", "SERIE-FAR" & DsF("TIP" & Cdc_fin) & "-" & DsF("SER" & Cdc_fin), "")
                                                         End If
                                                         If W_Num_Contador = 0 Then
+                                                            If Not Error_Inserta And Valor(Dsd("PAB" & Cdc_fin)) <> 100 Then
+                                                                Fin_creacion_doc_Tyc(Eor_Fac, WCTT_fin, Dsd("DOC" & Cdc_fin), Dsd("TIP" & Cdc_fin), Dsd("SER" & Cdc_fin), Dsd("NUM" & Cdc_fin), 0, 0)
+                                                            End If
+                                                            If Wbtn_Aceptar Then
+                                                                Rnormal()
+                                                                For I_Boto = 1 To UBound(MBot) - 1
+                                                                    MBot(I_Boto).Enabled = Boton1_Estado(I_Boto)
+                                                                Next I_Boto
+                                                                For I_Texto = 1 To UBound(MTxt) - 1
+                                                                    MTxt(I_Texto).Enabled = Texto1_Estado(I_Texto)
+                                                                Next I_Texto
+                                                            End If
                                                             MsgBox("AVISO: El contador es 0. Indique el valor del contador")
                                                             Exit Sub
                                                         End If
@@ -662,7 +703,9 @@ GeneraF:
                                         Ws1 = Ws1 & mk_fec(DrCI("FEC" & Cdc_ini))
                                         If Eor_Fac = "E" Then
                                             Ds = Sel("SELECT DESDIE FROM DIE WHERE CLIDIE = " & DrCI(Whc_Ref_Cli_Pro & Cdc_ini) & " AND CODDIE = " & DrCI("DIE" & Cdc_ini), "", "", False, False, "", "", False)
-                                            Ws1 = Ws1 & " " & Cadena(Ds.Tables(0).Rows(0)("DESDIE")) & " "
+                                            If Ds.Tables(0).Rows.Count > 0 Then
+                                                Ws1 = Ws1 & " " & Cadena(Ds.Tables(0).Rows(0)("DESDIE")) & " "
+                                            End If
                                         End If
                                     Else
                                         Ws1 = Ws1 & "****** N/"
@@ -691,10 +734,10 @@ GeneraF:
                                         Ws1 = Ws1 & "  "
                                         Ws1 = Ws1 & mk_fec(DrCI("FEC" & Cdc_ini))
                                     End If
-                                    If Par("ENL-SRETXT") <> "N" And Not Nada(DrCI("NRE" & Cdc_ini), False) Then
+                                    If Par("ENL-NRETXT") <> "N" And Not Nada(DrCI("NRE" & Cdc_ini), False) Then
                                         Ws1 = Ws1 & " " & "NR:" & Trim(DrCI("NRE" & Cdc_ini))
                                     End If
-                                    If Par("ENL-NRETXT") <> "N" And Not Nada(DrCI("SRE" & Cdc_ini), False) Then
+                                    If Par("ENL-SRETXT") <> "N" And Not Nada(DrCI("SRE" & Cdc_ini), False) Then
                                         Ws1 = Ws1 & " " & "SR:" & Trim(DrCI("SRE" & Cdc_ini))
                                     End If
                                     Ws1 = Ws1 & " ******"
