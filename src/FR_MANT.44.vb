@@ -34,7 +34,7 @@ Partial Public Class FR_MANT
                     Fil("FPA" & Cdc) = Dt.Tables(0).Rows(0)("CODFP1" & Att)
                     ' Quotes in Doc and Tip are doubled for the SQL literal. CLng throws if Num is
                     ' not numeric.
-                    Sql("UPDATE CFC SET FPACFC = " & CLng(Fil("FPA" & Cdc)) & " WHERE DOCCFC = '" & Replace(Doc, "'", "''") & "' AND TIPCFC = '" & Replace(Tip, "'", "''") & "' AND NUMCFC = " & CLng(Num), "", False, True)
+                    Sql("UPDATE CFC SET FPACFC = " & CLng(Fil("FPA" & Cdc)) & " WHERE DOCCFC = '" & Replace(Doc, "'", "''") & "' AND TIPCFC = '" & Replace(Tip, "'", "''") & "' AND SERCFC = '" & Replace(Ser, "'", "''") & "' AND NUMCFC = " & CLng(Num), "", False, True)
                     ' Totals are recalculated after the payment method changes, so the returned
                     ' row and the next range check use the new total.
                     Fil = Version7.Actualiza_Totales_Doc_Tyc(Eor_Fac, Doc, Tip, Ser, Num, Vd3, SumaPortes, False)
@@ -48,7 +48,7 @@ Partial Public Class FR_MANT
                     If Fil("TOT" & Cdc) >= Valor_00(Dt.Tables(0).Rows(0)("IM2FPA" & Att)) Then
 
                         Fil("FPA" & Cdc) = Dt.Tables(0).Rows(0)("CODFP2" & Att)
-                        Sql("UPDATE CFC SET FPACFC = " & CLng(Fil("FPA" & Cdc)) & " WHERE DOCCFC = '" & Replace(Doc, "'", "''") & "' AND TIPCFC = '" & Replace(Tip, "'", "''") & "' AND NUMCFC = " & CLng(Num), "", False, True)
+                        Sql("UPDATE CFC SET FPACFC = " & CLng(Fil("FPA" & Cdc)) & " WHERE DOCCFC = '" & Replace(Doc, "'", "''") & "' AND TIPCFC = '" & Replace(Tip, "'", "''") & "' AND SERCFC = '" & Replace(Ser, "'", "''") & "' AND NUMCFC = " & CLng(Num), "", False, True)
                         Fil = Version7.Actualiza_Totales_Doc_Tyc(Eor_Fac, Doc, Tip, Ser, Num, Vd3, SumaPortes, False)
 
                     End If
