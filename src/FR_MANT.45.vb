@@ -221,8 +221,9 @@ Partial Public Class FR_MANT
                     MColumna = New DataColumn()
                     MColumna.DataType = Type.GetType("System.String")
                     MColumna.ColumnName = Mid(MCampos(I), 1, 6)
-                    Funciones.Columns.Add(MColumna)
+                    MTabla.Columns.Add(MColumna)
                 Next
+                If MDsOrigen Is Nothing Then MDsOrigen = New DataSet()
                 MDsOrigen.Tables.Add(MTabla)
             End If
             If MOkPasa Then
@@ -294,6 +295,16 @@ Partial Public Class FR_MANT
                 MHa = 0
                 If MDsOrigen.Tables.Count = 0 Then
                     MsgBox("Definición incorrecta de datos")
+                    SqlServer = MTieMul
+                    Conecta(Genera_Cnn())
+                    Usa_Conexion = MEsSql
+                    Conexion_Siempre_Config = MConect
+                    Siempre_Abierta = MSiempreabierta
+                    If SqlServer Then Conexion_Cierra()
+                    If Conexion_Siempre_Config Then Conecta(Genera_Cnn("CONFIG.MDB"))
+                    If Siempre_Abierta Then Conexion_Abre()
+                    No_Carga_Ram = MOk
+                    Depura_Fic = Mdep
                     Return "NO"
                 End If
                 For Each MFilOri In MDsOrigen.Tables(0).Rows
@@ -412,6 +423,7 @@ Partial Public Class FR_MANT
                 End If
                 MDsMod2 = Sel("SELECT * FROM " & M2Dest & " WHERE 1=0", "", M2Usuar)
                 MDsDestino.Tables(0).TableName = M2Dest
+                Usa_Conexion = MEsSql
                 MConect = Conexion_Siempre_Config
                 MEsSql = Usa_Conexion
                 MSiempreabierta = Siempre_Abierta
@@ -562,7 +574,11 @@ Partial Public Class FR_MANT
             End If
             If InStr(M2DestBd, "FTP|") > 0 Then
                 MCampos = Get_Campos(M2DestBd)
-                MFCampos = Quita_Especiales(Quita_Parentesis(Traduce_Campos(Cadena(MDsMod3.Tables(0).Rows(0)("SA3CFGTRA")))))
+                If MOkPasa Then
+                    MFCampos = Quita_Especiales(Quita_Parentesis(Traduce_Campos(Cadena(MDsMod3.Tables(0).Rows(0)("SA3CFGTRA")))))
+                Else
+                    MFCampos = Quita_Especiales(Quita_Parentesis(Traduce_Campos(Cadena(MCamposDest))))
+                End If
                 Envia_1_Fichero(M2Bata, MFCampos, Cond, M2Dest, IdPantalla)
                 Envia_1_Fichero_ftp(M2Dest, "ftp.transfer.example", "user@transfer.example", "FTP_PASSWORD", "/html/ficheros/zclientes", MEsta)
             End If
