@@ -46,7 +46,7 @@ Partial Public Class FR_MANT
 
             If Marca1 Then
                 Dtemp = DateTime.Now.Subtract(Last_Hora_Actividad)
-                If Dtemp.Minutes >= 30 Then
+                If Dtemp.TotalMinutes >= 30 Then
 
                     ' Resetting the activity time makes the prompt repeat only after another 30
                     ' minutes without activity.
@@ -133,12 +133,12 @@ Partial Public Class FR_MANT
 
                     ' Seconds since the last activity are shown in the label. After 20 of them
                     ' with an empty DPC grid, ACEPTAR is pressed.
-                    If Tiempo.Seconds < 5 Then
+                    If Tiempo.TotalSeconds < 5 Then
                         Procesa_Acciones("(FUN-TEXTOLABEL=TEXTO|PESAJE PESOS GRANDES)")
                     Else
-                        Procesa_Acciones("(FUN-TEXTOLABEL=TEXTO|PESAJE PESOS GRANDES " & Tiempo.Seconds & ")")
+                        Procesa_Acciones("(FUN-TEXTOLABEL=TEXTO|PESAJE PESOS GRANDES " & Int(Tiempo.TotalSeconds) & ")")
                     End If
-                    If Tiempo.Seconds >= 20 Then
+                    If Tiempo.TotalSeconds >= 20 Then
                         If GridDs(Gi("DPC")).Tables.Count = 0 Then
                             Procesa_Acciones("(FUN-EJECUTABOT=ACEPTAR)")
                         Else
@@ -159,6 +159,7 @@ Partial Public Class FR_MANT
             If TextoText("AUTOMATICO") = "S" Then
 
                 Peso = 0
+                Marca1 = True
                 If Traduce_Campos("@L-DPCPEN-KOUDPC", False) = "K" Then
                     ' The Lordatec reader is used only when ParPesaje is not "1", the company is
                     ' LORDATEC, and neither development mode is on.
@@ -211,9 +212,8 @@ Partial Public Class FR_MANT
 
                 If PesoEstable And TextoText("EANAUT") <> "" And TextoText("LOTEFIJO") = "" And Valor(TextoText("PESDPC")) > 0 Then
                     Dtemp = DateTime.Now.Subtract(Last_Hora_Actividad)
-                    ' Needs at least half a second since the last activity: one whole second, or
-                    ' 500 ms or more.
-                    If Dtemp.Seconds >= 1 Or Dtemp.Milliseconds >= 500 Then
+                    ' Needs at least half a second since the last activity.
+                    If Dtemp.TotalMilliseconds >= 500 Then
                         DebePasarPorCero = True
                         Texto("PESOULT").Text = TextoText("PESDPC")
                         Procesa_Acciones(Texto("EANAUT").Acm)
@@ -416,7 +416,7 @@ Partial Public Class FR_MANT
                             Next
 
                             Tabla = GridDs(Gi("SPEAKER")).Tables(0).Select("TEXTO=''")
-                            For i = 1 To UBound(Tabla)
+                            For i = 0 To UBound(Tabla)
                                 GridDs(Gi("SPEAKER")).Tables(0).Rows.Remove(Tabla(i))
                             Next
                         End If
@@ -424,7 +424,7 @@ Partial Public Class FR_MANT
                         ' Each queued line is spoken and then blanked. Blank rows are removed on
                         ' the next 5-second round.
                         If Par("0SPEAKER") <> "N" Then
-                            For i = 1 To GridDs(Gi("SPEAKER")).Tables(0).Rows.Count - 1
+                            For i = 0 To GridDs(Gi("SPEAKER")).Tables(0).Rows.Count - 1
                                 TextoRow = Traduce_Campos(LCase(GridDs(Gi("SPEAKER")).Tables(0).Rows(i).Item(0)), False)
                                 Reproducir_Palabras_Marchas(TextoRow)
                                 GridDs(Gi("SPEAKER")).Tables(0).Rows(i).Item(0) = ""
@@ -582,7 +582,7 @@ Partial Public Class FR_MANT
                             ' 4º PASO. Si es recurrente, miramos si ha pasado el tiempo
                             Minutos = ((HFINCFGTAR - (FeUsuCfgTar - HORAJCFGTAR)) / 60)
 
-                            Minutos = Int(Minutos) + ((100 * (Minutos - Int(Minutos))) / 60)
+                            Minutos = Int(Minutos) + ((60 * (Minutos - Int(Minutos))) / 100)
 
                             ' Keeps the smallest wait seen across all rows for the status line.
                             ' Zero means no candidate yet, so the first candidate is always taken.
