@@ -62,6 +62,7 @@ Partial Public Class FR_MANT
                 FileOpen(2, FicheroUnico, OpenMode.Append)
             End If
 
+            Try
             For Each Fila_Comun In Ds_Comun.Tables(0).Rows
 
                 If Not Nada(Fila_Comun.Item("IDIOMA")) Then
@@ -175,9 +176,18 @@ Partial Public Class FR_MANT
                         If Not Nada(Fila_Comun.Item("CADART"), True) Then
                             If Par("CADUCIDAD") = "M" Or Par("CADUCIDAD") = "N" Then
                                 'hay que sumar meses
-                                VAL = CDate(Fila_Comun.Item("FECCFA")).AddMonths(Fila_Comun.Item("CADART"))
-                                If Par("CADUCIDAD") = "M" Then VAL = Ultimo_dia(Month(VAL), Year(VAL)) & "/" & Month(VAL) & "/" & Year(VAL)
-                                VAL = mk_fec(VAL)
+                                If IsDate(Fila_Comun.Item("FECCFA")) Or Not IsDate(Fila_Comun.Item("CAD")) Then
+                                    If IsDate(Fila_Comun.Item("FECCFA")) Then
+                                        VAL = CDate(Fila_Comun.Item("FECCFA")).AddMonths(Fila_Comun.Item("CADART"))
+                                    Else
+                                        MsgBox("AVISO: No se encontró el CFA (parte de elaboración) correspondiente" & vbNewLine & "Se usará la fecha de hoy como elaboración", MsgBoxStyle.Critical)
+                                        VAL = CDate(Glo_Hoy).AddMonths(Fila_Comun.Item("CADART"))
+                                    End If
+                                    If Par("CADUCIDAD") = "M" Then VAL = Ultimo_dia(Month(VAL), Year(VAL)) & "/" & Month(VAL) & "/" & Year(VAL)
+                                    VAL = mk_fec(VAL)
+                                Else
+                                    VAL = CStr(Fila_Comun.Item("CAD"))
+                                End If
                                 Linea_txt = Replace(Linea_txt, "!D-CADUCICFA", VAL)
                             Else
                                 If IsDate(Fila_Comun.Item("FECCFA")) Then
@@ -341,8 +351,12 @@ Partial Public Class FR_MANT
 
                 FileClose(1)
             Next
-            ' The output is closed only after all rows, so a failure mid-loop leaves it open.
+            ' The output is closed only after all rows; a failure mid-loop closes both files below.
             FileClose(2)
+            Finally
+                FileClose(1)
+                FileClose(2)
+            End Try
 
         End If
 
