@@ -116,6 +116,7 @@ Partial Public Class FR_MANT
 
         If Existe_fic(AppDrive & "\WSOFYS-7\CAP-STO.TXT", False) Then
             FileOpen(1, AppDrive & "\WSOFYS-7\CAP-STO.TXT", OpenMode.Input)
+            Try
             ' The line in progress is saved if valid, otherwise discarded, so imported lines start
             ' from a clean grid state.
             If Linea_ok(Gi(Ddc)) Then
@@ -129,7 +130,7 @@ Partial Public Class FR_MANT
 
                 ' A record with no tab is taken to continue on the next physical line, so the two
                 ' lines are joined before splitting.
-                If InStr(Linea, Tab) = 0 Then
+                If InStr(Linea, Tab) = 0 And Not EOF(1) Then
                     Linea = Linea + LineInput(1)
                 End If
 
@@ -149,7 +150,7 @@ Partial Public Class FR_MANT
 
                     ' The terminal writes a decimal point, which is turned into a comma before
                     ' parsing, so "1.5" is read as "1,5".
-                    CanSer = Valor_00(Replace(R(2), ".", ","))
+                    CanSer = If(UBound(R) >= 2, Valor_00(Replace(R(2), ".", ",")), 0)
 
                     'LOTES E IMEI
 
@@ -255,7 +256,9 @@ Partial Public Class FR_MANT
             Loop
             ' The file is deleted only after every line has been read, so the next import does not
             ' load these lines again.
-            FileClose(1)
+            Finally
+                FileClose(1)
+            End Try
             Kill(AppDrive & "\WSOFYS-7\CAP-STO.TXT")
 
             'Volver a meter lineas en blanco
@@ -346,6 +349,7 @@ Partial Public Class FR_MANT
 
         If Existe_fic(AppDrive & "\WSOFYS-7\CAP-ENT.TXT", False) Then
             FileOpen(1, AppDrive & "\WSOFYS-7\CAP-ENT.TXT", OpenMode.Input)
+            Try
             If Not Graba_Detalle(Gi(Ddc), True, True) Then
                 Cancela_Detalle(Gi(Ddc), "")
             End If
@@ -353,7 +357,7 @@ Partial Public Class FR_MANT
             Do While Not EOF(1)
                 Linea = LineInput(1)
 
-                If InStr(Linea, Tab) = 0 Then
+                If InStr(Linea, Tab) = 0 And Not EOF(1) Then
                     Linea = Linea + LineInput(1)
                 End If
 
@@ -447,7 +451,9 @@ Partial Public Class FR_MANT
 
 
             Loop
-            FileClose(1)
+            Finally
+                FileClose(1)
+            End Try
             Kill(AppDrive & "\WSOFYS-7\CAP-ENT.TXT")
 
             'Volver a meter lineas en blanco
