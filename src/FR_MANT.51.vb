@@ -207,6 +207,10 @@ Partial Public Class FR_MANT
                         DsCpc = Datos.Sel("SELECT * FROM CAC WHERE NUMCAC = " & Valor(TextoText("VA2CPC")))
                         If DsCpc.Tables(0).Rows.Count > 0 Then
                             Row_CAC = DsCpc.Tables(0).Rows(0)
+                        Else
+                            MsgBox("ALBARAN No existente en Procesa_Entrega")
+                            Par_Tab.Columns("ST0").Caption = TrataNulos
+                            Exit Sub
                         End If
                     End If
                 Else
@@ -339,9 +343,8 @@ Partial Public Class FR_MANT
             M_Modelo = "" : M_Colores = ""
             Do
                 FIL = False
-                ' This mode reads the delivery from the NUMCEN field, not from WNUMCEN, and
-                ' compares units only; weights are not matched.
-                DS = Datos.Sel("SELECT * FROM DEN WHERE NUMDEN = " & Valor(Texto("NUMCEN").Text) &
+                ' This mode compares units only; weights are not matched.
+                DS = Datos.Sel("SELECT * FROM DEN WHERE NUMDEN = " & Valor(WNUMCEN) &
                      " AND ASIDEN < CANDEN ORDER BY LINDEN")
 
                 For Each RowD In DS.Tables(0).Rows
@@ -410,7 +413,7 @@ Partial Public Class FR_MANT
                     End If
                 Next RowD
             Loop While FIL
-            DS = Datos.Sel("SELECT * FROM DEN WHERE NUMDEN = " & Valor(Texto("NUMCEN").Text) &
+            DS = Datos.Sel("SELECT * FROM DEN WHERE NUMDEN = " & Valor(WNUMCEN) &
                      " AND ASIDEN < CANDEN ORDER BY LINDEN")
             If DS.Tables(0).Rows.Count > 0 Then
                 'Entregas de más
@@ -466,7 +469,7 @@ Partial Public Class FR_MANT
             ' Picks lots on this delivery whose stock units are now zero but whose weight is not,
             ' and settles the leftover weight as a loss.
             DS = Datos.Sel("SELECT ARTARA, LOTARA, ALMARA FROM DEN INNER JOIN ARA ON ARTDEN = ARTARA AND LOTDEN = LOTARA AND ALMDEN = ALMARA " &
-                   "WHERE NUMDEN = " & Valor(Texto("NUMCEN").Text) &
+                   "WHERE NUMDEN = " & Valor(WNUMCEN) &
                    " AND (ENTARA-SALARA) = 0 AND CANDEN <> 0 AND LOTDEN <> '' AND PESARA <> 0")
 
             For Each RD In DS.Tables(0).Rows
