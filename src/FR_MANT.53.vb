@@ -38,6 +38,7 @@ Partial Public Class FR_MANT
         Loop Until Existe_fic(AppDrive & "\WSOFYS-7\CAP-STO.TXT", True) OrElse MsgBoxResult.Yes <> MsgBox("(" & Glo_Catalogo & ") ¿Desea reintentar?", MsgBoxStyle.YesNo)
         If Existe_fic(AppDrive & "\WSOFYS-7\CAP-STO.TXT", False) Then
             FileOpen(1, AppDrive & "\WSOFYS-7\CAP-STO.TXT", OpenMode.Input)
+            Try
             If Not Linea_ok(Gi("DAP")) Then
                 Cancela_Detalle(Gi("DAP"), "")
             ElseIf Not Graba_Detalle(Gi("DAP"), True, True) Then
@@ -133,7 +134,9 @@ Partial Public Class FR_MANT
                 If Not Graba_Detalle(Gi("DAP"), True, True) Then Cancela_Detalle(Gi("DAP"), "")
 Final:
             Loop
+            Finally
             FileClose(1)
+            End Try
             Kill(AppDrive & "\WSOFYS-7\CAP-STO.TXT")
         End If
         Ds_Art = Nothing
@@ -209,6 +212,7 @@ Final:
             End If
 
             FileOpen(1, AppDrive & "\WSOFYS-7\CAP-STO.TXT", OpenMode.Input)
+            Try
             Do Until EOF(1)
                 Linea = LineInput(1)
                 If InStr(Linea, Chr(9)) = 0 Then Linea = Linea & LineInput(1)
@@ -259,7 +263,9 @@ Final:
                 End If
 Final:
             Loop
+            Finally
             FileClose(1)
+            End Try
             Kill(AppDrive & "\WSOFYS-7\CAP-STO.TXT")
 
             Inserta_Linea(Gi(Ddc))
