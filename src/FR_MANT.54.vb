@@ -44,6 +44,7 @@ Partial Public Class FR_MANT
             Dim LI As String, LC As String
             Dim CAMP() As String
             FileOpen(1, AppDrive & "\WSOFYS-7\CAP-STO.TXT", OpenMode.Input)
+            Try
             ' When no line is being edited, a line with code "-" is saved and a new line is opened
             ' before the captured lines are added.
             If Nada(Texto("CODDMO").Text, False) Then
@@ -55,7 +56,7 @@ Partial Public Class FR_MANT
                 LI = LineInput(1)
                 ' A line with no tab is joined with the next one, since each record needs
                 ' tab-separated fields.
-                If InStr(LI, vbTab) = 0 Then LI = LI + LineInput(1)
+                If InStr(LI, vbTab) = 0 AndAlso Not EOF(1) Then LI = LI + LineInput(1)
                 LI = Replace(LI, Chr(14), "")
                 CAMP = Get_Campos_Tab(LI)
                 Dim Lote As String = " "
@@ -97,7 +98,9 @@ Partial Public Class FR_MANT
                 End If
             Loop
 
-            FileClose(1)
+            Finally
+                FileClose(1)
+            End Try
             ' The capture file is deleted after reading, so the same lines are not imported twice.
             Kill(AppDrive & "\WSOFYS-7\CAP-STO.TXT")
 
@@ -133,12 +136,13 @@ Partial Public Class FR_MANT
         Next
 
 
-        Datos.Sql("UPDATE CLA SET SUICLA = '' WHERE SUICLA = '!b'", "", False, True)
-
         If Empresa("FENVILIA") Or Empresa("TARIFAS") Then
             MsgBox("Opción no habilitada en FENVILIA o TARIFAS")
+            Rnormal()
             Exit Sub
         End If
+
+        Datos.Sql("UPDATE CLA SET SUICLA = '' WHERE SUICLA = '!b'", "", False, True)
 
         Datos.Sel("SELECT * FROM CLA WHERE 1=0", "", "", False, False, "", "", False)
 
@@ -201,18 +205,18 @@ Partial Public Class FR_MANT
 
             For I = 1 To UBound(NCA)
                 If dr0.Table.Columns.IndexOf(NCO(I)) <> -1 Then
+                    ' A configured column missing from the sheet stops the whole import, and
+                    ' rows already saved stay saved.
+                    If dr0.Table.Columns.IndexOf(NCO(I)) = -1 Or Cr.Table.Columns.IndexOf(NCO(I)) = -1 Then
+                        MsgBox("AVISO: Configuración incorrecta de parámetros EXCELCLA* o en fichero " & Fichero & vbLf & "La columna " & NCA(I) & " debe existir")
+                        Exit Sub
+                    End If
                     If dr0(NCO(I)).GetType Is GetType(Date) Then
                         If IsDate(Cr(NCO(I))) Then
                             dr0(NCO(I)) = Cr(NCO(I))
                             If Not Nada(dr0(NCO(I)), False) Then NULO = False
                         End If
                     Else
-                        ' A configured column missing from the sheet stops the whole import, and
-                        ' rows already saved stay saved.
-                        If dr0.Table.Columns.IndexOf(NCO(I)) = -1 Or Cr.Table.Columns.IndexOf(NCO(I)) = -1 Then
-                            MsgBox("AVISO: Configuración incorrecta de parámetros EXCELCLA* o en fichero " & Fichero & vbLf & "La columna " & NCA(I) & " debe existir")
-                            Exit Sub
-                        End If
                         If Not Nada(Cr(NCO(I)), False) Then
 
                             Select Case Tipo_Dato_Campo(NCO(I))
@@ -338,9 +342,9 @@ Partial Public Class FR_MANT
             End If
 
             Pasa = True
-            ' A row is neither matched nor saved when both article limits are empty or CLICLA is
-            ' empty.
-            If (Nada(dr0("ARICLA"), False) And Nada(dr0("ARFCLA"), False) Or Nada(dr0("CLICLA"), True) And Nada(dr0("CLICLA"), True)) Then
+            ' A row is neither matched nor saved when both article limits are empty or both client
+            ' limits are empty.
+            If (Nada(dr0("ARICLA"), False) And Nada(dr0("ARFCLA"), False) Or Nada(dr0("CLICLA"), True) And Nada(dr0("CLFCLA"), True)) Then
                 Pasa = False
             End If
             If Pasa Then
