@@ -150,6 +150,7 @@ Partial Public Class FR_MANT
             Campo_Detalle.ColumnName = "COD" & Ddc
             Campo_Detalle.MaxLength = 15
             Ds.Tables(0).Columns.Add(Campo_Detalle)
+            Dim Sin_Alm As Boolean = Ds.Tables(0).Columns.IndexOf("ALM" & Ddc) = -1
             If Ds.Tables(0).Columns.IndexOf("ALM" & Ddc) = -1 Then 'Crear la columna ALM si no existe
                 Campo_Detalle = New DataColumn
                 Campo_Detalle.ColumnName = "ALM" & Ddc
@@ -161,10 +162,10 @@ Partial Public Class FR_MANT
                 Ds2 = Sel("SELECT ARTARA, ALMARA FROM ARA WHERE LOTARA = '" & Replace(Dr("LOT" & Ddc).ToString(), "'", "''") & "' ORDER BY ENTARA-SALARA DESC, PESARA DESC")
                 If Ds2.Tables(0).Rows.Count = 0 Then
                     Dr("COD" & Ddc) = "-"
-                    If Ds.Tables(0).Columns.IndexOf("ALM" & Ddc) = -1 Then Dr("ALM" & Ddc) = Par("WAL")
+                    If Sin_Alm Then Dr("ALM" & Ddc) = Par("WAL")
                 Else
                     Dr("COD" & Ddc) = Ds2.Tables(0).Rows(0)("ARTARA")
-                    If Ds.Tables(0).Columns.IndexOf("ALM" & Ddc) = -1 Then Dr("ALM" & Ddc) = Ds2.Tables(0).Rows(0)("ALMARA")
+                    If Sin_Alm Then Dr("ALM" & Ddc) = Ds2.Tables(0).Rows(0)("ALMARA")
                 End If
             Next
         End If
@@ -234,6 +235,7 @@ Partial Public Class FR_MANT
                 Inserta_Linea(Gi(Ddc))
                 ' Waits until the code box of the new line is editable before writing to it.
                 Do While Texto("COD" & Ddc).ReadOnly
+                    Application.DoEvents()
                 Loop
                 Application.DoEvents()
                 ' Every sheet column whose name matches a form field is copied as is. Later steps
@@ -318,7 +320,7 @@ Partial Public Class FR_MANT
 
             ' Records the customer's reference for the article, so later sheets can find it by
             ' SRECLN.
-            If EorP = "E" AndAlso Ds.Tables(0).Columns.IndexOf("SRECLN") <> -1 AndAlso Ds.Tables(0).Columns.IndexOf("COD" & Ddc) <> -1 Then
+            If EorP = "E" AndAlso Ds.Tables(0).Columns.IndexOf("SRECLN") <> -1 AndAlso Ds.Tables(0).Columns.IndexOf("COD" & Ddc) <> -1 AndAlso Ds2 IsNot Nothing AndAlso Ds2.Tables(0).Rows.Count > 0 Then
                 Linea = New_row("CLN")
                 Linea("CLICLN") = CliPro : Linea("ARTCLN") = Ds2.Tables(0).Rows(0)("CODART") : Linea("SRECLN") = Cadena(Dr("SRECLN"))
                 Graba("CLN", Linea, "", "", False, , "SRECLN")
