@@ -33,6 +33,7 @@ Partial Public Class FR_MANT
         Dim Letra As Short
         Dim Exito As Boolean
         Dim NomBre_Fich As String
+        Dim Lista_Hoja As String
         Rarena()
         I1 = 0
         If CargarEn <> "" Then
@@ -47,14 +48,21 @@ Partial Public Class FR_MANT
         End If
         Dim BdImp As DataSet = Datos_Access.Excel_Ds(Fichero, HojaDatos, True)
         ' Excel_Ds returning Nothing ends the load with no message.
-        If BdImp Is Nothing Then Exit Sub
+        If BdImp Is Nothing Then
+            Rnormal()
+            Exit Sub
+        End If
         If BdImp.Tables.Count = 0 Then
             MsgBox("Error en fichero excel : " & Fichero)
+            Rnormal()
             Exit Sub
         End If
         Dim DrLor As DataRow = Datos.New_row(NomBre_Fich)
         ' A table name Datos.New_row cannot build a row for ends the load.
-        If DrLor Is Nothing Then Exit Sub
+        If DrLor Is Nothing Then
+            Rnormal()
+            Exit Sub
+        End If
         strsql = ""
         ' Trailing spaces in sheet headers would stop them matching table column names.
         For Col_p1 = 0 To BdImp.Tables(0).Columns.Count - 1
@@ -76,23 +84,25 @@ Partial Public Class FR_MANT
         'Recorre las columnas del fichero las debe encontrar
         For Col_p1 = 0 To Clv.Tables(NomBre_Fich).Columns.Count - 1
             If BdImp.Tables(0).Columns.IndexOf(Clv.Tables(NomBre_Fich).Columns(Col_p1).ColumnName) = -1 Then
-                strsql = ""
+                Lista_Hoja = ""
                 For Col_p2 = 0 To BdImp.Tables(0).Columns.Count - 1
-                    strsql = strsql & BdImp.Tables(0).Columns(Col_p2).ColumnName & ", "
+                    Lista_Hoja = Lista_Hoja & BdImp.Tables(0).Columns(Col_p2).ColumnName & ", "
                 Next
                 If NomBre_Fich = "ARA" And Clv.Tables(NomBre_Fich).Columns(Col_p1).ColumnName = "LOTARA" Then
-                    If MsgBoxResult.Yes = MsgBox("AVISO IMPORTANTE: La columna " & Clv.Tables(NomBre_Fich).Columns(Col_p1).ColumnName & " debe estar en el fichero " & Fichero & vbCrLf & "La lista de campos detectada es :" & vbCrLf & strsql & vbCrLf & "¿Desea continuar cargando el fichero igualmente?", MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2) Then
-                        strsql = strsql & "LOTARA, "
+                    If MsgBoxResult.Yes = MsgBox("AVISO IMPORTANTE: La columna " & Clv.Tables(NomBre_Fich).Columns(Col_p1).ColumnName & " debe estar en el fichero " & Fichero & vbCrLf & "La lista de campos detectada es :" & vbCrLf & Lista_Hoja & vbCrLf & "¿Desea continuar cargando el fichero igualmente?", MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2) Then
+                        strsql = strsql & "LOTARA,"
                         Continue For
                     End If
                 End If
-                MsgBox("AVISO IMPORTANTE: La columna " & Clv.Tables(NomBre_Fich).Columns(Col_p1).ColumnName & " debe estar en el fichero " & Fichero & vbCrLf & "La lista de campos detectada es :" & vbCrLf & strsql & vbCrLf & "Se interrumpirá el proceso")
+                MsgBox("AVISO IMPORTANTE: La columna " & Clv.Tables(NomBre_Fich).Columns(Col_p1).ColumnName & " debe estar en el fichero " & Fichero & vbCrLf & "La lista de campos detectada es :" & vbCrLf & Lista_Hoja & vbCrLf & "Se interrumpirá el proceso")
+                Rnormal()
                 Exit Sub
             End If
         Next
         ' An empty list means no sheet column matched the table.
         If Nada(strsql, False) Then
             MsgBox("AVISO: No se ha definido ninguna columna que pertenezca al fichero " & NomBre_Fich & vbCrLf & "La primera fila debe tener los nombres de los campos")
+            Rnormal()
             Exit Sub
         End If
         ' Drops the trailing comma.
