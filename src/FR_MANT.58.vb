@@ -105,6 +105,7 @@ Partial Public Class FR_MANT
 
         If Wds.Tables.Count = 0 Then
             MsgBox("Error en fichero excel : " & Fichero)
+            Rnormal()
             Exit Sub
 
         Else
