@@ -191,18 +191,27 @@ Partial Public Class FR_MANT
                 If Tab_Txt <> 0 Then
                     If Tab_Txt > Tabs Then
                         MsgBox("AVISO: La pestaña " & Tab_Txt & " del texto " & MiRtf.Name & " no existe.", MsgBoxStyle.Critical Or MsgBoxStyle.SystemModal)
-                        Tab_Txt = 1
-                        ' The row is corrected too, because the tab page index below is read back
-                        ' from TABTXT, not from Tab_Txt.
-                        Fil_Txt("TABTXT") = 1
+                        If Tabs > 0 Then
+                            Tab_Txt = 1
+                            ' The row is corrected too, because the tab page index below is read back
+                            ' from TABTXT, not from Tab_Txt.
+                            Fil_Txt("TABTXT") = 1
+                        Else
+                            Tab_Txt = 0
+                            Fil_Txt("TABTXT") = 0
+                        End If
                     End If
 
                     If Tab_Txt = 1 And Hay_Lista Then
                         Textos_En_Pestaña1 = True
                     End If
 
-                    Its = Fil_Txt("TABTXT") - 1
-                    Me.Tab.TabPages(Its).Controls.Add(MiRtf)
+                    If Tab_Txt = 0 Then
+                        Me.Controls.Add(MiRtf)
+                    Else
+                        Its = Fil_Txt("TABTXT") - 1
+                        Me.Tab.TabPages(Its).Controls.Add(MiRtf)
+                    End If
                 Else
                     Me.Controls.Add(MiRtf)
                 End If
@@ -237,6 +246,7 @@ Partial Public Class FR_MANT
                     'FNOTXT,FTITXT
                     If Not Nada(Fil_Txt("FNOTXT"), False) Then
                         Fuente_Combo = Fil_Txt("FNOTXT")
+                        Estilo_Fuente = FontStyle.Regular
                         If Fil_Txt("FTITXT") = "1" Then Estilo_Fuente = FontStyle.Bold
                         If Fil_Txt("FTITXT") = "2" Then Estilo_Fuente = FontStyle.Italic
                         If Fil_Txt("FTITXT") = "3" Then Estilo_Fuente = FontStyle.Regular
@@ -268,6 +278,7 @@ Partial Public Class FR_MANT
                     Else
                         ' With no font name the default font keeps its name, its size is scaled
                         ' with the FONTSIZE key and the style is forced to regular.
+                        Tamañox = Mtx.Font.Size
                         Mtx.Font = New Font(Mtx.Font.Name, Resolu(Mtx.Font.Size, "X", PantaOriginalX, PantaOriginalY, "FONTSIZE"), FontStyle.Regular)
                     End If
                     Mtx.Fno = Cadena(Fil_Txt("FNOTXT"))
