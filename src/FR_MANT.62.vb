@@ -13,14 +13,14 @@ Partial Public Class FR_MANT
         End If
         For Each row In Tab.TabPages
             If Not row Is Nothing Then
-                r = Tab.GetTabRect(row.TabIndex)
+                r = Tab.GetTabRect(Tab.TabPages.IndexOf(row))
                 ' In Version11, when ResolucionX is not 1, the tab is painted 10 pixels narrower.
                 If Version11(EstFrm) And ResolucionX <> 1 Then r.Width = r.Width - 10
                 ' Tag holds a background code in characters 1-3 and a text code in 5-7. In
                 ' Version11 they only switch colouring on, and fixed codes are used.
                 If Not Nada(Mid(row.Tag, 1, 3), False) Then
                     If Version11(EstFrm) Then
-                        If row.TabIndex = Tab.SelectedIndex Then
+                        If Tab.TabPages.IndexOf(row) = Tab.SelectedIndex Then
                             Graphics.FillRectangle(MiBrocha("501", " COLOR DE PESTAÑA ", Pantalla), r)
                         Else
                             Graphics.FillRectangle(MiBrocha("805", " COLOR DE PESTAÑA ", Pantalla), r)
@@ -45,15 +45,21 @@ Partial Public Class FR_MANT
                 FontSize = Resolu(TabFontSize, "X", PantaOriginalX, PantaOriginalY, "TABFONTSIZE")
                 ' The selected tab's text is bold with brush 502 in Version11, replacing any Tag
                 ' text colour. Otherwise it is underlined.
-                If row.TabIndex = Tab.SelectedIndex Then
+                If Tab.TabPages.IndexOf(row) = Tab.SelectedIndex Then
                     If Version11(EstFrm) Then
                         TextBrush = MiBrocha("502", " COLOR DE PESTAÑA ", Pantalla)
-                        Graphics.DrawString(row.Text, New Font("ARIAL", FontSize, FontStyle.Bold), TextBrush, CType(r.X + 4, Single), 2)
+                        Using TabFont As New Font("ARIAL", FontSize, FontStyle.Bold)
+                            Graphics.DrawString(row.Text, TabFont, TextBrush, CType(r.X + 4, Single), 2)
+                        End Using
                     Else
-                        Graphics.DrawString(row.Text, New Font("ARIAL", FontSize, FontStyle.Underline), TextBrush, CType(r.X + 4, Single), 2)
+                        Using TabFont As New Font("ARIAL", FontSize, FontStyle.Underline)
+                            Graphics.DrawString(row.Text, TabFont, TextBrush, CType(r.X + 4, Single), 2)
+                        End Using
                     End If
                 Else
-                    Graphics.DrawString(row.Text, New Font("ARIAL", FontSize, FontStyle.Regular), TextBrush, CType(r.X + 4, Single), 2)
+                    Using TabFont As New Font("ARIAL", FontSize, FontStyle.Regular)
+                        Graphics.DrawString(row.Text, TabFont, TextBrush, CType(r.X + 4, Single), 2)
+                    End Using
                 End If
             End If
         Next
