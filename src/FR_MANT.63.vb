@@ -73,7 +73,7 @@ Partial Public Class FR_MANT
                  "AND TIPCPR = TIPCFP AND CDPCPR = NUMCFP AND DOCCAR = DOCCFC AND TIPCAR = TIPCFC AND CDCCAR = NUMCFC AND  ESTCAR = 'X' AND ESTCPR <> 'X' )"
         End If
 
-        If Not Nada(TextoText("VIS")) Then
+        If Eor = "E" AndAlso Not Nada(TextoText("VIS")) Then
             Condiciones &= " AND CLICAR IN (SELECT CODCLI FROM CLI WHERE VISCLI LIKE '%" & Replace(TextoText("VIS"), "'", "''") & "%')"
         End If
         'Primero borro los grabados de este usuario en DC1 mal conectados ó impago
@@ -189,7 +189,7 @@ Siguiente:
         Else    'if busqueda_especial <> "COBP"                SOLO EN EL CASO DE CAMBIO DE POSICION
             If Par("PORTA") = "S" Then
                 MsgBox("Esta opción debe usarse sólo desde el servidor y no desde los portátiles")
-                Exit Sub
+                GoTo SALE
             End If
             Sql = "SELECT COB.*,FPACAR FROM COB INNER JOIN CAR ON DOCCOB = DOCCAR AND TIPCOB = TIPCAR AND CDCCOB = CDCCAR AND NRCCOB = NRCCAR WHERE ESTCCOB = 'P' AND " & Condiciones
             Dr = Datos.Sel(Sql,,,,,,, False)
@@ -214,8 +214,8 @@ Siguiente:
                 Datos.Graba(Dc1, Q)
             Next
         End If
-        Rnormal()
 SALE:
+        Rnormal()
     End Sub
 
     Private Shared Function Texto_Sql(ByVal Valor As Object) As String
