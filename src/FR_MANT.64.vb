@@ -39,8 +39,9 @@ Partial Public Class FR_MANT
                                 Procesando_Txt_Acd = True
                                 Procesando_Txt_Acd_Nombre = ctrSi.Nombre
                                 If (Glo_Desarrollo Or Glo_DesarrolloBraletro) And Depura_Fic Then Depura("     PROCESA ACCIONES " & ctrSi.Nombre & ".ACDTXTsig: " & dc, False)
-                                Procesando_Txt_Acd_Nombre = ""
                                 Procesa_Acciones(dc)
+                                Procesando_Txt_Acd = False
+                                Procesando_Txt_Acd_Nombre = ""
                             End If
                             dc = ctrSi.Aca
                             If dc <> "" Then
@@ -346,7 +347,7 @@ Partial Public Class FR_MANT
                             ' A row with both a debit and a credit account produces two lines for
                             ' the same amount.
                             If Not Nada(RCa1("HABCA1")) Then
-                                Haber += Valor(RCa1("IMPCA1"))
+                                Haber += Valor_00(RCa1("IMPCA1"))
                                 RDas = New_row("DAS")
                                 RDas("IMPDAS") = Valor_00(RCa1("IMPCA1"))
                                 RDas("CONDAS") = RCa1("CPTCA1")
