@@ -47,7 +47,7 @@ Partial Public Class FR_MANT
         Dim Q As DataSet = Nothing
         Dim Qp As DataSet = Nothing
         Dim QC, Li, Qc2 As DataSet
-        Dim L, CL As DataRow
+        Dim L, CL, CQ As DataRow
         Dim O, NO As Boolean
         Dim Sin_Datos As Boolean
         Dim Lp As Integer
@@ -77,12 +77,13 @@ Partial Public Class FR_MANT
         '          a bastante más
         Pizzeria_Imp_No_Prorra(FecIni, FecFin, Pizzeria, Total, Q)
         ' BImpor is the total of all headers for the pizzeria and period, not only those in Q.
-        Qp = Datos.Sel("SELECT SUM(TOTCAC) FROM CAC WHERE AGECAC = " & Val(Pizzeria) & Construct(FecIni & ":" & FecFin, "FECCAC", "F", False))
+        Qp = Datos.Sel("SELECT ISNULL(SUM(TOTCAC),0) FROM CAC WHERE AGECAC = " & Val(Pizzeria) & Construct(FecIni & ":" & FecFin, "FECCAC", "F", False))
         BImpor = Qp.Tables(0).Rows(0).Item(0)
         H = 0
         Do
             H = H + 1
             For Each CL In Q.Tables(0).Rows
+                CQ = CL
                 TotDoc = CL.Item("TOTCAC")
                 Li = Datos.Get_Det_All(Sin_Datos, "A" & Format(Val(Pizzeria), "00"), "0", CL.Item("NUMCAC"))
                 Lp = -1
@@ -121,12 +122,13 @@ Partial Public Class FR_MANT
                     CL = Qc2.Tables(0).Rows(0)
                     If CL.Item("TOTCAC") <> 0 Then Exit Do
                     Datos.Sql("UPDATE DAC SET CANDAC = CANDAC + 1, TOTDAC = (CANDAC+1)*PREDAC " & _
-                              "WHERE DOCDAC = '" & Replace(Cadena(CL.Item("DOCCAC")), "'", "''") & "' AND CDCDAC = " & Val(Cadena(CL.Item("NUMCAC"))) & " AND " & _
+                              "WHERE DOCDAC = '" & Replace(Cadena(CL.Item("DOCCAC")), "'", "''") & "' AND TIPDAC = '" & Replace(Cadena(CL.Item("TIPCAC")), "'", "''") & "' AND CDCDAC = " & Val(Cadena(CL.Item("NUMCAC"))) & " AND " & _
                               "LINDAC = " & Lp)
                     If NO Then Exit Do
                     NO = True
                 Loop
                 UC = CL.Item("TOTCAC")
+                CQ.Item("TOTCAC") = UC
                 '.........
                 BImpor = BImpor - TotDoc + UC
                 PTotal = PTotal - TotDoc + UC
@@ -171,10 +173,10 @@ Partial Public Class FR_MANT
         End If
         QPru = Datos.Sel("SELECT ISNULL(SUM(TOTCAC),0) FROM CAC WHERE FECCAC >= '" & Fd & "' AND FECCAC <= '" & Fh & "'")
         Tickets = QPru.Tables(0).Rows(0).Item(0)
-        Mostrar = InputBox("Teclee importe simulación ventas para la cifra " & Int(Tickets), "Importe simulación", 0)
+        Mostrar = Valor(InputBox("Teclee importe simulación ventas para la cifra " & Int(Tickets), "Importe simulación", 0))
         ' Entering 0 cancels.
         If Mostrar = 0 Then Exit Sub
-        Media = InputBox("Teclee importe medio del ticket", "Importe medio", "")
+        Media = Valor(InputBox("Teclee importe medio del ticket", "Importe medio", ""))
         If Media = 0 Then Exit Sub
         QPru = Datos.Sel("SELECT ISNULL(SUM(TOTDAC),0) FROM VI_CAC_DAC WHERE FECCAC >= '" & Fd & "' AND FECCAC <= '" & Fh & "' AND KOUDAC = 'K' AND CLICAC > 9900 AND TOTCAC > " & Valor_Str(Media))
         ' Spreads the gap over the qualifying lines only. For example, Tickets 10000, Mostrar 8000
@@ -255,7 +257,7 @@ Partial Public Class FR_MANT
             If Fic = "PRE" Or Fic = "INM" Or Fic = "HINM" Then
                 ' For these tables, a match is also accepted at characters 4 to 6. Names
                 ' containing INMM are excluded so they are not taken for INM.
-                If Mid(Texto, 4, 3) = Fic And InStr(Texto, "INMM") = 0 Then Traspaso = True
+                If Mid(Texto, 4, Lfic) = Fic And InStr(Texto, "INMM") = 0 Then Traspaso = True
             End If
 
             ' WCLI ends in CLI but is not treated as a CLI field.
@@ -287,7 +289,7 @@ Partial Public Class FR_MANT
             If Mid(Texto, Len(Texto) - Lraso + 1, Lraso) = Fichero Then Traspaso = True
 
             If Fichero = "PRE" Or Fichero = "INM" Or Fichero = "HINM" Then
-                If Mid(Texto, 4, 3) = Fichero Then Traspaso = True
+                If Mid(Texto, 4, Lraso) = Fichero Then Traspaso = True
             End If
         End If
         Return Traspaso
