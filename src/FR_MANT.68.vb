@@ -113,11 +113,11 @@ Partial Public Class FR_MANT
             WRowNec("ALMNECFAB") = WRow("ALMARA")
             ' The sign is flipped to store a positive need. For example, 100 in, 80 out and a
             ' minimum of 50 gives 20 − 50 = −30, which is stored as a need of 30.
-            WRowNec("NECCNECFAB") = -WRow("NECCNECFAB")
+            WRowNec("NECCNECFAB") = Math.Max(0, -Valor(WRow("NECCNECFAB")))
             ' The quantity to make starts equal to the need.
-            WRowNec("FABCNECFAB") = -WRow("NECCNECFAB")
-            WRowNec("NECPNECFAB") = -WRow("NECPNECFAB")
-            WRowNec("FABPNECFAB") = -WRow("NECPNECFAB")
+            WRowNec("FABCNECFAB") = Math.Max(0, -Valor(WRow("NECCNECFAB")))
+            WRowNec("NECPNECFAB") = Math.Max(0, -Valor(WRow("NECPNECFAB")))
+            WRowNec("FABPNECFAB") = Math.Max(0, -Valor(WRow("NECPNECFAB")))
 
 
             Graba("NECFAB", WRowNec, "A", "", False, "", "", "", "", "")
