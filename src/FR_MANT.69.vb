@@ -62,7 +62,7 @@ Partial Public Class FR_MANT
 
                         ' Need is the sales line quantity times the breakdown quantity. For
                         ' example, 5 units with 2 per unit adds 10.
-                        Unidades = Fila("CANDPC") * Fila_Wcfadpc("CANDES")
+                        Unidades = Fila("CANWCFADPC") * Fila_Wcfadpc("CANDES")
                         Fila_Wcfamat("NECWCFAMAT") += Unidades
                         Datos.Graba("WCFAMAT", Fila_Wcfamat, "", "", False, "", "", "", "", "")
 
