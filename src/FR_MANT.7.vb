@@ -499,9 +499,10 @@ Partial Public Class FR_MANT
                                     IU = True
                                 Else
                                     ' HER-SAL with some other image loads that file.
-                                    ' Image.FromFile throws if the path does not exist, and it
-                                    ' keeps the file locked while the image lives.
-                                    MiBot.Image = System.Drawing.Image.FromFile(Imagen_Boton)
+                                    ' A path that does not exist leaves the button without an
+                                    ' image, and Image.FromFile keeps the file locked while the
+                                    ' image lives.
+                                    If Existe_fic(Imagen_Boton) Then MiBot.Image = System.Drawing.Image.FromFile(Imagen_Boton)
                                     IU = True
                                 End If
                             End If
@@ -1186,11 +1187,16 @@ Partial Public Class FR_MANT
                     Else
 
 
-                        ' Tab buttons get no name check, so a name already in Botones makes
-                        ' Columns.Add throw DuplicateNameException.
+                        ' A repeated name on a tab page is handled as on the form: a warning,
+                        ' and the button is not registered.
                         Columna.Caption = Format(TabNo, "00") + formato(Tab.TabPages(TabNo - 1).Controls.IndexOf(MiBot), "00000")
-                        Botones.Columns.Add(Columna)
-                        MiBot.Caption = Campos_Caption(TabNo, Tab.TabPages(TabNo - 1).Controls.IndexOf(MiBot), "")
+                        If Botones.Columns.IndexOf(Columna.ColumnName) = -1 Then
+                            Botones.Columns.Add(Columna)
+                            MiBot.Caption = Campos_Caption(TabNo, Tab.TabPages(TabNo - 1).Controls.IndexOf(MiBot), "")
+                        Else
+                            MsgBox("AVISO: El botón " & Columna.ColumnName & " ya existe." & vbCrLf & "Si tiene creada una preferencia NBOT para " & Pantalla & " y " & Columna.ColumnName & " elimínela", MsgBoxStyle.SystemModal)
+                            GoTo Siguiente_Boton
+                        End If
                     End If
 
                     ' For TAREAS users, only HER-SAL, ACERCADE, ACTUV7 and ACTUV7T stay visible,
@@ -1256,7 +1262,7 @@ Siguiente_Boton:
                     ' cached in NColor. While a slot still equals the form colour (no ABRE button
                     ' found), the search repeats for every calendar button on that tab.
                     If NColor(0).ToString = Me.BackColor.ToString Then
-                        For I82 = 0 To UBound(MBot) - 1
+                        For I82 = 0 To UBound(MBot)
                             If Mid(MBot(I82).Nombre, 1, 4) = "ABRE" Then
                                 If Val(Mid(Botones.Columns(MBot(I82).Nombre).Caption, 1, 2)) = 0 Then
                                     NColor(0) = MBot(I82).BackColor
@@ -1271,7 +1277,7 @@ Siguiente_Boton:
                 ElseIf TabNo <= Tabs Then
                     Tab.TabPages(TabNo - 1).Controls.Add(MiBot)
                     If NColor(TabNo).ToString = Me.BackColor.ToString Then
-                        For I82 = 0 To UBound(MBot) - 1
+                        For I82 = 0 To UBound(MBot)
                             If Mid(MBot(I82).Nombre, 1, 4) = "ABRE" Then
                                 If Val(Mid(Botones.Columns(MBot(I82).Nombre).Caption, 1, 2)) = TabNo Then
                                     NColor(TabNo) = MBot(I82).BackColor
