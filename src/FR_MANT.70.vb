@@ -126,7 +126,7 @@ Partial Public Class FR_MANT
             ' "XXX" means the job is finished. The order is set to 'X', which keeps it out of
             ' later loads.
             If Dr1("FTRAWDF4") = "XXX" Then
-                Datos.Sql("UPDATE CFA SET ESTCFA = 'X' WHERE DOCCFA = '" & TextoSql(Dr("DOCDF4")) & "' AND TIPCFA = '" & TextoSql(Dr("TIPDF4")) & "' AND NUMCFA = " & Dr("CFADF4"))
+                Datos.Sql("UPDATE CFA SET ESTCFA = 'X' WHERE DOCCFA = '" & TextoSql(Dr1("DOCDF4WDF4")) & "' AND TIPCFA = '" & TextoSql(Dr1("TIPDF4WDF4")) & "' AND NUMCFA = " & Dr1("CFADF4WDF4"))
 
             Else
                 ' A pending ('P') row for the destination step is reused if one exists; otherwise
