@@ -89,7 +89,7 @@ Partial Public Class FR_MANT
                             If Empresa("DRARETO") AndAlso Tiene_Escandallo(.Item("MATL68")) Then
                                 Wkot = I("CANFABDPC") * Valor(Par("DIGAPAR1"))
                                 Wkot = F_Redon(Wkot)
-                                Wds2 = Sel("SELECT " & I("CLICPC") & " AS CLICPC , '" & Replace(I("DOCDPC").ToString, "'", "''") & "' AS DOCDPC,'" & Replace(I("TIPDPC").ToString, "'", "''") & "' AS TIPDPC, " & I("CDCDPC") & " AS CDCDPC, " & I("LINDPC") & " AS LINDPC,'" & Replace(.Item("MATL68").ToString, "'", "''") & "' AS CODDPC,'" & Replace(I("KOUDPC").ToString, "'", "''") & "' AS KOUDPC," & Valor_Update(.Item("CANMATL68")) & " AS CANDPC," & Valor_Update(I("PESDPC")) & " AS PESDPC," & Valor_Update(Wkot) & " AS CANFABDPC ")
+                                Wds2 = Sel("SELECT " & I("CLICPC") & " AS CLICPC , '" & Replace(I("DOCDPC").ToString, "'", "''") & "' AS DOCDPC,'" & Replace(I("TIPDPC").ToString, "'", "''") & "' AS TIPDPC, " & I("CDCDPC") & " AS CDCDPC, " & I("LINDPC") & " AS LINDPC,'" & Replace(.Item("MATL68").ToString, "'", "''") & "' AS CODDPC,'" & Replace(I("KOUDPC").ToString, "'", "''") & "' AS KOUDPC," & Valor_Update(.Item("CANMATL68")) & " AS CANDPC," & Valor_Update(I("PESDPC")) & " AS PESDPC," & Valor_Update(Wkot) & " AS CANFABDPC, ENTART-SALART AS STOCK, PSCART, PSPART FROM ART WHERE CODART = '" & Replace(.Item("MATL68").ToString, "'", "''") & "'")
                                 Necesidades_Cpc_Recursiva(Wds2, MatIni, MatFin, Wlis)
                             End If
                         End With
