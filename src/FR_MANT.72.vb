@@ -12,7 +12,7 @@ Partial Public Class FR_MANT
         Dim i As Integer, num_row_df1 As Integer = 0, row_dpc As DataRow, sql_sel As String
         Dim Data_Set_Sel1 As DataSet
         Dim flag_primer_reg As Boolean = False, lin_num_ord_ini As Integer = 0, r_dpc As Integer
-        Dim primer_registro_ord_fab As Boolean, j As Integer, rs_lot_5 As DataSet
+        Dim primer_registro_ord_fab As Boolean, j As Integer, rs_lot_5 As DataSet, k As Integer
         Dim rc_cfa As DataRow, rdf1 As DataRow, row_c As DataRow, r_art As DataRow, row_lot As DataRow, ssql As String
         Dim A As Double, B As Double, Al As Short
         Dim flag_contador As Boolean
@@ -54,9 +54,9 @@ Partial Public Class FR_MANT
                             End If
                         End If
                     End If
-                    ' flag_primer_reg is never set back to False inside the loop. Only the first
-                    ' confirmed article gets a new header, and later articles append lines to the
-                    ' same rc_cfa, with r_dpc continuing from its last value.
+                    ' flag_primer_reg goes back to False only when a DRARETO header is deleted
+                    ' below. Otherwise only the first confirmed article gets a new header, and later
+                    ' articles append lines to the same rc_cfa, with r_dpc continuing from its last value.
                     If flag_primer_reg = False Then
                         rc_cfa = New_Row("CFA")
                         rc_cfa("DOCCFA") = Par("FABTIPORD")
@@ -122,6 +122,7 @@ Partial Public Class FR_MANT
                         rdf1("CANDF1") = cant_cpc
                         rdf1("PESDF1") = peso_cpc
                         If Par("LOT") = "S" And Nada(rdf1("LOTDF1")) Then
+                            k = 0
 otra_lote_linea_df1:
                             If Par("FABTIPORD") = "FAB" Then
                                 Busca_Lotes_Disponibles(rdf1("CODDF1"), rdf1("ALMDF1"), 0, 0, "", rs_lot_5, , , , , "S")
@@ -129,23 +130,24 @@ otra_lote_linea_df1:
                                 Busca_Lotes_Disponibles(rdf1("CODDF1"), rdf1("ALMDF1"), 0, 0, "", rs_lot_5, , , , , "N")
                             End If
                             For Each row_lot In rs_lot_5.Tables(0).Rows
-                                ' A batch that covers both quantity and weight of the first order
+                                ' A batch that covers both quantity and weight of the current order
                                 ' line puts its lot on that line, and those amounts no longer need
                                 ' to be produced.
-                                If row_lot("EXIS") >= rs_lin_dpc.Tables(0).Rows(0)("CANDPC") And row_lot("PESO") >= rs_lin_dpc.Tables(0).Rows(0)("PESDPC") Then
-                                    A = rs_lin_dpc.Tables(0).Rows(0)("CANDPC")
-                                    B = rs_lin_dpc.Tables(0).Rows(0)("PESDPC")
+                                If row_lot("EXIS") >= rs_lin_dpc.Tables(0).Rows(k)("CANDPC") And row_lot("PESO") >= rs_lin_dpc.Tables(0).Rows(k)("PESDPC") Then
+                                    A = rs_lin_dpc.Tables(0).Rows(k)("CANDPC")
+                                    B = rs_lin_dpc.Tables(0).Rows(k)("PESDPC")
                                     cant_cpc = cant_cpc - A
                                     peso_cpc = peso_cpc - B
-                                    rs_lin_dpc.Tables(0).Rows(0)("LOTDPC") = row_lot("LOTARA")
-                                    Graba("DPC", rs_lin_dpc.Tables(0).Rows(0), "S")
+                                    rs_lin_dpc.Tables(0).Rows(k)("LOTDPC") = row_lot("LOTARA")
+                                    Graba("DPC", rs_lin_dpc.Tables(0).Rows(k), "S")
+                                    k = k + 1
                                 Else
-                                    ' When no batch covers the whole first order line, that line
+                                    ' When no batch covers the whole current order line, that line
                                     ' is split: a copy carries this batch's full quantity and lot,
                                     ' and the original keeps the rest. For example, a line of 100
                                     ' units with a 30-unit batch becomes a new line of 30 with the
                                     ' lot and the original reduced to 70.
-                                    rc = Sel("SELECT * FROM DPC WHERE DOCDPC = '" & Texto_Sql(rs_lin_dpc.Tables(0).Rows(0)("DOCDPC")) & "' AND TIPDPC = '" & Texto_Sql(rs_lin_dpc.Tables(0).Rows(0)("TIPDPC")) & "' AND CDCDPC = " & rs_lin_dpc.Tables(0).Rows(0)("CDCDPC") & " AND LINDPC = " & rs_lin_dpc.Tables(0).Rows(0)("LINDPC"))
+                                    rc = Sel("SELECT * FROM DPC WHERE DOCDPC = '" & Texto_Sql(rs_lin_dpc.Tables(0).Rows(k)("DOCDPC")) & "' AND TIPDPC = '" & Texto_Sql(rs_lin_dpc.Tables(0).Rows(k)("TIPDPC")) & "' AND CDCDPC = " & rs_lin_dpc.Tables(0).Rows(k)("CDCDPC") & " AND LINDPC = " & rs_lin_dpc.Tables(0).Rows(k)("LINDPC"))
                                     row_c = New_Row("DPC")
                                     For j = 0 To rc.Tables(0).Columns.Count - 1
                                         row_c(j) = rc.Tables(0).Rows(0)(j)
@@ -173,18 +175,19 @@ otra_linea_con_otro_lote:
                                     rc.Tables(0).Rows(0)("PESDPC") = rc.Tables(0).Rows(0)("PESDPC") - B
                                     rc.Tables(0).Rows(0)("CAJDPC") = rc.Tables(0).Rows(0)("CANDPC") / rc.Tables(0).Rows(0)("UNICAJDPC")
                                     rc.Tables(0).Rows(0)("TOTDPC") = Total_Linea(rc.Tables(0).Rows(0), "DPC")
-                                    rs_lin_dpc.Tables(0).Rows(0)("CANDPC") = rc.Tables(0).Rows(0)("CANDPC")
-                                    rs_lin_dpc.Tables(0).Rows(0)("PESDPC") = rc.Tables(0).Rows(0)("PESDPC")
-                                    rs_lin_dpc.Tables(0).Rows(0)("CAJDPC") = rc.Tables(0).Rows(0)("CAJDPC")
-                                    rs_lin_dpc.Tables(0).Rows(0)("TOTDPC") = rc.Tables(0).Rows(0)("TOTDPC")
+                                    rs_lin_dpc.Tables(0).Rows(k)("CANDPC") = rc.Tables(0).Rows(0)("CANDPC")
+                                    rs_lin_dpc.Tables(0).Rows(k)("PESDPC") = rc.Tables(0).Rows(0)("PESDPC")
+                                    rs_lin_dpc.Tables(0).Rows(k)("CAJDPC") = rc.Tables(0).Rows(0)("CAJDPC")
+                                    rs_lin_dpc.Tables(0).Rows(k)("TOTDPC") = rc.Tables(0).Rows(0)("TOTDPC")
                                     Graba("DPC", rc.Tables(0).Rows(0), "S")
                                     ' With more than one batch, the search restarts from the label
                                     ' so that batches are fetched again after the split.
                                     If Not rs_lot_5.Tables(0).Rows.Count <= 1 Then GoTo otra_lote_linea_df1
                                 End If
                                 ' Batch search stops as soon as nothing is left to cover.
-                                If cant_cpc = 0 And peso_cpc = 0 Then Exit For
+                                If (cant_cpc = 0 And peso_cpc = 0) Or k >= rs_lin_dpc.Tables(0).Rows.Count Then Exit For
                             Next
+                        End If
                             ' Whatever is still uncovered is what must be manufactured. Only then
                             ' is the DF1 line saved and every selected order line linked to it,
                             ' with only the four link fields written.
@@ -204,14 +207,15 @@ otra_linea_con_otro_lote:
                             Else
                                 ' When stock covers everything, no DF1 line is written. For
                                 ' DRARETO the header is deleted and the counter is called with "R"
-                                ' and that number. Clearing primer_registro_ord_fab also skips the
-                                ' final loop and message for the whole run.
+                                ' and that number. The next article that needs manufacturing opens a
+                                ' new header; without one, the final loop and message are skipped.
                                 MsgBox("Hay suficiente stock y no generará línea de fabricación")
                                 If Empresa("DRARETO") Then
                                     MsgBox("Se eliminará el parte " & num_row_df1)
                                     Sql("DELETE FROM CFA WHERE DOCCFA = '" & Texto_Sql(rc_cfa("DOCCFA")) & "' AND TIPCFA = '" & Texto_Sql(rc_cfa("TIPCFA")) & "' AND NUMCFA = " & rc_cfa("NUMCFA"))
                                     Contador_Acu(flag_contador, "", "R", 96, rc_cfa("NUMCFA"), , rc_cfa("DOCCFA"), rc_cfa("TIPCFA"), rc_cfa("NUMCFA"))
                                     primer_registro_ord_fab = False
+                                    flag_primer_reg = False
                                 End If
                             End If
                             ' For DRARETO, an article with a bill of materials and GLOART other
@@ -226,7 +230,6 @@ otra_linea_con_otro_lote:
                                     End If
                                 End If
                             End If
-                        End If
                     End If
                 End If
             End If
