@@ -53,6 +53,7 @@ Partial Public Class FR_MANT
                             If Datos.Sel(cmd, "", "", False, False, "", "", False).Tables(0).Rows(0)(0) = 0 Then
                                 Anyadir = True
                                 p_row = ds.Tables(0).Rows(0)
+                                i = Comun_Publico.Valor(Comun_Publico.Sel_Valores("", "SELECT MAX(LINDF1) FROM DF1 WHERE DOCDF1 = @P1 AND TIPDF1 = @P2 AND CFADF1 = @P3", p_row("DOCCFA"), p_row("TIPCFA"), p_row("NUMCFA")).Tables(0).Rows(0)(0))
 
                             End If
                         End If
