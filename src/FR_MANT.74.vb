@@ -259,10 +259,9 @@ Partial Public Class FR_MANT
 
         'Buscar la cantidad ya servida y restarla
 
-        LinAlb = 0
         For i = 1 To UBound(Codigo)
             Instruccion = "SELECT ISNULL(SUM(CANDAC),0) FROM VI_CAC_DAC WHERE DIECAC = " & NumDie & _
-             " AND CODDAC = '" & Replace(Codigo(i), "'", "''") & "' AND DESDAC = '" & Replace(Descripcion(i), "'", """") & "'"
+             " AND CODDAC = '" & Replace(Codigo(i), "'", "''") & "' AND DESDAC = '" & Replace(Descripcion(i), "'", "''") & "'"
             ' ISNULL makes an article with nothing delivered yet count as 0.
             Trob_ant = Valor(Datos.Sel(Instruccion, , , , , , , True).Tables(0).Rows(0).Item(0))
             ' This is what is still to be served. For example, 120 measured minus 80 delivered
@@ -279,7 +278,7 @@ Partial Public Class FR_MANT
                 NO_Salir = False
 
                 Instruccion = "SELECT * FROM VI_CPC_DPC WHERE CLICPC = " & CodCli & " AND DIECPC = " & NumDie & _
-                 " AND CODDPC = '" & Replace(Codigo(i), "'", "''") & "' AND DESDPC = '" & Replace(Descripcion(i), "'", """") & "' AND CANDPC > CA1DPC ORDER BY LINDPC"
+                 " AND CODDPC = '" & Replace(Codigo(i), "'", "''") & "' AND DESDPC = '" & Replace(Descripcion(i), "'", "''") & "' AND CANDPC > CA1DPC ORDER BY LINDPC"
                 DsCpc = Datos.Sel(Instruccion, , , , , , , True)
 
                 If DsCpc.Tables(0).Rows.Count > 0 Then
