@@ -53,7 +53,7 @@ Partial Public Class FR_MANT
         AlbIni = 0
         AlbFin = 0
 
-        QueryCCO = "SELECT DISTINCT CLICCO, NOMCLI, FPACLI, AGECLI, DCOCLI, DPPCLI, DESCLI, IVACLI, REQCLI, DIXCLI, PMATCCO FROM CCO INNER JOIN CLI ON CLICCO = CODCLI WHERE " & _
+        QueryCCO = "SELECT DISTINCT CLICCO, NOMCLI, FPACLI, AGECLI, DCOCLI, DPPCLI, DESCLI, IVACLI, REQCLI, DIXCLI FROM CCO INNER JOIN CLI ON CLICCO = CODCLI WHERE " & _
            Quita_and(Construct(CcoIni & ":" & CcoFin, "CODCCO", "A") & _
                         Construct(CliIni & ":" & CliFin, "CLICCO", "N"))
 
@@ -70,7 +70,7 @@ Partial Public Class FR_MANT
 
                 'Agrupar las lineas de Albaranes 
 
-                CADENA = "SELECT CCODFP, FASDFP, DESDFP, MAX(KOUDFP) AS KOUDFP, MAX(CPOCCO) AS CPOCCO, MAX(CLICCO) AS CLICCO, SUM(CANDFP) AS CANTIDAD, SUM(PESDFP) AS PESO, SUM(TOTDFP) AS TOTDFP, MAX(CODDFP) AS CODDFP, MAX(FAMART) AS FAMART, MAX(PV1ART) AS PV1ART, MAX(PV2ART) AS PV2ART, MAX(PV3ART) AS PV3ART, MAX(PV4ART) AS PV4ART, MAX(PV5ART) AS PV5ART, MAX(PV6ART) AS PV6ART, MAX(MG1ART) AS MG1ART, MAX(MG2ART) AS MG2ART, MAX(MG3ART) AS MG3ART, MAX(MG4ART) AS MG4ART, MAX(MG5ART) AS MG5ART, MAX(MG6ART) AS MG6ART, MAX(IVAART) AS IVAART, MAX(UNCART) AS UNCART, MAX(DT1ART) AS DT1ART, MAX(IOFART) AS IOFART, MAX(FOFART) AS FOFART, MAX(TARCLI) AS TARCLI, MAX(TTACLI) AS TTACLI " & _
+                CADENA = "SELECT CCODFP, FASDFP, DESDFP, MAX(KOUDFP) AS KOUDFP, MAX(CPOCCO) AS CPOCCO, MAX(CLICCO) AS CLICCO, SUM(CANDFP) AS CANTIDAD, SUM(PESDFP) AS PESO, SUM(TOTDFP) AS TOTDFP, MAX(CODDFP) AS CODDFP, MAX(FAMART) AS FAMART, MAX(PV1ART) AS PV1ART, MAX(PV2ART) AS PV2ART, MAX(PV3ART) AS PV3ART, MAX(PV4ART) AS PV4ART, MAX(PV5ART) AS PV5ART, MAX(PV6ART) AS PV6ART, MAX(MG1ART) AS MG1ART, MAX(MG2ART) AS MG2ART, MAX(MG3ART) AS MG3ART, MAX(MG4ART) AS MG4ART, MAX(MG5ART) AS MG5ART, MAX(MG6ART) AS MG6ART, MAX(IVAART) AS IVAART, MAX(UNCART) AS UNCART, MAX(DT1ART) AS DT1ART, MAX(IOFART) AS IOFART, MAX(FOFART) AS FOFART, MAX(TARCLI) AS TARCLI, MAX(TTACLI) AS TTACLI, MAX(PMATCCO) AS PMATCCO " & _
                  " FROM VI_CFP_DFP INNER JOIN ART ON CODART = CODDFP INNER JOIN CCO ON CCODFP = CODCCO INNER JOIN CLI ON CLICCO = CODCLI" & _
                 " WHERE "
                 CADENA = CADENA & Quita_and(Construct(FecIni & ":" & FecFin, "FECCFP", "F"))
@@ -157,8 +157,12 @@ Partial Public Class FR_MANT
                         ' Si tiene % de material --> Precio Medio * CANTIDADES * (1 + % Material/100)
                         '2=> si el precio del cliente es diferente que el precio medio hay que coger el cliente
                         '3=> si el centro de coste tiene el %Material distinto de 0, hay que coger este %
-                        If DR1("PMATCCO") <> 0 Then
-                            PREDAC = drDfp("TOTDFP") / drDfp("CANTIDAD") * (1 + DR1("PMATCCO") / 100)
+                        If drDfp("PMATCCO") <> 0 Then
+                            If drDfp("KOUDFP") = "K" Then
+                                PREDAC = drDfp("TOTDFP") / drDfp("PESO") * (1 + drDfp("PMATCCO") / 100)
+                            Else
+                                PREDAC = drDfp("TOTDFP") / drDfp("CANTIDAD") * (1 + drDfp("PMATCCO") / 100)
+                            End If
                         Else
                             If drDfp("DESDFP") <> DESART Then
                                 If drDfp("KOUDFP") = "K" Then
