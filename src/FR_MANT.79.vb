@@ -143,7 +143,7 @@ Partial Public Class FR_MANT
 
                 End If
 
-                Datos.Sql("UPDATE DFC SET TIPDFC = '1', CDCDFC = " & Trp_Reg_Des("NUMCFC") & " WHERE DOCDFC = '" & Literal_Sql_Acum(Trp_Reg_Ori("DOCCFC")) & "' AND TIPDFC = '" & Literal_Sql_Acum(Trp_Reg_Ori("TIPCFC")) & "' AND CDCDFC = " & Trp_Reg_Ori("NUMCFC") & " AND LINDFC = " & Valor(Lin), , False, True)
+                Datos.Sql("UPDATE DFC SET TIPDFC = '1', CDCDFC = " & Trp_Reg_Des("NUMCFC") & ", LINDFC = " & Valor(Sel_Valores("", "SELECT 10+ISNULL(MAX(LINDFC),0) FROM DFC WHERE DOCDFC = @P1 AND TIPDFC = '1' AND CDCDFC = @P2", Trp_Reg_Des("DOCCFC"), Trp_Reg_Des("NUMCFC")).Tables(0).Rows(0)(0)) & " WHERE DOCDFC = '" & Literal_Sql_Acum(Trp_Reg_Ori("DOCCFC")) & "' AND TIPDFC = '" & Literal_Sql_Acum(Trp_Reg_Ori("TIPCFC")) & "' AND CDCDFC = " & Trp_Reg_Ori("NUMCFC") & " AND LINDFC = " & Valor(Lin), , False, True)
                 Actualiza_Totales_Doc("E", Trp_Reg_Ori("DOCCFC"), Trp_Reg_Ori("TIPCFC"), Trp_Reg_Ori("NUMCFC"), -1, No_Hagas_Activated, True)
                 Actualiza_Totales_Doc("E", Trp_Reg_Des("DOCCFC"), Trp_Reg_Des("TIPCFC"), Trp_Reg_Des("NUMCFC"), -1, No_Hagas_Activated, True)
             Next
