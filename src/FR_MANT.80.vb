@@ -297,7 +297,7 @@ Partial Public Class FR_MANT
 
                 Sql("UPDATE DPC SET TIPDPC = '1', CDCDPC = " & New_Reg("NUMCPC") & ", LINDPC = " & Nue_Lin & ", TEXDPC = '" & Rg("NUMCPC") & "' + ISNULL(TEXDPC,'') WHERE DOCDPC = '" & Rg("DOCCPC") &
                         "' AND TIPDPC = '" & Rg("TIPCPC") & "' AND CDCDPC = " & Rg("NUMCPC") &
-                        " AND LINDPC = " & Lin,
+                        " AND LINDPC = " & CInt(Valor(Lin)),
                     "", False, True)
 
                 Actualiza_Totales_Doc("E", Rg("DOCCPC"), Rg("TIPCPC"), Rg("NUMCPC"), -1, No_Hagas_Activated, True)
