@@ -20,6 +20,7 @@ Partial Public Class FR_MANT
         Dim Ds, Ds_det, DSCli, Ds_vei As DataSet
         Dim Dr, drDet As DataRow
         Dim lsalida, lNomCli As String
+        Dim lUltDoc As String = ""
         Dim Esta_Cerrado As Boolean
 
         ' Both flags are evaluated because Or does not short-circuit; the search runs only when
@@ -82,13 +83,15 @@ Partial Public Class FR_MANT
                 lsalida &= vbCrLf & "Factura " & Dr("NUMCFC") & " Fecha " & Dr("FECCFC") & " Garantía " & Dr("GARCFC") & " meses"
                 ' The delivery-note lookup and the order lookup use the same VD0/VD1/VD2
                 ' reference, and each adds its line only if its own table holds a match.
-                DsCli = Sel("SELECT NUMCAC,FECCAC FROM CAC WHERE DOCCAC = '" & Replace(Dr("VD0CFC") & "", "'", "''") & "' AND TIPCAC = '" & Replace(Dr("VD1CFC") & "", "'", "''") & "' AND NUMCAC = " & Dr("VD2CFC"), "", "", False, False, "", "", False)
-                If DsCli.Tables(0).Rows.Count > 0 Then
-                    lsalida &= vbCrLf & " (albarán : " & DsCli.Tables(0).Rows(0)("NUMCAC") & " - " & DsCli.Tables(0).Rows(0)("FECCAC") & " )"
-                End If
-                DsCli = Sel("SELECT NUMCPC,FECCPC FROM CPC WHERE DOCCPC = '" & Replace(Dr("VD0CFC") & "", "'", "''") & "' AND TIPCPC = '" & Replace(Dr("VD1CFC") & "", "'", "''") & "' AND NUMCPC = " & Dr("VD2CFC"), "", "", False, False, "", "", False)
-                If DsCli.Tables(0).Rows.Count > 0 Then
-                    lsalida &= vbCrLf & " (pedido : " & DsCli.Tables(0).Rows(0)("NUMCPC") & " - " & DsCli.Tables(0).Rows(0)("FECCPC") & " )"
+                If Not Nada(Dr("VD2CFC"), False) Then
+                    DsCli = Sel("SELECT NUMCAC,FECCAC FROM CAC WHERE DOCCAC = '" & Replace(Dr("VD0CFC") & "", "'", "''") & "' AND TIPCAC = '" & Replace(Dr("VD1CFC") & "", "'", "''") & "' AND NUMCAC = " & Dr("VD2CFC"), "", "", False, False, "", "", False)
+                    If DsCli.Tables(0).Rows.Count > 0 Then
+                        lsalida &= vbCrLf & " (albarán : " & DsCli.Tables(0).Rows(0)("NUMCAC") & " - " & DsCli.Tables(0).Rows(0)("FECCAC") & " )"
+                    End If
+                    DsCli = Sel("SELECT NUMCPC,FECCPC FROM CPC WHERE DOCCPC = '" & Replace(Dr("VD0CFC") & "", "'", "''") & "' AND TIPCPC = '" & Replace(Dr("VD1CFC") & "", "'", "''") & "' AND NUMCPC = " & Dr("VD2CFC"), "", "", False, False, "", "", False)
+                    If DsCli.Tables(0).Rows.Count > 0 Then
+                        lsalida &= vbCrLf & " (pedido : " & DsCli.Tables(0).Rows(0)("NUMCPC") & " - " & DsCli.Tables(0).Rows(0)("FECCPC") & " )"
+                    End If
                 End If
                 If Not Nada(Dr("SRECFC"), False) Then
                     Ds_vei = Sel("SELECT * FROM VEI WHERE MATVEI= '" & Replace(Dr("SRECFC") & "", "'", "''") & "'", "", "", False, False, "", "", False)
@@ -113,7 +116,8 @@ Partial Public Class FR_MANT
                  "WHERE DOCCAC = DOCDAC AND TIPCAC = TIPDAC AND NUMCAC = CDCDAC AND CODDAC = CODART AND GARART > 0 AND CLICAC = " & Cliente & " ORDER BY DOCCAC, TIPCAC, NUMCAC", "", "", False, False, "", "", False)
         For Each Dr In Ds.Tables(0).Rows
             '.............................................CABECERA
-            If IsDate(Dr("FECCAC")) AndAlso DateDiff(DateInterval.Day, Dr("FECCAC"), Date.Today) / 30 < Dr("GARART") Then
+            If (Dr("DOCCAC") & "|" & Dr("TIPCAC") & "|" & Dr("NUMCAC")) <> lUltDoc AndAlso IsDate(Dr("FECCAC")) AndAlso DateDiff(DateInterval.Day, Dr("FECCAC"), Date.Today) / 30 < Dr("GARART") Then
+                lUltDoc = Dr("DOCCAC") & "|" & Dr("TIPCAC") & "|" & Dr("NUMCAC")
                 lsalida &= vbCrLf & "Albarán " & Dr("NUMCAC") & " Fecha " & Dr("FECCAC")
                 If Not Nada(Dr("SRECAC"), False) Then
                     Ds_vei = Sel("SELECT * FROM VEI WHERE MATVEI= '" & Replace(Dr("SRECAC") & "", "'", "''") & "'", "", "", False, False, "", "", False)
@@ -135,9 +139,8 @@ Partial Public Class FR_MANT
                 For Each drDet In Ds_det.Tables(0).Rows
                     QuitarNulos(drDet, True, False, "")
                     If InStr(drDet("DESDAC"), "****") = 0 Then
-                        ' Every detail line shows the GARART of the current row's article, not the
-                        ' warranty of the line's own article.
-                        lsalida &= vbCrLf & "     " & drDet("CODDAC") & " - " & drDet("DESDAC") & " Garantía " & Dr("GARART") & " meses"
+                        ' Each detail line shows the warranty of its own article, if it has one.
+                        lsalida &= vbCrLf & "     " & drDet("CODDAC") & " - " & drDet("DESDAC") & Gar_Linea(Ds, Dr, "AC", drDet("CODDAC"))
                     End If
                 Next
                 lsalida &= vbCrLf
@@ -147,9 +150,11 @@ Partial Public Class FR_MANT
         '############################################# FACTURAS
         Ds = Sel("SELECT DISTINCT DOCCFC,TIPCFC,NUMCFC,SRECFC,FECCFC,GARART,CODDFC FROM CFC,DFC,ART " &
                  "WHERE ((VD0CFC <> 'ALB' AND VD0CFC <> 'TIC') OR VD0CFC IS NULL) AND DOCCFC = DOCDFC AND TIPCFC = TIPDFC AND NUMCFC = CDCDFC AND CODDFC = CODART AND GARART > 0 AND CLICFC = " & Cliente & " ORDER BY DOCCFC, TIPCFC, NUMCFC", "", "", False, False, "", "", False)
+        lUltDoc = ""
         For Each Dr In Ds.Tables(0).Rows
             '.............................................CABECERA
-            If DateDiff(DateInterval.Day, Dr("FECCFC"), Date.Today) / 30 < Dr("GARART") Then
+            If (Dr("DOCCFC") & "|" & Dr("TIPCFC") & "|" & Dr("NUMCFC")) <> lUltDoc AndAlso DateDiff(DateInterval.Day, Dr("FECCFC"), Date.Today) / 30 < Dr("GARART") Then
+                lUltDoc = Dr("DOCCFC") & "|" & Dr("TIPCFC") & "|" & Dr("NUMCFC")
                 lsalida &= vbCrLf & "Factura " & Dr("NUMCFC") & " Fecha " & Dr("FECCFC")
                 If Not Nada(Dr("SRECFC"), False) Then
                     Ds_vei = Sel("SELECT * FROM VEI WHERE MATVEI= '" & Replace(Dr("SRECFC") & "", "'", "''") & "'", "", "", False, False, "", "", False)
@@ -161,7 +166,7 @@ Partial Public Class FR_MANT
                 For Each drDet In Ds_det.Tables(0).Rows
                     QuitarNulos(drDet, True, False, "")
                     If InStr(drDet("DESDFC"), "****") = 0 Then
-                        lsalida &= vbCrLf & "     " & drDet("CODDFC") & " - " & drDet("DESDFC") & " Garantía " & Dr("GARART") & " meses"
+                        lsalida &= vbCrLf & "     " & drDet("CODDFC") & " - " & drDet("DESDFC") & Gar_Linea(Ds, Dr, "FC", drDet("CODDFC"))
                     End If
                 Next
                 lsalida &= vbCrLf
@@ -186,5 +191,14 @@ Partial Public Class FR_MANT
             End If
         End If
     End Sub
+
+    Private Function Gar_Linea(ByVal Ds As DataSet, ByVal Dr As DataRow, ByVal Suf As String, ByVal Codigo As Object) As String
+        For Each drArt As DataRow In Ds.Tables(0).Rows
+            If drArt("DOCC" & Suf).Equals(Dr("DOCC" & Suf)) AndAlso drArt("TIPC" & Suf).Equals(Dr("TIPC" & Suf)) AndAlso drArt("NUMC" & Suf).Equals(Dr("NUMC" & Suf)) AndAlso (drArt("CODD" & Suf) & "") = (Codigo & "") Then
+                Return " Garantía " & drArt("GARART") & " meses"
+            End If
+        Next
+        Return ""
+    End Function
 
 End Class
