@@ -172,7 +172,13 @@ COMPENSAR:
       End If
       If MsgBoxResult.No <> MsgBox("¿ Desea compensar el importe total de " & mk_edit("1", WIm3, False) & "e ?" & vbCrLf & " (Pinche en N si quiere variar el importe a compensar)", MsgBoxStyle.YesNo) Then
       Else
-        WIm3 = InputBox("Indique importe a compensar:", "COMPENSAR ANTICIPO", WIm3)
+        Dim WTxtIm As String = InputBox("Indique importe a compensar:", "COMPENSAR ANTICIPO", WIm3)
+        If WTxtIm = "" Then GoTo FIN
+        If Not IsNumeric(WTxtIm) Then
+          MsgBox("Importe incorrecto")
+          GoTo COMPENSAR
+        End If
+        WIm3 = WTxtIm
         WIm3 = -WIm3
         ' The typed amount is accepted only if, once negated, it is below zero and not beyond
         ' WIm1. With WIm1 = -500, typing 200 gives -200 and passes; typing 600 gives -600 and asks
