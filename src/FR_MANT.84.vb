@@ -43,7 +43,7 @@ Partial Public Class FR_MANT
                             Txt = Cadena(Dra("AVICPR"))
                         End If
 
-                        AviTxt &= vbCrLf & vbTab & Dra("FECCPR") & vbTab & mk_edit("1", -Fal_Cpr(Dra), False) & vbTab & Txt
+                        AviTxt &= vbCrLf & vbTab & Dra("FECCPR") & vbTab & mk_edit("1", -Compensado, False) & vbTab & Txt
                     End If
 
                     Union_Recibos(True, "", "", Dra("DOCCPR"), Dra("TIPCPR"), Dra("CDPCPR"), Dra("NRCCPR"), Doc, Tip, Num, Nrc, "R", Compensado, FechaAnotacion)
