@@ -119,6 +119,7 @@ Partial Public Class FR_MANT
         Campo_ColCAC = Col_x
         Campo_FilaCAC = Fil_x
         Dim iArtPadre As Boolean
+        Dim HayHijo As Short = 0
         '''''''
         For Each ir In GridDs(Gi("ART")).Tables(0).Rows
             Version7.QuitarNulos(ir)
@@ -127,13 +128,13 @@ Partial Public Class FR_MANT
                 Familia = ir("FAMART")
                 IrsT = GridDs(Gi("FAM")).Tables(0).Select("CODFAM=" & Familia)
                 Dim NumBotones As Integer = IrsT(0)("NUMBOTONES")
-                ' Hay becomes UBound of the rows with a non-empty ARTPADRE across the whole ART
-                ' table, not only this family. That is their count minus one, so with no such rows
-                ' it is -1. Without an ARTPADRE column it stays 0.
-                If ir.Table.Columns.IndexOf("ARTPADRE") <> -1 Then Hay = UBound(GridDs(Gi("ART")).Tables(0).Select("ARTPADRE<>''"))
+                ' Hay becomes the count of the rows with a non-empty ARTPADRE across the whole ART
+                ' table, not only this family. With no such rows it is 0. Without an ARTPADRE
+                ' column it stays 0.
+                If ir.Table.Columns.IndexOf("ARTPADRE") <> -1 Then Hay = UBound(GridDs(Gi("ART")).Tables(0).Select("ARTPADRE<>''")) + 1
                 ' A paged article grid loses two cells to the "-" and "+" buttons. With 4 columns
-                ' and 3 rows that leaves 10 articles per page. For 25 articles and Hay = -1,
-                ' F_Redon gets 26 / 10 = 2.6. FilaImp is the last page number that the wrap-around
+                ' and 3 rows that leaves 10 articles per page. For 25 articles and Hay = 0,
+                ' F_Redon gets 25 / 10 = 2.5. FilaImp is the last page number that the wrap-around
                 ' targets below use.
                 FilaImp = F_Redon((NumBotones - Hay) / (Col_Dep_i * Fil_Dep_i - 2), 1, True)
                 FilDep = 1
@@ -384,7 +385,7 @@ Partial Public Class FR_MANT
                 Bot.Datos = Bot.Datos & "|IMA" & Format(indice_ima, "000") & "AGRSNART=" & ir("AGRSNART") & "|" & "ARTPADRE=" & ir("ARTPADRE")
 
                 ' Child articles (non-empty ARTPADRE) have their own layout. Each new parent
-                ' restarts at (Col_x, Fil_x) with Hay = 1, and the children fill Col_Dep_i per
+                ' restarts at (Col_x, Fil_x) with its own child count, and the children fill Col_Dep_i per
                 ' row. The Mod at 345 has no zero check, so Col_Dep_i must be nonzero here.
                 If ir("ARTPADRE") <> "" Then
                     Bot.Datos &= "|AGRSNMAT=T"
@@ -392,13 +393,14 @@ Partial Public Class FR_MANT
                         IndiceBotX = Col_x
                         IndiceBotY = Fil_x
                         WARTPADRE = ir("ARTPADRE")
-                        Hay = 1
+                        HayHijo = 0
                     End If
+                    HayHijo += 1
                     Bot.Location = New System.Drawing.Point(Resolu(IndiceBotX, "X", PantaOriginalX, PantaOriginalY, "BOTLOCATION"),
                                                             Resolu(IndiceBotY, "Y", PantaOriginalX, PantaOriginalY, "BOTLOCATION"))
                     MIma(indice_ima).Location = Bot.Location
                     IndiceBotX = IndiceBotX + Col_i + Col_Categ_i
-                    If Hay Mod Col_Dep_i = 0 Then
+                    If HayHijo Mod Col_Dep_i = 0 Then
                         IndiceBotX = Col_x
                         IndiceBotY = IndiceBotY + Fil_i + Fil_Categ_i
                     End If
@@ -431,7 +433,7 @@ Partial Public Class FR_MANT
                     ' The CCOLOR target must equal the Bot.Nombre built for this button. If the
                     ' naming format changes, these script strings must change with it.
                     Acc &= "(FUN-CCOLOR-BOT=ART" & Format(Familia, "0000000") & Format(FilDep, "00") & Format(ColDep, "00") & "|503" & "|501)"
-                    Acc &= "(FUN-TPV-TACFUN=ARTGRUPO|" & ir("CODART")
+                    Acc &= "(FUN-TPV-TACFUN=ARTGRUPO|" & ir("CODART") & ")"
                 Else
                     Acc &= "(FUN-TAC-BORCOL=ART)"
                     Acc &= "(FUN-ASIGNACION=CODDAC|" & ir("CODART") & ")"
@@ -698,7 +700,7 @@ Partial Public Class FR_MANT
             ' ColDep is moved past every value used in the loop, so the "FAM-" and "FAM+" column
             ' names stay unique.
             ColDep = ColDep + 1
-            MBot(oldind_elim).Acc = "(FUN-TPV-TACFUN=FAMPAG" & Format(FilDep, "00") & ")"
+            MBot(oldind_elim).Acc = "(FUN-TAC-BORCOL=FAM)(FUN-TPV-TACFUN=FAMPAG" & Format(FilDep, "00") & ")"
             Bot = New MiButton
             Bot.Nombre = "FAM-" & ColDep
             '
@@ -812,7 +814,7 @@ Partial Public Class FR_MANT
                     Bot.Datos = "USUPAG" & Format(FilDep, "00")
                     Acc = ""
                     Acc &= "(FUN-TAC-BORCOL=USU)"
-                    Acc = "(FUN-TPV-TACFUN=USUPAG" & Format(FilDep - 1, "00") & ")"
+                    Acc &= "(FUN-TPV-TACFUN=USUPAG" & Format(FilDep - 1, "00") & ")"
                     Bot.Acc = Acc
                     Añade_Boton(oldind_boton, Bot)
                     If FilDep - 1 = 0 Then
@@ -844,7 +846,7 @@ Partial Public Class FR_MANT
                     Bot.Datos = "USUPAG" & Format(FilDep, "00")
                     Acc = ""
                     Acc &= "(FUN-TAC-BORCOL=USU)"
-                    Acc = "(FUN-TPV-TACFUN=USUPAG" & Format(FilDep + 1, "00") & ")"
+                    Acc &= "(FUN-TPV-TACFUN=USUPAG" & Format(FilDep + 1, "00") & ")"
                     Bot.Acc = Acc
                     Añade_Boton(oldind_boton, Bot)
                     Campo_ColCAC = LocX_Ini
@@ -919,7 +921,7 @@ Partial Public Class FR_MANT
         If FilDep > 1 Then
             ' oldind_elim was set again in this section, so this rewrite reaches the page-1 staff
             ' "-" and not the family one.
-            MBot(oldind_elim).Acc = "(FUN-TPV-TACFUN=USUPAG" & Format(FilDep, "00") & ")"
+            MBot(oldind_elim).Acc = "(FUN-TAC-BORCOL=USU)(FUN-TPV-TACFUN=USUPAG" & Format(FilDep, "00") & ")"
             ColDep = ColDep + 1
 
             Bot = New MiButton
@@ -947,7 +949,7 @@ Partial Public Class FR_MANT
             Bot.Datos = "USUPAG" & Format(FilDep, "00")
             Acc = ""
             Acc &= "(FUN-TAC-BORCOL=USU)"
-            Acc = "(FUN-TPV-TACFUN=USUPAG" & Format(FilDep - 1, "00") & ")"
+            Acc &= "(FUN-TPV-TACFUN=USUPAG" & Format(FilDep - 1, "00") & ")"
             Bot.Acc = Acc
             Añade_Boton(oldind_boton, Bot)
             ColDep = ColDep + 1
@@ -976,7 +978,7 @@ Partial Public Class FR_MANT
             Bot.Datos = "USUPAG" & Format(FilDep, "00")
             Acc = ""
             Acc &= "(FUN-TAC-BORCOL=USU)"
-            Acc = "(FUN-TPV-TACFUN=USUPAG" & Format(1, "00") & ")"
+            Acc &= "(FUN-TPV-TACFUN=USUPAG" & Format(1, "00") & ")"
             Bot.Acc = Acc
             Añade_Boton(oldind_boton, Bot)
 
