@@ -46,7 +46,7 @@ Partial Public Class FR_MANT
             dr = RD2(xi)
 
             ' Color , tipo y tamaño de la letra del Grid
-            Dim NuevoStyle As FontStyle
+            Dim NuevoStyle As FontStyle = System.Drawing.FontStyle.Regular
 
             ' Filas de las Grids
             ' DataGrid
@@ -122,7 +122,7 @@ Partial Public Class FR_MANT
                 If d <= UBound(w) Then
                     Campo_Lis = w(d)
                     ' A zero width in TSELIS also blanks the title.
-                    If Valor(t(d)) = 0 Then Campo_Lis = ""
+                    If d <= UBound(t) AndAlso Valor(t(d)) = 0 Then Campo_Lis = ""
                 Else
                     Campo_Lis = ""
                 End If
@@ -182,10 +182,10 @@ Partial Public Class FR_MANT
 
                         est = Mid((myDataGridTextBoxColumn.MappingName), Len((myDataGridTextBoxColumn.MappingName)), 1)
                         ' Ready the Name of the Column
-                        a = CShort(InStr(3, myDataGridTextBoxColumn.MappingName, "_"))
-                        ' The name is cut at the first underscore from position 3 on. Example:
+                        a = CShort(InStrRev(myDataGridTextBoxColumn.MappingName, "_"))
+                        ' The name is cut at the last underscore from position 3 on. Example:
                         ' PRECIO_N2 gives type N, format 2 and mapping name PRECIO.
-                        If a > 0 Then myDataGridTextBoxColumn.MappingName = Trim(Mid(myDataGridTextBoxColumn.MappingName, 1, a - 1))
+                        If a >= 3 Then myDataGridTextBoxColumn.MappingName = Trim(Mid(myDataGridTextBoxColumn.MappingName, 1, a - 1))
                     End If
                 End If
 
@@ -210,7 +210,7 @@ Partial Public Class FR_MANT
 
                 ' This must run before the width is set below. Zeroing t(ia) is what gives the
                 ' hidden cost column a zero width, which works because d equals ia here.
-                If UBound(Comun_Publico.DsCFGPRE.Tables(0).Select("CLACFGPRE='INICIO-PANT-COSTES'")) <> -1 AndAlso (Pantalla = "M-ART" And w(ia) = "COSTE") Then
+                If UBound(Comun_Publico.DsCFGPRE.Tables(0).Select("CLACFGPRE='INICIO-PANT-COSTES'")) <> -1 AndAlso (Pantalla = "M-ART" AndAlso ia <= UBound(w) AndAlso w(ia) = "COSTE") Then
                     ' Hay que esconder el coste
                     t(ia) = 0
                     Campo_Lis = ""
