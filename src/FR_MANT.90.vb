@@ -17,8 +17,9 @@ Partial Public Class FR_MANT
 
 
     Function Datos_Imagen_Tpv(ByVal Pantalla As String, ByVal TipoBoton As String, ByVal Img As Image, ByVal Codigo As String, ByVal Descripcion As String, ByVal Precio As Double, ByVal Formato As String) As Image
+        Dim MyGraph As Graphics = Nothing
         Try
-            Dim MyGraph As Graphics = Graphics.FromImage(Img)
+            MyGraph = Graphics.FromImage(Img)
             Dim Descr(3) As String
             Dim Cade As String
             Dim i As Int16
@@ -30,7 +31,7 @@ Partial Public Class FR_MANT
             Select Case Formato
                 Case "1"
                     If TipoBoton = "ART" Then
-                        MyGraph.DrawString(Codigo, New Font("COURIER NEW", 7, FontStyle.Bold), Brushes.Black, New Point(0, 0))
+                        Dibuja_Texto(MyGraph, Codigo, "COURIER NEW", 7, Brushes.Black, New Point(0, 0))
                         If Pantalla = "TPV-TAC-FR" Then
                             AltoFuente = 12
                         Else
@@ -42,9 +43,9 @@ Partial Public Class FR_MANT
                         AltoFuente = AltoFuente * Img.Height / 100
                         ' A price of -1 means there is no price, so ">>>>" is drawn instead.
                         If Precio = -1 Then
-                            MyGraph.DrawString(">>>>", New Font("COURIER NEW", AltoFuente, FontStyle.Bold), Brushes.Black, New Point(50, 0))
+                            Dibuja_Texto(MyGraph, ">>>>", "COURIER NEW", AltoFuente, Brushes.Black, New Point(50, 0))
                         Else
-                            MyGraph.DrawString(mk_edit("1", Precio, False), New Font("COURIER NEW", AltoFuente, FontStyle.Bold), Brushes.Black, New Point(50, 0))
+                            Dibuja_Texto(MyGraph, mk_edit("1", Precio, False), "COURIER NEW", AltoFuente, Brushes.Black, New Point(50, 0))
                         End If
                     End If
                     ' Splits the description into at most three lines, Descr(1) to Descr(3);
@@ -89,13 +90,13 @@ Partial Public Class FR_MANT
                         ' Lines sit at 15%, 30% and 45% of the height. Family buttons add W_Sep
                         ' once to line two and twice to line three. For a 100 px image that gives
                         ' 15, 40 and 65.
-                        MyGraph.DrawString(Descr(1), New Font("ARIAL", AltoFuente, FontStyle.Bold), Brushes.Black, New Point(5, Img.Height - 85 * Img.Height / 100))
+                        Dibuja_Texto(MyGraph, Descr(1), "ARIAL", AltoFuente, Brushes.Black, New Point(5, Img.Height - 85 * Img.Height / 100))
                     End If
                     If Descr(2) <> "" Then
-                        MyGraph.DrawString(Descr(2), New Font("ARIAL", AltoFuente, FontStyle.Bold), Brushes.Black, New Point(5, Img.Height + W_Sep - 70 * Img.Height / 100))
+                        Dibuja_Texto(MyGraph, Descr(2), "ARIAL", AltoFuente, Brushes.Black, New Point(5, Img.Height + W_Sep - 70 * Img.Height / 100))
                     End If
                     If Descr(3) <> "" Then
-                        MyGraph.DrawString(Descr(3), New Font("ARIAL", AltoFuente, FontStyle.Bold), Brushes.Black, New Point(5, Img.Height + W_Sep + W_Sep - 55 * Img.Height / 100))
+                        Dibuja_Texto(MyGraph, Descr(3), "ARIAL", AltoFuente, Brushes.Black, New Point(5, Img.Height + W_Sep + W_Sep - 55 * Img.Height / 100))
                     End If
                 Case "2"
                     ' A parameter value of "N" leaves the picture with no text for that button
@@ -110,33 +111,41 @@ Partial Public Class FR_MANT
                     AltoFuente = 7 * Img.Width / Img.HorizontalResolution
                     If Precio = -1 Then
                         If Empresa("DEMO129") Then
-                            MyGraph.DrawString(Codigo & " >>>", New Font("COURIER NEW", AltoFuente, FontStyle.Bold), Brushes.Black, New Point(0, 0))
+                            Dibuja_Texto(MyGraph, Codigo & " >>>", "COURIER NEW", AltoFuente, Brushes.Black, New Point(0, 0))
                         Else
-                            MyGraph.DrawString(Codigo & " >>>", New Font("COURIER NEW", AltoFuente, FontStyle.Bold), Brushes.White, New Point(0, 0))
+                            Dibuja_Texto(MyGraph, Codigo & " >>>", "COURIER NEW", AltoFuente, Brushes.White, New Point(0, 0))
                         End If
                     Else
                         If Empresa("MILARIA") Or Empresa("DEMO129") Then
-                            MyGraph.DrawString(Codigo & " " & mk_edit("1", Precio, False) & "€", New Font("COURIER NEW", AltoFuente, FontStyle.Bold), Brushes.Black, New Point(0, 0))
+                            Dibuja_Texto(MyGraph, Codigo & " " & mk_edit("1", Precio, False) & "€", "COURIER NEW", AltoFuente, Brushes.Black, New Point(0, 0))
                         Else
-                            MyGraph.DrawString(Codigo & " " & mk_edit("1", Precio, False) & "€", New Font("COURIER NEW", AltoFuente, FontStyle.Bold), Brushes.White, New Point(0, 0))
+                            Dibuja_Texto(MyGraph, Codigo & " " & mk_edit("1", Precio, False) & "€", "COURIER NEW", AltoFuente, Brushes.White, New Point(0, 0))
                         End If
                     End If
                     AltoFuente = 7 * Img.Width / Img.HorizontalResolution
                     If Empresa("MILARIA") Or Empresa("DEMO129") Then
                         ' Places the description below the code line: size 14 at 96 dpi gives
                         ' 22.4, taken as 22 px.
-                        MyGraph.DrawString(Descripcion, New Font("ARIAL", AltoFuente, FontStyle.Bold), Brushes.Black, New Point(15, AltoFuente * Img.VerticalResolution / 60))
+                        Dibuja_Texto(MyGraph, Descripcion, "ARIAL", AltoFuente, Brushes.Black, New Point(15, AltoFuente * Img.VerticalResolution / 60))
                     Else
-                        MyGraph.DrawString(Descripcion, New Font("ARIAL", AltoFuente, FontStyle.Bold), Brushes.White, New Point(15, AltoFuente * Img.VerticalResolution / 60))
+                        Dibuja_Texto(MyGraph, Descripcion, "ARIAL", AltoFuente, Brushes.White, New Point(15, AltoFuente * Img.VerticalResolution / 60))
                     End If
             End Select
             MyGraph.Dispose()
             MyGraph = Nothing
         Catch ex As Exception
 
+        Finally
+            If MyGraph IsNot Nothing Then MyGraph.Dispose()
         End Try
         Return Img
     End Function
+
+    Private Sub Dibuja_Texto(ByVal Grafico As Graphics, ByVal TextoDib As String, ByVal Fuente As String, ByVal Alto As Single, ByVal Pincel As Brush, ByVal Punto As Point)
+        Using F As New Font(Fuente, Alto, FontStyle.Bold)
+            Grafico.DrawString(TextoDib, F, Pincel, Punto)
+        End Using
+    End Sub
 
     Private Sub Añade_Boton(ByRef Contador As Int16, ByRef NewBot As MiButton)
         Contador = Contador + 1
@@ -169,7 +178,11 @@ Partial Public Class FR_MANT
                         ' The stream is left open on purpose: GDI+ needs the source stream of an
                         ' Image from FromStream for as long as the Image is in use.
                         St = New System.IO.MemoryStream(ImagenDeBytes)
+                        Dim ImagenAnterior As Image = MIma(1).Image
                         MIma(1).Image = System.Drawing.Image.FromStream(St)
+                        If ImagenAnterior IsNot Nothing Then ImagenAnterior.Dispose()
+                    Else
+                        MIma(1).Image = Nothing
                     End If
                 Else
                     MIma(1).Image = Nothing
@@ -198,7 +211,9 @@ Partial Public Class FR_MANT
                     Else
                         ImagenDeBytes = GridDs(Gi("CRU")).Tables(0).Rows(TextoText("ICRU"))("IMAART")
                         St = New System.IO.MemoryStream(ImagenDeBytes)
+                        Dim ImagenAnterior As Image = MIma(2).Image
                         MIma(2).Image = System.Drawing.Image.FromStream(St)
+                        If ImagenAnterior IsNot Nothing Then ImagenAnterior.Dispose()
                     End If
                 Else
                     MIma(2).Image = Nothing
