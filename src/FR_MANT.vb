@@ -152,7 +152,7 @@ Partial Public Class FR_MANT
                 ' PRIN screens without tabs get a taller bar (113 instead of 71 before scaling)
                 ' and FormFactor 1.2. That enlarges every title-bar button: the close button then
                 ' sits at width - 60 instead of width - 50.
-                If Mid(Pantalla, 1, 5) = "PRIN" And Val(.Item("TABFRM")) = 0 Then
+                If Mid(Pantalla, 1, 4) = "PRIN" And Val(.Item("TABFRM")) = 0 Then
                     MiPanel.Size = New System.Drawing.Size(Me.Size.Width, Resolu(113, "Y", CInt(PantaOriginalX), CInt(PantaOriginalY), "TEXTSIZE"))
                     FormFactor = 1.2
                 Else
@@ -574,7 +574,7 @@ Partial Public Class FR_MANT
                     End If
                     Tab.TabPages.Add(TabPag)
                     AddHandler TabPag.Paint, AddressOf Me.TabPage_Paint
-                    AddHandler Tab.Click, AddressOf TabPage_Click
+                    If I = 1 Then AddHandler Tab.Click, AddressOf TabPage_Click
                 Next
             Else
                 If Version11(EstFrm) Then Me.BackColor = MiColor("502", "", Pantalla)
@@ -869,13 +869,13 @@ Partial Public Class FR_MANT
                                 ' Without a text control for the column, the last two characters
                                 ' of the alias give the alignment type and the number format.
                                 ' "TOTAL_N2" gives "N" and "2", and the mapping is cut at the
-                                ' first underscore from position 3, so it becomes "TOTAL". That
+                                ' last underscore from position 3, so it becomes "TOTAL". That
                                 ' matches the column name left in Cols_Selec once the _N2 suffix
                                 ' has been stripped.
                                 FaceName = Mid(Txc.MappingName, Len(Txc.MappingName) - 1, 1)
                                 ElTEXTO = Mid(Txc.MappingName, Len(Txc.MappingName), 1)
-                                X = InStr(3, Txc.MappingName, "_")
-                                If X > 0 Then Txc.MappingName = Trim(Mid(Txc.MappingName, 1, X - 1))
+                                X = InStrRev(Txc.MappingName, "_")
+                                If X > 2 Then Txc.MappingName = Trim(Mid(Txc.MappingName, 1, X - 1))
                             End If
 
                         End If
