@@ -58,6 +58,10 @@ Partial Public Class FR_INICIO
         Datos.Sql("UPDATE OPE SET PV2OPE = 0 WHERE PV2OPE IS NULL") : On Error GoTo 0
         Datos.Sql("UPDATE OPE SET PV3OPE = 0 WHERE PV3OPE IS NULL") : On Error GoTo 0
         Datos.Sql("UPDATE OPE SET PV4OPE = 0 WHERE PV4OPE IS NULL") : On Error GoTo 0
+        If Not SqlServer Then
+            ' Other engines had OPEC created empty, so the rows are added here before the copies.
+            Datos.Sql("INSERT INTO OPEC (OPEOPEC,CLVOPEC,PREOPEC,ARTOPEC) SELECT CODOPE, CLVCPTH, 0, '' FROM OPE, CPTH WHERE NOT EXISTS (SELECT * FROM OPEC N WHERE N.OPEOPEC = CODOPE AND N.CLVOPEC = CLVCPTH)")
+        End If
         ' Mapping: H takes PV1OPE, HE and HD take PV2OPE, HS takes PV3OPE. PV4OPE is not copied.
         ' These copies must run before the columns are dropped below.
         Datos.Sql("UPDATE OPEC, OPE SET PREOPEC = PV1OPE WHERE CODOPE = OPEOPEC AND CLVOPEC = 'H'") : On Error GoTo 0
