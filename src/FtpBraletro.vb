@@ -142,7 +142,7 @@ Module FtpBraletro
             End If
 
             If ArjCOPY = "1" Then
-                While Not (Existe_fic(AppDrive & "\FTPSOFYS\CONFIG.ARJ", False))
+                While Glo_Desarrollo AndAlso Not (Existe_fic(AppDrive & "\FTPSOFYS\CONFIG.ARJ", False))
                     Dim contador1 As Integer
                     Dim contador2 As Integer
                     For contador1 = 1 To 100000
@@ -246,6 +246,7 @@ SUBE_EXE:
         Kill("C:\0\ZENVAVIK.ARJ")
         Kill("C:\0\ZENVAVIK.EXE")
         FileCopy("C:\PUNTONET\00_FORM11\BIN\RELEASE\ZENVAVIK.EXE", "C:\0\ZENVAVIK.EXE")
+        Shell(AppDrive & "\WSOFYS-7\ARJ A C:\0\ZENVAVIK.ARJ C:\0\ZENVAVIK.EXE", AppWinStyle.MaximizedFocus, True)
         On Error GoTo 0
         ConectaFtp("ftp.braletro.example", "braletro", "<FTP_WEB_PASSWORD>", ConexionAbierta, True)
         Put_Fic("C:\0\ZENVAVIK.ARJ", "ZENVAVIK.ARJ", "ftp.braletro.example", "/public_html/wsofys-7", FtpError, True, True)
@@ -456,12 +457,16 @@ BORRA_WEB:
 
             If (rs2.Tables(0).Rows.Count = 0) Then
                 MsgBox("No puede descargar la actualización. No existe el servidor vinculado CONFIGCLI" & vbCrLf & vbCrLf & "Contacte con Braletro Informática")
+                Forms(IdPanta).Panta.Boton("HER-SAL").Enabled = True
+                Cursor.Current = Cursors.Arrow
                 Exit Sub
             End If
 
             rs2 = Datos.Sel("SELECT * FROM CONFIGCLI..FRM WHERE 1=0", "", "", False, False, "", "", False)
             If rs2.Tables.Count = 0 Then
                 MsgBox("No puede descargar la actualización. No existe la tabla FRM en el CONFIGCLI local" & vbCrLf & vbCrLf & "Contacte con Braletro Informática")
+                Forms(IdPanta).Panta.Boton("HER-SAL").Enabled = True
+                Cursor.Current = Cursors.Arrow
                 Exit Sub
             ElseIf rs2.Tables(0).Columns.IndexOf("UFMFRM") = -1 Then
                 Datos.Sql("ALTER TABLE CONFIGCLI..FRM ADD UFMFRM CHAR(8) NOT NULL DEFAULT '00000000'", "", False, True)
@@ -470,6 +475,8 @@ BORRA_WEB:
             rs2 = Datos.Sel("SELECT * FROM CONFIGCLI..BOT WHERE 1=0", "", "", False, False, "", "", False)
             If rs2.Tables.Count = 0 Then
                 MsgBox("No puede descargar la actualización. No existe la tabla BOT en el CONFIGCLI local" & vbCrLf & vbCrLf & "Contacte con Braletro Informática")
+                Forms(IdPanta).Panta.Boton("HER-SAL").Enabled = True
+                Cursor.Current = Cursors.Arrow
                 Exit Sub
             ElseIf rs2.Tables(0).Columns.IndexOf("UFMBOT") = -1 Then
                 Datos.Sql("ALTER TABLE CONFIGCLI..BOT ADD UFMBOT CHAR(8) NOT NULL DEFAULT '00000000'", "", False, True)
@@ -478,6 +485,8 @@ BORRA_WEB:
             rs2 = Datos.Sel("SELECT * FROM CONFIGCLI..LBL WHERE 1=0", "", "", False, False, "", "", False)
             If rs2.Tables.Count = 0 Then
                 MsgBox("No puede descargar la actualización. No existe la tabla LBL en el CONFIGCLI local" & vbCrLf & vbCrLf & "Contacte con Braletro Informática")
+                Forms(IdPanta).Panta.Boton("HER-SAL").Enabled = True
+                Cursor.Current = Cursors.Arrow
                 Exit Sub
             ElseIf rs2.Tables(0).Columns.IndexOf("UFMLBL") = -1 Then
                 Datos.Sql("ALTER TABLE CONFIGCLI..LBL ADD UFMLBL CHAR(8) NOT NULL DEFAULT '00000000'", "", False, True)
@@ -486,6 +495,8 @@ BORRA_WEB:
             rs2 = Datos.Sel("SELECT * FROM CONFIGCLI..LIS WHERE 1=0", "", "", False, False, "", "", False)
             If rs2.Tables.Count = 0 Then
                 MsgBox("No puede descargar la actualización. No existe la tabla LIS en el CONFIGCLI local" & vbCrLf & vbCrLf & "Contacte con Braletro Informática")
+                Forms(IdPanta).Panta.Boton("HER-SAL").Enabled = True
+                Cursor.Current = Cursors.Arrow
                 Exit Sub
             ElseIf rs2.Tables(0).Columns.IndexOf("UFMLIS") = -1 Then
                 Datos.Sql("ALTER TABLE CONFIGCLI..LIS ADD UFMLIS CHAR(8) NOT NULL DEFAULT '00000000'", "", False, True)
@@ -494,6 +505,8 @@ BORRA_WEB:
             rs2 = Datos.Sel("SELECT * FROM CONFIGCLI..TXT WHERE 1=0", "", "", False, False, "", "", False)
             If rs2.Tables.Count = 0 Then
                 MsgBox("No puede descargar la actualización. No existe la tabla TXT en el CONFIGCLI local" & vbCrLf & vbCrLf & "Contacte con Braletro Informática")
+                Forms(IdPanta).Panta.Boton("HER-SAL").Enabled = True
+                Cursor.Current = Cursors.Arrow
                 Exit Sub
             ElseIf rs2.Tables(0).Columns.IndexOf("UFMTXT") = -1 Then
                 Datos.Sql("ALTER TABLE CONFIGCLI..TXT ADD UFMTXT CHAR(8) NOT NULL DEFAULT '00000000'", "", False, True)
@@ -502,6 +515,8 @@ BORRA_WEB:
             rs2 = Datos.Sel("SELECT * FROM CONFIGCLI..CUA WHERE 1=0", "", "", False, False, "", "", False)
             If rs2.Tables.Count = 0 Then
                 MsgBox("No puede descargar la actualización. No existe la tabla CUA en el CONFIGCLI local" & vbCrLf & vbCrLf & "Contacte con Braletro Informática")
+                Forms(IdPanta).Panta.Boton("HER-SAL").Enabled = True
+                Cursor.Current = Cursors.Arrow
                 Exit Sub
             ElseIf rs2.Tables(0).Columns.IndexOf("UFMCUA") = -1 Then
                 Datos.Sql("ALTER TABLE CONFIGCLI..CUA ADD UFMCUA CHAR(8) NOT NULL DEFAULT '00000000'", "", False, True)
@@ -510,6 +525,8 @@ BORRA_WEB:
             rs2 = Datos.Sel("SELECT * FROM CONFIGCLI..GRA WHERE 1=0", "", "", False, False, "", "", False)
             If rs2.Tables.Count = 0 Then
                 MsgBox("No puede descargar la actualización. No existe la tabla GRA en el CONFIGCLI local" & vbCrLf & vbCrLf & "Contacte con Braletro Informática")
+                Forms(IdPanta).Panta.Boton("HER-SAL").Enabled = True
+                Cursor.Current = Cursors.Arrow
                 Exit Sub
             ElseIf rs2.Tables(0).Columns.IndexOf("UFMGRA") = -1 Then
                 Datos.Sql("ALTER TABLE CONFIGCLI..GRA ADD UFMGRA CHAR(8) NOT NULL DEFAULT '00000000'", "", False, True)
@@ -703,11 +720,11 @@ DESCARGA:
         ConectaFtp("ftp.braletro.example", "jalmera@braletro.example", "<FTP_PASSWORD>", Ferror, True)
         If Config_Sql Then GoTo Actuacion
         Get_Fic("CONFIG.ARJ", Glo_PathSinEmp & "zact7\wsofys-7\config.arj", "ftp.braletro.example", "/wsofys-7", FtpError, True)
-        If FtpError Then Exit Sub
+        If FtpError Then Desconecta() : Exit Sub
         Get_Fic("ZENVAVIK.ARJ", Glo_PathSinEmp & "zact7\wsofys-7\zenvavik.arj", "ftp.braletro.example", "/wsofys-7", FtpError, True)
-        If FtpError Then Exit Sub
+        If FtpError Then Desconecta() : Exit Sub
         Get_Fic("WSOFYS-7.ARJ", Glo_PathSinEmp & "zact7\wsofys-7\wsofys-7.arj", "ftp.braletro.example", "/wsofys-7", FtpError, True)
-        If FtpError Then Exit Sub
+        If FtpError Then Desconecta() : Exit Sub
 
         'whsofys-7.arj es obligatorio descargarlo
         If Todo Then
@@ -798,7 +815,7 @@ Actuacion:
                 PrintLine(1, "")
                 PrintLine(1, "*** Pc's activados e Indicadores de uso hasta hoy ACTIVOS ***")
                 Cte = ""
-                If InStr(Glo_Path, "LORDATEC,ZALMETRO,LORDATEC,OBDAREX,CALRITRA,MINEMEX,GARDATIX,EMPRESA01,OBTATRA,SYMEVIK,EMPRESA02,ZALLEVEL,IXLALOR,NORRAVEX,OBLETEC,EVVONO,WELRONO,DRANEVEL,WELNETOR,TELVOVEX,GALSANIA,BRISALIN,DALDELIX,ZENRAVIK,EMPRESA03,BRIRINOR,DORLETOR,SELRALOR,TALNELIA,FENRIZA,EMPRESA04,DALMEFEN,LANRARA,BRARIDOR,DALSALOR,PRIRIBEX,LANTARIX,TELLAZA,EMPRESA05") > 0 Then
+                If InStr(",LORDATEC,ZALMETRO,LORDATEC,OBDAREX,CALRITRA,MINEMEX,GARDATIX,EMPRESA01,OBTATRA,SYMEVIK,EMPRESA02,ZALLEVEL,IXLALOR,NORRAVEX,OBLETEC,EVVONO,WELRONO,DRANEVEL,WELNETOR,TELVOVEX,GALSANIA,BRISALIN,DALDELIX,ZENRAVIK,EMPRESA03,BRIRINOR,DORLETOR,SELRALOR,TALNELIA,FENRIZA,EMPRESA04,DALMEFEN,LANRARA,BRARIDOR,DALSALOR,PRIRIBEX,LANTARIX,TELLAZA,EMPRESA05,", "," & UCase(Glo_EmpDir) & ",") > 0 Then
                     rs2 = Datos.Sel("SELECT MAX('') AS OBSPTOS, MAX(0) AS NUMPTOS, MAX('') AS CLVPTOS, MAX(0) AS HOUPTOS, MAX('S') AS ACTPTOS, MIN(FEUPTOS) AS FEIPTOS, MAX(FEUPTOS) AS FEUPTOS, NPCPTOS, MAX(NPCPTOS) AS USUPTOS FROM ( SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM LORDATEC..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM ZALMETRO..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM LORDATEC..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM OBDAREX..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM CALRITRA..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM MINEMEX..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM GARDATIX..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM EMPRESA01..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM OBTATRA..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM SYMEVIK..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM EMPRESA02..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM ZALLEVEL..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM IXLALOR..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM NORRAVEX..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM OBLETEC..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM EVVONO..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM WELRONO..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM DRANEVEL..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM WELNETOR..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM TELVOVEX..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM GALSANIA..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM BRISALIN..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM DALDELIX..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM ZENRAVIK..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM EMPRESA03..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM BRIRINOR..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM DORLETOR..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM SELRALOR..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM TALNELIA..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM FENRIZA..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM EMPRESA04..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM DALMEFEN..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM LANRARA..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM BRARIDOR..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM DALSALOR..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM PRIRIBEX..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM LANTARIX..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM TELLAZA..PTOS WHERE ACTPTOS = 'S'  UNION ALL SELECT FEUPTOS, NPCPTOS, CLVPTOS FROM EMPRESA05..PTOS WHERE ACTPTOS = 'S'  ) X GROUP BY NPCPTOS ORDER BY 1 DESC ", "", "", False, False, "", "", False)
                     Cte = "AGRICULTURAS"
                 End If
@@ -900,6 +917,10 @@ Actuacion:
         'Abre conexión
         lpszAgent = "vb wininet"
         dwAccessType = 1
+        If hOpen <> 0 Then
+            If bActiveSession Then Return True
+            InternetCloseHandle(hOpen)
+        End If
         hOpen = InternetOpen(lpszAgent, dwAccessType, vbNullString, vbNullString, 0)
 
         'Control de errores
@@ -969,6 +990,7 @@ Actuacion:
         Try
             Dim req As WebRequest
             req = WebRequest.Create(url)
+            req.Credentials = New NetworkCredential(Usuario, Password)
             req.Method = "HEAD"
 
             Using resp As WebResponse = req.GetResponse()
@@ -996,6 +1018,7 @@ Actuacion:
         Try
             Dim req As WebRequest
             req = WebRequest.Create(url)
+            req.Credentials = New NetworkCredential(Usuario, Password)
             req.Method = "HEAD"
 
             Using resp As WebResponse = req.GetResponse()
@@ -1088,6 +1111,8 @@ Actuacion:
                 If LocAvisaError Then ErrorOut(Err.LastDllError, "FtpPutFile", "Error al subir el fichero [" & FicLoc & "]")
                 Exit Sub  'Error
             End If
+        Else
+            FtpError = True
         End If
     End Sub
 
@@ -1218,7 +1243,9 @@ Actuacion:
         'Array de ficheros de string
         Dim Lista() As String
         Dim Linea As String
-        Lista = Split(New IO.StreamReader(ftp.GetResponse.GetResponseStream).ReadToEnd, vbCrLf)
+        Using resp As WebResponse = ftp.GetResponse, rd As New IO.StreamReader(resp.GetResponseStream)
+            Lista = Split(rd.ReadToEnd, vbCrLf)
+        End Using
         For Each Linea In Lista
             If Len(Linea) > 2 Then
                 MsgBox(Datos_Fichero_Ftp("ftp.braletro.example", "jalmera@braletro.example", "<FTP_PASSWORD>", "descargas", Linea))
@@ -1233,8 +1260,10 @@ Actuacion:
         requestFileDateTime.Credentials = New NetworkCredential(Wusu, Wpass)
         requestFileDateTime.Method = WebRequestMethods.Ftp.GetDateTimestamp
 
-        Dim responseFileDatetime As FtpWebResponse = requestFileDateTime.GetResponse()
-        Dim dtLastModified As Date = responseFileDatetime.LastModified
+        Dim dtLastModified As Date
+        Using responseFileDatetime As FtpWebResponse = requestFileDateTime.GetResponse()
+            dtLastModified = responseFileDatetime.LastModified
+        End Using
 
         Return Fichero & "|" & dtLastModified.ToString
 
@@ -1252,7 +1281,7 @@ Actuacion:
             Directorio = Mid(Directorio, 2, Len(Directorio))
         End If
         Try
-            Dim request As FtpWebRequest = CType(FtpWebRequest.Create(Servidorprefijo & Directorioant), FtpWebRequest)
+            Dim request As FtpWebRequest = CType(FtpWebRequest.Create(Servidorprefijo & Directorio), FtpWebRequest)
             request.Credentials = New NetworkCredential(Usuario, Password)
             request.Method = WebRequestMethods.Ftp.MakeDirectory
             Dim response As FtpWebResponse = CType(request.GetResponse, FtpWebResponse)
