@@ -7,9 +7,9 @@ Imports System.Windows.Forms
 Module GeneraEan
 
     ''' <summary>
-    ''' Shared by both encoders and overwritten by whichever loader ran last. Code128_Str,
-    ''' Code128_GetWidth and Code13_Str do not load it, so the matching Carga_Datos_* must have run
-    ''' before them. The Print routines reload it on every call.
+    ''' Shared by both encoders and overwritten by whichever loader ran last. Code128_Str and
+    ''' Code13_Str do not load it, so the matching Carga_Datos_* must have run before them. The
+    ''' Print routines and Code128_GetWidth reload it on every call.
     ''' </summary>
     Private CodeArr() As tCode
 
@@ -280,9 +280,9 @@ Module GeneraEan
 
             ' Remove character
 
-            If CodeType = eCodeType.eCode_CodeSetC Then
-                ' CodeType now holds the set used for this symbol. C consumed a pair; A or B
-                ' consumed one character.
+            If Len(CharStr) = 2 Then
+                ' A digit pair taken in set C consumes two characters; anything else consumes
+                ' one character.
                 Str_Renamed = Mid(Str_Renamed, 3)
             Else
                 Str_Renamed = Mid(Str_Renamed, 2)
@@ -390,8 +390,13 @@ Module GeneraEan
         Dim CheckSum As Integer
         Dim Ean As Integer
 
-        ' Unlike Code128_Print, spaces and parentheses are not stripped here, so "(" and ")" are
-        ' measured as set B characters.
+        ' As in Code128_Print, spaces and parentheses are stripped, so the same symbols are
+        ' measured.
+        Str_Renamed = Replace(Str_Renamed, " ", "")
+        Str_Renamed = Replace(Str_Renamed, "(", "")
+        Str_Renamed = Replace(Str_Renamed, ")", "")
+
+        Carga_Datos_Ean128()
         CodeStr = Replace(Code128_Str(Str_Renamed), " ", "")
 
         ' Calculate ean lenght
@@ -524,6 +529,10 @@ Module GeneraEan
             XPos = XPos + (Val(Mid(ini & "0", 2, 1)) * BarWidth)
 
         Loop While Len(codigo) <> 0
+        Graphic1.Dispose()
+        hPen.Dispose()
+        blackPen.Dispose()
+        Dim OldImage As Image = Pic.Image
         If Empresa("DORTELOR") Then
             ' Rotating swaps the bitmap's width and height, while the PictureBox keeps TamX ×
             ' TamY.
@@ -532,6 +541,9 @@ Module GeneraEan
 
         Else
             Pic.Image = MyImage
+        End If
+        If OldImage IsNot Nothing AndAlso OldImage IsNot MyImage Then
+            OldImage.Dispose()
         End If
 
 
@@ -732,6 +744,9 @@ Module GeneraEan
             Primer_Codigo = Primer_Codigo + (Val(Mid(ini & "0", 2, 1)) * BarWidth)
 
         Loop While Len(codigo) <> 0
+        Graphic1.Dispose()
+        hPen.Dispose()
+        blackPen.Dispose()
 
         ' la subrutina Code13_Print pasa la informacion al PictureBox "Pic" del Cod EAN ---> Pic.Image = MyImage
         Pic.Image = MyImage
