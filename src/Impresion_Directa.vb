@@ -31,9 +31,11 @@ Module Impresion_Directa
 
   Private Sub PrintPageHandler(ByVal sender As Object, ByVal args As System.Drawing.Printing.PrintPageEventArgs)
 
-    Dim fuente As New Font("Microsoft San Serif", 10)
-
-    args.Graphics.DrawString(MiTexto, New Font(fuente, FontStyle.Regular), Brushes.Black, 50, 50)
+    Using fuente As New Font("Microsoft San Serif", 10)
+      Using fuenteNormal As New Font(fuente, FontStyle.Regular)
+        args.Graphics.DrawString(MiTexto, fuenteNormal, Brushes.Black, 50, 50)
+      End Using
+    End Using
 
   End Sub
 End Module
