@@ -66,7 +66,9 @@ Public Class MiTabControl
 
                     ' Centres the text: a rect at X=0 of width 95 with 40 px of text gives x =
                     ' 47.5 - 20 = 27.5. It is measured in the regular font even when drawn bold.
-                    x = (Grafico.MeasureString(tb.Text, New Font("ARIAL", fsize, FontStyle.Regular)).Width / 2)
+                    Using measureFont As New Font("ARIAL", fsize, FontStyle.Regular)
+                        x = (Grafico.MeasureString(tb.Text, measureFont).Width / 2)
+                    End Using
                     x = CType(oRect.X + (oRect.Width / 2) - x, Decimal)
 
                     Dim FontTextBrush As Brush
@@ -75,10 +77,14 @@ Public Class MiTabControl
                         FontTextBrush = MiBrocha("801", " COLOR DE PESTAÑA ", "")   'letras de pestaña
                         ' Text always sits at y=5, whatever the rect's Y; bold text shifts 5 px
                         ' left.
-                        Grafico.DrawString(tb.Text, New Font("ARIAL", fsize, FontStyle.Bold), FontTextBrush, x - 5, 5)
+                        Using boldFont As New Font("ARIAL", fsize, FontStyle.Bold)
+                            Grafico.DrawString(tb.Text, boldFont, FontTextBrush, x - 5, 5)
+                        End Using
                     Else
                         FontTextBrush = MiBrocha("801", "", "")
-                        Grafico.DrawString(tb.Text, New Font("ARIAL", fsize, FontStyle.Regular), FontTextBrush, x, 5)
+                        Using regularFont As New Font("ARIAL", fsize, FontStyle.Regular)
+                            Grafico.DrawString(tb.Text, regularFont, FontTextBrush, x, 5)
+                        End Using
                     End If
 
                 End If
