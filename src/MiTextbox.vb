@@ -50,7 +50,7 @@ Public Class MiTextbox
     Public Property Fno As String
     Public Property Fti As String
     Public Property Fta As String
-    Private VAmed As String
+    Private VAmed As String = "False"
     ''' <summary>
     ''' Backed by a String field, so the Boolean round-trips through text.
     ''' </summary>
