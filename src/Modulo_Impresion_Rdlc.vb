@@ -78,6 +78,7 @@ Module Modulo_Impresion_Rdlc
       ' The white fill is painted before the image, so the image lies over a blank area.
       ev.Graphics.FillRectangle(Brushes.White, myRectangle)
       ev.Graphics.DrawImage(pageImage, myRectangle)
+      pageImage.Dispose()
       m_currentPageIndex += 1
       ' Printing continues until every rendered stream has been used.
       ev.HasMorePages = (m_currentPageIndex < m_streams.Count)
@@ -173,8 +174,8 @@ Module Modulo_Impresion_Rdlc
           End If
           Dim sel_crystal As String
           sel_crystal = "SELECT " & Select_Rdl & " FROM "
-          If CInt(InStr(Tablas, " WHERE ") > 0) > 0 Then
-            sel_crystal = sel_crystal & " WHERE " & Campos & " " & Tablas
+          If CInt(InStr(Tablas, " WHERE ")) > 0 Then
+            sel_crystal = sel_crystal & Tablas & " AND (" & Campos & ")"
           Else
             sel_crystal = sel_crystal & Tablas & " WHERE " & Campos
           End If
@@ -223,7 +224,7 @@ Module Modulo_Impresion_Rdlc
       DeviceInfo = "<DeviceInfo><OutputFormat>EMF</OutputFormat><PageWidth>" & Rdls(NumRdl).PageWidth & "</PageWidth><PageHeight>" &
         Rdls(NumRdl).PageHeight & "</PageHeight><MarginTop>" & Rdls(NumRdl).TopMargin &
         "</MarginTop><MarginLeft>" & Rdls(NumRdl).LeftMargin & "</MarginLeft><MarginRight>" & Rdls(NumRdl).RightMargin &
-        "</MarginRight><MarginBottom>" & Rdls(NumRdl).BottomMargin & "0cm</MarginBottom></DeviceInfo>"
+        "</MarginRight><MarginBottom>" & Rdls(NumRdl).BottomMargin & "</MarginBottom></DeviceInfo>"
 
       Depura("      IMPRESORA : " & pd.PrinterSettings.PrinterName, False)
       Depura("      PAPEL : " & DeviceInfo, False)
