@@ -28,8 +28,8 @@ Module Version11_Varios
             Exit Sub
         End If
 
-        ' This is set once before the loop and is not reset per mail. An order mail without a
-        ' <COMPANY> tag keeps the value left by the previous order mail.
+        ' This is reset to "K" for each order mail, so an order mail without a <COMPANY> tag
+        ' gets the default value.
         Dim Separador As String = "K"
 
         'Instanciamos el objeto Outlook para poder manipular los elementos del mismo
@@ -79,6 +79,7 @@ Module Version11_Varios
                 If Item.UnRead = True And InStr(Item.Subject, "Nuevo encargo") > 0 And InStr(Item.Body, "<ORDER>") > 0 Then
                     Html_Body = Item.Body
                     Dcpc = Datos.New_row("CPC")
+                    Separador = "K"
                     ' The tags are matched case-sensitively at each character position. If a tag
                     ' repeats, the last occurrence wins because each match overwrites the field.
                     ' After a match, J is left at the closing tag, so the following checks in the
@@ -89,7 +90,7 @@ Module Version11_Varios
                         If Mid(Html_Body, J, Len(Cad1)) = Cad1 Then
                             H_desde = ""
                             J = J + Len(Cad1)
-                            Do While Mid(Html_Body, J, Len(Cad2)) <> Cad2
+                            Do While J <= Len(Html_Body) AndAlso Mid(Html_Body, J, Len(Cad2)) <> Cad2
                                 H_desde = H_desde & Mid(Html_Body, J, 1)
                                 J = J + 1
                             Loop
@@ -100,7 +101,7 @@ Module Version11_Varios
                         If Mid(Html_Body, J, Len(Cad1)) = Cad1 Then
                             H_desde = ""
                             J = J + Len(Cad1)
-                            Do While Mid(Html_Body, J, Len(Cad2)) <> Cad2
+                            Do While J <= Len(Html_Body) AndAlso Mid(Html_Body, J, Len(Cad2)) <> Cad2
                                 H_desde = H_desde & Mid(Html_Body, J, 1)
                                 J = J + 1
                             Loop
@@ -111,7 +112,7 @@ Module Version11_Varios
                         If Mid(Html_Body, J, Len(Cad1)) = Cad1 Then
                             H_desde = ""
                             J = J + Len(Cad1)
-                            Do While Mid(Html_Body, J, Len(Cad2)) <> Cad2
+                            Do While J <= Len(Html_Body) AndAlso Mid(Html_Body, J, Len(Cad2)) <> Cad2
                                 H_desde = H_desde & Mid(Html_Body, J, 1)
                                 J = J + 1
                             Loop
@@ -126,7 +127,7 @@ Module Version11_Varios
                         If Mid(Html_Body, J, Len(Cad1)) = Cad1 Then
                             H_desde = ""
                             J = J + Len(Cad1)
-                            Do While Mid(Html_Body, J, Len(Cad2)) <> Cad2
+                            Do While J <= Len(Html_Body) AndAlso Mid(Html_Body, J, Len(Cad2)) <> Cad2
                                 H_desde = H_desde & Mid(Html_Body, J, 1)
                                 J = J + 1
                             Loop
@@ -226,7 +227,7 @@ Module Version11_Varios
                         If Mid(Html_Body, J, Len(Cad1)) = Cad1 Then
                             H_desde = ""
                             J = J + Len(Cad1)
-                            Do While Mid(Html_Body, J, Len(Cad2)) <> Cad2
+                            Do While J <= Len(Html_Body) AndAlso Mid(Html_Body, J, Len(Cad2)) <> Cad2
                                 H_desde = H_desde & Mid(Html_Body, J, 1)
                                 J = J + 1
                             Loop
@@ -251,7 +252,7 @@ Module Version11_Varios
                             If Mid(Html_Body, J, Len(Cad1)) = Cad1 Then
                                 H_desde = ""
                                 J = J + Len(Cad1)
-                                Do While Mid(Html_Body, J, Len(Cad2)) <> Cad2
+                                Do While J <= Len(Html_Body) AndAlso Mid(Html_Body, J, Len(Cad2)) <> Cad2
                                     H_desde = H_desde & Mid(Html_Body, J, 1)
                                     J = J + 1
                                 Loop
@@ -333,7 +334,10 @@ Salto:
         stream.Close()
 
         Response = request.GetResponse
-        cadena_json = New System.IO.StreamReader(Response.GetResponseStream()).ReadToEnd
+        Using Reader_Login As New System.IO.StreamReader(Response.GetResponseStream())
+            cadena_json = Reader_Login.ReadToEnd
+        End Using
+        Response.Close()
         ' The token is cut by position, not parsed. With {"sesion":"abc"}, "sesion" starts at 3,
         ' and 3+3+6 = 12 skips the quote, colon and opening quote. Dropping the last 2 characters
         ' removes the closing quote and brace, leaving abc. This only works while sesion is the
@@ -388,7 +392,10 @@ Salto:
             End Try
             If Response2 IsNot Nothing Then
                 '4. Obtiene orden
-                cadena_json = New System.IO.StreamReader(Response2.GetResponseStream()).ReadToEnd
+                Using Reader2 As New System.IO.StreamReader(Response2.GetResponseStream())
+                    cadena_json = Reader2.ReadToEnd
+                End Using
+                Response2.Close()
 
                 Dr_Cli = Datos.New_row("CLI")
                 Dr_Cli = Valores_Defecto_Fic(Dr_Cli)
@@ -508,12 +515,12 @@ Salto:
                 End If
 
                 ' Customers are matched by name and address. With several matches, the search is
-                ' repeated by name or e-mail, then by name or tax id. Only exactly one match
+                ' repeated by name and e-mail, then by name and tax id. Only exactly one match
                 ' reuses an existing customer; zero or several create a new one.
                 Ds_Cli = Datos.Sel("SELECT CODCLI FROM CLI WHERE NOMCLI = '" & Replace(Dr_Cli.Item("NOMCLI").ToString, "'", "''") & "' AND DIRCLI = '" & Replace(Dr_Cli.Item("DIRCLI"), "'", "''") & "'")
 
-                If Ds_Cli.Tables(0).Rows.Count > 1 AndAlso Not Nada(Dr_Cli.Item("EMACLI")) Then Ds_Cli = Datos.Sel("SELECT CODCLI FROM CLI WHERE NOMCLI = '" & Replace(Dr_Cli.Item("NOMCLI").ToString, "'", "''") & "' OR EMACLI = '" & Replace(Dr_Cli.Item("EMACLI").ToString, "'", "''") & "'")
-                If Ds_Cli.Tables(0).Rows.Count > 1 AndAlso Not Nada(Dr_Cli.Item("CIFCLI")) Then Ds_Cli = Datos.Sel("SELECT CODCLI FROM CLI WHERE NOMCLI = '" & Replace(Dr_Cli.Item("NOMCLI").ToString, "'", "''") & "' OR CIFCLI = '" & Replace(Dr_Cli.Item("CIFCLI").ToString, "'", "''") & "'")
+                If Ds_Cli.Tables(0).Rows.Count > 1 AndAlso Not Nada(Dr_Cli.Item("EMACLI")) Then Ds_Cli = Datos.Sel("SELECT CODCLI FROM CLI WHERE NOMCLI = '" & Replace(Dr_Cli.Item("NOMCLI").ToString, "'", "''") & "' AND EMACLI = '" & Replace(Dr_Cli.Item("EMACLI").ToString, "'", "''") & "'")
+                If Ds_Cli.Tables(0).Rows.Count > 1 AndAlso Not Nada(Dr_Cli.Item("CIFCLI")) Then Ds_Cli = Datos.Sel("SELECT CODCLI FROM CLI WHERE NOMCLI = '" & Replace(Dr_Cli.Item("NOMCLI").ToString, "'", "''") & "' AND CIFCLI = '" & Replace(Dr_Cli.Item("CIFCLI").ToString, "'", "''") & "'")
                 If Ds_Cli.Tables(0).Rows.Count = 1 Then
                     Dr_Cli = Ds_Cli.Tables(0).Rows(0)
                 Else
@@ -646,7 +653,10 @@ Salto:
             request.Headers.Add("X-Api-Key", "<ACM_API_KEY>")
             request.Headers.Add("Customer-Identificator", "belrotix")
             Response = request.GetResponse
-            cadena_json = New System.IO.StreamReader(Response.GetResponseStream()).ReadToEnd
+            Using Reader_Lista As New System.IO.StreamReader(Response.GetResponseStream())
+                cadena_json = Reader_Lista.ReadToEnd
+            End Using
+            Response.Close()
         End If
 
         'Obtiene lista con pedidos pendientes
@@ -735,8 +745,8 @@ Salto:
                 Resultado = Mid(AX, Pos, PosF - Pos)
                 Resultado = Replace(Resultado, """", "")
                 Dr_Cpc.Item("CLICPC") = Resultado
-                ' An unknown customer only raises a warning. The header is still saved without the
-                ' customer's terms.
+                ' An unknown customer raises a warning and ends the run before the header is
+                ' saved.
                 Ds_Cli = Get_Cli(Error_Cli, Dr_Cpc.Item("CLICPC"))
                 If Not Error_Cli Then
                     Dr_Cpc.Item("FPACPC") = Ds_Cli.Tables(0).Rows(0).Item("FPACLI")
@@ -749,6 +759,7 @@ Salto:
                     Dr_Cpc.Item("DIECPC") = Ds_Cli.Tables(0).Rows(0).Item("DIXCLI")
                 Else
                     MsgBox("Cliente " & Resultado & " no encontrado. Pedido " & L_Request(I))
+                    Exit Sub
                 End If
 
                 Dr_Cpc.Item("EMPCPC") = Glo_Usu
@@ -803,7 +814,7 @@ Salto:
                     PosF = InStr(Pos, AX, ",")
                     Resultado = Mid(AX, Pos, PosF - Pos)
                     Resultado = Replace(Resultado, """", "")
-                    Cantidad = Resultado
+                    Cantidad = Double.Parse(Resultado, System.Globalization.CultureInfo.InvariantCulture)
 
                     'unitType
                     Cadena = """unitType"":"
@@ -938,8 +949,8 @@ Salto:
     End Sub
 
     ''' <summary>
-    ''' Same signing as Firmar for a given file. Only the last assignment of path, password and
-    ''' certificate position takes effect.
+    ''' Same signing as Firmar for a given file. The path comes from SIICER outside development.
+    ''' Only the last assignment of password and certificate position takes effect.
     ''' </summary>
     Public Sub Firmar_PDF(FicheroPdf As String)
 
@@ -953,8 +964,10 @@ Salto:
         Dim Num_cert As String
 
         Path = Par("SIICER")
-        Path = "c:\mis textos\braletro\CERTIFICADO PABLO 05-11-2022.p12"
-        Path = "c:\mis textos\braletro\11111111H_PABLO_RUIZ__R__B00000000_.p12"
+        If Glo_Desarrollo Then
+            Path = "c:\mis textos\braletro\CERTIFICADO PABLO 05-11-2022.p12"
+            Path = "c:\mis textos\braletro\11111111H_PABLO_RUIZ__R__B00000000_.p12"
+        End If
 
 
         Dim pdfSignature As New SelectPdf.PdfImageElement(0, 0, 100, 100, "C:\WSOFYS-7\FIRMA_V.PNG")
@@ -996,9 +1009,16 @@ Salto:
         Dim data As Byte() = New System.Text.UTF8Encoding().GetBytes(postData)
         request.Method = "POST"
         request.ContentType = "application/x-www-form-urlencoded"
-        request.GetRequestStream().Write(data, 0, data.Length)
+        Using requestStream As Stream = request.GetRequestStream()
+            requestStream.Write(data, 0, data.Length)
+        End Using
 
-        Dim responseString As String = New IO.StreamReader(request.GetResponse.GetResponseStream()).ReadToEnd
+        Dim responseString As String
+        Using response As Net.WebResponse = request.GetResponse()
+            Using reader As New IO.StreamReader(response.GetResponseStream())
+                responseString = reader.ReadToEnd
+            End Using
+        End Using
         ' A send counts as successful only when the response holds both sent true and message ok.
         ' Otherwise the raw response is shown.
         If InStr(responseString, "sent"":""true") = 0 Or InStr(responseString, "message"":""ok") = 0 Then
