@@ -56,16 +56,17 @@ Partial Public Class FR_MANT
 
         If Existe_fic(AppDrive & "\WSOFYS-7\CAP-STO.TXT", False) Then
             FileOpen(1, AppDrive & "\WSOFYS-7\CAP-STO.TXT", OpenMode.Input)
+            Try
             Do Until EOF(1)
                 s = LineInput(1)
                 ' A record with no tab has been split across two lines, so the next line is
                 ' appended before parsing.
-                If InStr(s, vbTab) = 0 Then s = s & LineInput(1)
+                If InStr(s, vbTab) = 0 AndAlso Not EOF(1) Then s = s & LineInput(1)
                 s = Replace(s, Chr(14), "")
                 If lp = "1" Then campos2 = Get_Campos_Tab(s)
                 If lp = "2" Then campos2 = Get_Campos_Coma(s)
                 If lp = "PRUEBAS" Then campos2 = Get_Campos_Tab(s)
-                If UBound(campos2) >= 1 Then
+                If UBound(campos2) >= 2 Then
                     ' Dots become commas so the quantity parses with a comma decimal separator:
                     ' "2.5" becomes "2,5".
                     Valor_00(Replace(campos2(2), ".", ","))
@@ -74,7 +75,9 @@ Partial Public Class FR_MANT
                     appEXCEL.Cells(f, 2) = campos2(2)
                 End If
             Loop
+            Finally
             FileClose(1)
+            End Try
             ' The file is deleted after reading, so a later run waits for a fresh download.
             Kill(AppDrive & "\WSOFYS-7\CAP-STO.TXT")
         End If
@@ -117,6 +120,7 @@ Partial Public Class FR_MANT
 
         If Existe_fic(AppDrive & "\WSOFYS-7\CAP-STO.TXT", False) Then
             FileOpen(1, AppDrive & "\WSOFYS-7\CAP-STO.TXT", OpenMode.Input)
+            Try
 
             ' The pending detail line is saved before new lines are appended; if saving fails, it
             ' is cancelled.
@@ -124,10 +128,10 @@ Partial Public Class FR_MANT
 
             Do Until EOF(1)
                 s = LineInput(1)
-                If InStr(s, vbTab) = 0 Then s = s & LineInput(1)
+                If InStr(s, vbTab) = 0 AndAlso Not EOF(1) Then s = s & LineInput(1)
                 s = Replace(s, Chr(14), "")
                 campos = Get_Campos_Tab(s)
-                If UBound(campos) >= 1 Then
+                If UBound(campos) >= 2 Then
                     ' Dots become commas so "2.5" is read as "2,5".
                     can = Valor_00(Replace(campos(2), ".", ","))
                     ' Only a nonzero quantity resets pr, the dimensions and the lot; a zero
@@ -189,7 +193,9 @@ Partial Public Class FR_MANT
                     End If
                 End If
             Loop
+            Finally
             FileClose(1)
+            End Try
             Kill(AppDrive & "\WSOFYS-7\CAP-STO.TXT")
         End If
         ' Leaves a new line open at the end of the document.
