@@ -12,6 +12,7 @@ Public Class iSql
         Dim i, j As Integer
         Dim K_Sql As String
         Dim Control As Boolean
+        Dim Res As DataSet
         ' Answering Yes drops the pending edits. The flag is cleared so closing the form does not
         ' ask again.
         If Pend_Grabar Then
@@ -37,15 +38,16 @@ Public Class iSql
             End If
             Cursor.Current = Cursors.WaitCursor
             If Not Nada(Base_Datos, False) Then
-                Wds = Sel_Mdb(SqlTxt.Text, Base_Datos, "")
+                Res = Sel_Mdb(SqlTxt.Text, Base_Datos, "")
             Else
-                Wds = Sel(SqlTxt.Text, "", "", False, False, "", "", False)
+                Res = Sel(SqlTxt.Text, "", "", False, False, "", "", False)
             End If
             ' An empty DataSet is treated as a failed query, and the previous grid binding stays.
-            If Wds.Tables.Count = 0 Then
+            If Res.Tables.Count = 0 Then
                 MsgBox("Selección de datos incorrecta")
                 Exit Sub
             End If
+            Wds = Res
             ' The result table must be named "Table" for the binding to show rows.
             GridDatos.SetDataBinding(Wds, "Table")
             Registro()
@@ -88,20 +90,25 @@ Public Class iSql
                 ' change between preview and confirmation.
                 Del_Upd = SqlTxt.Text
                 K_Sql = Del_Upd
-                ' The "DELETE *" form must be replaced first. Otherwise the next line would turn
-                ' it into "SELECT * * FROM".
-                K_Sql = Replace(K_Sql, "DELETE *", "SELECT *")
-                K_Sql = Replace(K_Sql, "DELETE", "SELECT *")
+                ' Only the first DELETE, the statement keyword, is replaced. The "DELETE *" form
+                ' is replaced with its asterisk, so it does not become "SELECT * * FROM".
+                i = InStr(K_Sql, "DELETE")
+                If Mid(K_Sql, i, 8) = "DELETE *" Then
+                    K_Sql = Mid(K_Sql, 1, i - 1) & "SELECT *" & Mid(K_Sql, i + 8)
+                Else
+                    K_Sql = Mid(K_Sql, 1, i - 1) & "SELECT *" & Mid(K_Sql, i + 6)
+                End If
                 If Mid(K_Sql, 1, 10) = "SELECT * D" Then
                     K_Sql = Replace(K_Sql, "SELECT * D", "SELECT * ")
                 End If
                 Cursor.Current = Cursors.WaitCursor
                 If Not Nada(Base_Datos, False) Then
-                    Wds = Sel_Mdb(K_Sql, Base_Datos, "")
+                    Res = Sel_Mdb(K_Sql, Base_Datos, "")
                 Else
-                    Wds = Sel(K_Sql, "", "", False, False, "", "", False)
+                    Res = Sel(K_Sql, "", "", False, False, "", "", False)
                 End If
-                If Wds.Tables.Count <> 0 Then
+                If Res.Tables.Count <> 0 Then
+                    Wds = Res
                     GridDatos.SetDataBinding(Wds, "Table")
                     GridDatos.ReadOnly = True
                     Pend_Grabar = False
@@ -127,20 +134,22 @@ Public Class iSql
                     K_Sql = "SELECT * " & Mid(Del_Upd, j, Len(Del_Upd))
                 Else
                     j = InStr(Del_Upd, " WHERE ")
+                    If j = 0 Then j = InStr(Del_Upd, "WHERE")
                     ' Keeps the text up to " SET " plus the WHERE clause onward. For "UPDATE ART
                     ' SET DESART='X' WHERE CODART='1'", i is 11, giving "UPDATE ART   WHERE
                     ' CODART='1'", then "SELECT * FROM ART   WHERE CODART='1'". It requires " SET
-                    ' " and " WHERE " with a space on each side.
+                    ' " with a space on each side; WHERE is found with or without them.
                     K_Sql = Mid(Del_Upd, 1, i) & " " & Mid(Del_Upd, j, Len(Del_Upd))
                     K_Sql = Replace(K_Sql, "UPDATE", "SELECT * FROM")
                 End If
                 Cursor.Current = Cursors.WaitCursor
                 If Not Nada(Base_Datos, False) Then
-                    Wds = Sel_Mdb(K_Sql, Base_Datos, "")
+                    Res = Sel_Mdb(K_Sql, Base_Datos, "")
                 Else
-                    Wds = Sel(K_Sql, "", "", False, False, "", "", False)
+                    Res = Sel(K_Sql, "", "", False, False, "", "", False)
                 End If
-                If Wds.Tables.Count <> 0 Then
+                If Res.Tables.Count <> 0 Then
+                    Wds = Res
                     GridDatos.SetDataBinding(Wds, "Table")
                     GridDatos.ReadOnly = True
                     Pend_Grabar = False
