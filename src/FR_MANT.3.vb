@@ -51,6 +51,7 @@ Partial Public Class FR_MANT
                         Glo_Posic_X = InStr(PC(i), "!X-COL")
                         If Glo_Posic_X > 0 Then
                             Glo_Posic_Y = Val(Mid(PC(i), Glo_Posic_X + 6, 2))
+                            If Mid(PC(i), Glo_Posic_X + 6, 2) <> Format(Glo_Posic_Y, "00") Then Exit Do
                             PC(i) = Replace(Replace(Replace(PC(i), "!X-COL" & Format(Glo_Posic_Y, "00"), Cadena(x(e.Row, Glo_Posic_Y))), ")", ""), "(", "")
                         End If
                     Loop While Glo_Posic_X > 0
@@ -417,7 +418,7 @@ Partial Public Class FR_MANT
                 ' GRAGRA is a comma list: field 1 is the type and fields 2 to 5 are coordinates. A
                 ' line goes from (2,3) to (4,5). A rectangle uses x, y, width and height.
                 aGra = Get_Campos_Coma(CStr(Fila_Sel("GRAGRA")))
-                If UBound(aGra) > 2 Then
+                If UBound(aGra) >= 5 Then
                     Select Case aGra(1)
                         Case "01"       'LINE (2,3,4,5)   3030
                             l.Color = MiColor(CStr(Fila_Sel("COLGRA")), "GRAFICOS", Pantalla)
@@ -444,7 +445,9 @@ Partial Public Class FR_MANT
                             ' The fill uses the same scaled bounds and is painted over the outline
                             ' just drawn.
                             If Not Nada(Fila_Sel("CORGRA"), False) Then
-                                Superficie.FillRectangle(New SolidBrush(MiColor(CStr(Fila_Sel("CORGRA")), "GRAFICOS", Pantalla)), Resolu(Iz, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(De, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(Ho, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(Ba, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"))
+                                Using Brocha As New SolidBrush(MiColor(CStr(Fila_Sel("CORGRA")), "GRAFICOS", Pantalla))
+                                    Superficie.FillRectangle(Brocha, Resolu(Iz, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(De, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(Ho, "X", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"), Resolu(Ba, "Y", PantaOriginalX, PantaOriginalY, "RECTANGLESIZE"))
+                                End Using
                             End If
                     End Select
                 End If
