@@ -20,6 +20,7 @@ Partial Public Class FR_MANT
                     If Not Ejecutando_Tarea Then
                         MsgBox("ERROR EN DATOS BUCLE")
                     End If
+                    Rnormal()
                     Exit Sub
                 Else
                     ' The table is renamed to what Fic_Sel returns for the query, which the
