@@ -126,6 +126,16 @@ Public Class PantallasTests
         End Try
     End Sub
 
+    ' ESC with the list last entered (Lista_Enter) closes a screen not kept in memory.
+    <Fact>
+    Public Sub Esc_Desde_La_Lista_Cierra_La_Pantalla()
+        Using F As FR_MANT = ScreensTests.Abre("M-ART")
+            Paso(F, "Lista_Enter", Nothing, EventArgs.Empty)
+            Paso(F, "FR_MANT_KeyDown", F, New KeyEventArgs(Keys.Escape))
+            Assert.False(F.Visible)
+        End Using
+    End Sub
+
     ' A button with a password asks for it in U-PASSWORD: the wrong one stops the button, the right
     ' one lets it open its screen.
     <Fact>
