@@ -368,6 +368,20 @@ Public Class DocumentosTests
         End Using
     End Sub
 
+    ' ENL-SRETXT at N leaves the order's SR: out of the note's reference line; its NR: stays.
+    <Fact>
+    Public Sub Enlace_De_Tallas_Sin_Sre_Deja_El_Nre()
+        Using F As FR_MANT = Pedido_De_Tallas(9, 2), M As New Mensajes_Del_Programa
+            Comun_Publico.Sql_Valores("", "UPDATE CDCTC SET NRECDCTC = 'PEDIDO9', SRECDCTC = 'OBRA9' WHERE DOCCDCTC = 'PED' AND NUMCDCTC = 9")
+            Comun_Publico.Par_Tab.Columns.Add("ENL-SRETXT").Caption = "N"
+            F.Procesa_Funcion("(FUN-ENLACE-C-A=CPC|PED|0|CAC|ALB|0|9|9||||||||||||||E||||N||!HOY|0|0|0|A|0||)")
+            Dim Linea As String = CStr(Comun_Publico.Sel_Valores(Comun_Publico.SqlDatos, "SELECT DESDDCTC FROM DDCTC WHERE DOCDDCTC = 'ALB' AND MODDDCTC = '-' AND " &
+                "(TIPDDCTC, SERDDCTC, NUMDDCTC) IN (SELECT TIPDDCTC, SERDDCTC, NUMDDCTC FROM DDCTC WHERE DOCDDCTC = 'ALB' AND MODDDCTC = 'CAMISA9')").Tables(0).Rows(0)(0))
+            Assert.Contains("NR:PEDIDO9", Linea)
+            Assert.DoesNotContain("SR:", Linea)
+        End Using
+    End Sub
+
     ' The user closes each print screen that a job opens (Abierta: one was opened).
     Private Class Impresion_Cerrada
         Implements IDisposable
