@@ -382,6 +382,15 @@ Public Class DocumentosTests
         End Using
     End Sub
 
+    ' A partial link (line 1, 1 unit) to a note number that does not exist stops with its warning.
+    <Fact>
+    Public Sub Enlace_Parcial_De_Tallas_A_Albaran_Que_No_Existe_Avisa()
+        Using F As FR_MANT = Pedido_De_Tallas(10, 2), M As New Mensajes_Del_Programa
+            F.Procesa_Funcion("(FUN-ENLACE-C-A=CPC|PED|0|CAC|ALB|0|10|10||||||||||||||E||||N||!HOY|1|1|9999999|A|0||)")
+            Assert.Equal("AVISO: Documento destino no encontrado. No se puede realizar el enlace parcial.", String.Join(" ## ", M.Textos))
+        End Using
+    End Sub
+
     ' The user closes each print screen that a job opens (Abierta: one was opened).
     Private Class Impresion_Cerrada
         Implements IDisposable
