@@ -46,7 +46,7 @@ Partial Public Class FR_MANT
             End If
             Do Until EOF(1)
                 Linea = LineInput(1)
-                If InStr(Linea, Chr(9)) = 0 Then Linea = Linea & LineInput(1)
+                If InStr(Linea, Chr(9)) = 0 AndAlso Not EOF(1) Then Linea = Linea & LineInput(1)
                 Linea = Replace(Linea, Chr(14), "")
                 Arr = Get_Campos_Tab(Linea)
 
@@ -215,7 +215,7 @@ Final:
             Try
             Do Until EOF(1)
                 Linea = LineInput(1)
-                If InStr(Linea, Chr(9)) = 0 Then Linea = Linea & LineInput(1)
+                If InStr(Linea, Chr(9)) = 0 AndAlso Not EOF(1) Then Linea = Linea & LineInput(1)
                 Linea = Replace(Linea, Chr(14), "")
                 Arr = Get_Campos_Tab(Linea)
 
