@@ -193,8 +193,9 @@ Partial Public Class FR_MANT
                             Inserta_Linea(Gi(Ddc))
                             ' Waits until the code field of the newly inserted line is editable
                             ' before writing to it.
-                            Do
-                            Loop Until Not Texto("COD" & Ddc).readonly
+                            Do Until Not Texto("COD" & Ddc).readonly
+                                Application.DoEvents()
+                            Loop
 
                             ' A general block, a customer block on "E" or a supplier block on "R"
                             ' only raises a warning. The line is still added.
@@ -408,8 +409,9 @@ Partial Public Class FR_MANT
 
                 If Not Ins_ok And Not Nada(R(1), False) And UBound(R) >= 3 Then
                     Inserta_Linea(Gi(Ddc))
-                    Do
-                    Loop Until Not Texto("COD" & Ddc).readonly
+                    Do Until Not Texto("COD" & Ddc).readonly
+                        Application.DoEvents()
+                    Loop
 
                     Texto("COD" & Ddc).Text = Sql_Art.Tables(0).Rows(0).Item("CODART")
                     Texto("DES" & Ddc).Text = Sql_Art.Tables(0).Rows(0).Item("DESART")
