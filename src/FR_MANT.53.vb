@@ -90,8 +90,9 @@ Partial Public Class FR_MANT
                     Texto("CODDAP").Text = "-"
                 Else
                     Inserta_Linea(Gi("DAP"))
-                    Do
-                    Loop While Texto("CODDAP").ReadOnly
+                    Do While Texto("CODDAP").ReadOnly
+                        Application.DoEvents()
+                    Loop
                     For Vale = 0 To GridDs(Gi("DAP")).Tables(0).Rows.Count - 1
                         If Cadena(GridDs(Gi("DAP")).Tables(0).Rows(Vale).Item("CODDAP")) = Ds_Art.Tables(0).Rows(0).Item("CODART") Then
                             If Empresa("LANVOZO") Or Empresa("BELTANIX") Then
