@@ -20,6 +20,7 @@ Partial Public Class FR_MANT
         Excel_Ds = Datos_Access.Excel_Ds(Fichero, "", True)
         If Excel_Ds.Tables.Count = 0 Then
             MsgBox("Error en fichero excel : " & Fichero)
+            Rnormal()
             Exit Sub
         End If
         No_Carga_Ram = True
