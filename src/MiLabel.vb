@@ -23,7 +23,7 @@ Public Class MiLabel
     Public Property Fno As String
     Public Property Fti As String
     Public Property Fta As String
-    Private VAmed As String
+    Private VAmed As String = "False"
     Public Property Amed As Boolean
         Get
             Return VAmed
