@@ -127,4 +127,16 @@ Public Class ExternosTests
         End Try
     End Sub
 
+    ' A send whose login the server refuses uploads nothing, and says so in its error flag.
+    <Fact>
+    Public Sub Ftp_Envio_Sin_Sesion_Da_Error()
+        If Environment.GetEnvironmentVariable("PRINEREX_FTP") Is Nothing Then Environment.SetEnvironmentVariable("PRINEREX_FTP", "127.0.0.1:2121")
+        Dim Nombre As String = "TRASPASO-" & Guid.NewGuid().ToString("N").Substring(0, 8).ToUpper() & ".TXT"
+        File.WriteAllText(Path.Combine(Carpeta, Nombre), "CODCLI;NOMCLI")
+        Dim FtpError As Boolean = False
+        FtpBraletro.Envia_1_Fichero_ftp(Carpeta & "\" & Nombre, "ftp.transfer.example", "user@transfer.example", "OTRA_CLAVE", "/html/ficheros/zclientes", FtpError)
+        Assert.True(FtpError)
+        Assert.False(File.Exists(Path.Combine(If(Environment.GetEnvironmentVariable("PRINEREX_FTP_DIR"), "/var/tmp/prinerex-ftp"), "raiz", "html", "ficheros", "zclientes", LCase(Nombre))))
+    End Sub
+
 End Class
