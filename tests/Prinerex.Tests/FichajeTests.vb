@@ -371,4 +371,32 @@ Public Class FichajeTests
         Assert.Empty(Mensajes.Textos)
     End Sub
 
+    ' An order mail without its company tag, read after one of company C, goes to the default customer.
+    <Fact>
+    Public Sub Encargo_Sin_Compania_Tras_Uno_De_C_Va_Al_Cliente_Por_Defecto()
+        Dim Bandeja As String = Carpeta_Nueva("bandeja2")
+        Environment.SetEnvironmentVariable("PRINEREX_OUTLOOK_INBOX", Bandeja)
+        ReDim Comun_Publico.Forms(1)
+        Comun_Publico.Forms(1).Panta = New FR_MANT
+        For Each Cliente As String In {"50493", "62087"}
+            Deshacer.Filas("DELETE FROM DIE WHERE CLIDIE = " & Cliente)
+            Deshacer.Filas("DELETE FROM CLI WHERE CODCLI = " & Cliente, "INSERT INTO CLI (CODCLI, NOMCLI, FPACLI, AGECLI, IVACLI, REQCLI, DCOCLI, DPPCLI, DESCLI, DIXCLI) VALUES (" & Cliente & ", 'ASEGURADORA', 2, 1, 'S', 'N', 0, 0, 0, 1)")
+        Next
+        Deshacer.Filas("DELETE FROM CPC WHERE SRECPC IN ('ORD-78', 'ORD-79')")
+        Deshacer.Contadores()
+        Datos.Sql("UPDATE ACU SET NUMACU = GREATEST(IFNULL(NUMACU, 0), (SELECT IFNULL(MAX(NUMCPC), 0) FROM CPC WHERE DOCCPC = 'PED' AND TIPCPC = '0')) WHERE DRNACU = 1", "", False, True)
+        File.WriteAllText(Path.Combine(Bandeja, "1.eml"), "From: avisos@ejemplo.test" & vbCrLf & "Subject: Nuevo encargo" & vbCrLf & vbCrLf &
+                          "<ORDER><ID_ORDER>ORD-78</ID_ORDER><OPERATION_DATE>03/05/2026</OPERATION_DATE><COMPANY>C</COMPANY></ORDER>" & vbCrLf)
+        File.WriteAllText(Path.Combine(Bandeja, "2.eml"), "From: avisos@ejemplo.test" & vbCrLf & "Subject: Nuevo encargo" & vbCrLf & vbCrLf &
+                          "<ORDER><ID_ORDER>ORD-79</ID_ORDER><OPERATION_DATE>03/05/2026</OPERATION_DATE></ORDER>" & vbCrLf)
+        Try
+            Call New FR_MANT().Procesa_Funcion("(FUN-GENERALIED=)")
+        Finally
+            Environment.SetEnvironmentVariable("PRINEREX_OUTLOOK_INBOX", Nothing)
+        End Try
+
+        Assert.Equal("62087", Dato("SELECT CLICPC FROM CPC WHERE SRECPC = 'ORD-78'").ToString())
+        Assert.Equal("50493", Dato("SELECT CLICPC FROM CPC WHERE SRECPC = 'ORD-79'").ToString())
+    End Sub
+
 End Class
