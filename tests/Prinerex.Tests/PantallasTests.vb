@@ -278,6 +278,27 @@ Public Class PantallasTests
         End Using
     End Sub
 
+    ' The SQL console after a query that fails keeps the rows it shows (the grid's cell can move), and
+    ' an UPDATE whose WHERE starts a new line shows the rows it will change.
+    <Fact>
+    Public Sub Consola_Sql_Tras_Un_Error_Y_Update_Con_El_Where_En_Otra_Linea()
+        Using F As FR_MANT = ScreensTests.Abre("U-CFG-ACC")
+            Datos.Sql("INSERT INTO FAM (CODFAM, NOMFAM) VALUES (98, 'PRUEBA 1'), (99, 'PRUEBA 2')", "", False, True)
+            F.Procesa_Acciones(F.Boton("ISQL").Acc)
+            Using Consola As iSql = Application.OpenForms.OfType(Of iSql)().Single()
+                Consola.SqlTxt.Text = "SELECT CODFAM, NOMFAM FROM FAM WHERE CODFAM > 97"
+                Consola.Ejecutar.PerformClick()
+                Consola.SqlTxt.Text = "SELECT * FROM FAM WHERE CODIGO = 98"
+                Consola.Ejecutar.PerformClick()
+                Consola.GridDatos.CurrentCell = New DataGridCell(1, 0)
+                Assert.EndsWith("2 de 2", Consola.GridDatos.CaptionText)
+                Consola.SqlTxt.Text = "UPDATE FAM SET NOMFAM = 'PRUEBA 3'" & vbCrLf & "WHERE CODFAM = 98"
+                Consola.Ejecutar.PerformClick()
+                Assert.Equal("Registros: 1", Consola.Registros.Text)
+            End Using
+        End Using
+    End Sub
+
     ' A customer made on M-CLI gets its address 1 (DIE, a copy of its own: TR_CLI_INS), the one its
     ' documents point at (DIXCLI, DIECAC). The customer and its address go at the end.
     <Fact>
