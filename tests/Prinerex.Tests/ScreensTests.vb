@@ -108,4 +108,23 @@ Public Class ScreensTests
         End Using
     End Sub
 
+    ' A list with more names than widths (the count mismatch is only warned): the screen opens and the
+    ' column without a width gets the default one.
+    <Fact>
+    Public Sub Lista_Con_Menos_Anchos_Que_Columnas_Se_Abre()
+        Inicia()
+        If Comun_Publico.No_Cargada("M-CAC") Then Comun_Publico.Carga_Panta_Config("M-CAC", True)
+        Dim Lista As DataRow = Comun_Publico.DsLIS.Tables(0).Select("FRMLIS = 'M-CAC' AND NOMLIS = 'DAC'")(0)
+        Dim Anchos As String = Lista("TSELIS")
+        Lista("TSELIS") = Anchos.Substring(0, Anchos.LastIndexOf("|"))
+        Try
+            Using Mensajes As New Mensajes_Del_Programa, F As FR_MANT = Abre("M-CAC")
+                Dim Columnas As GridColumnStylesCollection = CType(GetType(FR_MANT).GetField("Grid", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(F), MiDataGrid())(F.Gi("DAC")).TableStyles(0).GridColumnStyles
+                Assert.Equal({"Importe", "50"}, {Columnas(8).HeaderText, CStr(Columnas(8).Width)})
+            End Using
+        Finally
+            Lista("TSELIS") = Anchos
+        End Try
+    End Sub
+
 End Class
