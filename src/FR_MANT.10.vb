@@ -53,8 +53,8 @@ Partial Public Class FR_MANT
                 ' Tipo de letra
                 If Not Nada(Fila("FNOCUA"), False) Then
                     ValN = Fila("FNOCUA")
-                    ' Only codes 1 to 9 set ValF2; any other code keeps the style from an earlier
-                    ' box, or Regular if none set it.
+                    ' Codes 1 to 9 set ValF2; any other code gives Regular.
+                    ValF2 = FontStyle.Regular
                     If Fila("FTICUA") = "1" Then ValF2 = FontStyle.Bold
                     If Fila("FTICUA") = "2" Then ValF2 = FontStyle.Italic
                     If Fila("FTICUA") = "3" Then ValF2 = FontStyle.Regular
