@@ -35,21 +35,19 @@ Public Class MiTabControl
                 If Not tb Is Nothing Then
                     Dim oRect As Rectangle
 
-                    ' Uses TabIndex as the tab position, so each page's TabIndex must match its
-                    ' place in TabPages.
-                    oRect = GetTabRect(tb.TabIndex)
+                    oRect = GetTabRect(TabPages.IndexOf(tb))
                     oRect.Width = oRect.Width - 5
                     oRect.Height = oRect.Height + 5
                     Dim Ele = Mid(tb.Tag, 1, 3)
                     If Not Nada(Ele, False) Then
-                        If tb.TabIndex = SelectedIndex Then
+                        If TabPages.IndexOf(tb) = SelectedIndex Then
                             ' The selected tab grows past the first adjustment; a 100x20 tab rect
                             ' becomes 95x25 and then 105x40.
                             oRect.Size = New Size(oRect.Width + 10, oRect.Height + 15)
                             Dim FondoBrush As Brush = MiBrocha("502", " COLOR DE PESTAÑA ", "")
                             Grafico.FillRectangle(FondoBrush, oRect)
                         Else
-                            If tb.TabIndex = 0 Then
+                            If TabPages.IndexOf(tb) = 0 Then
                                 ' The first unselected tab moves 5 px up and left and grows 5 px
                                 ' each way.
                                 oRect.Location = New Point(oRect.Location.X - 5, oRect.Location.Y - 5)
@@ -73,7 +71,7 @@ Public Class MiTabControl
 
                     Dim FontTextBrush As Brush
 
-                    If tb.TabIndex = SelectedIndex Then
+                    If TabPages.IndexOf(tb) = SelectedIndex Then
                         FontTextBrush = MiBrocha("801", " COLOR DE PESTAÑA ", "")   'letras de pestaña
                         ' Text always sits at y=5, whatever the rect's Y; bold text shifts 5 px
                         ' left.
