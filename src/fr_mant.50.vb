@@ -163,6 +163,7 @@ Partial Public Class FR_MANT
                             If Not b Then
                                 Inserta_Linea(Gi("DEN"))
                                 Do While Texto("ARTDEN").ReadOnly
+                                    Application.DoEvents()
                                 Loop
                                 Texto("ARTDEN").Text = tab.Tables(0).Rows(0)("CODART")
                                 Texto("DESDEN").Text = tab.Tables(0).Rows(0)("DESART")
@@ -185,6 +186,7 @@ Partial Public Class FR_MANT
                         ' With Glo_Tallas set, the code is written as read, without a lookup.
                         Inserta_Linea(Gi("DEN"))
                         Do While Texto("ARTDEN").ReadOnly
+                            Application.DoEvents()
                         Loop
                         Texto("ARTDEN").Text = campos(1)
                         can = Valor_00(Replace(campos(2), ".", ","))
