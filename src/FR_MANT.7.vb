@@ -1125,11 +1125,10 @@ Partial Public Class FR_MANT
                 If Not Nada(Filas_Bot(IR)("FNOBOT")) Then
                     ' Imagen_Boton is reused here to hold the font family name.
                     Imagen_Boton = Filas_Bot(IR)("FNOBOT")
+                    ' A style code outside 1 to 9 gives Regular.
+                    MiFontSty = FontStyle.Regular
                     If Filas_Bot(IR)("FTIBOT") = "1" Then MiFontSty = FontStyle.Bold
                     If Filas_Bot(IR)("FTIBOT") = "2" Then MiFontSty = FontStyle.Italic
-                    ' MiFontSty is declared outside the loop, so a style code outside 1 to 9 keeps
-                    ' the style of the previous button that had a font name. For the first such
-                    ' button it is Regular.
                     If (Filas_Bot(IR)("FTIBOT") = "3") Or Nada(Filas_Bot(IR)("FTIBOT")) Then MiFontSty = FontStyle.Regular
                     If Filas_Bot(IR)("FTIBOT") = "4" Then MiFontSty = FontStyle.Strikeout
                     If Filas_Bot(IR)("FTIBOT") = "5" Then MiFontSty = FontStyle.Underline
