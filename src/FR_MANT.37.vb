@@ -11,7 +11,7 @@ Partial Public Class FR_MANT
         Rarena()
 
         If Seleccion = "LISTA" Then
-            Ds = Es_Comun
+            Ds = Ds_Comun
         Else
             If InStr(UCase(Seleccion), "SELECT") > 0 Then
                 Seleccion = Quita_Parentesis(Traduce_Funciones(Seleccion))
@@ -28,7 +28,7 @@ Partial Public Class FR_MANT
                     Ds.Tables(0).TableName = Fic_Sel(Seleccion)
                 End If
             Else
-                Ds = Es_Comun
+                Ds = Ds_Comun
             End If
         End If
         If Ds.Tables.Count = 0 Then
