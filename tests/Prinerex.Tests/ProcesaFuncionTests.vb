@@ -34,6 +34,27 @@ Public Class ProcesaFuncionTests
         Assert.Equal("", F.Procesa_Funcion("(FUN-CALC-FECHA=|-|30)"))
     End Sub
 
+    ' A loop inside a loop, both over LISTA (the shared data): each row of the outer loop runs the
+    ' inner loop over every row.
+    <Fact>
+    Public Sub Bucle_Dentro_De_Un_Bucle_Sobre_La_Lista()
+        Dim Dir As String = Carpeta_Nueva("pf")
+        Comun_Publico.WsofysPath = Dir
+        Comun_Publico.Depura_Fic = True
+        Comun_Publico.Ds_Comun = New DataSet
+        Comun_Publico.Ds_Comun.Tables.Add("CLI").Columns.Add("CODCLI")
+        Comun_Publico.Ds_Comun.Tables(0).Rows.Add(1)
+        Comun_Publico.Ds_Comun.Tables(0).Rows.Add(2)
+        Try
+            Call New FR_MANT().Procesa_Funcion("(FUN-BUCLEDATOS=LISTA|(FUN-BUCLEDATOS=LISTA|(FUN-MENSAJE-01=!D-CODCLI)))")
+            Assert.Equal(4, System.Text.RegularExpressions.Regex.Matches(File.ReadAllText(Path.Combine(Dir, "DEPURA.TXT")), "Mensaje: ").Count)
+        Finally
+            Comun_Publico.Depura_Fic = False
+            Comun_Publico.Ds_Comun = Nothing
+            Directory.Delete(Dir, True)
+        End Try
+    End Sub
+
     ' CONCATENAR joins its data as they are, after evaluating each one (loop data, instructions).
     <Fact>
     Public Sub Concatenar_Une_Los_Datos()
