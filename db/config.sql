@@ -361,6 +361,7 @@ INSERT INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 ('CFGPRE', 'Preferencias', 'USUCFGPRE,CLACFGPRE'),
 ('CFGRAM', 'Tablas en memoria', 'USUCFGRAM,FICCFGRAM'),
 ('CFGTAR', 'Tareas programadas', 'USUCFGTAR,NOMCFGTAR'),
+('CLA', 'Condiciones', 'CODCLA'),
 ('CLI', 'Clientes', 'CODCLI'),
 ('COB', 'Cobros', 'DOCCOB,TIPCOB,CDCCOB,NRCCOB,ORDCOB'),
 ('CPC', 'Pedidos de clientes', 'DOCCPC,TIPCPC,NUMCPC'),
