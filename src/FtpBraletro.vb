@@ -1272,9 +1272,7 @@ Actuacion:
 
     Sub ftp_mkdir(ByVal Servidor As String, ByVal Usuario As String, ByVal Password As String, ByVal Directorio As String)
         Dim Servidorprefijo As String
-        Dim Directorioant As String
 
-        Directorioant = Directorio
         Servidorprefijo = "ftp://" & Servidor
 
         If Mid(Directorio, 1, 2) = "./" Then
