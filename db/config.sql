@@ -856,7 +856,7 @@ INSERT INTO BOT (FRMBOT, NOMBOT, ORDBOT, POXBOT, POYBOT, TAXBOT, TAYBOT, TXTBOT,
 -- (MIVTXT; text fields compare as text, so an empty one is below '0').
 UPDATE TXT SET MIVTXT = '0' WHERE (FRMTXT, NOMTXT) IN (('M-ART', 'CODART'), ('M-PAR', 'USUPAR'), ('M-PAR', 'CODPAR'), ('M-CAC', 'DOCCAC'), ('M-CAC', 'TIPCAC'), ('M-CFGTAR', 'USUCFGTAR'), ('M-CFGTAR', 'NOMCFGTAR'));
 UPDATE TXT SET MIVTXT = '1' WHERE (FRMTXT, NOMTXT) IN (('M-CLI', 'CODCLI'), ('M-PRO', 'CODPRO'), ('M-CAC', 'NUMCAC'));
--- Keys of the tables of the clock-in, race and wholesaler jobs (issue 23).
+-- Keys of the tables of the clock-in, race and wholesaler jobs.
 INSERT IGNORE INTO FIC (CODFIC, TXTFIC, CLVFIC) VALUES
 ('CPP', 'Pedidos de proveedores', 'DOCCPP,TIPCPP,NUMCPP'),
 ('DPP', 'Líneas de pedidos de proveedores', 'DOCDPP,TIPDPP,CDPDPP,LINDPP'),

@@ -9110,7 +9110,7 @@ CREATE TABLE Z14 (
   PRIMARY KEY (POLZ14, LINZ14)
 );
 
--- Columns the collection and document jobs of issue 19 read and write: the receipts' notice (AVICAR),
+-- Columns the collection and document jobs read and write: the receipts' notice (AVICAR),
 -- agent and links (CPR), the pending amount loaded for confirmation (IRECO1, IREPA1), the invoices'
 -- CAM that the loading of collections and payments carries over (FR_MANT.63.vb); document numbers are
 -- whole numbers, as in CAR.

@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports Prinerex
 
-' The start and administration jobs of issue 27 through the program's routines: the command line's
+' The start and administration jobs through the program's routines: the command line's
 ' company, scheduled tasks, new company, backups, locked documents, connections, updates and data
 ' sent by FTP, demo data and the licence server. Company folders are "C:\SOFYSDAT\..." as CONFIG.TXT
 ' names them; on Linux "C:" is a folder in the current directory. Needs the services of

@@ -1,7 +1,7 @@
 Imports NPOI.SS.UserModel
 Imports Prinerex
 
-' The outside code of issue 11 through the program's routines: the invoice QR of Datos.5.vb
+' The outside code through the program's routines: the invoice QR of Datos.5.vb
 ' (stubs/QrCodeNet), the hand-held terminal's dump to Excel (stubs/PtComm3, stubs/Office), the desktop shortcut of
 ' the first start (stubs/WScript) and the FTP transfer steps of FtpBraletro (stubs/WinInet, with the
 ' server of scripts/ftp.sh: PRINEREX_FTP, PRINEREX_FTP_DIR).

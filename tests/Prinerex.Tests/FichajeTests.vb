@@ -4,7 +4,7 @@ Imports MailKit
 Imports MimeKit
 Imports Prinerex
 
-' The jobs of issue 23 from their starts: the clock-in and race screens (db/config.sql) with FR_MANT's
+' The jobs from their starts: the clock-in and race screens (db/config.sql) with FR_MANT's
 ' timer, the signature box, the pharmacy wholesaler (catalogue and orders, with the server of
 ' stubs/ServidorPedidos), the phone and SMS (stubs/Centralita, stubs/ServidorSms), the e-mailed photos
 ' (the IMAP server of scripts/imap.sh) and the Outlook inbox orders (stubs/Office). They need the services

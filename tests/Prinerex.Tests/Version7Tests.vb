@@ -1,6 +1,6 @@
 Imports Prinerex
 
-' Module Version7: the rules of issue 3 as the program calls them (without a database: the
+' Module Version7: its rules as the program calls them (without a database: the
 ' document tables are passed in memory; lookups that need one come back empty).
 Public Class Version7Tests
 
