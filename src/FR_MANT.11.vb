@@ -161,7 +161,7 @@ Partial Public Class FR_MANT
         a = CType(sender, MiTextbox)
         If Pantalla = "U-MENSTAC" Then MiBeep(0, 0, "WARN.WAV")
         If Mid(a.Name, 1, 6) = "LISCTR" And Len(a.Name) > 6 Then
-            If e.KeyChar = Chr(13) Then
+            If e.KeyChar = ChrW(Keys.Enter) Then
                 ' The part of the name after "LISCTR_" is the Gi key of the grid whose Ado actions
                 ' run when Enter is pressed.
                 Call Procesa_Acciones(Grid(Gi(Replace(a.Name, "LISCTR_", ""))).Ado)
@@ -208,7 +208,7 @@ Partial Public Class FR_MANT
         End If
         If a.Multiline = False Then
             ' Enter is swallowed in single-line boxes so the key press is not processed further.
-            If e.KeyChar = Chr(13) Then
+            If e.KeyChar = ChrW(Keys.Enter) Then
                 e.Handled = True
             End If
         End If
