@@ -213,7 +213,7 @@ Partial Public Class FR_MANT
                         If Ejecutando_Tarea Then
                             MsgBox("AVISO: " & Glo_Catalogo & " - " & Glo_Usu & " Ejecutando tareas ahora mismo. No puede cerrar la aplicación", MsgBoxStyle.Critical)
                             e.Cancel = True
-                        ElseIf MsgBoxResult.Yes = MsgBox("AVISO: " & Glo_Catalogo & " Si cierra esta pantalla dejarán de ejecutarse las tareas programadas." & Chr(13) & "¿Desea cerrar " & Glo_Catalogo & " - " & Glo_Usu & " de todos modos?", MsgBoxStyle.YesNo + MsgBoxStyle.Critical + MsgBoxStyle.DefaultButton2 + MsgBoxStyle.SystemModal) Then
+                        ElseIf MsgBoxResult.Yes = MsgBox("AVISO: " & Glo_Catalogo & " Si cierra esta pantalla dejarán de ejecutarse las tareas programadas." & vbCr & "¿Desea cerrar " & Glo_Catalogo & " - " & Glo_Usu & " de todos modos?", MsgBoxStyle.YesNo + MsgBoxStyle.Critical + MsgBoxStyle.DefaultButton2 + MsgBoxStyle.SystemModal) Then
                             End
                         Else
                             e.Cancel = True
