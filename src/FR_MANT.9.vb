@@ -482,7 +482,7 @@ Partial Public Class FR_MANT
 
                     ' This is shown only in development mode, and INSLIS N or X silences it.
                     If Glo_Desarrollo Or Glo_DesarrolloBraletro Then
-                        MsgBox("AVISO IMPORTANTE: El fichero " & Grid(Gi(CType(dr("NOMLIS"), String))).Nombre & " no está definido en el CONFIG" & Chr(13) & Chr(10) &
+                        MsgBox("AVISO IMPORTANTE: El fichero " & Grid(Gi(CType(dr("NOMLIS"), String))).Nombre & " no está definido en el CONFIG" & vbCrLf &
                                "Ponga INSLIS = N ó X en el CONFIG para evitar este mensaje", MsgBoxStyle.SystemModal)
                     End If
 
@@ -495,7 +495,7 @@ Partial Public Class FR_MANT
                     ' and U-COM-FRUF are exempt from the warning.
                     If Glo_Desarrollo Or Glo_DesarrolloBraletro Then
                         If Pantalla <> "U-COM-FRUT" And Pantalla <> "U-COM-FRUF" Then
-                            MsgBox("AVISO IMPORTANTE: El fichero " & Grid(Gi(CType(dr("NOMLIS"), String))).Nombre & " no está definido en el CONFIG" & Chr(13) & Chr(10) &
+                            MsgBox("AVISO IMPORTANTE: El fichero " & Grid(Gi(CType(dr("NOMLIS"), String))).Nombre & " no está definido en el CONFIG" & vbCrLf &
                                    "Ponga INSLIS = N ó X en el CONFIG para evitar este mensaje", MsgBoxStyle.SystemModal)
                         End If
                     End If
@@ -624,7 +624,7 @@ Partial Public Class FR_MANT
             ' list's select. It is shown only on SQL Server.
             If MTxt(i).Lis <> "" AndAlso Grid_Editable(Gi(MTxt(i).Lis)) AndAlso (MTxt(i).VisSN And InStr(Grid(Gi(MTxt(i).Lis)).Sel, MTxt(i).Nombre) = 0) Then
                 If SqlServer Then
-                    MsgBox("AVISO : Texto " & MTxt(i).Nombre & " edición incorrecta. No está en la lista " & MTxt(i).Lis & Chr(13) & "Compruebe si tiene alguna Preferencia en la pantalla " & Pantalla & " y en la lista " & MTxt(i).Lis, MsgBoxStyle.SystemModal Or MsgBoxStyle.Critical, Nothing)
+                    MsgBox("AVISO : Texto " & MTxt(i).Nombre & " edición incorrecta. No está en la lista " & MTxt(i).Lis & vbCr & "Compruebe si tiene alguna Preferencia en la pantalla " & Pantalla & " y en la lista " & MTxt(i).Lis, MsgBoxStyle.SystemModal Or MsgBoxStyle.Critical, Nothing)
                 End If
             End If
         Next
