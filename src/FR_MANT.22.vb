@@ -309,9 +309,9 @@ Partial Public Class FR_MANT
                 If Linea.Table.Columns(x).MaxLength > 0 And Len(z.Text) > Linea.Table.Columns(x).MaxLength Then
                     Longitud = Len(z.Text)
                     z.Text = Mid(z.Text, 1, Linea.Table.Columns(x).MaxLength)
-                    MsgBox("AVISO: El texto " & Chr(13) & z.Text & Chr(13) & Chr(13) & _
-                    "de longitud " & Longitud & Chr(13) & Chr(13) & _
-                    "Ha sido truncado por exceso de tamaño" & Chr(13) & Chr(13) & _
+                    MsgBox("AVISO: El texto " & vbCr & z.Text & vbCr & vbCr & _
+                    "de longitud " & Longitud & vbCr & vbCr & _
+                    "Ha sido truncado por exceso de tamaño" & vbCr & vbCr & _
                     "Texto de pantalla : " & Linea.Table.Columns(x).ColumnName & " longitud máx. " & Linea.Table.Columns(x).MaxLength, MsgBoxStyle.Critical Or MsgBoxStyle.SystemModal)
                 End If
                 Linea.Item(x) = z.Text
