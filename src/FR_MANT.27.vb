@@ -148,8 +148,8 @@ Partial Public Class FR_MANT
                             LCadena = Mid(LCadena, 1, LTexto1.MaxLength)
                         End If
                         If LNO_Truncar Then
-                            MsgBox("AVISO: El texto " & Chr(13) & LCadena_Aux & Chr(13) & " ha sido truncado por exceso de tamaño" _
-                            & Chr(13) & "Texto de pantalla : " & LFic, MsgBoxStyle.SystemModal + MsgBoxStyle.Critical)
+                            MsgBox("AVISO: El texto " & vbCr & LCadena_Aux & vbCr & " ha sido truncado por exceso de tamaño" _
+                            & vbCr & "Texto de pantalla : " & LFic, MsgBoxStyle.SystemModal + MsgBoxStyle.Critical)
                             If Ultimo_Txt <> "" Then Texto(Ultimo_Txt).Focus()
                         End If
                     End If
