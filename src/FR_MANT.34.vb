@@ -30,7 +30,7 @@ Partial Public Class FR_MANT
                     Else
                         If (Fila.Table.Columns(n).MaxLength > 0) And Len(t.Text) > Fila.Table.Columns(n).MaxLength Then
                             t.Text = Mid(t.Text, 1, Fila.Table.Columns(n).MaxLength)
-                            MsgBox("AVISO: El texto " & Chr(13) & t.Text & Chr(13) & " ha sido truncado por exceso de tamaño" & Chr(13) & "Texto de pantalla : " & Fila.Table.Columns(n).ColumnName, MsgBoxStyle.Critical)
+                            MsgBox("AVISO: El texto " & vbCr & t.Text & vbCr & " ha sido truncado por exceso de tamaño" & vbCr & "Texto de pantalla : " & Fila.Table.Columns(n).ColumnName, MsgBoxStyle.Critical)
                         End If
                         Fila.Item(n) = t.Text
                     End If
@@ -281,7 +281,7 @@ Partial Public Class FR_MANT
                     Color_Texto(t, False)
                     If InStr(Glo_Avisos, Campos_Grid(Num_Grid).Columns.Item(n).ColumnName & "-" & Grid(Num_Grid).Nombre) = 0 Then
                         If t.Visible Then
-                            If MsgBox("AVISO IMPORTANTE: El campo " & Campos_Grid(Num_Grid).Columns.Item(n).ColumnName & " no puede editarse. Debe incluirlo en la lista " & Grid(Num_Grid).Nombre & Chr(13) & "¿Pinche en No para que no vuelva a avisar?", MsgBoxStyle.YesNo) = MsgBoxResult.No Then
+                            If MsgBox("AVISO IMPORTANTE: El campo " & Campos_Grid(Num_Grid).Columns.Item(n).ColumnName & " no puede editarse. Debe incluirlo en la lista " & Grid(Num_Grid).Nombre & vbCr & "¿Pinche en No para que no vuelva a avisar?", MsgBoxStyle.YesNo) = MsgBoxResult.No Then
                                 Glo_Avisos = Glo_Avisos & Campos_Grid(Num_Grid).Columns.Item(n).ColumnName & "-" & Grid(Num_Grid).Nombre
                             End If
                         End If
