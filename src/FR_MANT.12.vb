@@ -34,7 +34,7 @@ Partial Public Class FR_MANT
         k = 0
 
         ' para el numerico
-        If e.KeyValue = 110 Then
+        If e.KeyValue = Keys.Decimal Then
             ' Key code 110 is the numeric keypad decimal key. The mark is reset on every
             ' keystroke, so it reflects only the last key.
             Punto_Coma = True
@@ -56,7 +56,7 @@ Partial Public Class FR_MANT
         CampoTecla = ""
         ' Nregsgrid is the focus step: 1 for the next field, -1 for the previous, 0 to stay.
         Select Case e.KeyValue
-            Case 37 ' <-
+            Case Keys.Left ' <-
                 ' Si hay seleccionado todo el texto, y le das a esta tecla, significa que quieres mover el foco a la izquierda
                 If Txt.SelectionLength = Len(Txt.Text) Then
                     ' Quita la marca, porque si no me pasa el foco un campo abajo
@@ -65,7 +65,7 @@ Partial Public Class FR_MANT
                     Nregsgrid = -1
                 End If
 
-            Case 13 ' intro
+            Case Keys.Enter ' intro
                 If Pantalla = "TPV-TAC" And Txt.Nombre = "CANTIDAD" Then
                     Exit Sub
                 End If
@@ -76,15 +76,15 @@ Partial Public Class FR_MANT
                 No_Enfoque1 = False
                 No_Enfoque = False
 
-            Case 40 ' |
+            Case Keys.Down ' |
                 CampoTecla = "BAJAR"
                 Nregsgrid = 1
 
-            Case 38 ' |
+            Case Keys.Up ' |
                 CampoTecla = "SUBIR"
                 Nregsgrid = -1
 
-            Case 39 ' ------>
+            Case Keys.Right ' ------>
 
         End Select
         ' Any key that doesn't move focus clears the mark left by an action that focused a field.
@@ -100,7 +100,7 @@ Partial Public Class FR_MANT
                 If Not Lista.Enabled Then Exit Sub ' Por si hace From y se ha desactivado el grid para que no se pueda mover
 
                 ' el siguiente, el anterior, la primera y la última
-                If e.KeyValue = 34 Then ' re. pag.
+                If e.KeyValue = Keys.PageDown Then ' re. pag.
                     Dim indice As Integer = Lista.CurrentRowIndex
                     ' Page down jumps VisibleRowCount - 2 rows. With row 5 current and 12 rows
                     ' visible it goes to row 15; past the last row it goes to the last.
@@ -112,7 +112,7 @@ Partial Public Class FR_MANT
                     End If
                     Registro_Msg2()
                     Exit Sub
-                ElseIf e.KeyValue = 33 Then ' av. pag.
+                ElseIf e.KeyValue = Keys.PageUp Then ' av. pag.
                     Dim indice As Integer = Lista.CurrentRowIndex
                     ' Page up mirrors page down: from row 15 with 12 visible it goes to row 5, and
                     ' below 0 to the first row.
@@ -125,10 +125,10 @@ Partial Public Class FR_MANT
 
                     Registro_Msg2()
                     Exit Sub
-                ElseIf e.KeyValue = 35 Then ' end
+                ElseIf e.KeyValue = Keys.End Then ' end
                     MoveLast()
                     Exit Sub
-                ElseIf e.KeyValue = 36 Then ' home
+                ElseIf e.KeyValue = Keys.Home Then ' home
                     MoveFirst()
                     Exit Sub
                 ElseIf CampoTecla = "INTRO" AndAlso Existe_Boton("HER-ENV") AndAlso Boton("HER-ENV").Enabled AndAlso Enviable Then
@@ -136,7 +136,7 @@ Partial Public Class FR_MANT
                     Saliendo = True
                     Boton("HER-ENV").PerformClick()
                     Exit Sub
-                ElseIf (CampoTecla = "INTRO" Or e.KeyValue = 39) And Not Saliendo Then
+                ElseIf (CampoTecla = "INTRO" Or e.KeyValue = Keys.Right) And Not Saliendo Then
                     ' si estamos puliando la tecla de cerrar el tpv y le estamos dando al enter... salimos
                     If Glo_PulsandoTeclaTACTEC Or Glo_AbriendoPantaPorTeclaTACTEC Then
                         Glo_PulsandoTeclaTACTEC = False
@@ -167,7 +167,7 @@ Partial Public Class FR_MANT
                 ' Detail grid controls are named "LISCTR_" plus the grid key, so "LISCTR_LINEAS"
                 ' looks up "LINEAS" in Gi.
                 Dim idxgrid As Short = Gi.Item(Mid(Txt.Nombre, 8, 10))
-                If e.KeyValue = 34 Then ' re. pag.
+                If e.KeyValue = Keys.PageDown Then ' re. pag.
                     Dim indice As Integer = Grid(idxgrid).CurrentRowIndex
                     indice = indice + Grid(idxgrid).VisibleRowCount - 2
                     If indice > GridDs(idxgrid).Tables(0).Rows.Count - 1 Then
@@ -176,7 +176,7 @@ Partial Public Class FR_MANT
                         Grid(idxgrid).CurrentRowIndex = indice
                     End If
                     Exit Sub
-                ElseIf e.KeyValue = 33 Then ' av. pag.
+                ElseIf e.KeyValue = Keys.PageUp Then ' av. pag.
                     Dim indice As Integer = Grid(idxgrid).CurrentRowIndex
                     indice = indice - Grid(idxgrid).VisibleRowCount + 2
                     If indice < 0 Then
@@ -186,10 +186,10 @@ Partial Public Class FR_MANT
                     End If
 
                     Exit Sub
-                ElseIf e.KeyValue = 35 Then ' end
+                ElseIf e.KeyValue = Keys.End Then ' end
                     MoveLast_Detalle(idxgrid, False)
                     Exit Sub
-                ElseIf e.KeyValue = 36 Then ' home
+                ElseIf e.KeyValue = Keys.Home Then ' home
                     MoveFirst_Detalle(idxgrid, False)
                     Exit Sub
                 ElseIf CampoTecla = "INTRO" Then
@@ -229,7 +229,7 @@ Partial Public Class FR_MANT
                         Exit Sub
                     End If
                     Exit Sub
-                ElseIf e.KeyValue = 37 Then
+                ElseIf e.KeyValue = Keys.Left Then
                     If Existe_Boton("HER-GRA") Then
                         If Boton("HER-GRA").Enabled Then
                             If Existe_Texto(Ultimo_Campo_Grid(idxgrid)) Then
@@ -256,10 +256,10 @@ Partial Public Class FR_MANT
                     If Not hay Then Exit Sub
                     Inserta_Linea(idxgrid)
                     Exit Sub
-                ElseIf e.KeyValue = 66 Then
+                ElseIf e.KeyValue = Keys.B Then
                     Bajas_Grid_Linea(Grid(idxgrid).Nombre, False)
                     Exit Sub
-                ElseIf e.KeyValue = 65 Then
+                ElseIf e.KeyValue = Keys.A Then
                     Inserta_Linea(idxgrid)
                     Exit Sub
                 End If
@@ -322,7 +322,7 @@ Partial Public Class FR_MANT
         If Nregsgrid = 0 Then
             ' Key code 16 is Shift and 112 to 135 are F1 to F24. These keys don't count as typing
             ' in the field.
-            If e.KeyValue = 16 Or (e.KeyValue >= 112 And e.KeyValue <= 135) Then
+            If e.KeyValue = Keys.ShiftKey Or (e.KeyValue >= Keys.F1 And e.KeyValue <= Keys.F24) Then
                 Texto_Tecleado = ""
             Else
                 Texto_Tecleado = Txt.Nombre
