@@ -566,7 +566,7 @@ Partial Public Class FR_MANT
     Private Sub GridText_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         Dim Txt As MiTextbox
         Txt = sender
-        If e.KeyValue = 40 Or e.KeyValue = 38 Then  ' Arriba y abajo
+        If e.KeyValue = Keys.Down Or e.KeyValue = Keys.Up Then  ' Arriba y abajo
             ' After moving rows, the whole text is reselected so the next keystroke replaces the
             ' value.
             If Not Txt.Multiline Then
