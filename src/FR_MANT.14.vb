@@ -42,7 +42,7 @@ Partial Public Class FR_MANT
         Cont = 0
 
         ' Key 110 is the numeric keypad decimal key.
-        If e.KeyValue = 110 Then Punto_Coma = True Else Punto_Coma = False
+        If e.KeyValue = Keys.Decimal Then Punto_Coma = True Else Punto_Coma = False
         Last_Texto_Tecleado = Texto_Tecleado
         If Last_Texto_Tecleado = "" Then Last_Texto_Tecleado = Text.Nombre
 
