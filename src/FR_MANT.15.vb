@@ -188,7 +188,7 @@ Partial Public Class FR_MANT
     End Sub
     Private Sub ComboBoxKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
         ' Key value 13 is Enter. A read-only associated text box is left unchanged.
-        If e.KeyValue = 13 AndAlso Not Texto(MCom(ICom.Item(sender.NAME)).TextoAsoc).ReadOnly Then
+        If e.KeyValue = Keys.Enter AndAlso Not Texto(MCom(ICom.Item(sender.NAME)).TextoAsoc).ReadOnly Then
             Dim Texto_a_Poner As String
             ' For items with a semicolon, the field at index 1 of Get_Campos_PuntiComa goes into
             ' the text box. Other items go in whole.
