@@ -97,9 +97,9 @@ Partial Public Class FR_MANT
         'Leer los datos en la tabla original, para que no se hayan modificado
         Llena_Campos()
         If NoPregunta Then
-            ' 6 is the value of vbYes, so skipping the question behaves exactly as if the user had
+            ' Skipping the question behaves exactly as if the user had
             ' confirmed.
-            Si_No = 6
+            Si_No = vbYes
         Else
             Si_No = MsgBox("¿Desea eliminar " & Fi1Frm & " " & Clave_Txt() & " ?", vbDefaultButton2 + vbYesNo + vbSystemModal)
         End If
@@ -290,16 +290,16 @@ Partial Public Class FR_MANT
         Sin_Lineas = False
         If Not Grid_Borrable(GridNum) Then
             MsgBox("No está permitido borrar líneas de " & NomGrid, vbSystemModal)
-            ' 7 is vbNo, so the deletion below is skipped and focus returns to the grid list.
-            Wopc = 7
+            ' With vbNo the deletion below is skipped and focus returns to the grid list.
+            Wopc = vbNo
         ElseIf Not Automatico AndAlso (Grid(GridNum).Ins = "N" Or Not Grid_Editable(GridNum)) Then
             MsgBox("No está permitido borrar líneas de " & NomGrid, vbSystemModal)
-            Wopc = 7
+            Wopc = vbNo
         ElseIf Not Automatico Then
-            Wopc = 7
+            Wopc = vbNo
             Wpase = Grid(GridNum).Pa2
             ' An empty Pa2 or "*" means no password is asked. A wrong answer keeps Wpase
-            ' non-empty, so Wopc stays 7 and nothing is deleted, with no further message. The
+            ' non-empty, so Wopc stays vbNo and nothing is deleted, with no further message. The
             ' development flags accept any input.
             If Wpase <> "" And Wpase <> "*" Then
                 'Pues ahora lo pide
@@ -321,9 +321,9 @@ Partial Public Class FR_MANT
                                 vbCrLf & vbCrLf & Datos_Linea_Grid(GridNum) & ")||)")
                     ' Only "S" from the prompt confirms the deletion.
                     If Wconc <> "S" Then
-                        Wopc = 7
+                        Wopc = vbNo
                     Else
-                        Wopc = 6
+                        Wopc = vbYes
                         If Grid_Insert(GridNum) Then
                             Cancela_Detalle(GridNum, "")
                         End If
@@ -334,8 +334,8 @@ Partial Public Class FR_MANT
                 End If
             End If
         Else
-            ' Automatic deletions skip both the confirmation and the password. 6 is vbYes.
-            Wopc = 6
+            ' Automatic deletions skip both the confirmation and the password.
+            Wopc = vbYes
         End If
         If Wopc = vbYes Then
             'Llamada a las acciones que realizaría la acción de Aceptar
