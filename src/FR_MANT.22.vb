@@ -396,13 +396,13 @@ Partial Public Class FR_MANT
             ReDim DRow(0)
             'Si el grid es PAN-LIS no hay dr 
             If GridDs(GridNum).Tables(0).Rows.Count > 0 Then
-                DRow(0) = GridDs(GridNum).Tables(0).Rows(CInt(Grid(GridNum).CurrentRowIndex))
+                DRow(0) = GridDs(GridNum).Tables(0).Rows(Grid(GridNum).CurrentRowIndex)
             End If
         ElseIf Grid(GridNum).Ins = "X" Then
             ReDim DRow(0)
             'Si el grid es PAN-LIS no hay dr 
             If GridDs(GridNum).Tables(0).Rows.Count > 0 Then
-                DRow(0) = GridDs(GridNum).Tables(0).Rows(CInt(Grid(GridNum).CurrentRowIndex))
+                DRow(0) = GridDs(GridNum).Tables(0).Rows(Grid(GridNum).CurrentRowIndex)
             End If
         Else
             [Select] = Condicion_Detalle(GridNum)
@@ -649,12 +649,12 @@ Partial Public Class FR_MANT
                     ' empty or an extra part is set. An empty field with no extra part passes.
                     If Ent_Vals(y) <> "" And (Ent_Vals_2(y) <> "" Or Not Comun_Publico.Nada(z.Text, False)) Then
                         Call Comun_Publico.Depura("      Comprobando enlace: " & z.Nombre & " = " & z.Text & " con el fichero : " & Ent_Vals(y), False)
-                        If Not Enlace_Ok(z, Ent_Vals(y), Ent_Vals_2(y), CShort(y)) Then
+                        If Not Enlace_Ok(z, Ent_Vals(y), Ent_Vals_2(y), y) Then
                             ' For the last field typed, the linked values are refreshed once and
                             ' the lookup retried before the line is failed.
                             If z.Nombre = Me.Ultimo_Txt Then
                                 Call Haz_Enlazas(z, True, False)
-                                If Enlace_Ok(z, Ent_Vals(y), Ent_Vals_2(y), CShort(y)) Then
+                                If Enlace_Ok(z, Ent_Vals(y), Ent_Vals_2(y), y) Then
                                     Continue For
                                 End If
                             End If
