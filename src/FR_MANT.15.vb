@@ -22,7 +22,7 @@ Partial Public Class FR_MANT
         ' Focus goes back to the last typed text box when it belongs to this grid and is editable.
         ' Otherwise it goes to the grid's LISCTR_ text box, or on TPV-TAC's DAC grid to the
         ' configured function.
-        If Existe_Texto(Last_Texto_Tecleado) AndAlso (CType(Texto(Last_Texto_Tecleado).Lis, String) = LisAnt.Nombre And Not Texto(Last_Texto_Tecleado).ReadOnly) Then
+        If Existe_Texto(Last_Texto_Tecleado) AndAlso (Texto(Last_Texto_Tecleado).Lis = LisAnt.Nombre And Not Texto(Last_Texto_Tecleado).ReadOnly) Then
             Texto(Last_Texto_Tecleado).Focus()
             Se_Ha_Puesto_El_Foco_en_Last_Texto_Tecleado = True
         End If
