@@ -22,7 +22,7 @@ Partial Public Class FR_MANT
 
         Dim Sal As Short, Inser As Boolean
         Dim Sig As Short
-        Dim Text As MiTextbox
+        Dim Txt_Tecla As MiTextbox
         Dim Insertando_Una_Linea As Boolean
         Dim Sal_Y_Entra As Boolean
         Dim Ha_Sido_Nueva_Linea As Boolean
@@ -37,14 +37,14 @@ Partial Public Class FR_MANT
         Dim c As String() = Nothing, ok As Boolean
         Dim array_parametros() As String, s_condicion As String
 
-        Text = CType(sender, MiTextbox)
+        Txt_Tecla = CType(sender, MiTextbox)
 
         Cont = 0
 
         ' Key 110 is the numeric keypad decimal key.
         If e.KeyValue = Keys.Decimal Then Punto_Coma = True Else Punto_Coma = False
         Last_Texto_Tecleado = Texto_Tecleado
-        If Last_Texto_Tecleado = "" Then Last_Texto_Tecleado = Text.Nombre
+        If Last_Texto_Tecleado = "" Then Last_Texto_Tecleado = Txt_Tecla.Nombre
 
         Last_Hora_Actividad = DateTime.Now
         Texto_Tecleado = ""
@@ -53,28 +53,28 @@ Partial Public Class FR_MANT
         Sal = 0
         'Ver si se ha pasado del último campo de la clave 
         Sal_Y_Entra = False
-        ActualLIS = Gi(Text.Lis)
+        ActualLIS = Gi(Txt_Tecla.Lis)
         Select Case e.KeyValue
             Case Keys.Left
                 ' Left only moves to the previous field when the whole text is selected; otherwise
                 ' it just moves the caret.
-                If Text.SelectionLength = Len(Text.Text) Then
+                If Txt_Tecla.SelectionLength = Len(Txt_Tecla.Text) Then
                     Ha_Enfocado_Txt_En_Txt_Acd = False
                     Sig = -1
                 End If
             Case Keys.Enter
                 Ha_Enfocado_Txt_En_Txt_Acd = False
                 ' A # in a DESD field starts a letter search instead of moving on.
-                If Mid(Text.Name, 1, 4) = "DESD" Then
-                    If InStr(Text.Text, "#") > 0 Then
-                        Procesa_Funcion("(FUN-BUSCA-LETR=" & Text.Nombre & "|#)")
+                If Mid(Txt_Tecla.Name, 1, 4) = "DESD" Then
+                    If InStr(Txt_Tecla.Text, "#") > 0 Then
+                        Procesa_Funcion("(FUN-BUSCA-LETR=" & Txt_Tecla.Nombre & "|#)")
                         Exit Sub
                     End If
                 End If
                 ' With FUN-BAJARINTRO, Enter acts as Down on an existing line. On a line being
                 ' inserted it moves to the next field.
-                If InStr(Text.Ace, "FUN-BAJARINTRO=") > 0 Then
-                    If Grid_Insert(Gi(Text.Lis)) = False Then
+                If InStr(Txt_Tecla.Ace, "FUN-BAJARINTRO=") > 0 Then
+                    If Grid_Insert(Gi(Txt_Tecla.Lis)) = False Then
                         SendKeys.Send("{DOWN}")
                         Exit Sub
                     End If
@@ -84,14 +84,14 @@ Partial Public Class FR_MANT
                 No_Enfoque = False
             Case Keys.Tab
                 Ha_Enfocado_Txt_En_Txt_Acd = False
-                If Mid(Text.Name, 1, 4) = "DESD" Then
-                    If InStr(Text.Text, "#") > 0 Then
-                        Procesa_Funcion("(FUN-BUSCA-LETR=" & Text.Nombre & "|#)")
+                If Mid(Txt_Tecla.Name, 1, 4) = "DESD" Then
+                    If InStr(Txt_Tecla.Text, "#") > 0 Then
+                        Procesa_Funcion("(FUN-BUSCA-LETR=" & Txt_Tecla.Nombre & "|#)")
                         Exit Sub
                     End If
                 End If
-                If InStr(Text.Ace, "FUN-BAJARINTRO=") > 0 Then
-                    If Grid_Insert(Gi(Text.Lis)) = False Then
+                If InStr(Txt_Tecla.Ace, "FUN-BAJARINTRO=") > 0 Then
+                    If Grid_Insert(Gi(Txt_Tecla.Lis)) = False Then
                         SendKeys.Send("{DOWN}")
                         Exit Sub
                     End If
@@ -110,7 +110,7 @@ Partial Public Class FR_MANT
 
         ' Forward from the last grid field is turned into a move down one row (Sal = 1), and
         ' Sal_Y_Entra sends focus to the LISCTR_ control once the row change is done.
-        If Text.Multiline = False And Buscando = False And Text.Nombre = Ultimo_Campo_Grid(ActualLIS) And Sig = 1 Then
+        If Txt_Tecla.Multiline = False And Buscando = False And Txt_Tecla.Nombre = Ultimo_Campo_Grid(ActualLIS) And Sig = 1 Then
             'Parar justo al primer campo
             Sig = 0
             Sal = 1
@@ -119,12 +119,12 @@ Partial Public Class FR_MANT
 
         ' The field is remembered only for non-navigation keys other than F1 and F10.
         If Sig = 0 And Sal = 0 And e.KeyData.ToString <> "F10" And e.KeyData.ToString <> "F1" Then
-            Ultimo_Txt = Text.Nombre
+            Ultimo_Txt = Txt_Tecla.Nombre
         End If
 
         ' Multiline cells keep Enter, Tab and the arrows for their own text, so no field or row
         ' move is done.
-        If (Sig <> 0 Or Sal <> 0) AndAlso Text.Multiline = True Then
+        If (Sig <> 0 Or Sal <> 0) AndAlso Txt_Tecla.Multiline = True Then
             Sig = 0 : Sal = 0
         End If
 
@@ -137,22 +137,22 @@ Partial Public Class FR_MANT
                 Edita_Texto(CType(sender, MiTextbox))
                 Deshabilita_Cambio_Grid = False
                 '************ Aqui recupera las editadas **************
-                If Text.Acd <> "" Then
+                If Txt_Tecla.Acd <> "" Then
                     ' Set the name before running Acd so GridText_LostFocus skips this field if
                     ' the actions move focus; both values are cleared straight after.
                     Procesando_Txt_Acd = True
-                    Procesando_Txt_Acd_Nombre = Text.Nombre
+                    Procesando_Txt_Acd_Nombre = Txt_Tecla.Nombre
                     If Glo_Desarrollo Or Glo_DesarrolloBraletro Then
                         If Depura_Fic Then
-                            Depura("     PROCESA ACCIONES " & Text.Nombre & ".ACDTXTkeydown : " & Text.Acd, False)
+                            Depura("     PROCESA ACCIONES " & Txt_Tecla.Nombre & ".ACDTXTkeydown : " & Txt_Tecla.Acd, False)
                         End If
                     End If
-                    Procesa_Acciones(Text.Acd)
+                    Procesa_Acciones(Txt_Tecla.Acd)
                     Procesando_Txt_Acd_Nombre = ""
                     Procesando_Txt_Acd = False
                 End If
 
-                If Text.En1 <> "" Then
+                If Txt_Tecla.En1 <> "" Then
                     Haz_Enlazas(CType(sender, MiTextbox), False, False)
                     If Abriendo_Otra Then Exit Sub
                 End If
@@ -225,18 +225,18 @@ Partial Public Class FR_MANT
                 Inserta_Linea(ActualLIS)
             Else
                 If Not Ha_Enfocado_Txt_En_Acciones Then
-                    Text.Focus()
-                    Color_Texto(Text, True)
+                    Txt_Tecla.Focus()
+                    Color_Texto(Txt_Tecla, True)
                 Else
                     Ha_Enfocado_Txt_En_Acciones = False
                 End If
             End If
 
-            str_Aca = Text.Aca
+            str_Aca = Txt_Tecla.Aca
             If str_Aca <> "" Then
                 If Glo_Desarrollo Or Glo_DesarrolloBraletro Then
                     If Depura_Fic Then
-                        Depura("     PROCESA ACCIONES " & Text.Nombre & ".ACATXT: " & str_Aca, False)
+                        Depura("     PROCESA ACCIONES " & Txt_Tecla.Nombre & ".ACATXT: " & str_Aca, False)
                     End If
                 End If
                 Procesa_Acciones(str_Aca)
@@ -247,7 +247,7 @@ Partial Public Class FR_MANT
             If e.KeyValue = Keys.ShiftKey Or (e.KeyValue >= Keys.F1 And e.KeyValue <= Keys.F24) Then
                 Texto_Tecleado = ""
             Else
-                Texto_Tecleado = Text.Nombre
+                Texto_Tecleado = Txt_Tecla.Nombre
             End If
         End If
 
@@ -262,24 +262,24 @@ Partial Public Class FR_MANT
 
                 ' Wildcards are checked on the field being typed in. On any other field they are
                 ' checked only when Wi1, En1 and En2 are all set.
-                If Text.Nombre = Last_Texto_Tecleado Then
-                    If wilcard(Text.Text) Then
+                If Txt_Tecla.Nombre = Last_Texto_Tecleado Then
+                    If wilcard(Txt_Tecla.Text) Then
                         Dim Par As String
                         Par = ""
-                        If Cumple_Wi1(Text.Wi1, Par) Then ok = True
+                        If Cumple_Wi1(Txt_Tecla.Wi1, Par) Then ok = True
                     Else
                         ' No wildcard was typed, but a lookup button exists. If the button's Cam
                         ' list has three entries and its second field is another field that is
                         ' still empty (type A) or zero (type N), the text becomes a contains
                         ' search: "ROJ" turns into "*ROJ*".
-                        If Insertando_Una_Linea = False AndAlso Existe_Boton(Text.Wi1) And Text.Wi1 <> "" Then  'Directamente por el botón de la derecha.
-                            c = Get_Campos(Boton(Text.Wi1).Cam)
-                            If UBound(c) = 2 And c(1) <> Text.Nombre Then
+                        If Insertando_Una_Linea = False AndAlso Existe_Boton(Txt_Tecla.Wi1) And Txt_Tecla.Wi1 <> "" Then  'Directamente por el botón de la derecha.
+                            c = Get_Campos(Boton(Txt_Tecla.Wi1).Cam)
+                            If UBound(c) = 2 And c(1) <> Txt_Tecla.Nombre Then
 
                                 If Existe_Texto(c(1)) Then
                                     If (TextoText(c(1)) = "" And Texto(c(1)).Tip = "A") Or (Valor(TextoText(c(1))) = 0 And Texto(c(1)).Tip = "N") Then
-                                        If Text.Text <> "" Then
-                                            Text.Text = "*" & Text.Text & "*"
+                                        If Txt_Tecla.Text <> "" Then
+                                            Txt_Tecla.Text = "*" & Txt_Tecla.Text & "*"
                                             ok = True
                                         End If
                                     End If
@@ -288,11 +288,11 @@ Partial Public Class FR_MANT
                         End If
                     End If
                 Else
-                    If Not Nada(Text.Wi1, False) And Not Nada(Text.En1, False) And Not Nada(Text.En2, False) Then
-                        If wilcard(Text.Text) Then
+                    If Not Nada(Txt_Tecla.Wi1, False) And Not Nada(Txt_Tecla.En1, False) And Not Nada(Txt_Tecla.En2, False) Then
+                        If wilcard(Txt_Tecla.Text) Then
                             Dim Par As String
                             Par = ""
-                            If Cumple_Wi1(Text.Wi1, Par) Then ok = True
+                            If Cumple_Wi1(Txt_Tecla.Wi1, Par) Then ok = True
                         End If
                     End If
                 End If
@@ -332,7 +332,7 @@ Partial Public Class FR_MANT
 
 
             If No_Enfoque = False And No_Enfoque1 = False And Sig <> 0 Then
-                i = Campos_Grid(ActualLIS).Columns.IndexOf(Text.Nombre)
+                i = Campos_Grid(ActualLIS).Columns.IndexOf(Txt_Tecla.Nombre)
 
                 Do While True
                     If Abriendo_Otra Then Exit Do
@@ -356,16 +356,16 @@ Partial Public Class FR_MANT
                     If Sig > 0 Then
                         ' Sig and Ant override the next or previous column, but only when that
                         ' field is visible, editable and single-line.
-                        If Text.Sig <> "" Then
-                            Existe_Obj = Texto(Text.Sig)
+                        If Txt_Tecla.Sig <> "" Then
+                            Existe_Obj = Texto(Txt_Tecla.Sig)
                             If Existe_Obj.Visible = True And Existe_Obj.ReadOnly = False And Existe_Obj.Multiline = False Then
                                 Txt = Existe_Obj
                                 i = Campos_Grid(ActualLIS).Columns.IndexOf(Txt.Nombre)
                             End If
                         End If
                     Else
-                        If Text.Ant <> "" Then
-                            Existe_Obj = Texto(Text.Ant)
+                        If Txt_Tecla.Ant <> "" Then
+                            Existe_Obj = Texto(Txt_Tecla.Ant)
                             If Existe_Obj.Visible = True And Existe_Obj.ReadOnly = False And Existe_Obj.Multiline = False Then
                                 Txt = Existe_Obj
                                 i = Campos_Grid(ActualLIS).Columns.IndexOf(Txt.Nombre)
@@ -417,8 +417,8 @@ Partial Public Class FR_MANT
             Else
                 ' Reached after the last field was passed: focus goes to the list's LISCTR_
                 ' control.
-                If Sal_Y_Entra AndAlso Text.Lis <> "" Then
-                    Texto("LISCTR_" & Text.Lis).Focus() 'Hay que saltar al control de LIS.
+                If Sal_Y_Entra AndAlso Txt_Tecla.Lis <> "" Then
+                    Texto("LISCTR_" & Txt_Tecla.Lis).Focus() 'Hay que saltar al control de LIS.
                     Exit Sub
                 End If
 
