@@ -594,8 +594,8 @@ Sigue:
     Private Sub Lista_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Texto("LISCTR").Focus()
         If e.Button = MouseButtons.Left Then
-            Dim Grid As MiDataGrid = sender
-            Dim hti As DataGrid.HitTestInfo = Grid.HitTest(e.X, e.Y)
+            Dim Dg As MiDataGrid = sender
+            Dim hti As DataGrid.HitTestInfo = Dg.HitTest(e.X, e.Y)
             ' A header click clears Datos_ok, so the row is loaded again before the next print,
             ' edit or delete.
             If hti.Type = DataGrid.HitTestType.ColumnHeader Then
