@@ -21,8 +21,8 @@ Partial Public Class FR_MANT
         Dim i As Short
         Dim j As Short
         Dim k As Short
-        Dim Lab As MiTextbox
-        Dim Lab2 As MiTextbox
+        Dim Txt_Destino As MiTextbox
+        Dim Txt_Vecino As MiTextbox
         Dim Partes() As String
         Dim Acd As String
         Dim Partes_Fun() As String
@@ -403,13 +403,13 @@ Partial Public Class FR_MANT
             If i < 0 Then i = Campos.Columns.Count - 1
             If i > Campos.Columns.Count - 1 Then i = 0
 
-            Lab = Texto(Campos.Columns(i).ColumnName)
+            Txt_Destino = Texto(Campos.Columns(i).ColumnName)
 
             If Nregsgrid > 0 Then
                 ' An explicit Sig field wins over column order when it is visible, editable and
                 ' single line. i is reset to its column so any further passes go on from there.
                 If Txt.Sig <> "" Then
-                    Lab2 = Texto(Txt.Sig)
+                    Txt_Vecino = Texto(Txt.Sig)
                     ' Si el siguiente es un ctro. IPC con @TODO, no pasaria por aqui...
                     ' Si ha pasado (se ha insertado un FOR) y por la accion aca/acd.txt nos movemos al siguiente
                     If Not Buscando Then
@@ -444,15 +444,15 @@ Partial Public Class FR_MANT
                             End If
                         End If
                     End If
-                    If (Lab2.VisSN Or Lab2.Visible) And Not Lab2.ReadOnly And Not Lab2.Multiline Then
-                        Lab = Lab2
-                        i = Campos.Columns.IndexOf(Lab.Nombre)
+                    If (Txt_Vecino.VisSN Or Txt_Vecino.Visible) And Not Txt_Vecino.ReadOnly And Not Txt_Vecino.Multiline Then
+                        Txt_Destino = Txt_Vecino
+                        i = Campos.Columns.IndexOf(Txt_Destino.Nombre)
                     End If
 
 
                 End If
             ElseIf Txt.Ant <> "" Then
-                Lab2 = Texto(Txt.Ant)
+                Txt_Vecino = Texto(Txt.Ant)
                 ' Si ha pasado (se ha insertado un FOR) y por la accion aca/acd.txt nos movemos al siguiente
                 If Not Buscando Then
                     ' Same rule as for Sig, for the backward direction through Ant.
@@ -484,9 +484,9 @@ Partial Public Class FR_MANT
                         End If
                     End If
                 End If
-                If (Lab2.VisSN Or Lab2.Visible) And Not Lab2.ReadOnly And Not Lab2.Multiline Then
-                    Lab = Lab2
-                    i = Campos.Columns.IndexOf(Lab.Nombre)
+                If (Txt_Vecino.VisSN Or Txt_Vecino.Visible) And Not Txt_Vecino.ReadOnly And Not Txt_Vecino.Multiline Then
+                    Txt_Destino = Txt_Vecino
+                    i = Campos.Columns.IndexOf(Txt_Destino.Nombre)
                 End If
             End If
 
@@ -494,7 +494,7 @@ Partial Public Class FR_MANT
             ' todos los campos de lista son spin o no soportan multilinea.
             ' Caso especial: Si el campo es multiline y estamos en el grid del tpv (cuando
             ' generemos el grid dinámico, ver si tiene IPC), movemos el foco y pos a tomar por culo
-            If Mid(Lab.Nombre, 1, 6) <> "LISCTR" And Lab.Lis = "" And (Lab.VisSN Or Lab.Visible) And Not Lab.ReadOnly And Not Lab.Multiline Then
+            If Mid(Txt_Destino.Nombre, 1, 6) <> "LISCTR" And Txt_Destino.Lis = "" And (Txt_Destino.VisSN Or Txt_Destino.Visible) And Not Txt_Destino.ReadOnly And Not Txt_Destino.Multiline Then
                 If Tabs > 0 Then
                     ' recorremos el siguiente cambio de pagina.
                     j = Campos_Tab(Campos.Columns(i).Caption) - 1
@@ -502,7 +502,7 @@ Partial Public Class FR_MANT
                     If Not No_Enfoque And Not No_Enfoque1 Then
                         ' Going back to page 0 from a page beyond 1 lands on page 1 instead.
                         If Tab_Act() > 1 And j = 0 Then ' Cuando salimos de la pag1 a la 0, porque hay botones que llevan las acciones puestas (son algunos) y cuando las ejecuta sale de la pag 0 siempre, esto para que se quede en 1
-                            If Lab.Nombre = "LISCTR" Then
+                            If Txt_Destino.Nombre = "LISCTR" Then
                                 Tab.SelectedIndex = 0
                             Else
                                 Tab.SelectedIndex = 1
@@ -527,8 +527,8 @@ Partial Public Class FR_MANT
                 End If
                 ' Focus returns False when the control can't take focus. In that case the loop
                 ' goes on to the next candidate rather than stopping on it.
-                If Not Lab.ReadOnly AndAlso Lab.Focus Then
-                    Ultimo_Txt_Clickeado = Lab.Nombre
+                If Not Txt_Destino.ReadOnly AndAlso Txt_Destino.Focus Then
+                    Ultimo_Txt_Clickeado = Txt_Destino.Nombre
                     ' Si estabamos existiendo un código, nos vamos al campo de la clave, pero solo si no ha cancelado en campo de acceso... (que hayan borrado todo)
                     If Existiendo_Clave Then
                         Existiendo_Clave = False
