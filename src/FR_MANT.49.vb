@@ -248,7 +248,7 @@ Partial Public Class FR_MANT
                         End If
 
                     Else
-                        MsgBox("AVISO: Código de artículo en blanco o no encontrado" & Chr(13) & Chr(10) & "Artículo:" & R(1))
+                        MsgBox("AVISO: Código de artículo en blanco o no encontrado" & vbCrLf & "Artículo:" & R(1))
                     End If
 
                 End If
@@ -448,7 +448,7 @@ Partial Public Class FR_MANT
                     End If
 
                 Else
-                    MsgBox("AVISO: Código de artículo en blanco o no encontrado" & Chr(13) & Chr(10) & "Artículo:" & R(1))
+                    MsgBox("AVISO: Código de artículo en blanco o no encontrado" & vbCrLf & "Artículo:" & R(1))
                 End If
 
 
