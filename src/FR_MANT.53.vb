@@ -46,7 +46,7 @@ Partial Public Class FR_MANT
             End If
             Do Until EOF(1)
                 Linea = LineInput(1)
-                If InStr(Linea, Chr(9)) = 0 AndAlso Not EOF(1) Then Linea = Linea & LineInput(1)
+                If InStr(Linea, vbTab) = 0 AndAlso Not EOF(1) Then Linea = Linea & LineInput(1)
                 Linea = Replace(Linea, Chr(14), "")
                 Arr = Get_Campos_Tab(Linea)
 
@@ -98,7 +98,7 @@ Partial Public Class FR_MANT
                             If Empresa("LANVOZO") Or Empresa("BELTANIX") Then
                                 Be = vbYes
                             Else
-                                Be = MsgBox("AVISO: Artículo " & Trim(Cadena(GridDs(Gi("DAP")).Tables(0).Rows(Vale).Item("CODDAP"))) & " - " & Trim(Cadena(GridDs(Gi("DAP")).Tables(0).Rows(Vale).Item("DESDAP"))) & " con cantidad " & Cadena(GridDs(Gi("DAP")).Tables(0).Rows(Vale).Item("CANACTDAP")) & " ya existía y la nueva línea tiene cantidad " & Arr(2) & Chr(13) & "¿Desea acumular la línea a la anterior?", MsgBoxStyle.YesNo)
+                                Be = MsgBox("AVISO: Artículo " & Trim(Cadena(GridDs(Gi("DAP")).Tables(0).Rows(Vale).Item("CODDAP"))) & " - " & Trim(Cadena(GridDs(Gi("DAP")).Tables(0).Rows(Vale).Item("DESDAP"))) & " con cantidad " & Cadena(GridDs(Gi("DAP")).Tables(0).Rows(Vale).Item("CANACTDAP")) & " ya existía y la nueva línea tiene cantidad " & Arr(2) & vbCr & "¿Desea acumular la línea a la anterior?", MsgBoxStyle.YesNo)
                             End If
                             If vbYes = Be Then
                                 If Nada(Texto("CODDAP").Text, False) Then
@@ -216,7 +216,7 @@ Final:
             Try
             Do Until EOF(1)
                 Linea = LineInput(1)
-                If InStr(Linea, Chr(9)) = 0 AndAlso Not EOF(1) Then Linea = Linea & LineInput(1)
+                If InStr(Linea, vbTab) = 0 AndAlso Not EOF(1) Then Linea = Linea & LineInput(1)
                 Linea = Replace(Linea, Chr(14), "")
                 Arr = Get_Campos_Tab(Linea)
 
