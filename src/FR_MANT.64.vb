@@ -385,9 +385,9 @@ Partial Public Class FR_MANT
                     Wdebe = Valor_00(Wdebe)
                     Whaber = Valor_00(Whaber)
                     If Wdebe <> Whaber Then
-                        MsgBox("Fecha " & Fecha_Ant & " descuadrada" & Chr(13) &
-                               "Debe = " & mk_edit("1", Str(Wdebe)) & Chr(13) &
-                               "Haber = " & mk_edit("1", Str(Whaber)) & Chr(13) &
+                        MsgBox("Fecha " & Fecha_Ant & " descuadrada" & vbCr &
+                               "Debe = " & mk_edit("1", Str(Wdebe)) & vbCr &
+                               "Haber = " & mk_edit("1", Str(Whaber)) & vbCr &
                                "Descuadre = " & mk_edit("1", Str(Wdebe - Whaber)))
                         Check_cuadre_CA1 = False
                         Exit For
@@ -414,9 +414,9 @@ Partial Public Class FR_MANT
         ' The last date is never followed by a date change, so it is checked here after the loop.
         Desc = Valor_00(Wdebe) - Valor_00(Whaber)
         If Check_cuadre_CA1 And Desc <> 0 Then
-            MsgBox("Fecha " & Fecha_Ant & " descuadrada" & Chr(13) &
-                   "Debe = " & mk_edit("1", Str(Wdebe)) & Chr(13) &
-                   "Haber = " & mk_edit("1", Str(Whaber)) & Chr(13) &
+            MsgBox("Fecha " & Fecha_Ant & " descuadrada" & vbCr &
+                   "Debe = " & mk_edit("1", Str(Wdebe)) & vbCr &
+                   "Haber = " & mk_edit("1", Str(Whaber)) & vbCr &
                    "Descuadre = " & mk_edit("1", Str(Wdebe - Whaber)))
             Check_cuadre_CA1 = False
         End If
@@ -466,7 +466,7 @@ Partial Public Class FR_MANT
         ' of the last one.
         For Col = 1 To Len(ObjetoQA.Text)
             If Col < ObjetoQA.SelectionStart Then
-                If Mid(ObjetoQA.Text, Col, 1) = Chr(13) Then
+                If Mid(ObjetoQA.Text, Col, 1) = vbCr Then
                     Linea += 1
                     Pos = Col
                 End If
