@@ -351,7 +351,7 @@ Partial Public Class FR_MANT
                                         If Lon_Campo(MCampos(I)) <> -1 Then
                                             If Not MFilaMod(MCampos(I)) Is System.DBNull.Value Then
                                                 If Len(MFilaMod(MCampos(I))) > Lon_Campo(MCampos(I)) Then
-                                                    MAviso = "Se trunca el valor : " & MCampos(I) & " -" & MFilaMod(MCampos(I)) & "- de longitud " & Len(MFilaMod(MCampos(I))) & Chr(13) & "- pasa a -"
+                                                    MAviso = "Se trunca el valor : " & MCampos(I) & " -" & MFilaMod(MCampos(I)) & "- de longitud " & Len(MFilaMod(MCampos(I))) & vbCr & "- pasa a -"
                                                     MFilaMod(MCampos(I)) = Mid(MFilaMod(MCampos(I)), 1, Lon_Campo(MCampos(I)))
                                                     MAviso = MAviso & MFilaMod(MCampos(I)) & "- de longitud " & Len(MFilaMod(MCampos(I)))
                                                     If InStr(MMens, MCampos(I)) = 0 Then
