@@ -210,7 +210,7 @@ Partial Public Class FR_MANT
             ElseIf Par("FAC-RECTIF") = "N" Then
                 Anula_Rectif = False
             ElseIf Par("FAC-RECTIF") = "X" Then
-                If vbYes = MsgBox("AVISO : El documento " & DrTot("DOC" & Cab) & "-" & DrTot("TIP" & Cab) & "-" & DrTot("NUM" & Cab) & " es negativo. ¿Desea pasarlo a la serie de facturas rectificativas?" & Chr(13) & "Modifique el parámetro FAC-RECTIF para que no salga esta pregunta", vbYesNo + vbDefaultButton2) Then Anula_Rectif = True
+                If vbYes = MsgBox("AVISO : El documento " & DrTot("DOC" & Cab) & "-" & DrTot("TIP" & Cab) & "-" & DrTot("NUM" & Cab) & " es negativo. ¿Desea pasarlo a la serie de facturas rectificativas?" & vbCr & "Modifique el parámetro FAC-RECTIF para que no salga esta pregunta", vbYesNo + vbDefaultButton2) Then Anula_Rectif = True
             End If
             If Anula_Rectif And DrTot("SER" & Cab) <> "R" Then
                 Cambia_Serie(Eor_Fac, DrTot("DOC" & Cab), DrTot("TIP" & Cab), DrTot("NUM" & Cab), "R", Otro_Dnum_I, Otro_Dnum_F, IdPantalla)
