@@ -105,7 +105,7 @@ Partial Public Class FR_MANT
                 If Texto(Campos(Kk)).Lis <> Grid(Num_Grid).Nombre And Grid(Num_Grid).Fic <> "" Then
                     If Clv.Tables(Grid(Num_Grid).Fic).Columns.IndexOf(Campos(Kk)) <> -1 Then
                         If Grid(Num_Grid).Ins <> "X" Then
-                            MsgBox("AVISO: El texto " & Texto(Campos(Kk)).Nombre & " debe pertenecer a la lista " & Grid(Num_Grid).Nombre & vbCr & "Ponga X en la casilla Ins de la lista para que sea una lista desconectada (no modificable)", 16)
+                            MsgBox("AVISO: El texto " & Texto(Campos(Kk)).Nombre & " debe pertenecer a la lista " & Grid(Num_Grid).Nombre & vbCr & "Ponga X en la casilla Ins de la lista para que sea una lista desconectada (no modificable)", MsgBoxStyle.Critical)
                         End If
                     End If
                 End If
