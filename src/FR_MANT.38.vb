@@ -28,7 +28,7 @@ Partial Public Class FR_MANT
         Dim Facturar As New DataColumn
 
         Dim DsAux, DsAux2 As DataSet
-        Dim vSora As Boolean 'Si existe el formulario de Albarán_o_Factura enmascarado
+        Dim Panta_Enlace As Boolean 'Si existe el formulario de Albarán_o_Factura enmascarado
         Dim Filtrar_Doc As Boolean
         Dim Facturar_varios As Boolean
         Dim wPreparado As Boolean
@@ -519,14 +519,14 @@ Partial Public Class FR_MANT
         End If
 
         If Existe_Texto("GENDOC1") And Existe_Boton("ACEPTAR") And Existe_Boton("HER-SAL") Then
-            vSora = True
+            Panta_Enlace = True
         Else
-            vSora = False
+            Panta_Enlace = False
         End If
 
         'comporbar si alguna de las cabecéras es bloqueada revisar bloqueos activos
         If Check_Blq Then
-            Check_Bloqueados_Enlace(Cdc_ini, Tip_ini, vSora, DsIni)
+            Check_Bloqueados_Enlace(Cdc_ini, Tip_ini, Panta_Enlace, DsIni)
             If DsIni.Tables(0).Rows.Count = 0 Then GoTo FinEnlaceDoc_Sel
         End If
 
