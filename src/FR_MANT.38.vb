@@ -56,8 +56,8 @@ Partial Public Class FR_MANT
 
 
         'Proceso Entrada o Salida
-        Dim FecEin, FecFin, OpeIni, OpeFin As String
-        FecEin = TextoText("FEEINI")
+        Dim FecIni, FecFin, OpeIni, OpeFin As String
+        FecIni = TextoText("FEEINI")
         FecFin = TextoText("FEEFIN")
         OpeIni = TextoText("OPEINI")
         OpeFin = TextoText("OPEFIN")
@@ -290,15 +290,15 @@ Partial Public Class FR_MANT
         End If
 
         'Fecha Entrada
-        If Not Nada(FecEin, False) And Not Nada(FecFin, False) Then
+        If Not Nada(FecIni, False) And Not Nada(FecFin, False) Then
             DsAux = Datos.Sel(Replace("SELECT DOCCDC,TIPCDC,NUMCDC FROM CDC WHERE FEECDC IS NULL AND ESTCDC <> 'X'", "CDC", Cdc_ini), "", "", False, False, "", "", False)
             For Each row In DsAux.Tables(0).Rows
                 Datos.Sql(Replace("UPDATE CDC SET FEECDC = FECCDC WHERE DOCCDC = '" & row("DOC" & Cdc_ini) & "'" _
                     & " AND TIPCDC = '" & row("TIP" & Cdc_ini) & "'" _
                     & " AND NUMCDC = " & row("NUM" & Cdc_ini), "CDC", Cdc_ini), "", False, True)
             Next
-            Wor = Wor & Construct(FecEin & ":" & FecFin, "FEECDC", "F", False)
-            Wsel_Imp = Wsel_Imp & Construct(FecEin & ":" & FecFin, "{CDC.FEECDC}", "F", True)
+            Wor = Wor & Construct(FecIni & ":" & FecFin, "FEECDC", "F", False)
+            Wsel_Imp = Wsel_Imp & Construct(FecIni & ":" & FecFin, "{CDC.FEECDC}", "F", True)
         End If
 
         'Rango de importes
