@@ -19,7 +19,7 @@ Partial Public Class FR_MANT
         Dim W_Art As String, Lot As String, W_Pun2 As Short
         Dim W_Sn0 As Double, W_Sn1 As Double, Lot_Creado As Boolean, Ds_Art As DataSet, Arr() As String
         Dim W_Elec As String = ""
-        Dim Linea As String, Be As Short, Vale As Short
+        Dim Linea As String, Respuesta As Short, Fila As Short
 
         Capcom = Par("CAPCOM")
         If Nada(Capcom, False) Then Capcom = "2"
@@ -93,21 +93,21 @@ Partial Public Class FR_MANT
                     Do While Texto("CODDAP").ReadOnly
                         Application.DoEvents()
                     Loop
-                    For Vale = 0 To GridDs(Gi("DAP")).Tables(0).Rows.Count - 1
-                        If Cadena(GridDs(Gi("DAP")).Tables(0).Rows(Vale).Item("CODDAP")) = Ds_Art.Tables(0).Rows(0).Item("CODART") Then
+                    For Fila = 0 To GridDs(Gi("DAP")).Tables(0).Rows.Count - 1
+                        If Cadena(GridDs(Gi("DAP")).Tables(0).Rows(Fila).Item("CODDAP")) = Ds_Art.Tables(0).Rows(0).Item("CODART") Then
                             If Empresa("LANVOZO") Or Empresa("BELTANIX") Then
-                                Be = vbYes
+                                Respuesta = vbYes
                             Else
-                                Be = MsgBox("AVISO: Artículo " & Trim(Cadena(GridDs(Gi("DAP")).Tables(0).Rows(Vale).Item("CODDAP"))) & " - " & Trim(Cadena(GridDs(Gi("DAP")).Tables(0).Rows(Vale).Item("DESDAP"))) & " con cantidad " & Cadena(GridDs(Gi("DAP")).Tables(0).Rows(Vale).Item("CANACTDAP")) & " ya existía y la nueva línea tiene cantidad " & Arr(2) & vbCr & "¿Desea acumular la línea a la anterior?", MsgBoxStyle.YesNo)
+                                Respuesta = MsgBox("AVISO: Artículo " & Trim(Cadena(GridDs(Gi("DAP")).Tables(0).Rows(Fila).Item("CODDAP"))) & " - " & Trim(Cadena(GridDs(Gi("DAP")).Tables(0).Rows(Fila).Item("DESDAP"))) & " con cantidad " & Cadena(GridDs(Gi("DAP")).Tables(0).Rows(Fila).Item("CANACTDAP")) & " ya existía y la nueva línea tiene cantidad " & Arr(2) & vbCr & "¿Desea acumular la línea a la anterior?", MsgBoxStyle.YesNo)
                             End If
-                            If vbYes = Be Then
+                            If vbYes = Respuesta Then
                                 If Nada(Texto("CODDAP").Text, False) Then
                                     Cancela_Detalle(Gi("DAP"), "")
                                 ElseIf Not Graba_Detalle(Gi("DAP"), True, True) Then
                                     Cancela_Detalle(Gi("DAP"), "")
                                 End If
 
-                                Grid(Gi("DAP")).CurrentRowIndex = Vale
+                                Grid(Gi("DAP")).CurrentRowIndex = Fila
                                 Edita_linea(Gi("DAP"))
 
                                 If Texto("SRECAP").Text = "STOCK" Then
