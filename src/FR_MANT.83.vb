@@ -270,7 +270,7 @@ MARCA:
       CR_Des = Clr_R("AVI" & CarCpr)
       ' The line break is added only to a non-empty note, so notes never start with a blank line.
       If Not Nada(Clr_R("AVI" & CarCpr), False) Then
-        Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & Chr(13) & Chr(10)
+        Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & vbCrLf
       End If
       If DocIni = "ANT" Then
         Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & "Compensado con " & DocFin & "-" & CdcFin & "-" & NrcFin & " (" & mk_edit("1", WIm3, False) & "€)" & " Su/Ref: " & WCpr.Tables(0).Rows.Item(0).Item("SRE" & CarCpr) & " Fecha " & WCpr.Tables(0).Rows.Item(0).Item("FEC" & CarCpr)
@@ -297,7 +297,7 @@ MARCA:
 
       If Not Nada(CR_Des, False) And DocIni <> "ANT" Then                               '2015.02.17
         If Not Nada(Clr_R("AVI" & CarCpr), False) Then
-          Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & Chr(13) & Chr(10)
+          Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & vbCrLf
         End If
         Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & CR_Des
       End If
@@ -307,14 +307,14 @@ MARCA:
         ' before the merge.
         If WCpr.Tables(0).Rows.Item(0).Item("PAG" & CarCpr) <> 0 Then '2014.03.26
           Clr_R("AVI" & CarCpr) = "Recibo inicial " & DocFin & "-" & CdcFin & "-" & NrcFin & " (" & mk_edit("1", Valor_00(WCpr.Tables(0).Rows.Item(0).Item("IMP" & CarCpr)), False) & "€) Su/Ref: " & WCpr.Tables(0).Rows.Item(0).Item("SRE" & CarCpr) & " Fecha " & WCpr.Tables(0).Rows.Item(0).Item("FEC" & CarCpr)
-          Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & Chr(13) & Chr(10) & TxtCobPag & " " & Valor_00(WCpr.Tables(0).Rows.Item(0).Item("PAG" & CarCpr)) & " Pendiente " & DocFin & "-" & CdcFin & "-" & NrcFin & " (" & mk_edit("1", WIm2, False) & "€)" & " Su/Ref: " & WCpr.Tables(0).Rows.Item(0).Item("SRE" & CarCpr) & " Fecha " & WCpr.Tables(0).Rows.Item(0).Item("FEC" & CarCpr)
+          Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & vbCrLf & TxtCobPag & " " & Valor_00(WCpr.Tables(0).Rows.Item(0).Item("PAG" & CarCpr)) & " Pendiente " & DocFin & "-" & CdcFin & "-" & NrcFin & " (" & mk_edit("1", WIm2, False) & "€)" & " Su/Ref: " & WCpr.Tables(0).Rows.Item(0).Item("SRE" & CarCpr) & " Fecha " & WCpr.Tables(0).Rows.Item(0).Item("FEC" & CarCpr)
         Else
           Clr_R("AVI" & CarCpr) = "Recibo inicial " & DocFin & "-" & CdcFin & "-" & NrcFin & " (" & mk_edit("1", WIm2, False) & "€) Su/Ref: " & WCpr.Tables(0).Rows.Item(0).Item("SRE" & CarCpr) & " Fecha " & WCpr.Tables(0).Rows.Item(0).Item("FEC" & CarCpr)
         End If
       End If
 
       If Not Nada(Clr_R("AVI" & CarCpr), False) Then
-        Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & Chr(13) & Chr(10)
+        Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & vbCrLf
       End If
       If DocIni = "ANT" Then                                                            '2015.02.24
         Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & "Compensa anticipo " & DocIni & "-" & CdcIni & "-" & NrcIni & " (" & mk_edit("1", WIm3, False) & "€)" & " Su/Ref: " & WCar.Tables(0).Rows.Item(0).Item("SRE" & CarCpr) & " Fecha " & WCar.Tables(0).Rows.Item(0).Item("FEC" & CarCpr)
@@ -355,7 +355,7 @@ MARCA:
       CR_Hay = False
 
       If Not Nada(Clr_R("AVI" & CarCpr), False) Then
-        Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & Chr(13) & Chr(10)
+        Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & vbCrLf
         ' A source note that already contains "Incluye el recibo" marks the source as the result
         ' of an earlier merge.
         If InStr(Clr_R("AVI" & CarCpr), "Incluye el recibo") > 0 Then
@@ -385,21 +385,21 @@ MARCA:
       '2009.01.16
       If Not Nada(CR_Des, False) Then
         If Not Nada(Clr_R("AVI" & CarCpr), False) Then
-          Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & Chr(13) & Chr(10)
+          Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & vbCrLf
         End If
         Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & CR_Des
       End If
       If Nada(Clr_R("AVI" & CarCpr), False) Then                               ' 2013.09.27
         If WCpr.Tables(0).Rows.Item(0).Item("PAG" & CarCpr) <> 0 Then '2014.03.26
           Clr_R("AVI" & CarCpr) = "Recibo inicial " & DocFin & "-" & CdcFin & "-" & NrcFin & " (" & mk_edit("1", Valor_00(WCpr.Tables(0).Rows.Item(0).Item("IMP" & CarCpr)), False) & "€) Su/Ref: " & WCpr.Tables(0).Rows.Item(0).Item("SRE" & CarCpr) & " Fecha " & WCpr.Tables(0).Rows.Item(0).Item("FEC" & CarCpr)
-          Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & Chr(13) & Chr(10) & TxtCobPag & " " & Valor_00(WCpr.Tables(0).Rows.Item(0).Item("PAG" & CarCpr)) & " Pendiente " & DocFin & "-" & CdcFin & "-" & NrcFin & " (" & mk_edit("1", WIm2, False) & "€)" & " Su/Ref: " & WCpr.Tables(0).Rows.Item(0).Item("SRE" & CarCpr) & " Fecha " & WCpr.Tables(0).Rows.Item(0).Item("FEC" & CarCpr)
+          Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & vbCrLf & TxtCobPag & " " & Valor_00(WCpr.Tables(0).Rows.Item(0).Item("PAG" & CarCpr)) & " Pendiente " & DocFin & "-" & CdcFin & "-" & NrcFin & " (" & mk_edit("1", WIm2, False) & "€)" & " Su/Ref: " & WCpr.Tables(0).Rows.Item(0).Item("SRE" & CarCpr) & " Fecha " & WCpr.Tables(0).Rows.Item(0).Item("FEC" & CarCpr)
         Else
           Clr_R("AVI" & CarCpr) = "Recibo inicial " & DocFin & "-" & CdcFin & "-" & NrcFin & " (" & mk_edit("1", WIm2, False) & "€) Su/Ref: " & WCpr.Tables(0).Rows.Item(0).Item("SRE" & CarCpr) & " Fecha " & WCpr.Tables(0).Rows.Item(0).Item("FEC" & CarCpr)
         End If
       End If
 
       If Not Nada(Clr_R("AVI" & CarCpr), False) Then                                   '2013.12.10
-        Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & Chr(13) & Chr(10)
+        Clr_R("AVI" & CarCpr) = Clr_R("AVI" & CarCpr) & vbCrLf
       End If
       ' In that case the closing line names the destination itself with its pre-merge WIm2, rather
       ' than naming the source.
