@@ -191,7 +191,7 @@ Partial Public Class FR_MANT
                     End If
 
                     If Cat_falta(i) > DrDmed.Item("CANDMED") Then
-                        MsgBox("AVISO: La medición " & DrDmed.Item("FECCMED") & " número " & DrDmed.Item("NUMCMED") & " artículo " & DrDmed.Item("ARTDMED") & " es errónea por ser inferior a mediciones anteriores" & Chr(13) & Chr(10) & _
+                        MsgBox("AVISO: La medición " & DrDmed.Item("FECCMED") & " número " & DrDmed.Item("NUMCMED") & " artículo " & DrDmed.Item("ARTDMED") & " es errónea por ser inferior a mediciones anteriores" & vbCrLf & _
                                "Revise el albarán generado para comprobar y modificar las cantidades a facturar.")
                     End If
 
