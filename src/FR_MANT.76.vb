@@ -226,7 +226,7 @@ Partial Public Class FR_MANT
                     'Si el Cliente tiene avisos que lo emita
                     CADENA = Datos.Sql_Sel_Dr("SELECT AVICLI FROM CLI WHERE CODCLI = " & dr("CLICAC"), Cnn)
                     If Not Nada(CADENA) Then
-                        CADENA = Comun_Publico.Cadena("Cliente " & DR1("CLICCO") & " - " & DR1("NOMCLI") & Chr(13) + Chr(10) & CADENA)
+                        CADENA = Comun_Publico.Cadena("Cliente " & DR1("CLICCO") & " - " & DR1("NOMCLI") & vbCrLf & CADENA)
                         MsgBox(CADENA, vbInformation)
 
                     End If
