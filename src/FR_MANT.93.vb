@@ -77,7 +77,7 @@ Partial Public Class FR_MANT
     Private Sub Activa_Tab_Tecla(ByVal Tecla As Integer)
         Dim Num As Integer
 
-        If Tecla >= 97 And Tecla <= 105 Then Num = Tecla - 96 Else Num = Tecla - 48
+        If Tecla >= Keys.NumPad1 And Tecla <= Keys.NumPad9 Then Num = Tecla - Keys.NumPad0 Else Num = Tecla - Keys.D0
         If Tab Is Nothing Or Num < 1 Or Num > Tabs Then Exit Sub
         If Num <= Tab.TabPages.Count Then Tab.SelectedIndex = Num - 1
     End Sub
