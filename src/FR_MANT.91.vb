@@ -421,13 +421,13 @@ Partial Public Class FR_MANT
     Public Function PrintPDF(ByVal inFile As String) As Boolean
 
         Dim MyProcess As Process
-        Dim paso As String = ""
-        Abre_Fichero("", "ACROBAT", False, paso)
+        Dim Ruta_Acrobat As String = ""
+        Abre_Fichero("", "ACROBAT", False, Ruta_Acrobat)
         MyProcess = New Process()
         ' Quotes keep a path with spaces as one argument. A path already starting with a quote is
         ' left alone.
         If Mid(inFile, 1, 1) <> """" Then inFile = """" + inFile + """"
-        MyProcess.StartInfo.FileName = paso 'Acrobat
+        MyProcess.StartInfo.FileName = Ruta_Acrobat 'Acrobat
         ' /p prints the file and /h starts Acrobat hidden.
         MyProcess.StartInfo.Arguments = "/p /h " + inFile
         MyProcess.StartInfo.UseShellExecute = True
