@@ -16,9 +16,9 @@ Partial Public Class FR_MANT
         Rarena()
         Dim x, i As Int32
         Dim p_row, c_row, a_row As DataRow
-        Dim Desde1, Hasta2 As Integer
-        Desde1 = 0
-        Hasta2 = 0
+        Dim Primera_Orden, Ultima_Orden As Integer
+        Primera_Orden = 0
+        Ultima_Orden = 0
         Dim HayOrd As Boolean
         Dim Anyadir, Creada As Boolean
         HayOrd = False
@@ -60,7 +60,7 @@ Partial Public Class FR_MANT
                     End If
                 End If
 
-                ' Desde1, Hasta2 and HayOrd change only when a header is created here. If needs
+                ' Primera_Orden, Ultima_Orden and HayOrd change only when a header is created here. If needs
                 ' went only onto a reused order, the components are not loaded and the closing
                 ' message reports no order.
                 If Not Anyadir Then
@@ -85,11 +85,11 @@ Partial Public Class FR_MANT
                     Version7.QuitarNulos(p_row, True, False, "")
                     Datos.Graba("CFA", p_row, "A", "", False, "", "", "", "", "")
                     i = 0
-                    If Desde1 = 0 Then
-                        Desde1 = p_row.Item("NUMCFA")
+                    If Primera_Orden = 0 Then
+                        Primera_Orden = p_row.Item("NUMCFA")
                     End If
 
-                    Hasta2 = p_row.Item("NUMCFA")
+                    Ultima_Orden = p_row.Item("NUMCFA")
                     HayOrd = True
                     ' Once set, Anyadir is never reset, so every later accepted need is added as a
                     ' further line on this same order instead of opening a new header.
@@ -123,7 +123,7 @@ Partial Public Class FR_MANT
         If HayOrd Then
             ' Every number from the first to the last header created is processed, always with the
             ' document and type of the last p_row.
-            For x = Desde1 To Hasta2
+            For x = Primera_Orden To Ultima_Orden
                 ' When DF1DF2 is X, components are not loaded, but the order is still updated.
                 If Not Comun_Publico.Par("DF1DF2") = "X" Then
                     Comun_Publico.Df1_Df2_Carga_Escandallo(p_row.Item("DOCCFA"), p_row.Item("TIPCFA"), x, Comun_Publico.Par("WAL"), p_row.Item("CLICFA"), "", 0)
@@ -134,10 +134,10 @@ Partial Public Class FR_MANT
             Next
         End If
 
-        If Desde1 = 0 And Hasta2 = 0 Then
+        If Primera_Orden = 0 And Ultima_Orden = 0 Then
             MsgBox("No se generó ninguna orden de fabricación")
         Else
-            MsgBox("Se ha generado desde la orden de fabricación número :" & Desde1 & " hasta la " & Hasta2)
+            MsgBox("Se ha generado desde la orden de fabricación número :" & Primera_Orden & " hasta la " & Ultima_Orden)
         End If
         Rnormal()
 
@@ -148,8 +148,8 @@ Partial Public Class FR_MANT
         Rarena()
         Dim x, j, i As Int32
         Dim p_row, a_row, ArtCe_row As DataRow
-        Dim Desde1, Hasta1 As Integer
-        Desde1 = 0
+        Dim Primera_Orden, Ultima_Orden As Integer
+        Primera_Orden = 0
         Dim Creada As Boolean
         a_row = Nothing
 
@@ -209,11 +209,11 @@ Partial Public Class FR_MANT
         ' line follows.
         Datos.Graba("CFA", p_row, "A", "", False, "", "", "", "", "")
         i = 0
-        If Desde1 = 0 Then
-            Desde1 = p_row.Item("NUMCFA")
+        If Primera_Orden = 0 Then
+            Primera_Orden = p_row.Item("NUMCFA")
         End If
 
-        Hasta1 = p_row.Item("NUMCFA")
+        Ultima_Orden = p_row.Item("NUMCFA")
 
         j = 1
 
@@ -257,9 +257,9 @@ Partial Public Class FR_MANT
         Version7.QuitarNulos(a_row, True, False, "")
         Datos.Graba("DF1", a_row, "A", "", False, "", "", "", "", "")
 
-        ' j is always 1 and Desde1 equals Hasta1, so this loop handles the single order once.
+        ' j is always 1 and Primera_Orden equals Ultima_Orden, so this loop handles the single order once.
         If j <> 0 Then
-            For x = Desde1 To Hasta1
+            For x = Primera_Orden To Ultima_Orden
                 If Not Comun_Publico.Par("DF1DF2") = "X" Then
                     Comun_Publico.Df1_Df2_Carga_Escandallo(p_row.Item("DOCCFA"), p_row.Item("TIPCFA"), x, p_row.Item("ORICFA"), p_row.Item("CLICFA"), "", 0)
                 End If
@@ -274,10 +274,10 @@ Partial Public Class FR_MANT
         End If
         ' GALLATIA gets no closing message.
         If Not Comun_Publico.Empresa("GALLATIA") Then
-            If (Desde1 = 0 And Hasta1 = 0) Then
+            If (Primera_Orden = 0 And Ultima_Orden = 0) Then
                 MsgBox("Escandallo " & ArtCes & " : No se generó ninguna orden de fabricación")
             Else
-                MsgBox("Se ha generado desde la orden de fabricación número :" & Desde1 & " hasta la " & Hasta1)
+                MsgBox("Se ha generado desde la orden de fabricación número :" & Primera_Orden & " hasta la " & Ultima_Orden)
             End If
         End If
 
