@@ -17,28 +17,28 @@ Partial Public Class FR_MANT
         Dim Lin_Cot As Integer
         Dim ArtDes As String
         Dim Contador As Boolean
-        Dim IdeAlb As Integer = 0
-        Dim IdeAlb2 As Integer = 0
+        Dim Primer_Alb As Integer = 0
+        Dim Ultimo_Alb As Integer = 0
         Dim Nre_Cac As String
-        Dim Mi_dsEs5 As DataSet
-        Dim Mi_drES5 As DataRow
+        Dim Ds_Clientes As DataSet
+        Dim Dr_Cliente As DataRow
         SQL = "SELECT * FROM CLI WHERE ISNULL(BLQCLI,'') <> 'S' AND " & Quita_and(Construct(CliIni & ":" & CliFin, "CODCLI", "N", False))
-        Mi_dsEs5 = Datos.Sel(SQL, "", "", False, False, "", "", False)
-        For Each Mi_drES5 In Mi_dsEs5.Tables(0).Rows
+        Ds_Clientes = Datos.Sel(SQL, "", "", False, False, "", "", False)
+        For Each Dr_Cliente In Ds_Clientes.Tables(0).Rows
             ' The reference depends only on the date range. Rerunning the same range finds the
             ' earlier note, but an overlapping range gives a new reference and is not detected.
             Nre_Cac = "DPA" & formato(FecIni, "yyyymmdd", 0) & ":" & formato(FecFin, "yyyymmdd", 0)
             ' A note already carrying this reference means the customer was already invoiced for
             ' the period, so the customer is skipped after a warning.
-            If Datos.Sel("SELECT * FROM CAC WHERE CLICAC = " & Mi_drES5("CODCLI") & " AND NRECAC = '" & Nre_Cac & "'", "", "", False, False, "", "", False).Tables(0).Rows.Count > 0 Then
-                MsgBox("AVISO: Albarán del cliente " & Mi_drES5("NOMCLI") & " referencia " & Nre_Cac & " ya había sido generado")
+            If Datos.Sel("SELECT * FROM CAC WHERE CLICAC = " & Dr_Cliente("CODCLI") & " AND NRECAC = '" & Nre_Cac & "'", "", "", False, False, "", "", False).Tables(0).Rows.Count > 0 Then
+                MsgBox("AVISO: Albarán del cliente " & Dr_Cliente("NOMCLI") & " referencia " & Nre_Cac & " ya había sido generado")
                 GoTo Otro_Cliente
             End If
             Rarena()
             SQL = "SELECT CLICPAR, ARTDPAR, PV1ART, SUM(CANDPAR) AS CANTIDAD FROM CPAR INNER JOIN DPAR ON NUMCPAR = NUMDPAR" &
                                   " INNER JOIN ART ON CODART = ARTDPAR " &
                                   Construct(FecIni & ":" & FecFin, "FECCPAR", "F", False) &
-                                  Construct(Mi_drES5("CODCLI"), "CLICPAR", "N", False) &
+                                  Construct(Dr_Cliente("CODCLI"), "CLICPAR", "N", False) &
                                   " GROUP BY CLICPAR, ARTDPAR, PV1ART"
             Mi_Dsel1 = Datos.Sel(SQL, "", "", False, False, "", "", False)
             ' A customer with no work orders in the range gets no note and uses no counter number.
@@ -48,19 +48,19 @@ Partial Public Class FR_MANT
             mi_drow_obj("TIPCAC") = "0"
             ' The number is taken only after the customer has been shown to have lines.
             mi_drow_obj("NUMCAC") = Contador_Acu(Contador, "", "G", 2, "", "", "", "", "", "", "")
-            ' IdeAlb keeps the first number issued and IdeAlb2 the latest, so the closing message
+            ' Primer_Alb keeps the first number issued and Ultimo_Alb the latest, so the closing message
             ' can report both.
-            If IdeAlb = 0 Then IdeAlb = mi_drow_obj("NUMCAC")
-            IdeAlb2 = mi_drow_obj("NUMCAC")
+            If Primer_Alb = 0 Then Primer_Alb = mi_drow_obj("NUMCAC")
+            Ultimo_Alb = mi_drow_obj("NUMCAC")
             mi_drow_obj("CLICAC") = Mi_Dsel1.Tables(0).Rows(0)("CLICPAR")
-            mi_drow_obj("FPACAC") = Mi_drES5("FPACLI")
-            mi_drow_obj("AGECAC") = Mi_drES5("AGECLI")
-            mi_drow_obj("DCOCAC") = Mi_drES5("DCOCLI")
-            mi_drow_obj("DPPCAC") = Mi_drES5("DPPCLI")
-            mi_drow_obj("DESCAC") = Mi_drES5("DESCLI")
-            mi_drow_obj("IVACAC") = Mi_drES5("IVACLI")
-            mi_drow_obj("REQCAC") = Mi_drES5("REQCLI")
-            mi_drow_obj("DIECAC") = Mi_drES5("DIXCLI")
+            mi_drow_obj("FPACAC") = Dr_Cliente("FPACLI")
+            mi_drow_obj("AGECAC") = Dr_Cliente("AGECLI")
+            mi_drow_obj("DCOCAC") = Dr_Cliente("DCOCLI")
+            mi_drow_obj("DPPCAC") = Dr_Cliente("DPPCLI")
+            mi_drow_obj("DESCAC") = Dr_Cliente("DESCLI")
+            mi_drow_obj("IVACAC") = Dr_Cliente("IVACLI")
+            mi_drow_obj("REQCAC") = Dr_Cliente("REQCLI")
+            mi_drow_obj("DIECAC") = Dr_Cliente("DIXCLI")
             mi_drow_obj("ESTCAC") = "P"
             ' The note is dated at the end of the range, not on the day it is generated.
             mi_drow_obj("FECCAC") = FecFin
@@ -100,10 +100,10 @@ Otro_Cliente:
         Next
         Rnormal()
         ' Both numbers stay zero only when no note was written.
-        If IdeAlb = 0 And IdeAlb2 = 0 Then
+        If Primer_Alb = 0 And Ultimo_Alb = 0 Then
             MsgBox("No generó ningún albarán")
         Else
-            MsgBox("Albaranes generados " & IdeAlb & " al " & IdeAlb2)
+            MsgBox("Albaranes generados " & Primer_Alb & " al " & Ultimo_Alb)
         End If
     End Sub
 
