@@ -7,7 +7,7 @@ Partial Public Class FR_MANT
         Dim R, RdfP, Ralb, rMae As DataRow
         Dim RcFP As DataRow = Nothing
         Dim C As Integer
-        Dim Cli_Ant, Maq_Ant, NumIni, NumFin As Integer
+        Dim Cli_Ant, Cli_Act, NumIni, NumFin As Integer
         Dim Ok As Boolean
         Dim Mensaje, Txt, Sql As String
         Dim Por_Ant, Fij_Ant, Descuento As Double
@@ -53,11 +53,11 @@ Partial Public Class FR_MANT
             ' Rows whose discounted quantity rounds to 0 add no line. A client whose rows are all
             ' 0 gets no invoice.
             If R.Item("CAN") <> 0 Then
-                ' Maq_Ant receives the client code, so one invoice is opened per client. The ORDER
+                ' Cli_Act receives the client code, so one invoice is opened per client. The ORDER
                 ' BY on CLICAC keeps each client's rows together, which this change check relies
                 ' on.
-                Maq_Ant = R.Item("CLI")
-                If Cli_Ant <> Maq_Ant Then
+                Cli_Act = R.Item("CLI")
+                If Cli_Ant <> Cli_Act Then
                     ' Cli_Ant = 0 means no invoice is open yet. The previous invoice must be
                     ' closed here, before RcFP is replaced by the next header.
                     If Cli_Ant <> 0 Then
@@ -72,11 +72,11 @@ Partial Public Class FR_MANT
                     ' The supplier code is the client code. When Ok comes back True, a new
                     ' supplier row and ledger account are built. Otherwise the existing supplier
                     ' row is refreshed from the client's current name and address.
-                    Ds1 = Get_Pro(Ok, Maq_Ant)
+                    Ds1 = Get_Pro(Ok, Cli_Act)
                     If Ok Then
                         rMae = New_row("PRO")
                         rMae = Valores_Defecto_Fic(rMae)
-                        rMae.Item("CODPRO") = Maq_Ant
+                        rMae.Item("CODPRO") = Cli_Act
                         Ds2 = Get_Cli(Ok, R.Item("CLI"))
                         rMae.Item("NOMPRO") = Ds2.Tables(0).Rows(0).Item("NOMCLI")
                         rMae.Item("RZSPRO") = Ds2.Tables(0).Rows(0).Item("RZSCLI")
@@ -88,7 +88,7 @@ Partial Public Class FR_MANT
                         rMae.Item("FPAPRO") = 22
                         ' The account comes from the code. For example, client 300125 gives
                         ' "41.125" before Puntet is applied.
-                        rMae.Item("CUEPRO") = Puntet("41." & Maq_Ant - 300000)
+                        rMae.Item("CUEPRO") = Puntet("41." & Cli_Act - 300000)
                         rMae.Item("CCOPRO") = "6211000000"
                         rMae.Item("FACAPRO") = "S"
                         Crea_Mae(rMae.Item("CUEPRO"), rMae.Item("RZSPRO"), rMae.Item("CIFPRO"))
@@ -111,7 +111,7 @@ Partial Public Class FR_MANT
                     RcFP.Item("TIPCFP") = "0"
                     RcFP.Item("NUMCFP") = Contador_Acu(Ok, "", "G", 4)
                     RcFP.Item("SIISNCFP") = "N"
-                    RcFP.Item("PROCFP") = Maq_Ant
+                    RcFP.Item("PROCFP") = Cli_Act
                     RcFP.Item("FECCFP") = FecFra
                     RcFP.Item("HORCFP") = Hora()
                     RcFP.Item("EMPCFP") = Comun_Publico.Glo_Usu
@@ -195,7 +195,7 @@ Partial Public Class FR_MANT
                     Next
                     ' Por_Ant and Fij_Ant keep the first row's values for the whole client. They
                     ' feed the service totals when this invoice is closed.
-                    Cli_Ant = Maq_Ant
+                    Cli_Ant = Cli_Act
                     Por_Ant = R.Item("A_PORVEI")
                     Fij_Ant = R.Item("A_FIJVEI")
                 End If
