@@ -51,9 +51,9 @@ Partial Module Comun_Publico
 
         If Len(Trim(System.DateTime.Today)) <> 10 Then
             MsgBox("*** AVISO IMPORTANTE *** El formato de fecha que tiene Windows no es compatible con el formato esperado por Prinerex. Vaya a :" +
-                Chr(13) + Chr(13) +
+                vbCr + vbCr +
                 "Inicio / Panel de Control / Configuración regional y de idioma / Botón Personalizar / Pestaña Fecha / Seleccione en Formato de fecha corta el patrón : dd/MM/aaaa" +
-                Chr(13) + Chr(13) + "Cambie la configuración para que Prinerex funcione correctamente")
+                vbCr + vbCr + "Cambie la configuración para que Prinerex funcione correctamente")
         End If
 
         Glo_Fpa_Minimos = ""
@@ -383,8 +383,8 @@ SalidaExe:
             End If
 
             If ActualizarCaja And Not Glo_Resumen Then
-                If vbYes = MsgBox("AVISO: Las restricciones y controles de la base de datos están desactivados." & Chr(13) & Chr(13) &
-                       "Es importante activarlos para el correcto funcionamiento de la aplicación" & Chr(13) &
+                If vbYes = MsgBox("AVISO: Las restricciones y controles de la base de datos están desactivados." & vbCr & vbCr &
+                       "Es importante activarlos para el correcto funcionamiento de la aplicación" & vbCr &
                        "*** ¿DESEA REALIZAR AHORA UNA COMPROBACIÓN DE BASE DE DATOS? ***", vbYesNo) Then
                     Comprobacion("S", "S", "S", "N", "N", "", 0)
                 End If
@@ -444,7 +444,7 @@ SalidaExe:
                     Rw1.Item("AVICLI") = ""
                 End If
                 If InStr(Rw1.Item("AVICLI"), Des) = 0 Then
-                    Rw1.Item("AVICLI") = Rw1.Item("AVICLI") & Chr(13) & Chr(10) & Des
+                    Rw1.Item("AVICLI") = Rw1.Item("AVICLI") & vbCrLf & Des
                     Comando = "UPDATE CLI SET BLQCLI = 'S', AVICLI = '" & Replace(CStr(Rw1.Item("AVICLI")), "'", "''") & "' WHERE CODCLI = " & Rw1.Item("CLICAR")
                     Datos.Sql(Comando, "", False, True)
                     For Each Rw2 As DataRow In DsSQL.Tables(0).Rows
