@@ -49,7 +49,7 @@ Partial Module Comun_Publico
                             Dim Condiciones_SQL_Linea As String = "SELECT CODDAC FROM DAC LEFT OUTER JOIN ENVA ON CODDAC = CODENVA WHERE DOCDAC = '" & dr("DOC" & Campos(Campo)) & "' AND TIPDAC = '" & dr("TIP" & Campos(Campo)) & "' AND CDCDAC = '" & dr("NUM" & Campos(Campo)) & "' AND TOTDAC = 0 AND DT1DAC <> 100 AND CODDAC <> '-' AND ISNULL(TEXDAC,'') NOT IN ('ENVASE','OFERTA') AND CODENVA IS NULL"
                             Dim Datos2 As DataSet = Sel(Condiciones_SQL_Linea)
                             If Datos2.Tables(0).Rows.Count > 0 Then
-                                If Not Ejecutando_Tarea Then MsgBox("ADVERTENCIA: El documento " & dr("NUM" & Campos(Campo)) & " tiene líneas con total 0" & Chr(13) & Chr(13) & "               *** El listado no se puede imprimir ***", MsgBoxStyle.Exclamation, "IMPRESIÓN DE DOCUMENTOS")
+                                If Not Ejecutando_Tarea Then MsgBox("ADVERTENCIA: El documento " & dr("NUM" & Campos(Campo)) & " tiene líneas con total 0" & vbCr & vbCr & "               *** El listado no se puede imprimir ***", MsgBoxStyle.Exclamation, "IMPRESIÓN DE DOCUMENTOS")
                                 Listado_Impreso = False
                             End If
                         End If
@@ -57,7 +57,7 @@ Partial Module Comun_Publico
                             Dim Condiciones_SQL_Linea As String = "SELECT CODDFC FROM DFC LEFT OUTER JOIN ENVA ON CODDFC = CODENVA WHERE DOCDFC = '" & dr("DOC" & Campos(Campo)) & "' AND TIPDFC = '" & dr("TIP" & Campos(Campo)) & "' AND CDCDFC = '" & dr("NUM" & Campos(Campo)) & "' AND TOTDFC = 0 AND DT1DFC <> 100 AND CODDFC <> '-' AND ISNULL(TEXDFC,'') NOT IN ('ENVASE','OFERTA') AND CODENVA IS NULL"
                             Dim Datos2 As DataSet = Sel(Condiciones_SQL_Linea)
                             If Datos2.Tables(0).Rows.Count > 0 Then
-                                If Not Ejecutando_Tarea Then MsgBox("ADVERTENCIA: El documento " & dr("NUM" & Campos(Campo)) & " tiene líneas con total 0" & Chr(13) & Chr(13) & "               *** El listado no se puede imprimir ***", MsgBoxStyle.Exclamation, "IMPRESIÓN DE DOCUMENTOS")
+                                If Not Ejecutando_Tarea Then MsgBox("ADVERTENCIA: El documento " & dr("NUM" & Campos(Campo)) & " tiene líneas con total 0" & vbCr & vbCr & "               *** El listado no se puede imprimir ***", MsgBoxStyle.Exclamation, "IMPRESIÓN DE DOCUMENTOS")
                                 Listado_Impreso = False
                             End If
                         End If
@@ -65,9 +65,9 @@ Partial Module Comun_Publico
                         Dim Datos3 As DataSet = Sel(Condiciones_SQL_Documento)
                         If Datos3.Tables(0).Rows.Count > 0 Then
                             If InStr(Path_Listado, "CPC_15") > 0 Then
-                                If Not Ejecutando_Tarea Then MsgBox("ADVERTENCIA: El documento " & Datos3.Tables(0).Rows(0)("NUMBLQ") & " está siendo editado por el usuario " & Datos3.Tables(0).Rows(0)("USUBLQ") & Chr(13) & Chr(13) & "               *** El listado puede que no se imprima correctamente ***", MsgBoxStyle.Exclamation, "IMPRESIÓN DE RESUMEN DE PEDIDOS")
+                                If Not Ejecutando_Tarea Then MsgBox("ADVERTENCIA: El documento " & Datos3.Tables(0).Rows(0)("NUMBLQ") & " está siendo editado por el usuario " & Datos3.Tables(0).Rows(0)("USUBLQ") & vbCr & vbCr & "               *** El listado puede que no se imprima correctamente ***", MsgBoxStyle.Exclamation, "IMPRESIÓN DE RESUMEN DE PEDIDOS")
                             Else
-                                If Not Ejecutando_Tarea Then MsgBox("ADVERTENCIA: El documento " & Datos3.Tables(0).Rows(0)("NUMBLQ") & " está siendo editado por el usuario " & Datos3.Tables(0).Rows(0)("USUBLQ") & Chr(13) & Chr(13) & "               *** El listado no se imprimiría correctamente ***", MsgBoxStyle.Exclamation, "IMPRESIÓN DE DOCUMENTOS")
+                                If Not Ejecutando_Tarea Then MsgBox("ADVERTENCIA: El documento " & Datos3.Tables(0).Rows(0)("NUMBLQ") & " está siendo editado por el usuario " & Datos3.Tables(0).Rows(0)("USUBLQ") & vbCr & vbCr & "               *** El listado no se imprimiría correctamente ***", MsgBoxStyle.Exclamation, "IMPRESIÓN DE DOCUMENTOS")
                                 Listado_Impreso = False
                             End If
                         End If
