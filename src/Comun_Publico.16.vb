@@ -206,7 +206,7 @@ Partial Module Comun_Publico
             Lin = ""
             Campos = Get_Campos_Coma(Titulos_Columnas)
             For I = 1 To UBound(Campos)
-                Lin = Lin & Campos(I) & Chr(9)
+                Lin = Lin & Campos(I) & vbTab
             Next
             Lin = Mid(Lin, 1, Len(Lin) - 1)
             PrintLine(1, Lin)
@@ -228,13 +228,13 @@ Partial Module Comun_Publico
                         If r.Item(Campos_Aux(I + 1)) Is System.DBNull.Value Then r.Item(Campos_Aux(I + 1)) = ""
                         r.Item(Campos_Aux(I + 1)) = Replace(r.Item(Campos_Aux(I + 1)), vbCrLf, " ")
                         If r.Item(Campos_Aux(I + 1)) Is System.DBNull.Value Then r.Item(Campos_Aux(I + 1)) = ""
-                        r.Item(Campos_Aux(I + 1)) = Replace(r.Item(Campos_Aux(I + 1)), Chr(10), " ")
+                        r.Item(Campos_Aux(I + 1)) = Replace(r.Item(Campos_Aux(I + 1)), vbLf, " ")
                         If r.Item(Campos_Aux(I + 1)) Is System.DBNull.Value Then r.Item(Campos_Aux(I + 1)) = ""
                         r.Item(Campos_Aux(I + 1)) = Replace(r.Item(Campos_Aux(I + 1)), Chr(34), Chr(39))
                         If r.Item(Campos_Aux(I + 1)) Is System.DBNull.Value Then r.Item(Campos_Aux(I + 1)) = ""
-                        Lin = Lin & Chr(39) & Cadena(r.Item(Campos_Aux(I + 1))) & Chr(39) & Chr(9)
+                        Lin = Lin & Chr(39) & Cadena(r.Item(Campos_Aux(I + 1))) & Chr(39) & vbTab
                     Else
-                        Lin = Lin & r.Item(Campos_Aux(I + 1)) & Chr(9)
+                        Lin = Lin & r.Item(Campos_Aux(I + 1)) & vbTab
                     End If
                 Else
                     If r.Table.Columns.Item(I).DataType.ToString = "System.String" Then
@@ -243,13 +243,13 @@ Partial Module Comun_Publico
                         If r.Item(I) Is System.DBNull.Value Then r.Item(I) = ""
                         r.Item(I) = Replace(r.Item(I), vbCrLf, " ")
                         If r.Item(I) Is System.DBNull.Value Then r.Item(I) = ""
-                        r.Item(I) = Replace(r.Item(I), Chr(10), " ")
+                        r.Item(I) = Replace(r.Item(I), vbLf, " ")
                         If r.Item(I) Is System.DBNull.Value Then r.Item(I) = ""
                         r.Item(I) = Replace(r.Item(I), Chr(34), Chr(39))
                         If r.Item(I) Is System.DBNull.Value Then r.Item(I) = ""
-                        Lin = Lin & Chr(39) & Cadena(r.Item(I)) & Chr(39) & Chr(9)
+                        Lin = Lin & Chr(39) & Cadena(r.Item(I)) & Chr(39) & vbTab
                     Else
-                        Lin = Lin & r.Item(I) & Chr(9)
+                        Lin = Lin & r.Item(I) & vbTab
                     End If
                 End If
             Next
