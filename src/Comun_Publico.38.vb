@@ -270,7 +270,7 @@ Partial Module Comun_Publico
         End If
 
         ' DefaultButton2 makes No the default answer.
-        If Microsoft.VisualBasic.MsgBoxResult.Yes = MsgBox("AVISO: Va a contabilizar las devoluciones del fichero " & Fichero & Chr(13) & Chr(13) & "El usuario " & Glo_Usu & " no debe estar realizando cobros ni devoluciones en este momento" & Chr(13) & "¿Desea continuar?", MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2) Then
+        If Microsoft.VisualBasic.MsgBoxResult.Yes = MsgBox("AVISO: Va a contabilizar las devoluciones del fichero " & Fichero & vbCr & vbCr & "El usuario " & Glo_Usu & " no debe estar realizando cobros ni devoluciones en este momento" & vbCr & "¿Desea continuar?", MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2) Then
             Error_Car = False
             Codcco1 = 0
             ' Resultado_Xml holds pairs from index 1: an OrgnlEndToEndId, then the InstdAmt that
