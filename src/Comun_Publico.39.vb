@@ -231,8 +231,7 @@ Partial Module Comun_Publico
         Horas = Int(Segundos / 60)
         Dim Segda_Parte As String = Prim_Parte & Format(Horas, "00") & ":"
         Segundos = Segundos - (Horas * 60)
-        Dim Tercera_Parte As String = Segda_Parte & Format(Segundos, "00")
-        Return Tercera_Parte
+        Return Segda_Parte & Format(Segundos, "00")
     End Function
 
     ''' <summary>
