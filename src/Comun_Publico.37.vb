@@ -128,7 +128,7 @@ Partial Module Comun_Publico
     ''' Returns the 1-based index of the cached layout in Rdls, or 0 when an .RPT file is rejected.
     ''' </summary>
     Public Function RdlsRam_Cargado(ByVal Listado As String) As Short
-        Dim xmldoc2, Iq, XF2, XwF2, i As Integer
+        Dim Posicion, Iq, XF2, XwF2, i As Integer
         Dim XF() As String
         Dim Si_es As Boolean = False
         Dim Str_Campos As String = ""
@@ -173,27 +173,27 @@ Partial Module Comun_Publico
 
         Dim tag_ini, tag_fi, Valor_tag As String
 
-        Dim yy As String = ""
+        Dim Etiqueta As String = ""
         For i = 1 To 6
 
             Select Case i
-                Case 1 : yy = "<PageHeight>"
-                Case 2 : yy = "<PageWidth>"
-                Case 3 : yy = "<TopMargin>"
-                Case 4 : yy = "<BottomMargin>"
-                Case 5 : yy = "<LeftMargin>"
-                Case 6 : yy = "<RightMargin>"
+                Case 1 : Etiqueta = "<PageHeight>"
+                Case 2 : Etiqueta = "<PageWidth>"
+                Case 3 : Etiqueta = "<TopMargin>"
+                Case 4 : Etiqueta = "<BottomMargin>"
+                Case 5 : Etiqueta = "<LeftMargin>"
+                Case 6 : Etiqueta = "<RightMargin>"
             End Select
 
             Valor_tag = ""
-            xmldoc2 = InStr(strXml, yy)
+            Posicion = InStr(strXml, Etiqueta)
 
-            If xmldoc2 > 0 Then
+            If Posicion > 0 Then
                 ' The value runs up to the first "</" after the tag and keeps its unit, e.g.
                 ' "29.7cm".
-                For Iq = xmldoc2 To Len(strXml)
+                For Iq = Posicion To Len(strXml)
                     If Mid(strXml, Iq, 2) = "</" Then
-                        Valor_tag = Mid(strXml, xmldoc2 + Len(yy), Iq - (xmldoc2 + Len(yy)))
+                        Valor_tag = Mid(strXml, Posicion + Len(Etiqueta), Iq - (Posicion + Len(Etiqueta)))
                         Exit For
                     End If
                 Next
@@ -221,35 +221,35 @@ Partial Module Comun_Publico
 
         Next
 
-        Dim yy2 As String
-        Dim yy3 As String
+        Dim Texto_Buscado As String
+        Dim Texto_Nuevo As String
 
         ' The 2010 header and the section wrappers are rewritten into the 2008 report shape before
         ' loading.
-        yy2 = "<Report xmlns:rd=""http://schemas.microsoft.com/SQLServer/reporting/reportdesigner"" xmlns:cl=""http://schemas.microsoft.com/sqlserver/reporting/2010/01/componentdefinition"" xmlns=""http://schemas.microsoft.com/sqlserver/reporting/2010/01/reportdefinition"">"
-        yy3 = "<Report xmlns:rd=""http://schemas.microsoft.com/SQLServer/reporting/reportdesigner"" xmlns=""http://schemas.microsoft.com/sqlserver/reporting/2008/01/reportdefinition"">"
+        Texto_Buscado = "<Report xmlns:rd=""http://schemas.microsoft.com/SQLServer/reporting/reportdesigner"" xmlns:cl=""http://schemas.microsoft.com/sqlserver/reporting/2010/01/componentdefinition"" xmlns=""http://schemas.microsoft.com/sqlserver/reporting/2010/01/reportdefinition"">"
+        Texto_Nuevo = "<Report xmlns:rd=""http://schemas.microsoft.com/SQLServer/reporting/reportdesigner"" xmlns=""http://schemas.microsoft.com/sqlserver/reporting/2008/01/reportdefinition"">"
 
-        strXml = Replace(strXml, yy2, yy3)
+        strXml = Replace(strXml, Texto_Buscado, Texto_Nuevo)
 
-        yy2 = "<ReportSections>"
-        yy3 = ""
+        Texto_Buscado = "<ReportSections>"
+        Texto_Nuevo = ""
 
-        strXml = Replace(strXml, yy2, yy3)
+        strXml = Replace(strXml, Texto_Buscado, Texto_Nuevo)
 
-        yy2 = "<ReportSection>"
-        yy3 = ""
+        Texto_Buscado = "<ReportSection>"
+        Texto_Nuevo = ""
 
-        strXml = Replace(strXml, yy2, yy3)
+        strXml = Replace(strXml, Texto_Buscado, Texto_Nuevo)
 
-        yy2 = "</ReportSections>"
-        yy3 = ""
+        Texto_Buscado = "</ReportSections>"
+        Texto_Nuevo = ""
 
-        strXml = Replace(strXml, yy2, yy3)
+        strXml = Replace(strXml, Texto_Buscado, Texto_Nuevo)
 
-        yy2 = "</ReportSection>"
-        yy3 = ""
+        Texto_Buscado = "</ReportSection>"
+        Texto_Nuevo = ""
 
-        strXml = Replace(strXml, yy2, yy3)
+        strXml = Replace(strXml, Texto_Buscado, Texto_Nuevo)
 
 
         Rdls(x).XmlRdl = New XmlDocument()
@@ -278,19 +278,19 @@ Partial Module Comun_Publico
                 For XwF2 = 1 To UBound(XF)
 
                     If Not XF(XwF2) = "" Then
-                        xmldoc2 = InStr(Rdls(x).SelectRdl(Iq), "AS " & XF(XwF2))
+                        Posicion = InStr(Rdls(x).SelectRdl(Iq), "AS " & XF(XwF2))
 
-                        If xmldoc2 > 0 Then
+                        If Posicion > 0 Then
 
                             Dim Parentesis As Int16 = 0
                             ' Scanning back from "AS name" with a parenthesis count finds where
                             ' the expression starts: the comma or SELECT at depth zero. The bare
                             ' name is then replaced with "expr AS name".
-                            For Xi = xmldoc2 To 1 Step -1
+                            For Xi = Posicion To 1 Step -1
                                 If Mid(Rdls(x).SelectRdl(Iq), Xi, 1) = ")" Then Parentesis += 1
                                 If Mid(Rdls(x).SelectRdl(Iq), Xi, 1) = "(" Then Parentesis -= 1
                                 If (Mid(Rdls(x).SelectRdl(Iq), Xi, 6) = "SELECT" Or Mid(Rdls(x).SelectRdl(Iq), Xi, 1) = ",") And Parentesis = 0 Then
-                                    Rdls(x).CamposRdl(Iq) = Replace(Rdls(x).CamposRdl(Iq), "," & XF(XwF2) & ",", "," & Mid(Rdls(x).SelectRdl(Iq), Xi + 1, (xmldoc2 - Xi) + 2) & XF(XwF2) & ",", 1)
+                                    Rdls(x).CamposRdl(Iq) = Replace(Rdls(x).CamposRdl(Iq), "," & XF(XwF2) & ",", "," & Mid(Rdls(x).SelectRdl(Iq), Xi + 1, (Posicion - Xi) + 2) & XF(XwF2) & ",", 1)
                                     ' When the start was SELECT, the copy begins one character in
                                     ' and leaves "ELECT " at the front, which is cut off here.
                                     If Not Mid(Rdls(x).CamposRdl(Iq), 1, 7) = ",ELECT " Then
@@ -303,7 +303,7 @@ Partial Module Comun_Publico
 
                                 'añadido subselect
                                 If Mid(Rdls(x).SelectRdl(Iq), Xi, 7) = "(SELECT" And Parentesis = 0 Then
-                                    Rdls(x).CamposRdl(Iq) = Replace(Rdls(x).CamposRdl(Iq), "," & XF(XwF2) & ",", "," & Mid(Rdls(x).SelectRdl(Iq), Xi, (xmldoc2 - Xi) + 3) & XF(XwF2) & ",", 1)
+                                    Rdls(x).CamposRdl(Iq) = Replace(Rdls(x).CamposRdl(Iq), "," & XF(XwF2) & ",", "," & Mid(Rdls(x).SelectRdl(Iq), Xi, (Posicion - Xi) + 3) & XF(XwF2) & ",", 1)
                                     If Not Mid(Rdls(x).CamposRdl(Iq), 1, 7) = ",ELECT " Then
                                         Exit For
                                     Else
