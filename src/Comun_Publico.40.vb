@@ -63,31 +63,31 @@ Partial Module Comun_Publico
 
         'Buscamos en 1, ya que 0=SIN PANTALLA
         Dim m1 As Short = 1
-        Dim dos As Short = -1
+        Dim Hueco_Libre As Short = -1
         ' Takes the first slot with Estado "X" and disposes its old form before the slot is
         ' reused.
-        While m1 <= UBound(Forms) And dos = -1
+        While m1 <= UBound(Forms) And Hueco_Libre = -1
             'Cojo la primera que este libre (las poscisiones estan vacias ???)
             If Forms(m1).Estado = "X" Then
                 If Not Forms(m1).Panta Is Nothing Then
                     Forms(m1).Panta.Dispose()
                     Forms(m1).Panta = Nothing
                 End If
-                dos = m1
+                Hueco_Libre = m1
             End If
             m1 = m1 + 1
         End While
 
         '20161111 limpio la memoria antes de meter una pantalla no fuera que quedara la instancia del proceso del formulario, que pese tando ocupara memoria.
 
-        If dos = -1 Then
+        If Hueco_Libre = -1 Then
             ' With no free slot the array grows by one and keeps its entries, so the new slot is
             ' the old UBound plus 1.
-            dos = UBound(Forms) + 1
-            ReDim Preserve Forms(dos)
+            Hueco_Libre = UBound(Forms) + 1
+            ReDim Preserve Forms(Hueco_Libre)
             Comm_IdPantalla = UBound(Forms)
         Else
-            Comm_IdPantalla = dos
+            Comm_IdPantalla = Hueco_Libre
         End If
 
         Forms(Comm_IdPantalla).Nombre = Pantalla
