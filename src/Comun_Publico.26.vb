@@ -119,7 +119,7 @@ Partial Module Comun_Publico
         Dim J As Integer
         Dim Dr_Ame, Dr_Con, Dr_Sel As DataRow
         Dim Vec() As String
-        Dim Aux As Boolean
+        Dim Hay_Cambios As Boolean
         Dim Ds_Vi, Ds_Aux As DataSet
 
         ' Updates are applied unless BRALETRO-ACT is N.
@@ -136,7 +136,7 @@ Partial Module Comun_Publico
                 Sql("DELETE FROM PAR WHERE CODPAR = 'GAR'", "", False, True)
                 Sql("DELETE FROM PAR WHERE CODPAR = 'DES-FIJA'", "", False, True)
             End If
-            Aux = False
+            Hay_Cambios = False
 Repite:
             For Each Dr_Ame In DsAME.Tables(0).Rows
                 ' Rows above the recorded level are pending. When CompruebaListados is set,
@@ -179,7 +179,7 @@ Repite:
                                 ' With level 879 and DES-FIJA already present, the level becomes
                                 ' 880 and the scan restarts from the first row, so rows up to 880
                                 ' are skipped. This can happen only once, because the level no
-                                ' longer equals 879. Aux and X keep their values across the
+                                ' longer equals 879. Hay_Cambios and X keep their values across the
                                 ' restart.
                                 GoTo Repite
                             End If
@@ -195,7 +195,7 @@ Repite:
                                     Sql("INSERT INTO CFGPRE (USUCFGPRE, CLACFGPRE, VALCFGPRE) VALUES ('" & Vec2(J) & "','" & Dr_Ame!CLAAME & "','" & Dr_Ame!VALAME & "')", "", False, True)
                                 End If
                             Next
-                            Aux = True  'Dice que se hicieron modificaciones para generar el aviso de salir y entrar
+                            Hay_Cambios = True  'Dice que se hicieron modificaciones para generar el aviso de salir y entrar
                         Else
                             ' Any of these keywords anywhere in the text makes the row run as SQL.
                             ' Each keyword needs its trailing space to match.
@@ -213,7 +213,7 @@ Repite:
                                     End If
                                 End If
                                 Sql(Arregla_Sql(Dr_Ame!VALAME), "", False, True)
-                                Aux = True  'Dice que se hicieron modificaciones para generar el aviso de salir y entrar
+                                Hay_Cambios = True  'Dice que se hicieron modificaciones para generar el aviso de salir y entrar
                             Else
                                 If InStr(Cadena(Dr_Ame!VALAME), "FUN-") Then   'it is an amedida function
                                     ' The function name is the first 15 characters including "=",
@@ -291,9 +291,9 @@ Repite:
                 End If
             End If
 
-            ' Only configuration and SQL rows set Aux. User names starting with TAREAS never get
+            ' Only configuration and SQL rows set Hay_Cambios. User names starting with TAREAS never get
             ' the restart message.
-            If Aux And Mid(Glo_Usu, 1, 6) <> "TAREAS" Then
+            If Hay_Cambios And Mid(Glo_Usu, 1, 6) <> "TAREAS" Then
                 MsgBox("AVISO: Han sido modificados algunos parámetros de la aplicación. Salga y vuelva a entrar para que los cambios tengan efecto")
             End If
 
