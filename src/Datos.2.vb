@@ -23,7 +23,7 @@ Partial Module Datos
                     If Dc.MaxLength > 0 And Dato.Length > Dc.MaxLength Then
                         Dato = Mid$(Dato, 1, Dc.MaxLength)
                         If Avisa Then
-                            MsgBox("AVISO: El texto " + Chr(13) + Dato + Chr(13) + " ha sido truncado por exceso de tamaño")
+                            MsgBox("AVISO: El texto " + vbCr + Dato + vbCr + " ha sido truncado por exceso de tamaño")
                         End If
                     End If
                     Dato = Replace(Dato, "'", "''")
@@ -38,7 +38,7 @@ Partial Module Datos
                     If Dc.MaxLength > 0 And Dato.Length > Dc.MaxLength Then
                         Dato = Mid$(Dato, 1, Dc.MaxLength)
                         If Avisa Then
-                            MsgBox("AVISO: El texto " + Chr(13) + Dato + Chr(13) + " ha sido truncado por exceso de tamaño")
+                            MsgBox("AVISO: El texto " + vbCr + Dato + vbCr + " ha sido truncado por exceso de tamaño")
                         End If
                     End If
                     If Dato = "" Then
@@ -302,7 +302,7 @@ Partial Module Datos
                         Mensaje_Jalmera_Sql(ex.ToString, Dml)
                     Else
                         If Avisa_Error And (Glo_Desarrollo Or Glo_DesarrolloBraletro) Then
-                            MsgBox("DESARROLLO AVISO : ERROR en la instrucción (" + Glo_Catalogo + ") : " + Chr(13) + Dml + Chr(13) + ex.ToString + Chr(13))
+                            MsgBox("DESARROLLO AVISO : ERROR en la instrucción (" + Glo_Catalogo + ") : " + vbCr + Dml + vbCr + ex.ToString + vbCr)
                         End If
                         If Not Avisa_Error Then
                             Depura("### Error sub Borra ### " + Dml, False)
@@ -368,7 +368,7 @@ again:
                 Mensaje_Jalmera_Sql(ex.ToString, Dml)
             Else
                 If InStr(ex.ToString, "NO_ERROR") = 0 Then
-                    MsgBox(ex.ToString + " en " + Chr(13) + Comando.CommandText, vbCritical + vbOKOnly, "AVISO IMPORTANTE")
+                    MsgBox(ex.ToString + " en " + vbCr + Comando.CommandText, vbCritical + vbOKOnly, "AVISO IMPORTANTE")
                 End If
             End If
             If (Glo_Desarrollo Or Glo_DesarrolloBraletro) AndAlso MsgBoxResult.Yes = MsgBox("(" + Glo_Catalogo + ") ¿Desea reintentar?", vbYesNo + vbDefaultButton2) Then GoTo again
