@@ -197,7 +197,7 @@ Partial Module Datos
         Dim Columna As DataColumn
         Dim Fila As DataRow
         Dim Dml, Cond As String
-        Dim Inicio, i, KC As Integer
+        Dim Inicio, i, Milisegundos As Integer
         Dim CampoABCDE() As String
         Dim j As Short
         Dim Reloj As New Stopwatch
@@ -321,9 +321,9 @@ Partial Module Datos
         End If
 
         If CTSTiempos <> 0 Then
-            KC = CInt(Reloj.ElapsedMilliseconds)
-            If KC - Inicio > CTSTiempos Then
-                Controla_Braletro("Segundos-" + CStr(KC - Inicio) + vbCrLf + Dml, "TIEMPOS")
+            Milisegundos = CInt(Reloj.ElapsedMilliseconds)
+            If Milisegundos - Inicio > CTSTiempos Then
+                Controla_Braletro("Segundos-" + CStr(Milisegundos - Inicio) + vbCrLf + Dml, "TIEMPOS")
             End If
         End If
 
@@ -336,7 +336,7 @@ Partial Module Datos
 
         Dim Comando As SqlCommand
         Dim Dml As String
-        Dim Inicio, Kc As Integer
+        Dim Inicio, Milisegundos As Integer
         Dim Reloj As New Stopwatch
         Dim Daux As New DataSet
 
@@ -376,9 +376,9 @@ again:
         ConexionSQL.Close()
 
         If CTSTiempos <> 0 Then
-            Kc = CInt(Reloj.ElapsedMilliseconds)
-            If Kc - Inicio > CTSTiempos Then
-                Controla_Braletro("Segundos-" + CStr(Kc - Inicio) + vbCrLf + Dml, "TIEMPOS")
+            Milisegundos = CInt(Reloj.ElapsedMilliseconds)
+            If Milisegundos - Inicio > CTSTiempos Then
+                Controla_Braletro("Segundos-" + CStr(Milisegundos - Inicio) + vbCrLf + Dml, "TIEMPOS")
             End If
         End If
 
