@@ -63,7 +63,7 @@ Partial Module Datos
             Else
                 If InStr(ex.ToString, "NO_ERROR") = 0 Then
                     ConexionSQL.Close()
-                    MsgBox(ex.ToString + " en " + Chr(13) + SqlComm.CommandText,
+                    MsgBox(ex.ToString + " en " + vbCr + SqlComm.CommandText,
                            MsgBoxStyle.Critical, "AVISO IMPORTANTE")
                 End If
             End If
@@ -135,7 +135,7 @@ Partial Module Datos
             Else
                 If InStr(ex.ToString, "NO_ERROR") = 0 Then
                     ConexionSQL.Close()
-                    MsgBox(ex.ToString + " en " + Chr(13) + SqlComm.CommandText,
+                    MsgBox(ex.ToString + " en " + vbCr + SqlComm.CommandText,
                            MsgBoxStyle.Critical, "AVISO IMPORTANTE")
                 End If
             End If
@@ -232,7 +232,7 @@ Partial Module Datos
             Else
                 If InStr(ex.ToString, "NO_ERROR") = 0 Then
                     ConexionSQL.Close()
-                    MsgBox(ex.ToString + " en " + Chr(13) + MiCommand.CommandText,
+                    MsgBox(ex.ToString + " en " + vbCr + MiCommand.CommandText,
                            MsgBoxStyle.Critical, "AVISO IMPORTANTE")
                 End If
             End If
@@ -430,7 +430,7 @@ Partial Module Datos
             Else
                 If InStr(ex.ToString, "NO_ERROR") = 0 Then
                     ConexionSQL.Close()
-                    MsgBox(ex.ToString + " en " + Chr(13) + MiCommand.CommandText, MsgBoxStyle.Critical, "AVISO IMPORTANTE")
+                    MsgBox(ex.ToString + " en " + vbCr + MiCommand.CommandText, MsgBoxStyle.Critical, "AVISO IMPORTANTE")
                 End If
             End If
         End Try
@@ -543,7 +543,7 @@ Partial Module Datos
         Catch ex As Exception
             If InStr(ex.ToString, "NO_ERROR") = 0 Then
                 ConexionSQL.Close()
-                MsgBox(ex.ToString + " en " + Chr(13) + MiCommand.CommandText, MsgBoxStyle.Critical, "AVISO IMPORTANTE")
+                MsgBox(ex.ToString + " en " + vbCr + MiCommand.CommandText, MsgBoxStyle.Critical, "AVISO IMPORTANTE")
             End If
         End Try
 
@@ -645,8 +645,8 @@ ReiSql:
                             Informe(" ", False, True)
                             Informe(Excep.ToString + vbCrLf + "Error en la instrucción " + vbCrLf + Sql, False, True)
                         End If
-                        MsgBox("AVISO: Ejecute la instrucción desde el analizador de consultas" + Chr(13) +
-                               Excep.ToString + Chr(13) + "Error en la instrucción " + Chr(13) + Sql, MsgBoxStyle.Critical,
+                        MsgBox("AVISO: Ejecute la instrucción desde el analizador de consultas" + vbCr +
+                               Excep.ToString + vbCr + "Error en la instrucción " + vbCr + Sql, MsgBoxStyle.Critical,
                                "Error en la instrucción (" + Glo_Catalogo + ")")
                         If Glo_Desarrollo AndAlso MsgBoxResult.Yes = MsgBox("¿*** PARADA PARA DEPURAR ***?", MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2) Then
                             _DepuraParada = ""
@@ -655,9 +655,9 @@ ReiSql:
                     Sql = ""
                 Else
                     ' Only lines starting with -- are dropped. A comment after code on the same
-                    ' line stays in the batch. Each kept line ends with Chr(13).
+                    ' line stays in the batch. Each kept line ends with vbCr.
                     If Not Mid(Ins, 1, 2) = "--" Then
-                        Sql = Sql + Ins + Chr(13)
+                        Sql = Sql + Ins + vbCr
                     End If
                 End If
             Loop
