@@ -24,7 +24,7 @@ Partial Module Datos
         For I = 1 To Len(Instrucciones)
             ' The text is split at CR only. The LF of a CRLF pair stays at the start of the next
             ' line, so a GO line arrives here as LF & "GO".
-            If Mid(Instrucciones, I, 1) = Chr(13) Then
+            If Mid(Instrucciones, I, 1) = vbCr Then
                 If Len(Linea) > 1 Then
                     Esta_bien = False
                     If Mid(Linea, Len(Linea) - 1, 2) = "GO" Then
@@ -108,7 +108,7 @@ Partial Module Datos
                             Retardo(5)
                             Continue Do
                         Else
-                            MsgBox("AVISO: Ejecute la instrucción desde el analizador de consultas (" & Glo_Catalogo & ")" & Chr(13) & ex.ToString & Chr(13) & "Error en la instrucción " & Chr(13) & Instruc(I), MsgBoxStyle.Critical, "Error en la instrucción (" & Glo_Catalogo & ")")
+                            MsgBox("AVISO: Ejecute la instrucción desde el analizador de consultas (" & Glo_Catalogo & ")" & vbCr & ex.ToString & vbCr & "Error en la instrucción " & vbCr & Instruc(I), MsgBoxStyle.Critical, "Error en la instrucción (" & Glo_Catalogo & ")")
                             Exit Do
                         End If
                     End Try
@@ -130,7 +130,7 @@ Partial Module Datos
             MsgBox("Debe estar en una empresa de SqlServer nueva")
             Exit Sub
         End If
-        MsgBox("AVISO: El archivo debe estar ubicado en el disco duro del servidor SqlServer" & Chr(13) & "La empresa de Access debe estar convertida a la versión 7" & Chr(13) & "Debe haber hecho una comprobación de base de datos en la empresa Access" & Chr(13) & "No debe haber ningún usuario utilizando la aplicación.")
+        MsgBox("AVISO: El archivo debe estar ubicado en el disco duro del servidor SqlServer" & vbCr & "La empresa de Access debe estar convertida a la versión 7" & vbCr & "Debe haber hecho una comprobación de base de datos en la empresa Access" & vbCr & "No debe haber ningún usuario utilizando la aplicación.")
         ' DefaultButton2 makes Enter answer No.
         If (MsgBoxResult.Yes = MsgBox("¿Aviso se borrarán los datos de " & Glo_Dns & "-" & Glo_Catalogo & " ¿Desea continuar?", MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2)) = False Then Exit Sub
         If InputBox("CLAVE", "CLAVE") <> "EVALCSQL" Then Exit Sub
