@@ -288,9 +288,9 @@ Partial Module Datos
 
         While MiReader.Read
             ' GetString throws on a NULL column.
-            Dim NomLeido As String = MiReader.GetString(1).ToString
-            Dim CarLeido As String = MiReader.GetString(2).ToString
-            Dim ObsLeido As String = MiReader.GetString(3).ToString
+            Dim NomLeido As String = MiReader.GetString(1)
+            Dim CarLeido As String = MiReader.GetString(2)
+            Dim ObsLeido As String = MiReader.GetString(3)
             ' Rows whose name or folder fails the path check are skipped without notice.
             If Not Es_Ruta_Relativa_Valida(CarLeido, NomLeido) Then Continue While
             Nom_Fich1 = NomLeido
