@@ -158,7 +158,7 @@ repite23456:
         Dfg = "SELECT * FROM CFGEXP WHERE CODCFGEXP = '" & Replace(Fic_Export_Resultados, "'", "''") & "' AND (USUCFGEXP = 'XTODOS' OR USUCFGEXP = '" & Replace(Comun_Publico.Glo_Usu, "'", "''") & "')"
         Ds_Resultados = Datos.Sel(Dfg, "", "", False, False, "", "", False)
         If Ds_Resultados.Tables(0).Rows.Count = 0 Then
-            If vbYes = MsgBox("No existe ninguna definición de exportación del fichero " & Alias_Tabla & Chr(13) & Chr(10) & "¿Desea crearla ahora?", MsgBoxStyle.YesNo) Then
+            If vbYes = MsgBox("No existe ninguna definición de exportación del fichero " & Alias_Tabla & vbCrLf & "¿Desea crearla ahora?", MsgBoxStyle.YesNo) Then
                 Comun_Publico.Comm_Pantalla_Acciones = "(BOT-HER-ALT)(FUN-ASIGNACION=CODCFGEXP|" & Fic_Export_Resultados & ")(FUN-ASIGNACION=USUCFGEXP|" & Comun_Publico.Glo_Usu & ")(FUN-ASIGNACION=NOMCFGEXP|EXPORTACIÓN DE " & Fic_Export_Resultados & ")(FUN-ASIGNACION=CAMCFGEXP|" & Campos & ")(FUN-ASIGNACION=COLCFGEXP|" & Nombres_Par & ")"
                 Comun_Publico.Comm_Pantalla = "M-CFGEXP"
                 Comun_Publico.Abre_Form(Comun_Publico.Comm_Pantalla, False, True)
