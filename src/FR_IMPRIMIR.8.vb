@@ -217,7 +217,7 @@ Partial Public Class FR_IMPRIMIR
 						For k = 1 To n
 							If UCase(Mid(Comm_CommandText, k, 9)) = "SET @TXT_" Then
 
-								l = InStr(k, Comm_CommandText, Chr(13))
+								l = InStr(k, Comm_CommandText, vbCr)
 								aux = Mid(Comm_CommandText, k, l - k)
 
 								m = InStr(aux, "@TXT")
