@@ -16,14 +16,14 @@ Partial Public Class FR_IMPRIMIR
         ' Operator precedence makes this (top-row digit) Or (numpad digit). And binds tighter than
         ' Or in Visual Basic, so adding parentheses that change the grouping would break it. Any
         ' other key leaves accion at 0.
-        If e.KeyValue >= 48 And e.KeyValue <= 57 Or
-            e.KeyValue >= 96 And e.KeyValue <= 105 Then
+        If e.KeyValue >= Keys.D0 And e.KeyValue <= Keys.D9 Or
+            e.KeyValue >= Keys.NumPad0 And e.KeyValue <= Keys.NumPad9 Then
             accion = e.KeyValue - 48
         End If
 
         ' Numpad keys 96-105 got codes 48-57 above; this maps them to 0-9 too, so numpad 3 and
         ' top-row 3 both give 3.
-        If (e.KeyValue >= 96 And e.KeyValue <= 105) Then
+        If (e.KeyValue >= Keys.NumPad0 And e.KeyValue <= Keys.NumPad9) Then
             accion = e.KeyValue - 96
         End If
         ' Keys 1-5 pick tabs 0-4, so key 2 shows tab index 1. Key 0 and keys 6-9 do nothing here.
