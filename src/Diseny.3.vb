@@ -327,7 +327,7 @@ Partial Public Class Diseny
         ' Enter (key 13) applies both coordinates only when both boxes hold a number. Focus then goes
         ' to the vertical box with its text selected, so typing replaces it; Ver_KeyUp sends focus
         ' back, and Enter alternates between the two.
-        If e.KeyValue = 13 Then
+        If e.KeyValue = Keys.Enter Then
 
             Select Case TipoControl
 
@@ -377,7 +377,7 @@ Partial Public Class Diseny
 
             Case "LBL"
 
-                If e.KeyValue = 13 Then
+                If e.KeyValue = Keys.Enter Then
                     If Not Nada(LblHor.Text, True) And Not Nada(LblVer.Text, True) And IsNumeric(LblHor.Text) And IsNumeric(LblVer.Text) Then
                         Mueve(LblHor.Text, LblVer.Text, True)
                     End If
@@ -392,7 +392,7 @@ Partial Public Class Diseny
 
             Case "TXT"
 
-                If e.KeyValue = 13 Then
+                If e.KeyValue = Keys.Enter Then
                     If Not Nada(TxtHor.Text, True) And Not Nada(TxtVer.Text, True) And IsNumeric(TxtHor.Text) And IsNumeric(TxtVer.Text) Then
                         Mueve(TxtHor.Text, TxtVer.Text, True)
                     End If
@@ -407,7 +407,7 @@ Partial Public Class Diseny
 
             Case "BOT"
 
-                If e.KeyValue = 13 Then
+                If e.KeyValue = Keys.Enter Then
                     If Not Nada(BotHor.Text, True) And Not Nada(BotVer.Text, True) And IsNumeric(BotHor.Text) And IsNumeric(BotVer.Text) Then
                         Mueve(BotHor.Text, BotVer.Text, True)
                     End If
@@ -522,7 +522,7 @@ Partial Public Class Diseny
 
                 ' Enter applies the size only when both size boxes are non-blank, then moves focus
                 ' to the height box with its text selected.
-                If e.KeyValue = 13 Then
+                If e.KeyValue = Keys.Enter Then
                     If Not Nada(LblThor.Text, True) And Not Nada(LblTver.Text, True) Then
                         Tamaño(LblThor.Text, LblTver.Text)
                     End If
@@ -537,7 +537,7 @@ Partial Public Class Diseny
 
             Case "TXT"
 
-                If e.KeyValue = 13 Then
+                If e.KeyValue = Keys.Enter Then
                     If Not Nada(TxtThor.Text, True) And Not Nada(TxtTver.Text, True) Then
                         Tamaño(TxtThor.Text, TxtTver.Text)
                     End If
@@ -552,7 +552,7 @@ Partial Public Class Diseny
 
             Case "BOT"
 
-                If e.KeyValue = 13 Then
+                If e.KeyValue = Keys.Enter Then
                     If Not Nada(BotThor.Text, True) And Not Nada(BotTver.Text, True) Then
                         Tamaño(BotThor.Text, BotTver.Text)
                     End If
