@@ -96,7 +96,7 @@ Inicio:
                 QuitarNulos(Fil)
 
                 If Not (Comprueba = "S") And (Glo_Desarrollo Or Glo_DesarrolloBraletro) Then
-                    If Not (CType(Mid(Fil("DNSBAL"), 1, 3), String) = "192") Then
+                    If Not (Mid(Fil("DNSBAL"), 1, 3) = "192") Then
                         Informe("")
                         Informe("**** No se puede hacer pruebas con la balanza " & Fil("DESBAL") & " (" & Fil("DNSBAL") & ") ")
                         Informe("**** Es una balanza de cliente ****")
