@@ -56,7 +56,6 @@ Partial Module Datos
         '------------------------------------------------------
         Dim Rcn As New SqlDataAdapter
         Dim Tb As New DataSet
-        Dim Ds As DataSet
         Dim Donde As String
         Dim Fin As Short
         Dim _SqlId As Short
@@ -314,8 +313,7 @@ Partial Module Datos
             '------------------------------------------------------
         End If
 
-        Ds = Access_Sel(Query, Parametros, ConnStr, Coge_Ram, Ha_grabado, Datos_Ant, Modificados)
-        Return Ds
+        Return Access_Sel(Query, Parametros, ConnStr, Coge_Ram, Ha_grabado, Datos_Ant, Modificados)
 
     End Function
 
