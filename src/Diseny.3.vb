@@ -222,7 +222,7 @@ Partial Public Class Diseny
     ''' </summary>
     Private Sub Mueve(ByVal X As Integer, ByVal Y As Integer, ByVal Absoluta As Boolean)
 
-        Dim Secion As Short
+        Dim Indice As Short
         Dim Actual As Short
         Dim TabInd As Short
         Dim Filita(0) As DataRow
@@ -231,9 +231,9 @@ Partial Public Class Diseny
 
 
         If TipoControl <> "" Then
-            Secion = Busca_Objeto(Pantalla, NombreControl)
-            If Secion > 0 Then
-                TabInd = Campos_Tab(Objetos(Secion).Caption)
+            Indice = Busca_Objeto(Pantalla, NombreControl)
+            If Indice > 0 Then
+                TabInd = Campos_Tab(Objetos(Indice).Caption)
                 ' A tab index of 0 means the control sits directly on Panta. Otherwise it lives on
                 ' tab page TabInd - 1, so tab numbers here are 1-based.
                 If TabInd = 0 Then
@@ -241,33 +241,33 @@ Partial Public Class Diseny
                         ImX = X
                         ImY = Y
                     Else
-                        ImX = Objetos(Secion).PosX + X
-                        ImY = Objetos(Secion).PosY + Y
+                        ImX = Objetos(Indice).PosX + X
+                        ImY = Objetos(Indice).PosY + Y
                     End If
                     ' Positions never go below 1. From PosX 3, a step of -5 gives 1, not -2.
                     If ImX < 1 Then ImX = 1
                     If ImY < 1 Then ImY = 1
                     ' Only the on-screen location is passed through Resolu. PosX and PosY keep the
                     ' values before that conversion, and those are what get saved.
-                    Forms(Form).Panta.Controls(Campos_Ind(Objetos(Secion).Caption)).Location = New Point(Resolu(CStr(ImX), "X", Objetos(Secion).AnchoPanta, Objetos(Secion).AltoPanta, "LABELLOCATION"), Resolu(CStr(ImY), "Y", Objetos(Secion).AnchoPanta, Objetos(Secion).AltoPanta, "LABELLOCATION"))
+                    Forms(Form).Panta.Controls(Campos_Ind(Objetos(Indice).Caption)).Location = New Point(Resolu(CStr(ImX), "X", Objetos(Indice).AnchoPanta, Objetos(Indice).AltoPanta, "LABELLOCATION"), Resolu(CStr(ImY), "Y", Objetos(Indice).AnchoPanta, Objetos(Indice).AltoPanta, "LABELLOCATION"))
                 Else
                     If Absoluta Then
                         ImX = X
                         ImY = Y
                     Else
-                        ImX = Objetos(Secion).PosX + X
-                        ImY = Objetos(Secion).PosY + Y
+                        ImX = Objetos(Indice).PosX + X
+                        ImY = Objetos(Indice).PosY + Y
                     End If
                     If ImX < 1 Then ImX = 1
                     If ImY < 1 Then ImY = 1
-                    Forms(Form).Panta.Tab.TabPages(TabInd - 1).Controls(Campos_Ind(Objetos(Secion).Caption)).Location = New Point(Resolu(CStr(ImX), "X", Objetos(Secion).AnchoPanta, Objetos(Secion).AltoPanta, "LABELLOCATION"), Resolu(CStr(ImY), "Y", Objetos(Secion).AnchoPanta, Objetos(Secion).AltoPanta, "LABELLOCATION"))
+                    Forms(Form).Panta.Tab.TabPages(TabInd - 1).Controls(Campos_Ind(Objetos(Indice).Caption)).Location = New Point(Resolu(CStr(ImX), "X", Objetos(Indice).AnchoPanta, Objetos(Indice).AltoPanta, "LABELLOCATION"), Resolu(CStr(ImY), "Y", Objetos(Indice).AnchoPanta, Objetos(Indice).AltoPanta, "LABELLOCATION"))
                 End If
 
                 ' The counter counts objects, not edits, so moving the same object again doesn't
                 ' raise it. Past 20, every newly modified object shows the warning again.
-                If Not Objetos(Secion).Modificado Then
+                If Not Objetos(Indice).Modificado Then
 
-                    Objetos(Secion).Modificado = True
+                    Objetos(Indice).Modificado = True
                     Pend_Grabar = Pend_Grabar + 1
 
                     If Pend_Grabar > 20 Then
@@ -276,27 +276,27 @@ Partial Public Class Diseny
 
                 End If
 
-                Objetos(Secion).PosX = ImX
-                Objetos(Secion).PosY = ImY
+                Objetos(Indice).PosX = ImX
+                Objetos(Indice).PosY = ImY
 
                 ' Keeps the cached DataSet row in step with the new position. When no row matches,
                 ' only the control and Objetos are updated.
                 Select Case TipoControl
                     Case "LBL"
-                        Filita = DsLBL.Tables(0).Select("FRMLBL = '" & Objetos(Secion).Pantalla & "' AND NOMLBL = '" & Objetos(Secion).NombreOk & "'")
+                        Filita = DsLBL.Tables(0).Select("FRMLBL = '" & Objetos(Indice).Pantalla & "' AND NOMLBL = '" & Objetos(Indice).NombreOk & "'")
                         If UBound(Filita) <= -1 Then Exit Select
-                        Filita(0)("POXLBL") = Objetos(Secion).PosX
-                        Filita(0)("POYLBL") = Objetos(Secion).PosY
+                        Filita(0)("POXLBL") = Objetos(Indice).PosX
+                        Filita(0)("POYLBL") = Objetos(Indice).PosY
                     Case "TXT"
-                        Filita = DsTXT.Tables(0).Select("FRMTXT = '" & Objetos(Secion).Pantalla & "' AND NOMTXT = '" & Objetos(Secion).NombreOk & "'")
+                        Filita = DsTXT.Tables(0).Select("FRMTXT = '" & Objetos(Indice).Pantalla & "' AND NOMTXT = '" & Objetos(Indice).NombreOk & "'")
                         If UBound(Filita) <= -1 Then Exit Select
-                        Filita(0)("POXTXT") = Objetos(Secion).PosX
-                        Filita(0)("POYTXT") = Objetos(Secion).PosY
+                        Filita(0)("POXTXT") = Objetos(Indice).PosX
+                        Filita(0)("POYTXT") = Objetos(Indice).PosY
                     Case "BOT"
-                        Filita = DsBOT.Tables(0).Select("FRMBOT = '" & Objetos(Secion).Pantalla & "' AND NOMBOT = '" & Objetos(Secion).NombreOk & "'")
+                        Filita = DsBOT.Tables(0).Select("FRMBOT = '" & Objetos(Indice).Pantalla & "' AND NOMBOT = '" & Objetos(Indice).NombreOk & "'")
                         If UBound(Filita) <= -1 Then Exit Select
-                        Filita(0)("POXBOT") = Objetos(Secion).PosX
-                        Filita(0)("POYBOT") = Objetos(Secion).PosY
+                        Filita(0)("POXBOT") = Objetos(Indice).PosX
+                        Filita(0)("POYBOT") = Objetos(Indice).PosY
                 End Select
 
                 ' After an absolute move the boxes already hold the typed values, so they are
@@ -305,14 +305,14 @@ Partial Public Class Diseny
 
                     Select Case TipoControl
                         Case "LBL"
-                            LblHor.Text = Objetos(Secion).PosX
-                            LblVer.Text = Objetos(Secion).PosY
+                            LblHor.Text = Objetos(Indice).PosX
+                            LblVer.Text = Objetos(Indice).PosY
                         Case "TXT"
-                            TxtHor.Text = Objetos(Secion).PosX
-                            TxtVer.Text = Objetos(Secion).PosY
+                            TxtHor.Text = Objetos(Indice).PosX
+                            TxtVer.Text = Objetos(Indice).PosY
                         Case "BOT"
-                            BotHor.Text = Objetos(Secion).PosX
-                            BotVer.Text = Objetos(Secion).PosY
+                            BotHor.Text = Objetos(Indice).PosX
+                            BotVer.Text = Objetos(Indice).PosY
                     End Select
 
                 End If
@@ -431,7 +431,7 @@ Partial Public Class Diseny
     ''' </summary>
     Private Sub Tamaño(ByVal X As Integer, ByVal Y As Integer)
 
-        Dim Secion As Short
+        Dim Indice As Short
         Dim Actual As Short
         Dim TabInd As Short
         Dim Filita(0) As DataRow
@@ -440,11 +440,11 @@ Partial Public Class Diseny
 
         If TipoControl <> "" Then
 
-            Secion = Busca_Objeto(Pantalla, NombreControl)
+            Indice = Busca_Objeto(Pantalla, NombreControl)
 
-            If Secion > 0 Then
+            If Indice > 0 Then
 
-                TabInd = Campos_Tab(Objetos(Secion).Caption)
+                TabInd = Campos_Tab(Objetos(Indice).Caption)
 
                 If TabInd = 0 Then
 
@@ -454,7 +454,7 @@ Partial Public Class Diseny
                     If ImX < 1 Then ImX = 1
                     If ImY < 1 Then ImY = 1
 
-                    Forms(Form).Panta.Controls(Campos_Ind(Objetos(Secion).Caption)).Size = New Size(Resolu(CStr(ImX), "X", Objetos(Secion).AnchoPanta, Objetos(Secion).AltoPanta, "LABELLOCATION"), Resolu(CStr(ImY), "Y", Objetos(Secion).AnchoPanta, Objetos(Secion).AltoPanta, "LABELLOCATION"))
+                    Forms(Form).Panta.Controls(Campos_Ind(Objetos(Indice).Caption)).Size = New Size(Resolu(CStr(ImX), "X", Objetos(Indice).AnchoPanta, Objetos(Indice).AltoPanta, "LABELLOCATION"), Resolu(CStr(ImY), "Y", Objetos(Indice).AnchoPanta, Objetos(Indice).AltoPanta, "LABELLOCATION"))
 
                 Else
 
@@ -464,13 +464,13 @@ Partial Public Class Diseny
                     If ImX < 1 Then ImX = 1
                     If ImY < 1 Then ImY = 1
 
-                    Forms(Form).Panta.Tab.TabPages(TabInd - 1).Controls(Campos_Ind(Objetos(Secion).Caption)).Size = New Size(Resolu(CStr(ImX), "X", Objetos(Secion).AnchoPanta, Objetos(Secion).AltoPanta, "LABELLOCATION"), Resolu(CStr(ImY), "Y", Objetos(Secion).AnchoPanta, Objetos(Secion).AltoPanta, "LABELLOCATION"))
+                    Forms(Form).Panta.Tab.TabPages(TabInd - 1).Controls(Campos_Ind(Objetos(Indice).Caption)).Size = New Size(Resolu(CStr(ImX), "X", Objetos(Indice).AnchoPanta, Objetos(Indice).AltoPanta, "LABELLOCATION"), Resolu(CStr(ImY), "Y", Objetos(Indice).AnchoPanta, Objetos(Indice).AltoPanta, "LABELLOCATION"))
 
                 End If
 
-                If Not Objetos(Secion).Modificado Then
+                If Not Objetos(Indice).Modificado Then
 
-                    Objetos(Secion).Modificado = True
+                    Objetos(Indice).Modificado = True
                     Pend_Grabar = Pend_Grabar + 1
 
                     If Pend_Grabar > 20 Then
@@ -481,31 +481,31 @@ Partial Public Class Diseny
 
                 ' As with position, TamX and TamY keep the values before Resolu converts them for
                 ' display.
-                Objetos(Secion).TamX = ImX
-                Objetos(Secion).TamY = ImY
+                Objetos(Indice).TamX = ImX
+                Objetos(Indice).TamY = ImY
 
-                Resolu(CStr(Objetos(Secion).TamX), "X", Objetos(Secion).AnchoPanta, Objetos(Secion).AltoPanta, "LABELSIZE")
+                Resolu(CStr(Objetos(Indice).TamX), "X", Objetos(Indice).AnchoPanta, Objetos(Indice).AltoPanta, "LABELSIZE")
 
-                Resolu(CStr(Objetos(Secion).TamY), "Y", Objetos(Secion).AnchoPanta, Objetos(Secion).AltoPanta, "LABELSIZE")
+                Resolu(CStr(Objetos(Indice).TamY), "Y", Objetos(Indice).AnchoPanta, Objetos(Indice).AltoPanta, "LABELSIZE")
 
                 Select Case TipoControl
                     Case "LBL"
-                        Filita = DsLBL.Tables(0).Select("FRMLBL = '" & Objetos(Secion).Pantalla & "' AND NOMLBL = '" & Objetos(Secion).NombreOk & "'")
+                        Filita = DsLBL.Tables(0).Select("FRMLBL = '" & Objetos(Indice).Pantalla & "' AND NOMLBL = '" & Objetos(Indice).NombreOk & "'")
                         ' When the cached row is missing, the method ends here. The control size
                         ' and Objetos were already changed above.
                         If UBound(Filita) <= -1 Then Exit Sub
-                        Filita(0)("TAXLBL") = Objetos(Secion).TamX
-                        Filita(0)("TAYLBL") = Objetos(Secion).TamY
+                        Filita(0)("TAXLBL") = Objetos(Indice).TamX
+                        Filita(0)("TAYLBL") = Objetos(Indice).TamY
                     Case "TXT"
-                        Filita = DsTXT.Tables(0).Select("FRMTXT = '" & Objetos(Secion).Pantalla & "' AND NOMTXT = '" & Objetos(Secion).NombreOk & "'")
+                        Filita = DsTXT.Tables(0).Select("FRMTXT = '" & Objetos(Indice).Pantalla & "' AND NOMTXT = '" & Objetos(Indice).NombreOk & "'")
                         If UBound(Filita) <= -1 Then Exit Sub
-                        Filita(0)("TAXTXT") = Objetos(Secion).TamX
-                        Filita(0)("TAYTXT") = Objetos(Secion).TamY
+                        Filita(0)("TAXTXT") = Objetos(Indice).TamX
+                        Filita(0)("TAYTXT") = Objetos(Indice).TamY
                     Case "BOT"
-                        Filita = DsBOT.Tables(0).Select("FRMBOT = '" & Objetos(Secion).Pantalla & "' AND NOMBOT = '" & Objetos(Secion).NombreOk & "'")
+                        Filita = DsBOT.Tables(0).Select("FRMBOT = '" & Objetos(Indice).Pantalla & "' AND NOMBOT = '" & Objetos(Indice).NombreOk & "'")
                         If UBound(Filita) <= -1 Then Exit Sub
-                        Filita(0)("TAXBOT") = Objetos(Secion).TamX
-                        Filita(0)("TAYBOT") = Objetos(Secion).TamY
+                        Filita(0)("TAXBOT") = Objetos(Indice).TamX
+                        Filita(0)("TAYBOT") = Objetos(Indice).TamY
                 End Select
 
             End If
