@@ -18,7 +18,7 @@ Partial Module Dibal
 
         Dim CAC As DataRow
         Dim LAC As DataRow
-        Dim Err_xx As Boolean, CLI As DataRow
+        Dim No_Existe As Boolean, CLI As DataRow
         Dim CAC_Ds As DataSet
         Dim CLI_Ds As DataSet
         Dim COB_Ds As DataSet
@@ -300,8 +300,8 @@ Partial Module Dibal
                         ' A client code of 0 maps to the generic client 9998.
                         If CAC("CLICAC") = 0 Then CAC("CLICAC") = 9998
 
-                        CLI_Ds = Datos.Get_Cli(Err_xx, CStr(CAC("CLICAC")), "*", False)
-                        If Err_xx Then
+                        CLI_Ds = Datos.Get_Cli(No_Existe, CStr(CAC("CLICAC")), "*", False)
+                        If No_Existe Then
                             CLI = Datos.New_row("CLI")
                             CLI = Valores_Defecto_Fic(CLI)
                             CLI("CODCLI") = CAC("CLICAC")
@@ -310,10 +310,10 @@ Partial Module Dibal
                             CLI("IVACLI") = "I"
                             CLI("FPACLI") = 11
                             Crea_Cli(CLI)
-                            CLI_Ds = Datos.Get_Cli(Err_xx, CStr(CAC("CLICAC")), "*", False)
+                            CLI_Ds = Datos.Get_Cli(No_Existe, CStr(CAC("CLICAC")), "*", False)
                         End If
 
-                        CAC_Ds = Datos.Get_Fpa(Err_xx, CStr(CLI_Ds.Tables(0).Rows(0)("FPACLI")), "*", False)
+                        CAC_Ds = Datos.Get_Fpa(No_Existe, CStr(CLI_Ds.Tables(0).Rows(0)("FPACLI")), "*", False)
                         ' The document stays a ticket (TI) only when the client's payment form is
                         ' 11 or that payment form has an account in CUEFPA. Otherwise it is saved
                         ' as a delivery note ALB, which the collection step skips. The payment
@@ -448,8 +448,8 @@ Lineas_Detalle:
                                 ' The header is saved again, but the TI/ALB choice made earlier is
                                 ' not revisited.
                                 If Mid$(LAC("CODDAC"), 1, 1) = "9" And Mid$(LAC("CODDAC"), 1, 4) <> "9999" Then
-                                    CLI_Ds = Datos.Get_Cli(Err_xx, Mid$(LAC("CODDAC"), 2, 3), "*", False)
-                                    If Err_xx Then
+                                    CLI_Ds = Datos.Get_Cli(No_Existe, Mid$(LAC("CODDAC"), 2, 3), "*", False)
+                                    If No_Existe Then
                                         CLI = Datos.New_row("CLI")
                                         CLI = Valores_Defecto_Fic(CLI)
                                         CLI("CODCLI") = Mid$(LAC("CODDAC"), 2, 3)
@@ -457,9 +457,9 @@ Lineas_Detalle:
                                         CLI("NOMCLI") = Art_Ds.Tables(0).Rows(0)("DESART")
                                         If CLI("CODCLI") <> 0 Then
                                             Crea_Cli(CLI)
-                                            CLI_Ds = Datos.Get_Cli(Err_xx, Mid$(LAC("CODDAC"), 2, 3), "*", False)
+                                            CLI_Ds = Datos.Get_Cli(No_Existe, Mid$(LAC("CODDAC"), 2, 3), "*", False)
                                         Else
-                                            CLI_Ds = Datos.Get_Cli(Err_xx, CStr(9998), "*", False)
+                                            CLI_Ds = Datos.Get_Cli(No_Existe, CStr(9998), "*", False)
                                         End If
                                     End If
                                     CAC("CLICAC") = CLI_Ds.Tables(0).Rows(0)("CODCLI")
