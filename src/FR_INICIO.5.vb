@@ -161,9 +161,9 @@ ExistirAlgo:
         MySelect = "SELECT * FROM MASTER..SYSDATABASES"
         xSql = Datos.Sel(MySelect, "", Datos.Genera_Cnn(ConexionEnEmpresa, ""), False, False, "", "", False)
         If xSql.Tables.Count = 0 Then
-            MsgBox("Conexión incorrecta. Pruebe a cambiar mayúsculas y minúsculas en el nombre del servidor y password. Pruebe también las siguientes conexiones : " & Chr(13) &
-             LCase(Replace(ConexionEnEmpresa, System.Environment.MachineName, System.Environment.MachineName & "\SQLEXPRESS,1433")) & Chr(13) &
-             Replace(ConexionEnEmpresa, System.Environment.MachineName, System.Environment.MachineName & "\SQLEXPRESS") & Chr(13) &
+            MsgBox("Conexión incorrecta. Pruebe a cambiar mayúsculas y minúsculas en el nombre del servidor y password. Pruebe también las siguientes conexiones : " & vbCr &
+             LCase(Replace(ConexionEnEmpresa, System.Environment.MachineName, System.Environment.MachineName & "\SQLEXPRESS,1433")) & vbCr &
+             Replace(ConexionEnEmpresa, System.Environment.MachineName, System.Environment.MachineName & "\SQLEXPRESS") & vbCr &
              UCase(Replace(ConexionEnEmpresa, System.Environment.MachineName, System.Environment.MachineName & "\SQLEXPRESS")))
             Exit Sub
         End If
