@@ -2,10 +2,10 @@ Partial Public Class FR_INICIO
     Inherits System.Windows.Forms.Form
 
     Public Sub Nueva_Empresa_SqlServer(DatosConexion As String)
-        Dim Tabl$
+        Dim Linea_Script$
         Dim fich$
         Dim DatosCtl$(0)
-        Dim NombreConexion As String
+        Dim Unidad_App As String
         Dim ConexionEnEmpresa As String
         Dim VacíaBak As String
         Dim VacíaNombre As String
@@ -25,10 +25,10 @@ Partial Public Class FR_INICIO
             DatosCtl(3) = ""
             DatosConexion = DatosCtl(1) & "|" & DatosCtl(2) & "||" & DatosCtl(4) & "|" & DatosCtl(5)
         End If
-        NombreConexion = AppDrive
-        fich = InputBox("Nueva empresa en el servidor " & DatosCtl(2), "CREAR EMPRESA", NombreConexion & "\SOFYSDAT\DEMO")
+        Unidad_App = AppDrive
+        fich = InputBox("Nueva empresa en el servidor " & DatosCtl(2), "CREAR EMPRESA", Unidad_App & "\SOFYSDAT\DEMO")
         ' A bare name such as ACME with no SOFYSDAT in it becomes AppDrive & "\SOFYSDAT\ACME".
-        If InStr(fich, "SOFYSDAT") = 0 And fich = Nombre_Fichero(fich) Then fich = NombreConexion & "\SOFYSDAT\" & fich
+        If InStr(fich, "SOFYSDAT") = 0 And fich = Nombre_Fichero(fich) Then fich = Unidad_App & "\SOFYSDAT\" & fich
         If Nada(fich, False) Then Exit Sub
         If Not (Version7.Arj_Compatible(fich)) Then Exit Sub
         Dim NombreEntrada$
@@ -42,13 +42,13 @@ Partial Public Class FR_INICIO
                  "             con el nombre " & vbCrLf &
                  "    " & Replace(fich, NombreEntrada, NombreEntrada & "_ANT") & vbCrLf & vbCrLf &
                  "2.- Renombre el archivo " & vbCrLf &
-                 "    " & NombreConexion & "\SQLDATOS\" & NombreEntrada & "_LOG.ldf" & vbCrLf &
+                 "    " & Unidad_App & "\SQLDATOS\" & NombreEntrada & "_LOG.ldf" & vbCrLf &
                  "             con el nombre " & vbCrLf &
-                 "    " & NombreConexion & "\SQLDATOS\" & NombreEntrada & "_LOG.ldf_ANT" & vbCrLf & vbCrLf &
+                 "    " & Unidad_App & "\SQLDATOS\" & NombreEntrada & "_LOG.ldf_ANT" & vbCrLf & vbCrLf &
                  "3.- Renombre el archivo " & vbCrLf &
-                 "    " & NombreConexion & "\SQLDATOS\" & NombreEntrada & "_DATA.mdf" & vbCrLf &
+                 "    " & Unidad_App & "\SQLDATOS\" & NombreEntrada & "_DATA.mdf" & vbCrLf &
                  "             con el nombre " & vbCrLf &
-                 "    " & NombreConexion & "\SQLDATOS\" & NombreEntrada & "_DATA.mdf_ANT" & vbCrLf & vbCrLf &
+                 "    " & Unidad_App & "\SQLDATOS\" & NombreEntrada & "_DATA.mdf_ANT" & vbCrLf & vbCrLf &
                  "3.- Cree la empresa como si fuera una empresa nueva (con el mismo nombre que tenía antes)" & vbCrLf & vbCrLf &
                  "4.- Copie todos los archivos que hay en la carpeta " & vbCrLf &
                  "     " & fich & "_ANT" & vbCrLf &
@@ -105,7 +105,7 @@ ExistirAlgo:
             Glo_Unidad = ""
         End If
         If Glo_Unidad = "" Then
-            MsgBox("No se pudo establecer la ubicación de la carpeta SQLDATOS" & vbCrLf & "La empresa a crear debe tener un formato similar a: " & vbCrLf & vbCrLf & NombreConexion & "\SOFYSDAT\XXXXXXXX" & vbCrLf & vbCrLf & "donde XXXXXXXX es el código de la empresa")
+            MsgBox("No se pudo establecer la ubicación de la carpeta SQLDATOS" & vbCrLf & "La empresa a crear debe tener un formato similar a: " & vbCrLf & vbCrLf & Unidad_App & "\SOFYSDAT\XXXXXXXX" & vbCrLf & vbCrLf & "donde XXXXXXXX es el código de la empresa")
             Exit Sub
         End If
         If Not (Existe_dir(Glo_Unidad & "\SQLDATOS", False)) Then MkDir(Glo_Unidad & "\SQLDATOS")
@@ -189,18 +189,18 @@ ExistirAlgo:
         FileOpen(1, WsofysPath & "\CREATE7.SQL", OpenMode.Input)
         FileOpen(2, WsofysPath & "\WCREA.SQL", OpenMode.Output)
         Do While Not EOF(1)
-            Tabl = LineInput(1)
+            Linea_Script = LineInput(1)
             ' The template must not create tables or insert rows, because the tables come from the
             ' restored backup. Both files are closed before leaving.
-            If InStr(Tabl, "CREATE TABLE") > 0 Or InStr(Tabl, "INSERT INTO") > 0 Then
+            If InStr(Linea_Script, "CREATE TABLE") > 0 Or InStr(Linea_Script, "INSERT INTO") > 0 Then
                 FileClose(1)
                 FileClose(2)
                 MsgBox("AVISO: Fichero CREATE7.sql no está actualizado. Descárguelo de www.software-gestion.example")
                 Exit Sub
             End If
-            Tabl = Replace(Tabl, "##PATH##", Glo_Unidad & "\SQLDATOS\")
-            Tabl = Replace(Tabl, "##EMPRESA##", NombreEntrada)
-            PrintLine(2, Tabl)
+            Linea_Script = Replace(Linea_Script, "##PATH##", Glo_Unidad & "\SQLDATOS\")
+            Linea_Script = Replace(Linea_Script, "##EMPRESA##", NombreEntrada)
+            PrintLine(2, Linea_Script)
         Loop
         PrintLine(2, "GO")
         ' The database name goes into the script unquoted, which is one reason names must start
