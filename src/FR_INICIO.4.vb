@@ -24,7 +24,7 @@ Partial Public Class FR_INICIO
         End If
 
 
-        Dim Contar As String = 0
+        Dim Linea_Sin_Cifrar As String = 0
         Dim CambiosSql As Boolean
         Dim SQL_DNS_USUARIO_PASSWORD As Boolean
         Dim ServidorDes As String = "devpc1.example\SQL2005"
@@ -116,14 +116,14 @@ Partial Public Class FR_INICIO
                             Glo_SqlPass = DatosSQL(5)
                             ' A password containing "##" is passed with the catalog through
                             ' Des_Catalogo_Usuario_Password before use. Any other password is used
-                            ' as written, and its raw line is kept in Contar so the file can be
+                            ' as written, and its raw line is kept in Linea_Sin_Cifrar so the file can be
                             ' rewritten below.
                             If InStr(Glo_SqlPass, "##") > 0 Then
                                 Glo_SqlPass = Des_Catalogo_Usuario_Password(Glo_Catalogo, Glo_SqlPass)
                                 SQL_DNS_USUARIO_PASSWORD = False
                             Else
                                 SQL_DNS_USUARIO_PASSWORD = True
-                                Contar = TxtSql
+                                Linea_Sin_Cifrar = TxtSql
                             End If
                             ' SqlDatos is never cleared between lines, so the file is expected to
                             ' hold a single active connection line. Example: server SRV,1433,
@@ -183,7 +183,7 @@ Partial Public Class FR_INICIO
                         linea_SQL = LineInput(1)
                         ' The line is matched by its exact raw text. Every identical line in the
                         ' file is replaced.
-                        If linea_SQL = Contar Then
+                        If linea_SQL = Linea_Sin_Cifrar Then
                             If SQL_DNS_USUARIO_PASSWORD Then
                                 MiPassWord = Mod_Catalogo_Usuario_Password(Glo_Catalogo, Glo_SqlPass)
                                 linea_SQL = "SQLSERVER" & "|" & Glo_Dns & "|" & Glo_Catalogo & "|" & Glo_SqlUser & "|" & MiPassWord
@@ -1277,11 +1277,11 @@ Partial Public Class FR_INICIO
                     Dim Datos() As String = Get_Campos(Glo_linkadas)
                     If Glo_Catalogo <> Datos(1) Then
                         Dim G As Short
-                        Dim GGlobd_Todas_Gru As String = Glo_Catalogo
+                        Dim Lista_Ordenada As String = Glo_Catalogo
                         For G = 1 To UBound(Datos)
-                            If Datos(G) <> Glo_Catalogo Then GGlobd_Todas_Gru &= "|" & Datos(G)
+                            If Datos(G) <> Glo_Catalogo Then Lista_Ordenada &= "|" & Datos(G)
                         Next
-                        Glo_linkadas_ordenadas = GGlobd_Todas_Gru
+                        Glo_linkadas_ordenadas = Lista_Ordenada
                     Else
                         Glo_linkadas_ordenadas = Glo_linkadas
                     End If
