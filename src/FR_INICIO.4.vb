@@ -1298,14 +1298,12 @@ Partial Public Class FR_INICIO
                     Glo_UltUsu = ""
                 Else
                     If Par("BRALETRO-USU") = "S" Or Par("BRALETRO-USU") = "X" Or Mid(Glo_Usu, 1, 6) = "TAREAS" Then
-                        Dim MiFec As Date = Date.Now()
                         ' The "HH" format is a 24-hour clock, so 15:30:00 gives a stamp ending
                         ' "153000" and 03:30:00 one ending "033000".
-                        Glo_UltUsu = MiFec.ToString("yyyyMMddHHmmss")
+                        Glo_UltUsu = Date.Now().ToString("yyyyMMddHHmmss")
                         ' Single quotes in the user code are doubled so the string literal stays
                         ' intact.
-                        Dim Sq As String = "UPDATE USU SET ULTUSU = '" & Glo_UltUsu & "' WHERE CODUSU = '" & Replace(Glo_Usu, "'", "''") & "'"
-                        Sql(Sq, "", False, True)
+                        Sql("UPDATE USU SET ULTUSU = '" & Glo_UltUsu & "' WHERE CODUSU = '" & Replace(Glo_Usu, "'", "''") & "'", "", False, True)
                     Else
                         Glo_UltUsu = ""
                     End If
