@@ -57,8 +57,7 @@ Partial Public Class FR_INICIO
                     ' keep commas around each name. Received invoices are aged from HOYCAS rather
                     ' than FECCAS. Invoices with a line on an account starting with 479 and QUEDAS
                     ' = 'T' are left out.
-                    Dim SII_R As String = "SELECT NUMCAS FROM CAS WHERE TIPCAS = '0' AND EORCAS = 'R' AND FECCAS >= '01-07-2017' AND HOYCAS >= '01-07-2017' AND DATEDIFF(DAY,HOYCAS,DBO.FN_FECHA(GETDATE())) >= 8 AND ISNULL(SIISNCAS,'N') IN ('E', 'N','1') AND NUMCAS NOT IN (SELECT NUMCAS FROM VI_CAS_DAS WHERE CUEDAS LIKE '479%' AND QUEDAS = 'T') ORDER BY NUMCAS"
-                    Ds_Rec = Sel(SII_R)
+                    Ds_Rec = Sel("SELECT NUMCAS FROM CAS WHERE TIPCAS = '0' AND EORCAS = 'R' AND FECCAS >= '01-07-2017' AND HOYCAS >= '01-07-2017' AND DATEDIFF(DAY,HOYCAS,DBO.FN_FECHA(GETDATE())) >= 8 AND ISNULL(SIISNCAS,'N') IN ('E', 'N','1') AND NUMCAS NOT IN (SELECT NUMCAS FROM VI_CAS_DAS WHERE CUEDAS LIKE '479%' AND QUEDAS = 'T') ORDER BY NUMCAS")
                     If Ds_Rec.Tables(0).Rows.Count > 100 Then
                         MsgBox("AVISO IMPORTANTE: Tiene más de 100 facturas Recibidas pendientes de enviar al SII.")
                     ElseIf Ds_Rec.Tables(0).Rows.Count > 0 Then
@@ -78,8 +77,7 @@ Partial Public Class FR_INICIO
                     ' ('S','N','M'), so it would be counted as an SII error until set to 'N'. In
                     ' SQL Server, GETDATE() - 370 means 370 days back.
                     Sql(Cad_NSII)
-                    Dim SII_Recs As String = "SELECT COUNT(*) FROM CAS WHERE SUBSTRING(DOCCAS,1,2) = 'FA' AND SIISNCAS NOT IN ('S','N','M') AND FecCas >= GETDATE() - 370 "
-                    Ds_Rec = Sel(SII_Recs)
+                    Ds_Rec = Sel("SELECT COUNT(*) FROM CAS WHERE SUBSTRING(DOCCAS,1,2) = 'FA' AND SIISNCAS NOT IN ('S','N','M') AND FecCas >= GETDATE() - 370 ")
                     ' COUNT(*) always returns exactly one row, so Rows(0) exists even when nothing
                     ' matches.
                     If Ds_Rec.Tables(0).Rows(0)(0) > 0 Then
@@ -162,8 +160,7 @@ Partial Public Class FR_INICIO
                 'antes de acceder al sistema comprobamos cuantos dias hace que no hace un recálculo de existencias (si tiene AVIRECEXI con menos de 300)
                 If Valor(Par("AVIRECEXI")) > 0 And Val(Par("AVIRECEXI")) < "300" Then
                     Dim ultrecalexi As String, Ds_Rec2 As DataSet
-                    Dim Cadena_Recal As String = "SELECT TXTCTS,HORCTS FROM CTS WHERE ACCCTS = 'RECALC-EXIS' ORDER BY CODCTS DESC"
-                    Ds_Rec2 = Sel(Cadena_Recal)
+                    Ds_Rec2 = Sel("SELECT TXTCTS,HORCTS FROM CTS WHERE ACCCTS = 'RECALC-EXIS' ORDER BY CODCTS DESC")
                     If Ds_Rec2.Tables(0).Rows.Count > 0 Then
                         ultrecalexi = Ds_Rec2.Tables(0).Rows(0)("TXTCTS")
                     Else
@@ -229,8 +226,7 @@ Partial Public Class FR_INICIO
                 If Par("AVIRECSYS") > 0 And Val(Par("AVIRECSYS")) < "300" Then
                     ' Same 1 to 299 day rule as the stock recalculation. With no recorded
                     ' RECALC-SALDOS run, no warning is shown.
-                    Dim Cadena_Recal As String = "SELECT TXTCTS,HORCTS FROM CTS WHERE ACCCTS = 'RECALC-SALDOS' ORDER BY CODCTS DESC"
-                    Dim Ds_Rec2 As DataSet = Sel(Cadena_Recal)
+                    Dim Ds_Rec2 As DataSet = Sel("SELECT TXTCTS,HORCTS FROM CTS WHERE ACCCTS = 'RECALC-SALDOS' ORDER BY CODCTS DESC")
                     If Ds_Rec2.Tables(0).Rows.Count > 0 Then
                         If IsDate(Mid(Ds_Rec2.Tables(0).Rows(0)("HORCTS"), 1, 10)) Then
                             Dim fecha_largreclex As Date = Mid(Ds_Rec2.Tables(0).Rows(0)("HORCTS"), 1, 10)
@@ -249,8 +245,7 @@ Partial Public Class FR_INICIO
                 'antes de acceder al sistema comprobamos cuantos dias hace que no hace un recálculo económico (si tiene AVIRECECO con menos de 300)
                 If Par("AVIRECECO") > 0 And Val(Par("AVIRECECO")) < "300" Then
                     ' Same rule for RECALC-ECO runs. No recorded run means no warning.
-                    Dim Cadena_Recal As String = "SELECT TXTCTS,HORCTS FROM CTS WHERE ACCCTS = 'RECALC-ECO' ORDER BY CODCTS DESC"
-                    Dim Ds_Rec2 As DataSet = Sel(Cadena_Recal)
+                    Dim Ds_Rec2 As DataSet = Sel("SELECT TXTCTS,HORCTS FROM CTS WHERE ACCCTS = 'RECALC-ECO' ORDER BY CODCTS DESC")
                     If Ds_Rec2.Tables(0).Rows.Count > 0 Then
                         If IsDate(Mid(Ds_Rec2.Tables(0).Rows(0)("HORCTS"), 1, 10)) Then
                             Dim fecha_largreclex As Date = Mid(Ds_Rec2.Tables(0).Rows(0)("HORCTS"), 1, 10)
@@ -272,8 +267,7 @@ Partial Public Class FR_INICIO
                 'antes de acceder al sistema comprobamos cuantos dias hace que no hace una comprobación de base de datos (si tiene AVICOMPRO con menos de 300)
                 If Par("AVICOMPRO") > 0 And Val(Par("AVICOMPRO")) < "300" Then
                     ' Same rule for COMPROBACION runs. No recorded run means no warning.
-                    Dim Cadena_Recal As String = "SELECT TXTCTS,HORCTS FROM CTS WHERE ACCCTS = 'COMPROBACION' ORDER BY CODCTS DESC"
-                    Dim Ds_Rec2 As DataSet = Sel(Cadena_Recal)
+                    Dim Ds_Rec2 As DataSet = Sel("SELECT TXTCTS,HORCTS FROM CTS WHERE ACCCTS = 'COMPROBACION' ORDER BY CODCTS DESC")
                     If Ds_Rec2.Tables(0).Rows.Count > 0 Then
                         If IsDate(Mid(Ds_Rec2.Tables(0).Rows(0)("HORCTS"), 1, 10)) Then
                             Dim fecha_largreclex As Date = Mid(Ds_Rec2.Tables(0).Rows(0)("HORCTS"), 1, 10)
