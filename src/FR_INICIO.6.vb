@@ -38,9 +38,9 @@ Partial Public Class FR_INICIO
                 End If
                 ' Con "/" la lista de carpetas (Directory.GetFiles) también vale en Mono
                 Lista_Ficheros_Recursiva("C:/SOFYSDAT", "SOFYSSQL.TXT", Ficheros, -1, "", False)
-                Dim Cadena_1 As String
-                Dim Cadena_2 As String
-                Cadena_1 = ""
+                Dim Candidatos As String
+                Dim Candidato As String
+                Candidatos = ""
                 Dim Campos() As String
                 Dim i_2 As Short
                 For i_2 = 1 To UBound(Ficheros)
@@ -51,18 +51,18 @@ Partial Public Class FR_INICIO
                         ' A "##" in the password field sends it through
                         ' Des_Catalogo_Usuario_Password together with field 3.
                         If InStr(Campos(5), "##") > 0 Then
-                            Cadena_2 = Campos(1) & "|" & Campos(2) & "||" & Campos(4) & "|" & Des_Catalogo_Usuario_Password(Campos(3), Campos(5))
+                            Candidato = Campos(1) & "|" & Campos(2) & "||" & Campos(4) & "|" & Des_Catalogo_Usuario_Password(Campos(3), Campos(5))
                         Else
-                            Cadena_2 = Campos(1) & "|" & Campos(2) & "||" & Campos(4) & "|" & Campos(5)
+                            Candidato = Campos(1) & "|" & Campos(2) & "||" & Campos(4) & "|" & Campos(5)
                         End If
                         ' Duplicates are dropped by searching the tab-joined list for the whole
                         ' candidate between tabs, so only an equal entry is skipped.
-                        If InStr(vbTab & Cadena_1, vbTab & Cadena_2 & vbTab) = 0 Then
-                            Cadena_1 = Cadena_1 & Cadena_2 & vbTab
+                        If InStr(vbTab & Candidatos, vbTab & Candidato & vbTab) = 0 Then
+                            Candidatos = Candidatos & Candidato & vbTab
                         End If
                     End If
                 Next
-                Campos = Get_Campos_Tab(Cadena_1)
+                Campos = Get_Campos_Tab(Candidatos)
                 For i_2 = 1 To UBound(Campos)
                     ' Only entries mentioning SQLSERVER are offered.
                     If InStr(Campos(i_2), "SQLSERVER") > 0 Then
