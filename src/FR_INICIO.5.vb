@@ -157,10 +157,10 @@ ExistirAlgo:
 
         '17/03/20 COMPROBAR CONEXIÓN
         Dim MySelect$
-        Dim xSql As DataSet
+        Dim Ds_Bases As DataSet
         MySelect = "SELECT * FROM MASTER..SYSDATABASES"
-        xSql = Datos.Sel(MySelect, "", Datos.Genera_Cnn(ConexionEnEmpresa, ""), False, False, "", "", False)
-        If xSql.Tables.Count = 0 Then
+        Ds_Bases = Datos.Sel(MySelect, "", Datos.Genera_Cnn(ConexionEnEmpresa, ""), False, False, "", "", False)
+        If Ds_Bases.Tables.Count = 0 Then
             MsgBox("Conexión incorrecta. Pruebe a cambiar mayúsculas y minúsculas en el nombre del servidor y password. Pruebe también las siguientes conexiones : " & vbCr &
              LCase(Replace(ConexionEnEmpresa, System.Environment.MachineName, System.Environment.MachineName & "\SQLEXPRESS,1433")) & vbCr &
              Replace(ConexionEnEmpresa, System.Environment.MachineName, System.Environment.MachineName & "\SQLEXPRESS") & vbCr &
@@ -170,9 +170,9 @@ ExistirAlgo:
 
         ' Single quotes are doubled so the name stays inside the SQL literal.
         MySelect = "SELECT * FROM MASTER..SYSDATABASES WHERE NAME = '" & Replace(NombreEntrada, "'", "''") & "'"
-        xSql = Datos.Sel(MySelect, "", Datos.Genera_Cnn(ConexionEnEmpresa, ""), False, False, "", "", False)
-        If xSql.Tables(0).Rows.Count > 0 Then
-            MsgBox("Base de datos " & NombreEntrada & " ya existente en " & xSql.Tables(0).Rows(0).Item("filename"))
+        Ds_Bases = Datos.Sel(MySelect, "", Datos.Genera_Cnn(ConexionEnEmpresa, ""), False, False, "", "", False)
+        If Ds_Bases.Tables(0).Rows.Count > 0 Then
+            MsgBox("Base de datos " & NombreEntrada & " ya existente en " & Ds_Bases.Tables(0).Rows(0).Item("filename"))
             Exit Sub
         End If
 
@@ -264,8 +264,8 @@ ExistirAlgo:
         MySelect = "SELECT * FROM MASTER..SYSDATABASES WHERE NAME = '" & Replace(NombreEntrada, "'", "''") & "'"
         ' If the database does not appear on the server, the empty folder is removed and the
         ' application ends.
-        xSql = Datos.Sel(MySelect, "", Datos.Genera_Cnn(DatosConexion, ""), False, False, "", "", False)
-        If xSql.Tables(0).Rows.Count = 0 Then
+        Ds_Bases = Datos.Sel(MySelect, "", Datos.Genera_Cnn(DatosConexion, ""), False, False, "", "", False)
+        If Ds_Bases.Tables(0).Rows.Count = 0 Then
             Shell("NOTEPAD " & WsofysPath & "\INFORME.TXT", vbMaximizedFocus)
             MsgBox("ERROR en la creación de la empresa " & NombreEntrada)
             RmDir(fich)
