@@ -19,12 +19,12 @@ Module Centralita
         ' A nonzero RPC exception code is reported as a critical error; the call's own return
         ' value is only checked when the RPC step succeeded.
         If (Rpc_Exc_Code <> 0) Then
-            MsgBox("Imposible ejecutar la función, error: " & Rpc_Exc_Code, 16, "MakeCall()")
+            MsgBox("Imposible ejecutar la función, error: " & Rpc_Exc_Code, MsgBoxStyle.Critical, "MakeCall()")
         Else
-            ' Style 48 shows the exclamation icon, marking this as a warning rather than the
-            ' critical icon (16) used above.
+            ' The exclamation style marks this as a warning rather than the critical icon
+            ' used above.
             If (Call_Ret_Val <> 0) Then
-                MsgBox("Error" & Call_Ret_Val, 48, "MakeCall()")
+                MsgBox("Error" & Call_Ret_Val, MsgBoxStyle.Exclamation, "MakeCall()")
             End If
         End If
         ' Every call binds and unbinds, so no binding is kept between calls.
@@ -44,10 +44,10 @@ Module Centralita
         SMSServerBindRpc(Server, Puerto)
         Call_Ret_Val = SMSServerSendMessage(Numero, Mensaje, Rpc_Exc_Code)
         If (Rpc_Exc_Code <> 0) Then
-            MsgBox("Imposible ejecutar la función, error: " & Rpc_Exc_Code, 16, "Enviar mensaje SMS")
+            MsgBox("Imposible ejecutar la función, error: " & Rpc_Exc_Code, MsgBoxStyle.Critical, "Enviar mensaje SMS")
         Else
             If (Call_Ret_Val <> 0) Then
-                MsgBox("Error" & Call_Ret_Val, 48, "Enviar mensaje SMS")
+                MsgBox("Error" & Call_Ret_Val, MsgBoxStyle.Exclamation, "Enviar mensaje SMS")
             End If
         End If
         SMSServerUnbindRpc()
