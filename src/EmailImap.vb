@@ -473,7 +473,7 @@ Module EmailImap
                                     Else
                                         ' A subject number with no CPC row shows this box and then
                                         ' the general one below.
-                                        MsgBox("AVISO:" & Asunto & " no encontrado" & Chr(13) & Chr(10) & Chr(13) & Chr(10) & "En mensaje:" & Chr(13) & Mensaje.Subject)
+                                        MsgBox("AVISO:" & Asunto & " no encontrado" & vbCrLf & vbCrLf & "En mensaje:" & vbCr & Mensaje.Subject)
                                     End If
                                 End If
 
@@ -538,7 +538,7 @@ Module EmailImap
 
         ' Contador counts files written and Carga counts files that were already present, summed
         ' over all messages.
-        MsgBox(Contador & " ficheros cargados" & Chr(13) & Chr(10) & Chr(13) & Chr(10) & Carga & " ficheros ya existían")
+        MsgBox(Contador & " ficheros cargados" & vbCrLf & vbCrLf & Carga & " ficheros ya existían")
 
 
     End Sub
@@ -577,11 +577,11 @@ Module EmailImap
             ' Cada corte quita el texto hasta un fin de línea, sea CRLF o LF solo.
             ' Convert.FromBase64String salta los saltos de línea y los espacios, así que los que
             ' quedan en el cuerpo no paran la decodificación.
-            I = InStr(Base64, Chr(10))
+            I = InStr(Base64, vbLf)
             If I > 0 Then
                 Base64 = Trim(Mid(Base64, I + 1, Len(Base64)))
             End If
-            I = InStr(Base64, Chr(10))
+            I = InStr(Base64, vbLf)
             If I > 0 Then
                 Base64 = Trim(Mid(Base64, I + 1, Len(Base64)))
             End If
