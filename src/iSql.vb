@@ -168,7 +168,7 @@ Public Class iSql
             If InStr(SqlTxt.Text, "INSERT") > 0 And InStr(SqlTxt.Text, "TRIGGER") = 0 Then
                 Control = True
                 Del_Upd = SqlTxt.Text
-                If MsgBoxResult.Yes = MsgBox("¿Desea insertar las filas?" & Chr(13) & Del_Upd, MsgBoxStyle.DefaultButton2 + MsgBoxStyle.YesNo) Then
+                If MsgBoxResult.Yes = MsgBox("¿Desea insertar las filas?" & vbCr & Del_Upd, MsgBoxStyle.DefaultButton2 + MsgBoxStyle.YesNo) Then
                     Cursor.Current = Cursors.WaitCursor
                     If Not Nada(Base_Datos, False) Then
                         Sql(Del_Upd, Genera_Cnn(Base_Datos, ""), False, True)
@@ -185,7 +185,7 @@ Public Class iSql
             If (Control = False And (InStr(SqlTxt.Text, "DBCC ") > 0 Or InStr(SqlTxt.Text, "ALTER ") > 0 Or InStr(SqlTxt.Text, "EXEC ") > 0)) Or InStr(SqlTxt.Text, "CREATE ") > 0 Then
                 Control = True
                 Del_Upd = SqlTxt.Text
-                If MsgBoxResult.Yes = MsgBox("¿Desea hacer las alteraciones en la base de datos?" & Chr(13) & Del_Upd, MsgBoxStyle.DefaultButton2 + MsgBoxStyle.YesNo) Then
+                If MsgBoxResult.Yes = MsgBox("¿Desea hacer las alteraciones en la base de datos?" & vbCr & Del_Upd, MsgBoxStyle.DefaultButton2 + MsgBoxStyle.YesNo) Then
                     Cursor.Current = Cursors.WaitCursor
                     If Not Nada(Base_Datos, False) Then
                         Sql(Del_Upd, Genera_Cnn(Base_Datos, ""), False, True)
@@ -316,7 +316,7 @@ Public Class iSql
         ' After a DELETE runs, Del_Upd is cleared, so the UPDATE check below no longer matches.
         ' Answering No leaves the preview mode in place, and Button1 is the way back.
         If InStr(Del_Upd, "DELETE") > 0 Then
-            If MsgBoxResult.Yes = MsgBox("¿Desea eliminar todas las filas visualizadas?" & Chr(13) & Del_Upd, MsgBoxStyle.DefaultButton2 + MsgBoxStyle.YesNo) Then
+            If MsgBoxResult.Yes = MsgBox("¿Desea eliminar todas las filas visualizadas?" & vbCr & Del_Upd, MsgBoxStyle.DefaultButton2 + MsgBoxStyle.YesNo) Then
                 Cursor.Current = Cursors.WaitCursor
                 If Not Nada(Base_Datos, False) Then
                     Sql(Del_Upd, Genera_Cnn(Base_Datos, ""), False, True)
@@ -337,7 +337,7 @@ Public Class iSql
             End If
         End If
         If InStr(Del_Upd, "UPDATE") > 0 Then
-            If MsgBoxResult.Yes = MsgBox("¿Desea realizar los cambios sobre todas las filas visualizadas?" & Chr(13) & Del_Upd, MsgBoxStyle.DefaultButton2 + MsgBoxStyle.YesNo) Then
+            If MsgBoxResult.Yes = MsgBox("¿Desea realizar los cambios sobre todas las filas visualizadas?" & vbCr & Del_Upd, MsgBoxStyle.DefaultButton2 + MsgBoxStyle.YesNo) Then
                 Cursor.Current = Cursors.WaitCursor
                 If Not Nada(Base_Datos, False) Then
                     Sql(Del_Upd, Genera_Cnn(Base_Datos, ""), False, True)
