@@ -826,10 +826,10 @@ Actuacion:
                 Dim TextoWeb As String
                 For Each rw In rs2.Tables(0).Rows
                     If rw("ACTPTOS") = "S" Then
-                        TextoWeb = "Pc:(" & Cadena(rw("NPCPTOS")) & ")" & Space(20 - Len(Cadena(rw("NPCPTOS")))) & rw("CLVPTOS") & Chr(9) &
-                            "Activado: " & formato(rw("FEIPTOS"), "dd/mm/yyyy", 0) & Chr(9) &
-                            "Accesos: " & formato(Str(rw("NUMPTOS")), "00000", 0) & Chr(9) &
-                            "Último: " & Cadena(rw("USUPTOS")) & " ( " & formato(rw("FEUPTOS"), "dd/mm/yyyy", 0) & " - " & mk_edit("2", rw("HOUPTOS"), False) & " )" & Chr(9) &
+                        TextoWeb = "Pc:(" & Cadena(rw("NPCPTOS")) & ")" & Space(20 - Len(Cadena(rw("NPCPTOS")))) & rw("CLVPTOS") & vbTab &
+                            "Activado: " & formato(rw("FEIPTOS"), "dd/mm/yyyy", 0) & vbTab &
+                            "Accesos: " & formato(Str(rw("NUMPTOS")), "00000", 0) & vbTab &
+                            "Último: " & Cadena(rw("USUPTOS")) & " ( " & formato(rw("FEUPTOS"), "dd/mm/yyyy", 0) & " - " & mk_edit("2", rw("HOUPTOS"), False) & " )" & vbTab &
                             "Datos: " & Cadena(rw("OBSPTOS"))
                         PrintLine(1, TextoWeb)
                     End If
@@ -840,10 +840,10 @@ Actuacion:
                     PrintLine(1, "*** Puestos INACTIVOS ***")
                     For Each rw In rs2.Tables(0).Rows
                         If rw("ACTPTOS") = "N" Then
-                            TextoWeb = "Pc:(" & Cadena(rw("NPCPTOS")) & ")" & Space(20 - Len(Cadena(rw("NPCPTOS")))) & rw("CLVPTOS") & Chr(9) &
-                                "Activado: " & formato(rw("FEIPTOS"), "dd/mm/yyyy", 0) & Chr(9) &
-                                "Accesos: " & formato(Str(rw("NUMPTOS")), "00000", 0) & Chr(9) &
-                                "Último: " & Cadena(rw("USUPTOS")) & " ( " & formato(rw("FEUPTOS"), "dd/mm/yyyy", 0) & " - " & mk_edit("2", rw("HOUPTOS"), False) & " )" & Chr(9) &
+                            TextoWeb = "Pc:(" & Cadena(rw("NPCPTOS")) & ")" & Space(20 - Len(Cadena(rw("NPCPTOS")))) & rw("CLVPTOS") & vbTab &
+                                "Activado: " & formato(rw("FEIPTOS"), "dd/mm/yyyy", 0) & vbTab &
+                                "Accesos: " & formato(Str(rw("NUMPTOS")), "00000", 0) & vbTab &
+                                "Último: " & Cadena(rw("USUPTOS")) & " ( " & formato(rw("FEUPTOS"), "dd/mm/yyyy", 0) & " - " & mk_edit("2", rw("HOUPTOS"), False) & " )" & vbTab &
                                 "Datos: " & Cadena(rw("OBSPTOS"))
                             PrintLine(1, TextoWeb)
                         End If
