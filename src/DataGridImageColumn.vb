@@ -37,12 +37,12 @@ Public Class DataGridImageColumn
         If Not imgToDisplay Is Nothing Then
             If m_bCenterImage = True Then
                 ' For example, width 101 and image 40 give an offset of Floor(61 / 2) = 30.
-                bounds.X = bounds.X + Int(Math.Floor(CDbl((bounds.Width - imgToDisplay.Width) / 2)))
-                bounds.Y = bounds.Y + Int(Math.Floor(CDbl((bounds.Height - imgToDisplay.Height) / 2)))
+                bounds.X = bounds.X + Int(Math.Floor((bounds.Width - imgToDisplay.Width) / 2))
+                bounds.Y = bounds.Y + Int(Math.Floor((bounds.Height - imgToDisplay.Height) / 2))
             Else
                 ' X is set to an absolute 35, not to an offset from the cell.
                 bounds.X = 35
-                bounds.Y = bounds.Y + Int(Math.Floor(CDbl((bounds.Height - imgToDisplay.Height) / 2)))
+                bounds.Y = bounds.Y + Int(Math.Floor((bounds.Height - imgToDisplay.Height) / 2))
             End If
 
             g.DrawImage(imgToDisplay, bounds.X, bounds.Y)
@@ -52,14 +52,14 @@ Public Class DataGridImageColumn
             Case "DERECHA"
                 'Meter la descripcion aquí:  Coge su texto y lo pinta a su derecha
                 Using fuente As New Font("ARIAL", 8, FontStyle.Bold), brocha As Brush = MiBrocha("501", "", "")
-                    g.DrawString(imgTxt, fuente, brocha, CInt(bounds.X + 30), CInt(bounds.Y + 8))
+                    g.DrawString(imgTxt, fuente, brocha, bounds.X + 30, bounds.Y + 8)
                 End Using
             Case "NORMAL"
 
 
                 If imgTxt <> "" Then
                     Using fuente As New Font("ARIAL", 14, FontStyle.Bold), brocha As Brush = MiBrocha("501", "", "")
-                        g.DrawString(imgTxt, fuente, brocha, CInt(bounds.X), CInt(bounds.Y))
+                        g.DrawString(imgTxt, fuente, brocha, bounds.X, bounds.Y)
                     End Using
                 End If
 
