@@ -62,7 +62,7 @@ Public Class FormattableTextBoxColumn
                     ' fill.
                     g.DrawString(text.Substring(0, characterLength), e.TextFont, foreBrush, bounds.X, bounds.Y + 2)
                 Catch ex As Exception
-                    Console.WriteLine(ex.Message.ToString)
+                    Console.WriteLine(ex.Message)
                 End Try
 
             Catch
