@@ -1285,9 +1285,9 @@ Actuacion:
             Dim response As FtpWebResponse = CType(request.GetResponse, FtpWebResponse)
         Catch ex As Exception
             If Not (Ejecutando_Tarea) Then
-                MsgBox("error al crear carpeta " & Directorio & vbCrLf & ex.Message.ToString)
+                MsgBox("error al crear carpeta " & Directorio & vbCrLf & ex.Message)
             Else
-                Depura("#### ftp_mkdir : " & ex.Message.ToString, False)
+                Depura("#### ftp_mkdir : " & ex.Message, False)
             End If
 
         End Try
