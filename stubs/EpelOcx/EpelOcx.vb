@@ -243,7 +243,7 @@ Namespace Global.AxEpelOcx
             Dim Camino As String = Path.Combine(Balanza, Fichero)
             If File.Exists(Camino) Then
                 For Each Linea As String In File.ReadAllLines(Camino)
-                    If Linea <> "" Then Registros(Linea.Split(ChrW(9))(0)) = Linea
+                    If Linea <> "" Then Registros(Linea.Split(ControlChars.Tab)(0)) = Linea
                 Next
             End If
             Return Registros
@@ -255,7 +255,7 @@ Namespace Global.AxEpelOcx
 
         Private Shared Function Campos_De(ByVal Registro As String) As Dictionary(Of String, String)
             Dim Campos As New Dictionary(Of String, String)
-            For Each Parte As String In Registro.Split(ChrW(9))
+            For Each Parte As String In Registro.Split(ControlChars.Tab)
                 Dim I As Integer = Parte.IndexOf("="c)
                 If I > 0 Then Campos(Parte.Substring(0, I)) = Parte.Substring(I + 1)
             Next
