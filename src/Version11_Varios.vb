@@ -48,7 +48,7 @@ Module Version11_Varios
         Dim Cad2 As String
         Dim I As Integer
         Dim J As Integer
-        Dim I1 As Int16
+        Dim Creados As Int16
         Dim Leido As Boolean
         Dim Dcpc As System.Data.DataRow = Nothing
         Dim Item As Microsoft.Office.Interop.Outlook.MailItem = Nothing
@@ -201,7 +201,7 @@ Module Version11_Varios
                         ' The row is added first. The second write below updates only FEECPC, and
                         ' only when the stored value reads as a date.
                         Datos.Graba("CPC", Dcpc, "A")
-                        I1 = I1 + 1
+                        Creados = Creados + 1
 
                         Fecha = Dcpc.Item("FEECPC")
                         If IsDate(Fecha) Then
