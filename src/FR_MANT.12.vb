@@ -100,7 +100,7 @@ Partial Public Class FR_MANT
                 If Not Lista.Enabled Then Exit Sub ' Por si hace From y se ha desactivado el grid para que no se pueda mover
 
                 ' el siguiente, el anterior, la primera y la última
-                If e.KeyValue = Keys.PageDown Then ' re. pag.
+                If e.KeyValue = Keys.PageDown Then ' av. pag.
                     Dim indice As Integer = Lista.CurrentRowIndex
                     ' Page down jumps VisibleRowCount - 2 rows. With row 5 current and 12 rows
                     ' visible it goes to row 15; past the last row it goes to the last.
@@ -112,7 +112,7 @@ Partial Public Class FR_MANT
                     End If
                     Registro_Msg2()
                     Exit Sub
-                ElseIf e.KeyValue = Keys.PageUp Then ' av. pag.
+                ElseIf e.KeyValue = Keys.PageUp Then ' re. pag.
                     Dim indice As Integer = Lista.CurrentRowIndex
                     ' Page up mirrors page down: from row 15 with 12 visible it goes to row 5, and
                     ' below 0 to the first row.
@@ -167,7 +167,7 @@ Partial Public Class FR_MANT
                 ' Detail grid controls are named "LISCTR_" plus the grid key, so "LISCTR_LINEAS"
                 ' looks up "LINEAS" in Gi.
                 Dim idxgrid As Short = Gi.Item(Mid(Txt.Nombre, 8, 10))
-                If e.KeyValue = Keys.PageDown Then ' re. pag.
+                If e.KeyValue = Keys.PageDown Then ' av. pag.
                     Dim indice As Integer = Grid(idxgrid).CurrentRowIndex
                     indice = indice + Grid(idxgrid).VisibleRowCount - 2
                     If indice > GridDs(idxgrid).Tables(0).Rows.Count - 1 Then
@@ -176,7 +176,7 @@ Partial Public Class FR_MANT
                         Grid(idxgrid).CurrentRowIndex = indice
                     End If
                     Exit Sub
-                ElseIf e.KeyValue = Keys.PageUp Then ' av. pag.
+                ElseIf e.KeyValue = Keys.PageUp Then ' re. pag.
                     Dim indice As Integer = Grid(idxgrid).CurrentRowIndex
                     indice = indice - Grid(idxgrid).VisibleRowCount + 2
                     If indice < 0 Then
