@@ -2,7 +2,7 @@
 -- from them). FRM one row per screen, TXT its fields, LBL labels, BOT buttons, LIS grids, CUA frames,
 -- GRA charts (column lists: Comun_Publico.vb, Columnas_*); FIC the key columns of each table (Graba
 -- builds its WHERE from them), COL column captions, AME customisations. Read through
--- Carga_Cfg/Carga_Panta_Config (Comun_Publico.4.vb, .6.vb); rows are loaded only with CARxxx = 'S'.
+-- Carga_Cfg/Carga_Panta_Config (Comun_Publico.Carga_Cfg.vb, Comun_Publico.Carga_Panta_Config.vb); rows are loaded only with CARxxx = 'S'.
 -- Loaded into an empty database by scripts/services.sh.
 
 CREATE TABLE FRM (
@@ -320,7 +320,7 @@ CREATE TABLE COL (
   PRIMARY KEY (FICCOL, NOMCOL)
 );
 
--- The files the vendor publishes with its screens (CONFIGCLI, the same script; Datos.10.vb): the program's
+-- The files the vendor publishes with its screens (CONFIGCLI, the same script; Datos.Campos_Prohibidos_ConfigCLI.vb): the program's
 -- executable (CARFICH ZACT7) and the listings' folders, which the update (Recibe_Braletro) writes on disk;
 -- OBSFICH the file's date, yyyyMMddHHmmss. The update also copies GRA's remarks.
 CREATE TABLE FICH (

@@ -3,7 +3,7 @@
 -- (stubs/SqlServer), so the types are the ones SQL Server gave the program: CHAR columns come back
 -- blank-padded, DECIMAL(19,6) amounts, INT codes, DATETIME dates. Column types come from the program's
 -- own DDL (its upgrade steps' ALTER TABLE ... ADD, CREATE TABLE) where it has one; defaults from its
--- database check (Version8.3.vb, SP_BINDEFAULT); the rest from how the code uses the column.
+-- database check (Version8.Valores_Defecto.vb, SP_BINDEFAULT); the rest from how the code uses the column.
 -- Loaded into an empty database by scripts/services.sh.
 
 CREATE TABLE VERSION (
@@ -1058,8 +1058,8 @@ CREATE TABLE CAC (
   PRIMARY KEY (DOCCAC, TIPCAC, NUMCAC)
 );
 
--- Main (Comun_Publico.2.vb) takes a missing CAC_RESTRICCIONES as switched-off database checks; this is
--- the rule its database check (Version8.2.vb) puts on the delivery notes, less agent and address above
+-- Main (Comun_Publico.Main.vb) takes a missing CAC_RESTRICCIONES as switched-off database checks; this is
+-- the rule its database check (Version8.Crea_Restricciones.vb) puts on the delivery notes, less agent and address above
 -- 0: the customer that the scale collections make (Crea_Cli) has neither, and its tickets take them.
 ALTER TABLE CAC ADD CONSTRAINT CAC_RESTRICCIONES CHECK (SUBSTRING(DOCCAC,1,2) IN ('AL','TI') AND TIPCAC > ''
   AND NUMCAC > 0 AND NUMCAC < 9999999 AND CLICAC > 0 AND FPACAC > 0 AND ESTCAC NOT IN ('', ' '));
@@ -6315,7 +6315,7 @@ CREATE TABLE ARC (
   PRIMARY KEY (CODARC)
 );
 
--- Read and written by Datos_2 (Paiani_cod, Epelsa_Enviar_Datos).
+-- Read and written by Datos.Trasvase_Sql_Automatico (Paiani_cod, Epelsa_Enviar_Datos).
 CREATE TABLE PAIANI (
   CODPAIANI INT NOT NULL,
   NOMPAIANI CHAR(50),
@@ -9112,7 +9112,7 @@ CREATE TABLE Z14 (
 
 -- Columns the collection and document jobs read and write: the receipts' notice (AVICAR),
 -- agent and links (CPR), the pending amount loaded for confirmation (IRECO1, IREPA1), the invoices'
--- CAM that the loading of collections and payments carries over (FR_MANT.63.vb); document numbers are
+-- CAM that the loading of collections and payments carries over (FR_MANT.Carga_Co1_Pa1.vb); document numbers are
 -- whole numbers, as in CAR.
 ALTER TABLE CAR ADD COLUMN IF NOT EXISTS AVICAR TEXT;
 ALTER TABLE CPR ADD COLUMN IF NOT EXISTS SGACPR CHAR(1) DEFAULT 'N', ADD COLUMN IF NOT EXISTS AGECPR INT,
@@ -9122,7 +9122,7 @@ ALTER TABLE CFC ADD COLUMN IF NOT EXISTS CAMCFC DECIMAL(19,6);
 ALTER TABLE CFP ADD COLUMN IF NOT EXISTS CAMCFP DECIMAL(19,6);
 ALTER TABLE CO1 ADD COLUMN IF NOT EXISTS IRECO1 DECIMAL(19,6);
 ALTER TABLE PA1 ADD COLUMN IF NOT EXISTS IREPA1 DECIMAL(19,6);
--- The movements of a receipt (COB, PAG) as Union_Recibos writes them (FR_MANT.83.vb), with the
+-- The movements of a receipt (COB, PAG) as Union_Recibos writes them (FR_MANT.Union_Recibos.vb), with the
 -- accounting entry they belong to (TIPA, ASIA).
 ALTER TABLE COB ADD COLUMN IF NOT EXISTS TIPACOB CHAR(1), ADD COLUMN IF NOT EXISTS ASIACOB INT;
 ALTER TABLE PAG MODIFY CDPPAG INT, ADD COLUMN IF NOT EXISTS FECPAG DATETIME,
@@ -9134,17 +9134,17 @@ ALTER TABLE PAG MODIFY CDPPAG INT, ADD COLUMN IF NOT EXISTS FECPAG DATETIME,
 ALTER TABLE DAC MODIFY CCODAC CHAR(8), MODIFY FASDAC CHAR(5), MODIFY DESDAC VARCHAR(65);
 ALTER TABLE DPC MODIFY CCODPC CHAR(8), MODIFY FASDPC CHAR(5), MODIFY DESDPC VARCHAR(65);
 ALTER TABLE DFC MODIFY CCODFC CHAR(8), MODIFY FASDFC CHAR(5), MODIFY DESDFC VARCHAR(65);
--- The vending machines' commissions (Genera_Cfp_Velleza, FR_MANT.85.vb): percentage and fixed amount
+-- The vending machines' commissions (Genera_Cfp_Velleza, FR_MANT.Genera_Cfp_Velleza.vb): percentage and fixed amount
 -- of each machine, units sold on each note line.
 ALTER TABLE VEI MODIFY A_PORVEI DECIMAL(19,6), ADD COLUMN IF NOT EXISTS A_FIJVEI DECIMAL(19,6);
 ALTER TABLE DAC ADD COLUMN IF NOT EXISTS A_VENDAC DECIMAL(19,6);
--- The accounts of the quick entries (Grabar_CA1, FR_MANT.64.vb) are accounts, as MAE's; the entries'
+-- The accounts of the quick entries (Grabar_CA1, FR_MANT.Busca_Txt_Asientos.vb) are accounts, as MAE's; the entries'
 -- journal is a code (APU, HIS), as DASBOR's, and a line is ticked or not (PUNDAS S or N).
 ALTER TABLE CA1 MODIFY DEBCA1 CHAR(10), MODIFY HABCA1 CHAR(10);
 ALTER TABLE CAS MODIFY DIACAS CHAR(3);
 ALTER TABLE DAS MODIFY DIADAS CHAR(3), MODIFY PUNDAS CHAR(1);
 -- The supplier's tariff, as the customer's (TARCLI, TTACLI), with which a reception's goods beyond the
--- orders are priced (Procesa_Recepcion, FR_MANT.52.vb).
+-- orders are priced (Procesa_Recepcion, FR_MANT.Procesa_Recepcion.vb).
 ALTER TABLE PRO ADD COLUMN IF NOT EXISTS TARPRO CHAR(1), ADD COLUMN IF NOT EXISTS TTAPRO INT;
 -- The totals of the supplier documents, which Actualiza_Totales_Doc (Version7.vb) writes as in the customer ones.
 ALTER TABLE CAP ADD COLUMN IF NOT EXISTS BA1CAP DECIMAL(19,6), ADD COLUMN IF NOT EXISTS BA2CAP DECIMAL(19,6),
@@ -9173,7 +9173,7 @@ ALTER TABLE CFP ADD COLUMN IF NOT EXISTS BA1CFP DECIMAL(19,6), ADD COLUMN IF NOT
   ADD COLUMN IF NOT EXISTS IRECFP DECIMAL(19,6), ADD COLUMN IF NOT EXISTS TOTCFP DECIMAL(19,6);
 DELIMITER //
 
--- The insert triggers of the movements (TR_COB_INS, TR_PAG_INS, FR_INICIO.103.vb) carry each one to its
+-- The insert triggers of the movements (TR_COB_INS, TR_PAG_INS, FR_INICIO.Version_387_388.vb) carry each one to its
 -- receipt: an ordinary one is paid (PAG), a merge (UN) changes the amount (IMP), 34 and 35 are expenses
 -- (GAS, SGA S or N), 33 a return (EST D); 31 changes nothing. A receipt with nothing left to pay (FN_FAL, on
 -- the values just set: MariaDB assigns from left to right) in the direction of its own amount (0, or past 0
@@ -9206,7 +9206,7 @@ CREATE TRIGGER TR_CAC_INS AFTER INSERT ON CAC FOR EACH ROW
     AND FIND_IN_SET('TR_CAC_INS', IFNULL(@DISPARADORES_APAGADOS, '')) = 0//
 
 -- A new customer's address 1 (DIE) and a new supplier's (DIP), copied from its own when it has none, as
--- the insert triggers TR_CLI_INS and TR_PRO_INS of the upgrade (FR_INICIO.102.vb) make them; documents
+-- the insert triggers TR_CLI_INS and TR_PRO_INS of the upgrade (FR_INICIO.Versiones_388_391.vb) make them; documents
 -- point at it (DIECAC, DIECAP... DEFAULT 1; DIXCLI, DIXPRO). The customers and suppliers below get theirs.
 CREATE TRIGGER TR_CLI_INS AFTER INSERT ON CLI FOR EACH ROW
   INSERT INTO DIE (CLIDIE,CODDIE,POEDIE,PREDIE,DIEDIE,CPEDIE,TELDIE,TE1DIE,TEXDIE,DESDIE,PAIDIE,PERDIE,CGODIE,EMADIE,AGEDIE,AG2DIE,AG3DIE,AG4DIE,AG5DIE,AG6DIE,FPADIE,CPEXDIE,BCENDIE,ESTDIE)
@@ -9223,7 +9223,7 @@ CREATE TRIGGER TR_PRO_INS AFTER INSERT ON PRO FOR EACH ROW
       AND FIND_IN_SET('TR_PRO_INS', IFNULL(@DISPARADORES_APAGADOS, '')) = 0//
 
 -- A changed customer's (supplier's) address goes to its address 1, made first when it has none, as the
--- update triggers TR_CLI_UPD and TR_PRO_UPD of the upgrade (FR_INICIO.102.vb) keep it.
+-- update triggers TR_CLI_UPD and TR_PRO_UPD of the upgrade (FR_INICIO.Versiones_388_391.vb) keep it.
 CREATE TRIGGER TR_CLI_UPD AFTER UPDATE ON CLI FOR EACH ROW
   IF FIND_IN_SET('TR_CLI_UPD', IFNULL(@DISPARADORES_APAGADOS, '')) = 0 THEN
     INSERT INTO DIE (CLIDIE,CODDIE,POEDIE,PREDIE,DIEDIE,CPEDIE,TELDIE,TE1DIE,TEXDIE,DESDIE,PAIDIE,PERDIE,CGODIE,EMADIE,AGEDIE,AG2DIE,AG3DIE,AG4DIE,AG5DIE,AG6DIE,FPADIE,CPEXDIE,BCENDIE,ESTDIE)
@@ -9247,7 +9247,7 @@ CREATE TRIGGER TR_PRO_UPD AFTER UPDATE ON PRO FOR EACH ROW
       WHERE D.PRODIP = NEW.CODPRO AND D.CODDIP = 1;
   END IF//
 
--- The spread of an entry over the cost centres (DASC, PA_GENERA_DASC of fr_inicio.75.vb): each line whose
+-- The spread of an entry over the cost centres (DASC, PA_GENERA_DASC of FR_INICIO.Versiones_570_577.vb): each line whose
 -- account has centres (MAECCO) gives one line a centre, of its share of the amount, numbered 10, 20...
 CREATE PROCEDURE PA_GENERA_DASC(IN TIP CHAR(1), IN ASI INT)
 BEGIN
@@ -9272,17 +9272,17 @@ DELIMITER ;
 -- ---------------------------------------------------------------------------------------------------
 -- What the start reads, and a few rows to work with.
 
--- Check_Version (FR_INICIO.8.vb) takes 7.1165 as current: no upgrade step runs.
+-- Check_Version (FR_INICIO.Check_Version.vb) takes 7.1165 as current: no upgrade step runs.
 INSERT INTO VERSION (VER) VALUES ('7.1165');
 
--- The administrator (Usuario_Sql_Ok, Comun_Publico.29.vb); its password is ADMIN.
+-- The administrator (Usuario_Sql_Ok, Comun_Publico.Graba_Config_Xml.vb); its password is ADMIN.
 INSERT INTO USU (CODUSU, PASUSU, NOMUSU, GRUUSU, FRMUSU, CAJUSU, INVUSU, ADMUSU) VALUES
 ('ADMIN', 'ADMIN', 'ADMINISTRADOR DEL SISTEMA', '', '', 1, 'N', 'S');
 
 INSERT INTO EMP (CODEMP, NOMEMP, CATEMP) VALUES ('1', 'EMPRESA 1', 'EMP1');
 
 -- Parameters read at the start (Main, Empresa_Ok, Comprobaciones, Check_Ame; built-in defaults for
--- the rest in Comun_Publico.19.vb). ANO 1900 lets Get_Par set the year and number the counters on the
+-- the rest in Comun_Publico.Par_Y_Graba_Par.vb). ANO 1900 lets Get_Par set the year and number the counters on the
 -- first start. BRALETRO-AME is the customisation level (AME) the company is at.
 INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 ('XTODOS', 'ANO', 'Año en curso', '1900', 'GEN'),
@@ -9312,7 +9312,7 @@ INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 
 -- The cost the scale collections give each line (UPCDAC from ART's <TIPOCOS>ART).
 INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'TIPOCOS', 'Coste de las líneas (UPC: último precio de compra)', 'UPC', 'ART');
--- The cost of the pieces' breakdown lines (FUN-GENCFAFANI, FR_MANT.77.vb) and of the materials a production
+-- The cost of the pieces' breakdown lines (FUN-GENCFAFANI, FR_MANT.Albaran_Parte_Trabajo_Fani.vb) and of the materials a production
 -- order consumes (Df1_Df2_Carga_Escandallo): <COSTE-ESC>ART, UPC or PMC.
 INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'COSTE-ESC', 'Coste de los escandallos (UPC: último precio de compra, PMC: precio medio de compra)', 'UPC', 'COS');
 
@@ -9321,7 +9321,7 @@ INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'COST
 -- FK_DPC_ARA, FK_DAC_ARA and FK_DFC_ARA out).
 INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'OBLCLIARA', 'Líneas de clientes con su lote en ARA (S/N)', 'N', 'LOT');
 
--- The touch layout of TPV-TAC (TpvTac_Inicio, FR_MANT.89.vb): gaps, the grid and button size of the
+-- The touch layout of TPV-TAC (TpvTac_Inicio, FR_MANT.TpvTac_Inicio.vb): gaps, the grid and button size of the
 -- articles, the families and the employees, in the screen's design units.
 INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 ('XTODOS', 'TPVTAC001', 'TPV táctil: Separación horizontal entre botones', '5', 'TPV'),
@@ -9377,7 +9377,7 @@ INSERT INTO ACU (DRNACU, DESACU, NUMACU) VALUES
 INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'GAR', 'Garantías de los documentos', 'S', 'GEN');
 
 INSERT INTO ALM (CODALM, NOMALM) VALUES (1, 'ALMACEN CENTRAL');
--- 11: the cash payment the scales' customer 9998 takes when they make it (Dibal.5.vb: FPACLI = 11 'contado).
+-- 11: the cash payment the scales' customer 9998 takes when they make it (Dibal.Recibir_Datos_DFS.vb: FPACLI = 11 'contado).
 INSERT INTO FPA (CODFPA, DESFPA, ESTFPA) VALUES (1, 'CONTADO', 'S'), (2, 'RECIBO A 30 DIAS', 'S'), (11, 'CONTADO', 'S');
 INSERT INTO AGE (CODAGE, NOMAGE) VALUES (1, 'AGENTE GENERAL');
 INSERT INTO FAM (CODFAM, NOMFAM) VALUES (1, 'FRUTA'), (2, 'BEBIDAS'), (3, 'DROGUERIA');
@@ -9395,13 +9395,13 @@ INSERT INTO ARA (ARTARA, ALMARA, LOTARA, ENTARA, SALARA) VALUES
 ('0001', 1, '', 100, 10), ('0002', 1, '', 80, 5), ('0003', 1, '', 240, 24), ('0004', 1, '', 60, 6), ('0005', 1, '', 20, 2);
 -- The fruit is sold by weight (KOUART K): on TPV-TAC the POS scale weighs it.
 UPDATE ART SET KOUART = 'K' WHERE CODART IN ('0001', '0002');
--- The article "-", as the demo data makes it (Comun_Publico.34.vb): the scales' lines of a PLU that is no
+-- The article "-", as the demo data makes it (Comun_Publico.Datos_Demo.vb): the scales' lines of a PLU that is no
 -- article, and the movement tickets' lines, go under it.
 INSERT INTO ART (CODART, DESART, LOCART, FAMART, UNMART, UNCART, UNPART, IVAART, LINART, INVART) VALUES
 ('-', '', '*NO BORRAR*', 1, 1, 1, 1, '1', 'T', 'N');
 -- The model "-" of the size and colour documents: the reference line ("N/ 0000771") that a link
--- (FUN-ENLACE-C-A) writes first goes under it (FR_MANT.43.vb). SER, the series (campaign) of the notes
--- made from the size and colour orders (FR_MANT.43.vb, FR_MANT.51.vb, which takes 000 when it is blank).
+-- (FUN-ENLACE-C-A) writes first goes under it (FR_MANT.Enlace_Doc_Tyc.vb). SER, the series (campaign) of the notes
+-- made from the size and colour orders (FR_MANT.Enlace_Doc_Tyc.vb, FR_MANT.Procesa_Entrega.vb, which takes 000 when it is blank).
 INSERT INTO MODE (CODMODE, DESMODE) VALUES ('-', '');
 INSERT INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'SER', 'Serie/campaña', '000', 'DOCUM');
 
@@ -9473,7 +9473,7 @@ INSERT INTO CFGSEM (CODCFGSEM, DESCFGSEM, CONCFGSEM, AMACFGSEM, ROJCFGSEM, ACCCF
 ('ALBPEND', 'Albaranes de clientes pendientes de facturar', 'SELECT COUNT(*) FROM CAC WHERE DOCCAC = ''ALB'' AND ESTCAC = ''P''', 5, 10, '(FUN-ABRE-PANTA=M-CAC)', 'Albaranes pendientes'),
 ('STOCKBAJO', 'Artículos con menos de 20 unidades en almacén', 'SELECT COUNT(*) FROM ARA WHERE ENTARA - SALARA < 20', 1, 1, '(FUN-ABRE-PANTA=M-ART)', 'Existencias bajas');
 
--- The store number of the transfers (Procesa_Traspaso, FR_MANT.45.vb); 0: the central office.
+-- The store number of the transfers (Procesa_Traspaso, FR_MANT.Procesa_Traspaso.vb); 0: the central office.
 INSERT IGNORE INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES ('XTODOS', 'TIE', 'Número de tienda', '0', 'GEN');
 
 -- A transfer (FUN-PROCESATRA=CLI-PRO|condición): customers that are suppliers too, copied from CLI to
@@ -9499,7 +9499,7 @@ INSERT IGNORE INTO PAR (USUPAR, CODPAR, NOMPAR, VALPAR, CATPAR) VALUES
 ('XTODOS', 'ST0', 'Aviso de existencias a cero', 'N', 'STO');
 
 -- ---------------------------------------------------------------------------------------------------
--- Stored procedures that module Datos calls by name (Datos.6.vb) and the functions the program's SQL
+-- Stored procedures that module Datos calls by name (Datos.Procedimientos_Almacenados.vb) and the functions the program's SQL
 -- calls (DBO.FN_x). The stand-in runs an RPC by name as CALL with the parameters matched by name
 -- (@CODART to CODART); output parameters are OUT. Column names inside are qualified, because a bare
 -- name that is also a parameter means the parameter.
@@ -9591,7 +9591,7 @@ CREATE FUNCTION FN_POSICION_EDAD(CORREDOR INT, MARCHA VARCHAR(20)) RETURNS INT R
 
 DELIMITER ;
 
--- The articles of the vending machines (VI_A_TABACO, FR_MANT.85.vb): which they are is the company's
+-- The articles of the vending machines (VI_A_TABACO, FR_MANT.Genera_Cfp_Velleza.vb): which they are is the company's
 -- own; plainly, every article.
 CREATE VIEW VI_A_TABACO AS SELECT CODART FROM ART;
 
@@ -9676,7 +9676,7 @@ CREATE VIEW VI_CHO_DHO AS SELECT * FROM CHO INNER JOIN DHO ON CHO.NUMCHO = DHO.C
 CREATE VIEW VI_CAR_COB AS SELECT * FROM CAR INNER JOIN COB ON CAR.DOCCAR = COB.DOCCOB AND CAR.TIPCAR = COB.TIPCOB AND CAR.CDCCAR = COB.CDCCOB AND CAR.NRCCAR = COB.NRCCOB;
 CREATE VIEW VI_CPR_PAG AS SELECT * FROM CPR INNER JOIN PAG ON CPR.DOCCPR = PAG.DOCPAG AND CPR.TIPCPR = PAG.TIPPAG AND CPR.CDPCPR = PAG.CDPPAG AND CPR.NRCCPR = PAG.NRCPAG;
 CREATE VIEW VI_CAS_DAS AS SELECT * FROM CAS INNER JOIN DAS ON CAS.TIPCAS = DAS.TIPDAS AND CAS.ASICAS = DAS.ASIDAS;
--- The customer's workshop documents with their lines (FR_MANT.66), keyed as FK_DDCTC_CDCTC.
+-- The customer's workshop documents with their lines (FR_MANT.Genera_Albaranes_Tyc), keyed as FK_DDCTC_CDCTC.
 CREATE VIEW VI_CDCTC_DDCTC AS SELECT * FROM CDCTC INNER JOIN DDCTC ON CDCTC.DOCCDCTC = DDCTC.DOCDDCTC AND CDCTC.TIPCDCTC = DDCTC.TIPDDCTC
   AND CDCTC.SERCDCTC = DDCTC.SERDDCTC AND CDCTC.NUMCDCTC = DDCTC.NUMDDCTC;
 
@@ -9699,7 +9699,7 @@ CREATE VIEW VI_PEND_CLI AS SELECT DOC, TIP, NUM, FEC, TOT, EST, CLI, CAJ FROM
    WHERE SUBSTRING(DOCCAC,1,2) <> 'TI' AND ESTCAC <> 'X'
    UNION ALL SELECT DOCCAR, TIPCAR, CDCCAR, FECCAR, FN_FAL(IMPCAR,PAGCAR,SGACAR,GASCAR), ESTCAR, CLICAR, CAJCAR FROM CAR WHERE ESTCAR <> 'X') X;
 -- Stock movements of the sales (EOR E) and purchase (R) delivery notes and invoices, a line each, as
--- FR_MANT.27 (weight per unit bought) and VI_LOTES_DIAS read them; then the lots with their dates and
+-- FR_MANT.Procesa_Funcion_01 (weight per unit bought) and VI_LOTES_DIAS read them; then the lots with their dates and
 -- warehouses, sold or prepared for an order (Version_1131_1132).
 CREATE VIEW VI_XEYS AS
   SELECT 'E' AS EOR, DOCCAC AS DOC, TIPCAC AS TIP, NUMCAC AS NUM, SRECAC AS SRE, FECCAC AS FECHA, CODDAC AS ARTICULO, LOTDAC AS LOTE,
@@ -9710,7 +9710,7 @@ CREATE VIEW VI_XEYS AS
 CREATE VIEW VI_LOTES_DIAS AS SELECT DISTINCT ARTICULO, LOTE, FECHA, ALMACEN FROM
   (SELECT ARTICULO, LOTE, FECHA, ALMACEN FROM VI_XEYS WHERE EOR = 'E'
    UNION ALL SELECT ARTDPCPREP, LOTDPCPREP, FECDPCPREP, ALMDPCPREP FROM DPCPREP) X;
--- The documents with lines not weighed yet (A_PESOKDPC 'F', as FR_MANT.38 reads the orders), which the
+-- The documents with lines not weighed yet (A_PESOKDPC 'F', as FR_MANT.Enlace_Doc_Sel reads the orders), which the
 -- invoicing of weighed documents leaves out.
 CREATE VIEW VI_A_NOPESADOS AS SELECT DISTINCT DOCDAC AS DOC_NOPESADOS, TIPDAC AS TIP_NOPESADOS, CDCDAC AS NUM_NOPESADOS FROM DAC WHERE A_PESOKDAC = 'F';
 CREATE VIEW VI_A_NOPESADOS_CPC AS SELECT DISTINCT DOCDPC AS DOC_NOPESADOS, TIPDPC AS TIP_NOPESADOS, CDCDPC AS NUM_NOPESADOS FROM DPC WHERE A_PESOKDPC = 'F';

@@ -4,7 +4,7 @@
 #
 #  vsftpd    on 127.0.0.1:${PRINEREX_FTP_PUERTO:-2121} (passive ports 30000-30100 on 127.0.0.1), with a config
 #            file of its own in $PRINEREX_FTP_DIR (default /var/tmp/prinerex-ftp): vsftpd.conf, vsftpd.log.
-#  Account   the one the program's transfer steps log in with (FR_MANT.45.vb Procesa_Traspaso through
+#  Account   the one the program's transfer steps log in with (FR_MANT.Procesa_Traspaso.vb Procesa_Traspaso through
 #            Envia_1_Fichero_ftp / Recibe_1_Fichero_ftp): user "user@transfer.example", password
 #            "FTP_PASSWORD", a local user of this machine made for it (shell /bin/sh: vsftpd's PAM wants
 #            one listed in /etc/shells), chrooted in $PRINEREX_FTP_DIR/raiz, writing in its folders.

@@ -87,7 +87,7 @@ Partial Module Comun_Publico
     Public Rpts() As CrystalDecisions.CrystalReports.Engine.ReportDocument
     Public RptsCondicionFija() As String
     Public RptsCopias() As String
-#If False Then ' DUPLICADO Rdl_Str: la copia compilada está en Comun_Publico.42.vb:65-91 (ver README.md)
+#If False Then ' DUPLICADO Rdl_Str: la copia compilada está en Comun_Publico.Recalcula_Df2.vb:65-91 (ver README.md)
     ''' <summary>
     ''' Because this is a Structure, reading an element of Rdls() gives a copy. Setting Cond on that
     ''' copy leaves the array unchanged, so assign through Rdls(i) directly. Vis is a reference, so
@@ -134,7 +134,7 @@ Partial Module Comun_Publico
 
     Public Glo_PathSinEmp As String
     Public Glo_PathSin As String
-#If False Then ' DUPLICADO Glo_Usu: la copia compilada está en Comun_Publico.24.vb:8 (ver README.md)
+#If False Then ' DUPLICADO Glo_Usu: la copia compilada está en Comun_Publico.Graba_Lee_Maw.vb:8 (ver README.md)
     Public Glo_Usu As String
 #End If
     Public Glo_Usu_Ok As String
@@ -147,7 +147,7 @@ Partial Module Comun_Publico
     Public Glo_SqlUser As String
     Public Glo_SqlPass As String
     Public Glo_UsuPorta As String, Glo_EmpDir As String, Glo_Dns_Config As String, Config_Path As String
-#If False Then ' DUPLICADO Glo_Emp_*: la copia compilada está en Comun_Publico.24.vb:9 (ver README.md)
+#If False Then ' DUPLICADO Glo_Emp_*: la copia compilada está en Comun_Publico.Graba_Lee_Maw.vb:9 (ver README.md)
     Public Glo_Emp_sub As String
     Public Glo_Emp_cif As String
     Public Glo_Emp_dir As String

@@ -1,5 +1,5 @@
 ' Stand-in for the weighing scale on the network that the weighing screens read (Get_Peso in
-' src/Comun_Publico.48.vb through Lee_Peso_TCPIP, src/ComTcpiP.VB, when the company's parameters say
+' src/Comun_Publico.Copia_Automatica_Y_Peso.vb through Lee_Peso_TCPIP, src/ComTcpiP.vb, when the company's parameters say
 ' PESAJE = T, PESAJEPAR = its address, PESAJECOM = its port); a device that can't be had here. Usage:
 '   Bascula <port> <folder>      (listens on 127.0.0.1)
 ' The weight on its plate is the number (kilos, with a decimal point) of <folder>/PESO.TXT; no file,

@@ -337,7 +337,7 @@ Namespace Global.EpelOcx
         Dim SetNumber As String
         Dim weight As Integer
     End Structure
-    ''' <summary>A ticket header as the scale hands it over (Epelsa.2.vb fills one per ticket read).</summary>
+    ''' <summary>A ticket header as the scale hands it over (Epelsa.Recoger_Tickets.vb fills one per ticket read).</summary>
     Public Structure Epel_CabTick
         Dim Type As Integer
         Dim NTicket As Integer

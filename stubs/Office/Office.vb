@@ -1,5 +1,5 @@
 ' Stand-in for Microsoft Office Interop (Excel and Outlook), host programs that can't be had here. Only
-' the types and members that src/ calls (fr_mant.50.vb Capturador_Excel; Datos_Access.vb Excel_Ds;
+' the types and members that src/ calls (FR_MANT.Capturador_Recoge_Entrega.vb Capturador_Excel; Datos_Access.vb Excel_Ds;
 ' Version11_Varios.vb GENERALI_Encargos_Dialogos).
 ' - Excel: a workbook keeps the cells it is given; SaveAs writes them to the file it names (.xls through
 '   NPOI's HSSF, .xlsx through XSSF) and Workbooks.Open reads such a file back, every sheet with its

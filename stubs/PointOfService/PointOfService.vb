@@ -1,5 +1,5 @@
 ' Stand-in for POS for .NET (Microsoft.PointOfService) and the device service objects it would find,
-' which can't be had here. Only the types and members that src/ calls (Dibal.vb, Dibal.3.vb).
+' which can't be had here. Only the types and members that src/ calls (Dibal.vb, Dibal.Campos_KL_DibalPC.vb).
 ' Settings (environment variables):
 ' - PRINEREX_POS_DISPOSITIVOS: the service objects attached to this machine, separated by ";", for
 '   example "DIBAL SCALE;DIBAL POSPRINTER EXTERNAL". A name with SCALE is a scale, with DRAWER a cash

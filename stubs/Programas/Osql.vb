@@ -1,4 +1,4 @@
-' osql, SQL Server's command-line client, which the program runs to create a company (FR_INICIO.5.vb:
+' osql, SQL Server's command-line client, which the program runs to create a company (FR_INICIO.Nueva_Empresa_SqlServer.vb:
 ' osql -Sserver -Uuser -Ppassword -i script -o report). As osql does, it logs in to the server, sends the
 ' script batch by batch (a batch ends at a line GO) and writes to the report (or the console) each batch's
 ' result sets and the server's messages; an error does not stop the next batches. Only SQL logins: -E

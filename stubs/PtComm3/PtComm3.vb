@@ -1,6 +1,7 @@
 ' Stand-in for ptcomm3.exe, the program that moves files between the PC and the hand-held terminal (a
 ' data collector on a serial port), a device that can't be had here. Called as src/ calls it
-' (FR_MANT.48.vb, .49, fr_mant.50, .53, .54):
+' (FR_MANT.Etiquetadora_EtxTC.vb, FR_MANT.Recoge_Det_Entradas.vb, FR_MANT.Capturador_Recoge_Entrega.vb,
+' FR_MANT.Recoge_Sto_Recuento.vb, FR_MANT.Recoge_Mov_Xls_CLA.vb):
 '     ptcomm3 [/exit] /comport:N /ptaddr:A /batch:<file>
 ' The terminal on port N is the folder COM<N> of the folder that PRINEREX_CAPTURADOR names (environment
 ' variable): the files it holds. Each line of the batch file moves one file:

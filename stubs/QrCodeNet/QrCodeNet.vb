@@ -1,5 +1,5 @@
 ' Stand-in for Gma.QrCodeNet (its WinForms QrCodeImgControl), which no registry serves here. Only what
-' src/ calls (Datos.5.vb): a picture box whose Text is drawn as a QR code into its Image. The encoding is
+' src/ calls (Datos.Imagenes_Archivos.vb): a picture box whose Text is drawn as a QR code into its Image. The encoding is
 ' handed on to QRCoder, with the control's usual error-correction level M.
 Imports QRCoder
 

@@ -1,6 +1,6 @@
 ' Stand-in for Microsoft Report Viewer (Microsoft.Reporting.WinForms: ReportViewer, LocalReport), which no
-' registry serves here. Only the types and members that src/ calls (FR_IMPRIMIR.2/.8.vb,
-' Modulo_Impresion_Rdlc.vb).
+' registry serves here. Only the types and members that src/ calls (FR_IMPRIMIR.Carga_Pantalla.vb,
+' FR_IMPRIMIR.RDL_Vista_Previa.vb, Modulo_Impresion_Rdlc.vb).
 ' A LocalReport reads its parameters and its fixed texts from the RDLC definition it is given, keeps the
 ' parameter values and data sources set on it, and lays them out as pages of text: the fixed texts, the
 ' parameters, then each data source's table. Render("Image") hands each page over as an EMF picture

@@ -1,7 +1,7 @@
 ' Stand-in for the Windows Script Host shell object, CreateObject("WScript.Shell"), which has no COM
 ' server here. Microsoft.VisualBasic's CreateObject on Mono makes the class whose ProgId fits, looking in
 ' the calling program and in every .dll/.exe beside it, so this assembly only has to sit in the program's
-' folder. Only the members that src/ calls: SpecialFolders and CreateShortcut (Comun_Publico.3.vb).
+' folder. Only the members that src/ calls: SpecialFolders and CreateShortcut (Comun_Publico.Crea_Acceso_Directo.vb).
 Imports System.IO
 Imports System.Runtime.InteropServices
 

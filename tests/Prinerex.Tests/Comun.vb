@@ -167,7 +167,7 @@ Friend Module Comun
         Comun_Publico.SqlDatos = Datos.Genera_Cnn(If(Environment.GetEnvironmentVariable("PRINEREX_EMPRESA"), "SQLSERVER|127.0.0.1,1433|EMP1|sa|clave"), "")
         Datos.Conecta(Comun_Publico.SqlDatos)
         Comun_Publico.Carga_Lis()
-        ' The key columns of each table, as the start builds Clv from CONFIG's FIC (Comun_Publico.4.vb).
+        ' The key columns of each table, as the start builds Clv from CONFIG's FIC (Comun_Publico.Carga_Cfg.vb).
         Dim Config As String = Datos.Genera_Cnn(If(Environment.GetEnvironmentVariable("PRINEREX_CONFIG_SQL"), "SQLSERVER|127.0.0.1,1433|CONFIG|sa|clave"), "")
         Comun_Publico.Clv = New DataSet
         For Each Fic As DataRow In Datos.Sel("SELECT CODFIC, CLVFIC FROM FIC", "", Config).Tables(0).Rows

@@ -1,7 +1,7 @@
 Imports NPOI.SS.UserModel
 Imports Prinerex
 
-' The outside code through the program's routines: the invoice QR of Datos.5.vb
+' The outside code through the program's routines: the invoice QR of Datos.Imagenes_Archivos.vb
 ' (stubs/QrCodeNet), the hand-held terminal's dump to Excel (stubs/PtComm3, stubs/Office), the desktop shortcut of
 ' the first start (stubs/WScript) and the FTP transfer steps of FtpBraletro (stubs/WinInet, with the
 ' server of scripts/ftp.sh: PRINEREX_FTP, PRINEREX_FTP_DIR).
@@ -27,7 +27,7 @@ Public Class ExternosTests
     ' FUN-VFQRCFC--- (Guarda_VFQRCFC) stores in the invoice (CFC.VFQRCFC) the picture of the QR that
     ' the tax agency's check reads: its address with the company's NIF, series and number, date and
     ' total. Read back from the database and decoded, the picture gives that text. Needs the company database of
-    ' scripts/services.sh (the column is the one the upgrade step of FR_INICIO.9.vb adds).
+    ' scripts/services.sh (the column is the one the upgrade step of FR_INICIO.Versiones_1158_1165.vb adds).
     <Fact>
     Public Sub Qr_De_La_Factura_Se_Lee_Con_Su_Texto()
         Conecta_Empresa()
@@ -74,7 +74,7 @@ Public Class ExternosTests
         Assert.Empty(Mensajes.Textos)
     End Sub
 
-    ' Main, on a start with no shortcut on the desktop (Comun_Publico.2.vb), calls Crea_Acceso_Directo,
+    ' Main, on a start with no shortcut on the desktop (Comun_Publico.Main.vb), calls Crea_Acceso_Directo,
     ' which makes it through CreateObject("WScript.Shell"): a shortcut on the user's desktop to the
     ' program in <drive>\WSOFYS-7, started in that same folder.
     <Fact>
@@ -98,7 +98,7 @@ Public Class ExternosTests
         Assert.Contains("Comment=Acceso directo a Prinerex", Texto)
     End Sub
 
-    ' The FTP step of the transfers (Procesa_Traspaso, FR_MANT.45.vb): a file sent reaches the
+    ' The FTP step of the transfers (Procesa_Traspaso, FR_MANT.Procesa_Traspaso.vb): a file sent reaches the
     ' server's folder /html/ficheros/zclientes under its name in lower case, and comes back from it
     ' unchanged; a file the server doesn't have is reported and nothing is written.
     <Fact>

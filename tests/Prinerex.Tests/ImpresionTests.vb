@@ -199,7 +199,7 @@ Public Class ImpresionTests
     End Sub
 
     ' A listing found in none of the folders tells its caller so (Hay_Error), as the e-mail of the
-    ' export (FR_IMPRIMIR.7) sends nothing then.
+    ' export (FR_IMPRIMIR.Enviar_Email) sends nothing then.
     <Fact>
     Public Sub Exportar_Listado_No_Encontrado_Da_Error()
         Dim Hay_Error As Boolean

@@ -1,7 +1,7 @@
 Partial Public Class FR_MANT
     Inherits System.Windows.Forms.Form
 
-#If False Then ' DUPLICADO Texto_Sql: la copia compilada está en FR_MANT.63.vb:221-224 (ver README.md)
+#If False Then ' DUPLICADO Texto_Sql: la copia compilada está en FR_MANT.Carga_Co1_Pa1.vb:221-224 (ver README.md)
     ''' <summary>
     ''' Single quotes are doubled so the value can sit inside a SQL string literal.
     ''' </summary>

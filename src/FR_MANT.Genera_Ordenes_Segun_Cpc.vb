@@ -257,7 +257,7 @@ otra_linea_con_otro_lote:
         Rnormal()
     End Sub
 
-#If False Then ' DUPLICADO Texto_Sql: la copia compilada está en FR_MANT.63.vb:221-224 (ver README.md)
+#If False Then ' DUPLICADO Texto_Sql: la copia compilada está en FR_MANT.Carga_Co1_Pa1.vb:221-224 (ver README.md)
     ''' <summary>
     ''' Doubling single quotes lets the value sit inside a quoted SQL literal. Prefixing "" makes
     ''' Nothing concatenate as empty text.

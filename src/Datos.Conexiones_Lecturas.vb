@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 
 Partial Module Datos
 
-    ' Sólo consultas: Sql y Graba no escriben (Comun_Publico.5.vb, FR_INICIO.4.vb lo activan).
+    ' Sólo consultas: Sql y Graba no escriben (Comun_Publico.Carga_Cfg_Fila.vb, FR_INICIO.Empresa_Ok.vb lo activan).
     Public Permiso_Solo_Consultas As Boolean
     ' Filas vacías de cada tabla (New_row, Graba), cargadas por Carga_Row_Vacia.
     Public Ds_Fic As New DataSet

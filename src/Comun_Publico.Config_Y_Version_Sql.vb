@@ -29,7 +29,7 @@ Partial Module Comun_Publico
 
     ''' <summary>
     ''' Toma la configuración de pantallas del CONFIGCLI del servidor virtual de Braletro, el mismo
-    ''' que usa la descarga de ficheros de CONFIGCLI (Datos.10) cuando no hay CONFIG propio.
+    ''' que usa la descarga de ficheros de CONFIGCLI (Datos.Campos_Prohibidos_ConfigCLI) cuando no hay CONFIG propio.
     ''' </summary>
     Public Sub Usa_CONFIGCLI_ServidorVirtual()
         Glo_Dns_Config = "dbserver.example,1433"

@@ -16,7 +16,7 @@ Partial Public Class FR_MANT
 #Region "********** CALCULOS **********"
 
 
-#If False Then ' DUPLICADO Texto_Sql: la copia compilada está en FR_MANT.63.vb:221-224 (ver README.md)
+#If False Then ' DUPLICADO Texto_Sql: la copia compilada está en FR_MANT.Carga_Co1_Pa1.vb:221-224 (ver README.md)
     ''' <summary>
     ''' Doubles single quotes so the value can sit inside a quoted SQL literal; it is only valid
     ''' between quotes. Nothing and DBNull both come back as an empty string.
