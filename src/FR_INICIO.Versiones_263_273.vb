@@ -518,7 +518,7 @@ Partial Public Class FR_INICIO
         ' On SQL Server the modal message blocks before the X marker is written. Nothing in the
         ' database changes until the user closes it.
         If SqlServer Then
-            MsgBox("*** AVISO *** Esta actualización conlleva la ampliación de muchos campos de la base de datos" & Chr(13) & "Espere a que termine y no la interrumpa en ningún caso. Puede tardar bastante tiempo")
+            MsgBox("*** AVISO *** Esta actualización conlleva la ampliación de muchos campos de la base de datos" & vbCr & "Espere a que termine y no la interrumpa en ningún caso. Puede tardar bastante tiempo")
         End If
 
         Dim LetraVersion As String

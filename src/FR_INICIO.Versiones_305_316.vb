@@ -182,7 +182,7 @@ Partial Public Class FR_INICIO
 
         ' The message box blocks until the user closes it, so nothing else in this step runs
         ' before that.
-        MsgBox("*** AVISO *** Esta actualización puede tardar algunos minutos" & Chr(13) & "Espere a que termine y no la interrumpa en ningún caso. Puede tardar bastante tiempo")
+        MsgBox("*** AVISO *** Esta actualización puede tardar algunos minutos" & vbCr & "Espere a que termine y no la interrumpa en ningún caso. Puede tardar bastante tiempo")
 
         'Replace parámetros
         Datos.Sql("UPDATE PAR SET VALPAR = 'DOCCAR,TIPCAR,CDCCAR,NRCCAR,FECCAR,FPACAR,FEVCAR,IMPCAR,ESTCAR,CLICAR,LIQCAR,FLICAR,SRECAR,UFMCAR,AGECAR' WHERE CODPAR = 'ERDATOSCAR'")

@@ -38,7 +38,7 @@ Partial Public Class FR_INICIO
 
         'Inicio Modificación Global
 
-        MsgBox(MiVersion & " ---> " & Nueva_Version & " *** AVISO *** Esta actualización puede tardar algunos minutos" & Chr(13) & "Espere a que termine y no la interrumpa en ningún caso. Puede tardar bastante tiempo." & Chr(13) & Chr(13) & "                 *** Pulse intro para continuar ***")
+        MsgBox(MiVersion & " ---> " & Nueva_Version & " *** AVISO *** Esta actualización puede tardar algunos minutos" & vbCr & "Espere a que termine y no la interrumpa en ningún caso. Puede tardar bastante tiempo." & Chr(13) & Chr(13) & "                 *** Pulse intro para continuar ***")
 
         Dim HacerPorSiNoLoTiene As Boolean = True
 
@@ -273,7 +273,7 @@ Partial Public Class FR_INICIO
 
         'Inicio Modificación Global
 
-        MsgBox(MiVersion & " ---> " & Nueva_Version & " *** AVISO *** Esta actualización puede tardar algunos minutos" & Chr(13) & "Espere a que termine y no la interrumpa en ningún caso. Puede tardar bastante tiempo." & Chr(13) & Chr(13) & "                 *** Pulse intro para continuar ***")
+        MsgBox(MiVersion & " ---> " & Nueva_Version & " *** AVISO *** Esta actualización puede tardar algunos minutos" & vbCr & "Espere a que termine y no la interrumpa en ningún caso. Puede tardar bastante tiempo." & Chr(13) & Chr(13) & "                 *** Pulse intro para continuar ***")
 
         If SqlServer Then
             ' NOT NULL with DEFAULT 'U' gives every existing SQL Server row 'U'.
