@@ -327,7 +327,7 @@ Sigue:
         End If
     End Sub
     Private Sub Grid_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
-        If (e.KeyValue >= 49 And e.KeyValue <= 57) Or (e.KeyData >= 97 And e.KeyData <= 105) Then
+        If (e.KeyValue >= Keys.D1 And e.KeyValue <= Keys.D9) Or (e.KeyData >= Keys.NumPad1 And e.KeyData <= Keys.NumPad9) Then
             Activa_Tab_Tecla(e.KeyValue)
         Else
             FR_MANT_KeyDown(sender, e)

@@ -9,7 +9,7 @@ Partial Public Class FR_MANT 'QUITAR INHERITS Y PONER "AS FORM" PARA USAR DESDE 
         ' And binds tighter than Or, so this reads as top-row keys 1 to 9 (KeyValue 49 to 57) or
         ' numeric keypad 1 to 9 (KeyData 97 to 105). Because KeyData includes modifiers, a keypad
         ' digit pressed with Shift or Ctrl does not match.
-        If e.KeyValue >= 49 And e.KeyValue <= 57 Or e.KeyData >= 97 And e.KeyData <= 105 Then  '<<<< 1 A 9 ###
+        If e.KeyValue >= Keys.D1 And e.KeyValue <= Keys.D9 Or e.KeyData >= Keys.NumPad1 And e.KeyData <= Keys.NumPad9 Then  '<<<< 1 A 9 ###
             Activa_Tab_Tecla(CShort(e.KeyValue))
         ElseIf e.KeyCode = Keys.F8 AndAlso DateDiff(DateInterval.Second, Cuando_Ha_Borrado, DateTime.Now) < 30 Then
             Exit Sub

@@ -202,7 +202,7 @@ sigo:
 			' KeyValue 49 to 57 are the top-row keys 1 to 9, and KeyData 97 to 105 are NumPad1 to
 			' NumPad9; zero is not included. KeyData carries the modifiers, so a numpad digit with
 			' a modifier held does not match.
-			If (e.KeyValue >= 49 And e.KeyValue <= 57) Or (e.KeyData >= 97 And e.KeyData <= 105) Then
+			If (e.KeyValue >= Keys.D1 And e.KeyValue <= Keys.D9) Or (e.KeyData >= Keys.NumPad1 And e.KeyData <= Keys.NumPad9) Then
 				Tecla = e.KeyCode.ToString
 				' Normalises both key names to the bare digit, for example "D3" and "NumPad3" both
 				' become "3". A digit with no configured action switches tab through
@@ -214,7 +214,7 @@ sigo:
 				If Not NumTecla Then Activa_Tab_Tecla(e.KeyValue)
 			End If
 
-			If (e.KeyValue >= 65 And e.KeyValue <= 90) Or NumTecla Then
+			If (e.KeyValue >= Keys.A And e.KeyValue <= Keys.Z) Or NumTecla Then
 				If Not NumTecla Then Tecla = e.KeyCode.ToString
 				If Teclas.Columns.IndexOf(Tecla) <> -1 Then 'COGE TECLA
 					Accion = Teclas.Columns(Tecla).Caption
