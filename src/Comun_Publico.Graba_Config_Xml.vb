@@ -52,7 +52,7 @@ Partial Module Comun_Publico
         End If
 
         If Dt.Tables(0).Rows.Count = 0 Then
-            If Glo_Usu = "ADMIN" Then    'si no hay ninguno grabo uno por defecto
+            If Glo_Usu = "ADMIN" And Glo_Pass = "ADMIN" Then    'si no hay ninguno grabo uno por defecto
                 Dt = Datos.Sel("SELECT * FROM USU WHERE CODUSU = """ & Glo_Usu & """")
                 If Dt.Tables(0).Rows.Count = 0 Then
                     Datos.Sql("INSERT INTO USU(CODUSU,PASUSU,NOMUSU,GRUUSU,FRMUSU,CAJUSU,INVUSU) VALUES ('ADMIN','ADMIN','ADMINISTRADOR DEL SISTEMA', '', '', 0, '')")

@@ -74,6 +74,22 @@ Public Class StartTests
         Assert.Contains("Usuario no autorizado", Mensajes)
     End Sub
 
+    ' A company with no ADMIN row: ADMIN with a password other than the default ADMIN is refused, and
+    ' no ADMIN row is made (Usuario_Sql_Ok).
+    <Fact>
+    Public Sub Admin_Sin_Fila_Rechaza_Password_Erroneo()
+        Prepara_Inicio()
+        Conecta_Empresa()
+        Comun_Publico.Glo_DesarrolloBraletro = False
+        Comun_Publico.Glo_Usu = "ADMIN" : Comun_Publico.Glo_Pass = "NO-ES-SU-PASSWORD"
+        Using Deshacer As New Deshacer
+            Deshacer.Al_Final("INSERT INTO USU (CODUSU, PASUSU, NOMUSU, GRUUSU, FRMUSU, CAJUSU, INVUSU, ADMUSU) VALUES ('ADMIN', 'ADMIN', 'ADMINISTRADOR DEL SISTEMA', '', '', 1, 'N', 'S')")
+            Deshacer.Filas("DELETE FROM USU WHERE CODUSU = 'ADMIN'")
+            Assert.False(CBool(GetType(Comun_Publico).GetMethod("Usuario_Sql_Ok", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)))
+            Assert.Equal(0, Comun_Publico.Sel_Valores("", "SELECT * FROM USU WHERE CODUSU = 'ADMIN'").Tables(0).Rows.Count)
+        End Using
+    End Sub
+
     ' A user whose password has expired and who types the current one again is asked for another
     ' (Cambia_Password): the other one is saved, so the prompt does not come back at the next login.
     <Fact>
