@@ -684,15 +684,17 @@ Partial Public Class FR_INICIO
             Teclado.Columns("ALTGR+F12").Caption = "(FUN-PANTA-DISE=)"
 
         End If
-        ' These ALTGR+F1 to F5 assignments sit after End If, so they apply in every mode. The
-        ' ALT+F1 to F5 keys inside the block apply only in development mode.
-        Teclado.Columns("ALTGR+F1").Caption = "(FUN-XXXXXXXXXX=)"
-        ' Unlike ALT+F2 in the block above, this key carries only the ENABLETTXT token, without
-        ' ENABLETBOT.
-        Teclado.Columns("ALTGR+F2").Caption = "(FUN-ENABLETTXT=)"
-        Teclado.Columns("ALTGR+F3").Caption = "(FUN-MUESTRATXT=)"
-        Teclado.Columns("ALTGR+F4").Caption = "(FUN-VOLCADOTXT=)"
-        Teclado.Columns("ALTGR+F5").Caption = "(FUN-DEPURA-FIC=)(FUN-DEPURA-FIC=)"
+        ' These ALTGR+F1 to F5 assignments, like the ALT+F1 to F5 keys in the block above, apply
+        ' only in development mode.
+        If (Glo_Desarrollo Or Glo_DesarrolloBraletro) Then
+            Teclado.Columns("ALTGR+F1").Caption = "(FUN-XXXXXXXXXX=)"
+            ' Unlike ALT+F2 in the block above, this key carries only the ENABLETTXT token, without
+            ' ENABLETBOT.
+            Teclado.Columns("ALTGR+F2").Caption = "(FUN-ENABLETTXT=)"
+            Teclado.Columns("ALTGR+F3").Caption = "(FUN-MUESTRATXT=)"
+            Teclado.Columns("ALTGR+F4").Caption = "(FUN-VOLCADOTXT=)"
+            Teclado.Columns("ALTGR+F5").Caption = "(FUN-DEPURA-FIC=)(FUN-DEPURA-FIC=)"
+        End If
 
     End Sub
 

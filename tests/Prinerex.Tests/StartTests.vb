@@ -148,4 +148,24 @@ Public Class StartTests
         Assert.True(Inicio.IsDisposed Or Not Inicio.Visible)
     End Sub
 
+    ' Outside the development modes the keyboard table (Carga_Teclado) gives AltGr+F1 to F5, as
+    ' ALT+F1 to F5, no function: no debug, text dump or enabling of the screen's controls.
+    <Fact>
+    Public Sub Teclas_De_Depuracion_Solo_En_Desarrollo()
+        Prepara_Inicio()
+        Comun_Publico.Glo_DesarrolloBraletro = False
+        Dim Teclado As DataTable = Comun_Publico.Teclado
+        Comun_Publico.Teclado = New DataTable
+        Try
+            Using Inicio As New FR_INICIO
+                GetType(FR_INICIO).GetMethod("Carga_Teclado", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Inicio, Nothing)
+            End Using
+            For Each Tecla As String In {"ALT+F1", "ALT+F2", "ALTGR+F1", "ALTGR+F2", "ALTGR+F3", "ALTGR+F4", "ALTGR+F5"}
+                Assert.Equal(Tecla & " ", Tecla & " " & Comun_Publico.Teclado.Columns(Tecla).Caption)
+            Next
+        Finally
+            Comun_Publico.Teclado = Teclado
+        End Try
+    End Sub
+
 End Class
