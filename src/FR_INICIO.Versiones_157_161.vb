@@ -35,7 +35,7 @@ Partial Public Class FR_INICIO
             ' Without it, an error leaves the step before that final update.
             On Error Resume Next
         End If
-        Sql1 = Arregla_Sql("DROP     ")
+        Sql1 = Arregla_Sql("DROP TABLE TAR")
         Sql(Sql1, "", False, True)
         Sql1 = Arregla_Sql("CREATE TABLE CTAR ( CODCTAR CHAR(4),  DESCTAR CHAR(35), TEPCTAR CHAR(1),  IEPCTAR CHAR(1),  ABOCTAR DECIMAL, MONCTAR INT, INCCTAR CHAR(35))")
         Sql(Sql1, "", False, True)

@@ -81,4 +81,26 @@ Public Class EsquemaTests
         Comun_Publico.Sql_Valores(Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433||sa|clave", ""), "DROP DATABASE DECIMALES")
     End Sub
 
+    ' The upgrade from 7.160 to 7.161 drops TAR, the rates table of 7.159 that CTAR replaces (7.997
+    ' creates TAR anew), and creates CTAR, with no SQL error. TARIFAS, a company loaded anew, goes at the end.
+    <Fact>
+    Public Sub Actualizacion_160_161_Cambia_TAR_Por_CTAR()
+        Carga_Base("TARIFAS")
+        Comun_Publico.SqlServer = True
+        Comun_Publico.SqlDatos = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433|TARIFAS|sa|clave", "")
+        Datos.Conecta(Comun_Publico.SqlDatos)
+        Comun_Publico.Glo_Catalogo = "TARIFAS"
+        Comun_Publico.WsofysPath = Carpeta_Nueva("tarifas")
+        Datos.Sql("DROP TABLE CTAR")
+        Datos.Sql("ALTER TABLE CLI DROP COLUMN ADECLI")
+        Using Mensajes As New Mensajes_Del_Programa, Inicio As New FR_INICIO
+            Comun_Publico.MiVersion = "7.160"
+            Inicio.Version_160_161()
+            Assert.Empty(Mensajes.Textos)
+        End Using
+        Assert.Equal("7.161|0|1", String.Join("|", Datos.Sel("SELECT VER, CASE WHEN OBJECT_ID('TAR') IS NULL THEN 0 ELSE 1 END, " &
+            "CASE WHEN OBJECT_ID('CTAR') IS NULL THEN 0 ELSE 1 END FROM VERSION").Tables(0).Rows(0).ItemArray.Select(Function(V) Trim(V.ToString()))))
+        Comun_Publico.Sql_Valores(Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433||sa|clave", ""), "DROP DATABASE TARIFAS")
+    End Sub
+
 End Class
