@@ -802,6 +802,7 @@ Module Datos_Access
         Dim Clausula_Where As String = ""
         Dim Sentencia, L() As String
         Dim i As Short
+        Dim Valores(-1) As Object
 
         Ha_Borrado = False
 
@@ -810,7 +811,7 @@ Module Datos_Access
                 If Claves.Columns.IndexOf(Col.ColumnName) <> -1 Then
 
                     If Col.DataType.ToString = "System.String" Then
-                        Clausula_Where = Clausula_Where & " AND " & Col.ColumnName & " = " & Chr(34) & Dr(Col) & Chr(34)
+                        Añade_Valor(Valores, Dr(Col) & "") : Clausula_Where = Clausula_Where & " AND " & Col.ColumnName & " = @P" & (UBound(Valores) + 1)
                     Else
                         If Dr(Col) Is DBNull.Value Then
                             Clausula_Where = Clausula_Where & " AND " & Col.ColumnName & " = " & 0
@@ -854,6 +855,10 @@ Module Datos_Access
         End If
         Depura("BORRADO : " & Sentencia, False)
         ComandOledb = New OleDbCommand(Sentencia, Conexion)
+        ' Jet takes the parameters by their order.
+        For i = 0 To UBound(Valores)
+            ComandOledb.Parameters.AddWithValue("@P" & (i + 1), Valores(i))
+        Next
 
         If Usa_Conexion = False Then
             Conexion.Open()
