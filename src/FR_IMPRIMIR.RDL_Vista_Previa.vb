@@ -117,6 +117,7 @@ Partial Public Class FR_IMPRIMIR
 			ReDim Datasource(UBound(Comun_Publico.Rdls(i).TablasRdl))
 			ReDim ds(UBound(Comun_Publico.Rdls(i).TablasRdl))
 			For j = 1 To UBound(Comun_Publico.Rdls(i).TablasRdl)
+				Dim Valores(-1) As Object
 
 				If Not Nada(Condicion_Documento_Vista_Previa, False) Then
 					Condiciones_Loc = Condicion_Documento_Vista_Previa
@@ -228,9 +229,10 @@ Partial Public Class FR_IMPRIMIR
 								TextoText = Mid(aux, m + 1, l - m - 1)
 
 								TextoTextos = Forms(Comm_PantallaTextosListado).Panta.TextoText(NomText)
+								Añade_Valor(Valores, TextoTextos)
 
 								Comm_CommandText = Replace(Comm_CommandText, aux,
-																						Replace(aux, TextoText, TextoTextos))
+																						Replace(aux, "'" & TextoText & "'", "@P" & (UBound(Valores) + 1)))
 							End If
 						Next
 
@@ -283,7 +285,8 @@ Partial Public Class FR_IMPRIMIR
 				' Corrige las sentencias escritas como SALECT
 				Comm_CommandText = Replace(Comm_CommandText, "SALECT", "SELECT")
 
-				ds(j) = Datos.Sel(Comm_CommandText, "", "", False, False, "", "", False)
+				' Los textos de la pantalla van como parámetros; las comillas dobles del listado pasan a simples, como en Datos.Sel
+				ds(j) = If(UBound(Valores) < 0, Datos.Sel(Comm_CommandText, "", "", False, False, "", "", False), Sel_Valores("", Replace(Comm_CommandText, """", "'"), Valores))
 
 				If InStr(Archivo, "_MARC.RDL") > 0 Then
 					Datos.Sql("UPDATE CLI SET MARCADOCLI = 'N' WHERE ISNULL(MARCADOCLI,'') <> '' OR MARCADOCLI IS NULL", "", False, True)

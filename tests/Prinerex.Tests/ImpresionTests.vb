@@ -358,6 +358,32 @@ Public Class ImpresionTests
         Return Pantalla
     End Function
 
+    ' The Report Builder preview puts the text typed on the listing's screen (M-CAC's CLICAC for the
+    ' listing's SET @TXT_CLICAC, in the listing as RdlsRam_Cargado keeps it) in the listing's data.
+    <Fact>
+    Public Sub Vista_Previa_Rdl_Con_El_Texto_De_La_Pantalla()
+        ScreensTests.Iniciado = False
+        Try
+            Using F As FR_MANT = ScreensTests.Abre("M-CAC"), Pantalla As New FR_IMPRIMIR
+                F.Texto("CLICAC").Text = "O'BRIEN ""2"""
+                Comun_Publico.Comm_PantallaTextosListado = Comun_Publico.IForm("M-CAC")
+                Dim Rdl As New Comun_Publico.Rdl_Str With {.FilePath = Carpeta & "\TEXTOS.RDL", .XmlRdl = New Xml.XmlDocument(), .TablasRdl = {"", "CAC"},
+                    .JoinsRdl = {"", ""}, .CamposRdl = {"", "*"}, .ComandTextRdl = {"", "DECLARE @TXT_CLICAC VARCHAR(40)" & vbCr & "SET @TXT_CLICAC = 'NADIE'" & vbCr & "SELECT @TXT_CLICAC AS TEXTO"}}
+                Rdl.XmlRdl.LoadXml("<Report/>")
+                Comun_Publico.Rdls = If(Comun_Publico.Rdls, {Rdl}).Concat({Rdl}).ToArray()
+                Pantalla.Listado.Text = Rdl.FilePath
+                GetType(FR_IMPRIMIR).GetMethod("RDL_Vista_Previa", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Pantalla, Nothing)
+                Assert.Empty(Mensajes.Textos)
+                Dim Cr As Microsoft.Reporting.WinForms.ReportViewer = GetType(FR_IMPRIMIR).GetProperty("Cr", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Pantalla)
+                Dim Datos As List(Of Microsoft.Reporting.WinForms.ReportDataSource) = GetType(Microsoft.Reporting.WinForms.ReportDataSourceCollection).GetField("Lista",
+                    Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Cr.LocalReport.DataSources)
+                Assert.Equal("O'BRIEN ""2""", CType(Datos.Single().Value, DataTable).Rows(0)(0))
+            End Using
+        Finally
+            ScreensTests.Iniciado = False
+        End Try
+    End Sub
+
     Private Shared Function Impreso() As String
         Return Trim(Comun_Publico.Sel_Valores("", "SELECT IMSONCAC FROM CAC WHERE DOCCAC = @P1 AND NUMCAC = @P2", "ALB", 1).Tables(0).Rows(0)(0))
     End Function
