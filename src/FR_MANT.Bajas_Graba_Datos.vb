@@ -444,9 +444,11 @@ Partial Public Class FR_MANT
         If Cancela_Accion Then
             Cancela_Accion = False
             Graba_Datos = False
+            Grabando_Datos = False
         ElseIf Cancela_Bot Then
             Cancela_Bot = False
             Graba_Datos = False
+            Grabando_Datos = False
         Else
             ' The fields are checked again only when AAGFRM actions have run, because those
             ' actions can change field values.
@@ -544,6 +546,7 @@ Partial Public Class FR_MANT
                     Depura("Cancela_Bot en Graba", False)
                     Cancela_Bot = False
                     Graba_Datos = False
+                    Grabando_Datos = False
                     Exit Function
                 ElseIf Wioc <> "FIN-FASES" And Wioc <> "(FIN-FASES)" Then
                     Fas_Bot(IBot("HER-GRA")) = 1 + Fas_Bot(IBot("HER-GRA"))

@@ -201,6 +201,23 @@ Public Class FrMantTests
                      End Sub)
     End Sub
 
+    ' A save that the form's before-save actions cancel (AAGFRM) leaves the screen no longer saving.
+    <Fact>
+    Public Sub Grabar_Cancelado_Deja_De_Grabar()
+        En_Albaranes(Sub(F)
+                         Numero = Albaran_Nuevo(F, Deshacer, "3")
+                         Dim Frm As DataRow = CType(GetType(FR_MANT).GetField("Fila_Frm", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(F), DataRow())(0)
+                         Dim Antes As Object = Frm("AAGFRM")
+                         Try
+                             Frm("AAGFRM") = "(FUN-CANCELA-AC=)"
+                             Assert.False(ScreensTests.Paso(F, "Graba_Datos", ""))
+                             Assert.False(F.Grabando_Datos)
+                         Finally
+                             Frm("AAGFRM") = Antes
+                         End Try
+                     End Sub)
+    End Sub
+
     ' At a new document's first line its header is written only as Grabar writes it: a note with no
     ' customer (M-CAC), or an entry with the key of one on file (M-CAS, set up by the test and gone at its
     ' end), writes neither header nor line, and the status line says what Grabar says.
