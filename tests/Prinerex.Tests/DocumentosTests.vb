@@ -424,6 +424,18 @@ Public Class DocumentosTests
         End Using
     End Sub
 
+    ' An open delivery note of the customer for the same model is no order: only the order's line is served.
+    <Fact>
+    Public Sub Albaran_Abierto_No_Se_Sirve_Como_Pedido()
+        Using F As FR_MANT = Pedido_De_Tallas(11, 3), M As New Mensajes_Del_Programa, I As New Impresion_Cerrada
+            Deshacer.Filas("DELETE FROM DDCTC WHERE DOCDDCTC = 'ALB' AND NUMDDCTC = 990111; DELETE FROM CDCTC WHERE DOCCDCTC = 'ALB' AND NUMCDCTC = 990111",
+                           "INSERT INTO CDCTC (DOCCDCTC, TIPCDCTC, SERCDCTC, NUMCDCTC, CLICDCTC, FECCDCTC, FEECDCTC, ESTCDCTC, FPACDCTC, AGECDCTC, DIECDCTC) VALUES ('ALB', '0', '', 990111, 3, '2026-12-01', '2026-12-02', 'P', 1, 1, 1)",
+                           "INSERT INTO DDCTC (DOCDDCTC, TIPDDCTC, SERDDCTC, NUMDDCTC, LINDDCTC, MODDDCTC, COLDDCTC, C01DDCTC, S01DDCTC) VALUES ('ALB', '0', '', 990111, 1, 'CAMISA11', '01', 1, 0)")
+            F.Procesa_Funcion("(FUN-GENALB-TYC=3|3|0|9999|01/01/2000|31/12/2099||ZZZZZZZZZZ||||M)")
+            Assert.Equal("Se ha generado 1 líneas de albarán", String.Join(" ## ", M.Textos))
+        End Using
+    End Sub
+
     ' A link with printing (S) offers the documents it made to print (Imprime_doc_Enlace): a note
     ' of customer 2 becomes an invoice of the customer.
     <Fact>
