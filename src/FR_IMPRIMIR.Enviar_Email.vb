@@ -26,16 +26,6 @@ Partial Public Class FR_IMPRIMIR
         If Previa_Envio_Email("", "", "", "", Condiciones) = True Then
             Exportar_Listado("PDF", Listado.Text, Trim(Fic_Exportar.Text & ".PDF"), "N", Condiciones, Formulas, Cond_Adic, View_Change_Loc, Ordenacion, Salto_Envio)
 
-            Dim Condi_Crystal As String
-            ' Invoices are marked as e-mailed before the message is sent, so a failed send still
-            ' leaves them marked.
-            If InStr(Condiciones, "CFC.") > 0 Then
-                Condi_Crystal = Condicion_Crystal_Sql(Condiciones)
-                ' The customer print-flag test is made always true, so the UPDATE does not filter
-                ' on it.
-                Condi_Crystal = Replace(Condi_Crystal, "CLI.IMPFACCLI <> 'N'", "1=1")
-                Sql("UPDATE CFC SET EMSONCFC = '" & "S" & "', EMFECCFC = '" & Replace(Glo_Hoy, "'", "''") & "', EMUSUCFC = '" & Replace(Glo_Usu, "'", "''") & "' WHERE " & Condi_Crystal, "", False, True)
-            End If
             If Salto_Envio = False Then
                 Cond_Crys = Condiciones
                 Cond_Crys = Replace(Cond_Crys, "{", "")
@@ -81,6 +71,15 @@ Partial Public Class FR_IMPRIMIR
                     Cursor.Current = Cursors.Arrow
                     MsgBox("No se pudo enviar el email")
                 Else
+                    Dim Condi_Crystal As String
+                    ' Invoices are marked as e-mailed only once the message is sent.
+                    If InStr(Condiciones, "CFC.") > 0 Then
+                        Condi_Crystal = Condicion_Crystal_Sql(Condiciones)
+                        ' The customer print-flag test is made always true, so the UPDATE does not filter
+                        ' on it.
+                        Condi_Crystal = Replace(Condi_Crystal, "CLI.IMPFACCLI <> 'N'", "1=1")
+                        Sql("UPDATE CFC SET EMSONCFC = '" & "S" & "', EMFECCFC = '" & Replace(Glo_Hoy, "'", "''") & "', EMUSUCFC = '" & Replace(Glo_Usu, "'", "''") & "' WHERE " & Condi_Crystal, "", False, True)
+                    End If
                     Cursor.Current = Cursors.Arrow
                     MsgBox("Envío realizado")
                 End If

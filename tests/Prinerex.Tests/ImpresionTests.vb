@@ -182,6 +182,29 @@ Public Class ImpresionTests
         End Try
     End Sub
 
+    ' An invoice whose mail can't be sent (no address) is not marked as e-mailed.
+    <Fact>
+    Public Sub Factura_Sin_Envio_No_Se_Marca_Enviada()
+        ReDim Comun_Publico.Forms(1)
+        Comun_Publico.Forms(1).Panta = New FR_MANT
+        ' Today as the start sets it (Datos).
+        Comun_Publico.Glo_Hoy = Format(Today, "dd/MM/yyyy")
+        Using Deshacer As New Deshacer
+            Deshacer.Filas("DELETE FROM CFC WHERE DOCCFC = 'FAC' AND TIPCFC = '0' AND NUMCFC = 9901",
+                           "INSERT INTO CFC (DOCCFC, TIPCFC, NUMCFC, EMSONCFC) VALUES ('FAC', '0', 9901, 'N')")
+            Comun_Publico.Imprime("CFC*.RPT", "{CFC.DOCCFC} = ""FAC"" AND {CFC.TIPCFC} = ""0"" AND {CFC.NUMCFC} = 9901", "", "", "", "", "1", False, "", "", "", False, -1)
+            Using Pantalla As FR_IMPRIMIR = System.Windows.Forms.Application.OpenForms.OfType(Of FR_IMPRIMIR).Single()
+                Espera(Function() Pantalla.Listado.Text <> "")
+                Pantalla.Tab1.SelectedTab = Pestaña(Pantalla.Enviar_ema)
+                Espera(Function() Pantalla.Enviar_ema.Visible)
+                Pantalla.Email.Text = ""
+                Pantalla.Enviar_ema.PerformClick()
+            End Using
+            Assert.Contains("No se pudo enviar el email", Mensajes.Textos)
+            Assert.Equal("N", Comun_Publico.Sel_Valores("", "SELECT EMSONCFC FROM CFC WHERE DOCCFC = 'FAC' AND TIPCFC = '0' AND NUMCFC = 9901").Tables(0).Rows(0)(0))
+        End Using
+    End Sub
+
     ' A listing found in none of the folders is reported and nothing is written: a file left from
     ' an earlier export is gone. Report Builder listings (.RDL) can't be exported from here.
     <Fact>
