@@ -391,8 +391,9 @@ Partial Public Class FR_MANT
         C = ""
 
         Dim xTimeout As Integer = 0
-        ' The loop ends only when more than 10 printable characters are collected and the last
-        ' read was CR or LF. Shorter lines run on into the next one.
+        ' The loop ends when more than 10 printable characters are collected and the last read
+        ' was CR or LF, or after PESAJETIME reads (100 at least). Shorter lines run on into the
+        ' next one.
         Do
             ' DoEvents keeps the form responsive while waiting on the port.
             Application.DoEvents()
@@ -408,7 +409,7 @@ Partial Public Class FR_MANT
             End Try
             ' Control characters, including CR and LF, are dropped from the line.
             If Codigo >= 32 Then C = C + Chr(Codigo)
-        Loop Until Len(C) > 10 And (Codigo = 10 Or Codigo = 13)
+        Loop Until (Len(C) > 10 And (Codigo = 10 Or Codigo = 13)) Or xTimeout > Math.Max(Valor(ParPesajeComTimeout), 100)
 
         Linea = Linea + C
         ' In test mode the user can edit the line. The default text adds "Línea Ok>" and "<"
