@@ -93,13 +93,14 @@ Public Class TopazForm
         ' clear the hot spot list 
         SigPlusNET1.KeyPadClearHotSpotList()
         ' The file is already on disk when OK saved it, so GrabaFirma runs here only when the
-        ' window was closed some other way.
+        ' window was closed some other way, and only with a signature on the pad.
         SigPlusNET1.SetLCDCaptureMode(1)
         SigPlusNET1.SetTabletState(0)
-        If Not Existe_fic(Fichero_Firma, False) Then
+        If Not Existe_fic(Fichero_Firma, False) And SigPlusNET1.NumberOfTabletPoints() > 0 Then
             GrabaFirma()
         End If
-        ' This check runs again because GrabaFirma skips the save when the path is empty.
+        ' This check runs again because the save above is skipped with nothing signed, and
+        ' GrabaFirma skips it when the path is empty.
         If Not Existe_fic(Fichero_Firma, False) Then
             MsgBox("AVISO: Firma no capturada")
         End If
