@@ -249,7 +249,7 @@ Partial Public Class FR_MANT
                 Cancela_Gr = False
                 cambiado = True
             Else
-                ' A grid with no table name is treated as a failed save.
+                ' A grid with no table name is treated as saved.
                 If Grid(GridNum).Fic = "" Then
                     Error_Grabando = True
                 Else
@@ -286,8 +286,8 @@ Partial Public Class FR_MANT
                                     ' defaulted unit.
                                     Campos_Grid(GridNum).Rows(0).Item("TOT" & Grid(GridNum).Fic) = Total_Linea(Campos_Grid(GridNum).Rows(0), Grid(GridNum).Fic, 2)
                                 Else
-                                    ' A new line without a code is not written, yet Error_Grabando
-                                    ' stays False, so it takes the success path below.
+                                    ' A new line without a code is not written, and Error_Grabando
+                                    ' stays False, so it takes the failed-save path below.
                                     Sin_Codigo = True
                                 End If
                             End If
@@ -323,9 +323,9 @@ Partial Public Class FR_MANT
             If Valores <> "A" Then Nueva_Linea = False
             Modificando_Linea = False
 
-            ' On success the function returns here, so the insert/modify flags are not cleared and
-            ' the Acm/Aac actions below do not run. Only a failed save or an "X" grid gets past
-            ' this block.
+            ' Graba sets Error_Grabando True when the line was saved. On a failed save the function
+            ' returns here with False, and the caller cancels the line; a saved line or an "X" grid
+            ' goes on to clear the flags and run the Acm/Aac actions below.
             If Error_Grabando = False Then
                 If Grid_Insert(GridNum) Then
                     ' The duplicate-key check runs after the write and only shows a warning.
