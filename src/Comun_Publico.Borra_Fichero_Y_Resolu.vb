@@ -158,11 +158,12 @@ Partial Module Comun_Publico
         RDS = Datos.Sel("SELECT COUNT(*) FROM " & FicCAB & Where, "", "", False, False, "", "", False)
         If RDS.Tables(0).Rows(0).Item(0) <> 0 Then
             If MsgBoxResult.Yes <> MsgBox("¿Desea poner como pendientes " & RDS.Tables(0).Rows(0).Item(0) & " " & NomIva & "?", CInt(MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2)) Then Exit Sub
-            SQL = "UPDATE " & FicCAB & " SET EST" & FicCAB & " = 'P' " & Where
-            Datos.Sql(SQL, "", False, True)
             ' The header date, type and conditions filter is repeated through the join, so only
-            ' the lines of the documents just updated get CA1 set to 0.
+            ' the lines of the documents about to be updated get CA1 set to 0. The headers go to P
+            ' after it, so that a condition on their status still matches them here.
             SQL = "UPDATE " & FicDET & " SET CA1" & FicDET & " = 0 " & " FROM " & FicCAB & " INNER JOIN " & FicDET & " ON DOC" & FicCAB & " = DOC" & FicDET & " AND TIP" & FicCAB & " = TIP" & FicDET & " AND NUM" & FicCAB & " = " & Prefi & FicDET & " WHERE " & Quita_and(Where_TipDet) & Construct(FecIni & ":" & FecFin, "FEC" & FicCAB, "F", False) & Where_Tip
+            Datos.Sql(SQL, "", False, True)
+            SQL = "UPDATE " & FicCAB & " SET EST" & FicCAB & " = 'P' " & Where
             Datos.Sql(SQL, "", False, True)
         End If
 

@@ -168,6 +168,24 @@ Public Class AdministracionTests
         End Try
     End Sub
 
+    ' Poner_pendiente of the notes of a day whose status is C (ESTXXX = "C", as its comment shows):
+    ' the note goes back to P and its lines' CA1 to 0.
+    <Fact>
+    Public Sub Poner_Pendiente_Por_Estado_Repone_Las_Lineas()
+        Conecta_Empresa()
+        Comun_Publico.Sql_Valores("", "INSERT INTO CAC (DOCCAC, TIPCAC, NUMCAC, ESTCAC, FECCAC) VALUES ('ALB', '0', 990001, 'C', '2001-01-01')")
+        Comun_Publico.Sql_Valores("", "INSERT INTO DAC (DOCDAC, TIPDAC, CDCDAC, LINDAC, CODDAC, CA1DAC) VALUES ('ALB', '0', 990001, 1, '0001', 2)")
+        Try
+            Using M As New Mensajes_Del_Programa("¿Desea poner como pendientes")
+                Comun_Publico.Poner_pendiente("CAC", "01/01/2001", "01/01/2001", "", "P", "ESTXXX = ""C""")
+            End Using
+            Assert.Equal("P|0", Comun_Publico.Sel_Valores("", "SELECT CONCAT(TRIM(ESTCAC), '|', CAST(CA1DAC AS INT)) FROM CAC INNER JOIN DAC ON DOCDAC = DOCCAC AND TIPDAC = TIPCAC AND CDCDAC = NUMCAC WHERE NUMCAC = 990001").Tables(0).Rows(0)(0))
+        Finally
+            Comun_Publico.Sql_Valores("", "DELETE FROM DAC WHERE DOCDAC = 'ALB' AND CDCDAC = 990001")
+            Comun_Publico.Sql_Valores("", "DELETE FROM CAC WHERE DOCCAC = 'ALB' AND NUMCAC = 990001")
+        End Try
+    End Sub
+
     ' "Crear Empresa" on the login form, past the choice of server: the company typed
     ' (C:\SOFYSDAT\NUEVAEMP) gets its folder and its database, restored by osql from the empty
     ' company that ships beside the program (CREATE7.SQL, VACIASQL.bak); its connection goes into its
