@@ -128,7 +128,7 @@ Vuelve_sol:
                                 System.Windows.Forms.Cursor.Current = Windows.Forms.Cursors.WaitCursor
                                 GoTo llega
                             Else
-                                GoTo COMP
+                                Continue For
                             End If
                         End If
 
@@ -170,7 +170,7 @@ llega:
                                         GoTo Vuelve_sol
                                     End If
                                 End If
-                                GoTo COMP
+                                Exit Do
                             End If
                             Lineas = Get_Campos_Coma(lineas_fic)
                             Cab_Tick = New EpelOcx.Epel_CabTick
