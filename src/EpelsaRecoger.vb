@@ -229,7 +229,7 @@ Partial Class Epelsa
                     Existe_Lin_Drr = False
                     If Not Existe_Lin_Drr Then
                         Datos.Graba(Den_Drr, RegistroDAC)
-                        If Mid(LineaTXT, 1, 7) = "1" Then
+                        If Mid(LineaTXT, 7, 1) = "1" Then
                             RegistroDAC("LIN" & Den_Drr) += 1
                             RegistroDAC("CAN" & Den_Drr) = -RegistroDAC("CAN" & Den_Drr)
                             RegistroDAC("PES" & Den_Drr) = -RegistroDAC("PES" & Den_Drr)
