@@ -342,9 +342,9 @@ OtroFicheros:
 
                                 End If
 
-                                Do
+                                Cab("NUMCAC") = Numero_Ticket_Epelsa_All_Tickets(Fil("BASBAL"), Linea, Fil("NUMTICBAL"))
 
-                                    Cab("NUMCAC") = Numero_Ticket_Epelsa_All_Tickets(Fil("BASBAL"), Linea, Fil("NUMTICBAL"))
+                                Do
 
                                     Forms(Loc_IdPantalla).Panta.Msg2.Text = "Creando ticket ..." & Cab("NUMCAC")
                                     Cursor.Current = Cursors.WaitCursor
