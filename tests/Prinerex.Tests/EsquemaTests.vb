@@ -22,6 +22,16 @@ Public Class EsquemaTests
         End Using
     End Sub
 
+    ' A company loaded anew (Carga_Base) as the company in use, with a log folder of its own.
+    Private Shared Sub Abre_Base_Nueva(Nombre As String)
+        Carga_Base(Nombre)
+        Comun_Publico.SqlServer = True
+        Comun_Publico.SqlDatos = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433|" & Nombre & "|sa|clave", "")
+        Datos.Conecta(Comun_Publico.SqlDatos)
+        Comun_Publico.Glo_Catalogo = Nombre
+        Comun_Publico.WsofysPath = Carpeta_Nueva(LCase(Nombre))
+    End Sub
+
     ' Comprobacion (types, indexes, defaults, constraints, pending quantities) and the upgrade from
     ' 7.1163 (the columns of its two steps and all the views of Version8.Views) run to their end with
     ' no SQL error and no message box; the constraints that Main looks for are there. ESQUEMA goes at the end.
@@ -66,12 +76,7 @@ Public Class EsquemaTests
     ' DEC = 4 before it deletes the flag. DECIMALES, a company loaded anew, goes at the end.
     <Fact>
     Public Sub Actualizacion_61_62_Pasa_D34_A_Decimales()
-        Carga_Base("DECIMALES")
-        Comun_Publico.SqlServer = True
-        Comun_Publico.SqlDatos = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433|DECIMALES|sa|clave", "")
-        Datos.Conecta(Comun_Publico.SqlDatos)
-        Comun_Publico.Glo_Catalogo = "DECIMALES"
-        Comun_Publico.WsofysPath = Carpeta_Nueva("decimales")
+        Abre_Base_Nueva("DECIMALES")
         Datos.Sql("INSERT INTO PAR (USUPAR, CODPAR, VALPAR) VALUES ('XTODOS', 'D34', 'S')")
         Using Mensajes As New Mensajes_Del_Programa, Inicio As New FR_INICIO
             Comun_Publico.MiVersion = "7.061"
@@ -85,12 +90,7 @@ Public Class EsquemaTests
     ' creates TAR anew), and creates CTAR, with no SQL error. TARIFAS, a company loaded anew, goes at the end.
     <Fact>
     Public Sub Actualizacion_160_161_Cambia_TAR_Por_CTAR()
-        Carga_Base("TARIFAS")
-        Comun_Publico.SqlServer = True
-        Comun_Publico.SqlDatos = Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433|TARIFAS|sa|clave", "")
-        Datos.Conecta(Comun_Publico.SqlDatos)
-        Comun_Publico.Glo_Catalogo = "TARIFAS"
-        Comun_Publico.WsofysPath = Carpeta_Nueva("tarifas")
+        Abre_Base_Nueva("TARIFAS")
         Datos.Sql("DROP TABLE CTAR")
         Datos.Sql("ALTER TABLE CLI DROP COLUMN ADECLI")
         Using Mensajes As New Mensajes_Del_Programa, Inicio As New FR_INICIO

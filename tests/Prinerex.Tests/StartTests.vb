@@ -161,7 +161,7 @@ Public Class StartTests
                 GetType(FR_INICIO).GetMethod("Carga_Teclado", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Inicio, Nothing)
             End Using
             For Each Tecla As String In {"ALT+F1", "ALT+F2", "ALTGR+F1", "ALTGR+F2", "ALTGR+F3", "ALTGR+F4", "ALTGR+F5"}
-                Assert.Equal(Tecla & " ", Tecla & " " & Comun_Publico.Teclado.Columns(Tecla).Caption)
+                Assert.True(Comun_Publico.Teclado.Columns(Tecla).Caption = "", Tecla)
             Next
         Finally
             Comun_Publico.Teclado = Teclado
