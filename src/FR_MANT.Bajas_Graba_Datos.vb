@@ -192,6 +192,7 @@ Partial Public Class FR_MANT
                 End If
             Else
                 MsgBox("No se pudo borrar " & Fi1Frm & " " & Clave_Txt_Textos(), vbSystemModal)
+                Permite_Insertar_Linea = True
             End If
             Rnormal()
         End If
