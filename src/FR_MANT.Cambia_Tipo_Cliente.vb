@@ -119,7 +119,7 @@ Partial Public Class FR_MANT
 
                 Total = Total + 1
 
-                Trp_Tablas_1 = Datos.Sel("SELECT * FROM CFC WHERE DOCCFC = '" & Literal_Sql_Acum(Doc) & "' AND TIPCFC = '1' AND CLICFC = " & Trp_Reg_Ori("CLICFC"))
+                Trp_Tablas_1 = Datos.Sel("SELECT * FROM CFC WHERE DOCCFC = '" & Literal_Sql_Acum(Doc) & "' AND TIPCFC = '1' AND CLICFC = " & Trp_Reg_Ori("CLICFC") & " AND ESTCFC <> 'X'")
                 If Trp_Tablas_1.Tables(0).Rows.Count > 0 Then
                     Trp_Reg_Des = Trp_Tablas_1.Tables(0).Rows(0)
                 Else
