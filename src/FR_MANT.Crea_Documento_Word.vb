@@ -184,6 +184,7 @@ Partial Public Class FR_MANT
             End If
         End If
 
+        Try
         FileOpen(1, Nom_Plantilla, OpenMode.Binary, OpenAccess.Read)
         FileOpen(2, Nom_Fichero, OpenMode.Binary, OpenAccess.Write)
         While Not EOF(1)
@@ -352,8 +353,10 @@ Partial Public Class FR_MANT
             End If
             FilePut(2, Car)
         End While
+        Finally
         FileClose(1)
         FileClose(2)
+        End Try
 
         Call Abre_Fichero(Nom_Fichero)
         ' Every exit path clears Fila_Comun so this document's row is not left behind for the next

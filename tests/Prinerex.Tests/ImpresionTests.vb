@@ -363,6 +363,32 @@ Public Class ImpresionTests
         Assert.Equal("AVISO: No se pudo abrir C:\SOFYSDAT\EMP1\C0000002\" & Path.GetFileName(Hecho), Mensajes.Textos.Single().Split(vbCr)(0))
     End Sub
 
+    ' A template that stops the copy half-way (its last field runs into the file's end) leaves no file
+    ' open, so the next document is made.
+    <Fact>
+    Public Sub Plantilla_De_Word_Que_Falla_No_Deja_Ficheros_Abiertos()
+        Dim Anterior As String = Directory.GetCurrentDirectory()
+        Directory.CreateDirectory(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1"))
+        File.WriteAllText(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1", "CORTA.DOC"), "Sr. @@RZSCLI")
+        File.WriteAllText(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1", "CARTA.DOC"), "Sr. @@RZSCLI__________." & vbCrLf)
+        Directory.SetCurrentDirectory(Carpeta)
+        Comun_Publico.Glo_Path = "C:\SOFYSDAT\EMP1\"
+        Try
+            Using F As New FR_MANT
+                Using R As New Respuestas_Al_Programa("Indique nombre del documento", "corta")
+                    Assert.Throws(Of EndOfStreamException)(Function() F.Procesa_Funcion("(FUN-CREA-WORD-=|||2|CORTA.DOC|CLI)"))
+                End Using
+                Using R As New Respuestas_Al_Programa("Indique nombre del documento", "carta")
+                    F.Procesa_Funcion("(FUN-CREA-WORD-=|||2|CARTA.DOC|CLI)")
+                End Using
+            End Using
+        Finally
+            Directory.SetCurrentDirectory(Anterior)
+        End Try
+        Dim Hecho As String = Directory.GetFiles(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1", "C0000002"), "DOC*-carta.DOC").Single()
+        Assert.Equal("Sr. ACME COMERCIAL SL ." & vbCrLf, File.ReadAllText(Hecho))
+    End Sub
+
     ''' <summary>FR_IMPRIMIR as HER-IM2 opens it on delivery note 1, with its listing chosen.</summary>
     Private Function Abre_Pantalla() As FR_IMPRIMIR
         Comun_Publico.Imprime("CAC*.RPT", Seleccion, Seleccion_Sql, "", "", "", "1", False, "", "", "", False, -1)
