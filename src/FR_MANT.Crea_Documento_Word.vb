@@ -105,6 +105,7 @@ Partial Public Class FR_MANT
                     Path_Mes = Path & "C" & Format(Valor(CliProArt), "0000000")
                     Ord = "SELECT * FROM CLI WHERE CODCLI = " & Comun_Publico.Valor_Str(Valor(CliProArt))
                     Datos_Cliente = Datos.Sel(Ord)
+                    If Datos_Cliente.Tables(0).Rows.Count = 0 Then MsgBox("Cliente no encontrado") : Fila_Comun = Nothing : Exit Sub
                     Fila_Comun = Datos_Cliente.Tables(0).Rows(0)
                 Case "PRO"
                     ' "R" templates skip the contact and shipping address overrides further down.
@@ -113,12 +114,14 @@ Partial Public Class FR_MANT
                     Path_Mes = Path & "P" & Format(Valor(CliProArt), "0000000")
                     Ord = "SELECT * FROM PRO WHERE CODPRO = " & Comun_Publico.Valor_Str(Valor(CliProArt))
                     Datos_Cliente = Datos.Sel(Ord)
+                    If Datos_Cliente.Tables(0).Rows.Count = 0 Then MsgBox("Proveedor no encontrado") : Fila_Comun = Nothing : Exit Sub
                     Fila_Comun = Datos_Cliente.Tables(0).Rows(0)
                 Case "ART"
                     If Nada(CliProArt) Then Fila_Comun = Nothing : Exit Sub
                     Path_Mes = Path & "A" & CliProArt
                     Ord = "SELECT * FROM ART WHERE CODART = '" & Replace(CliProArt, "'", "''") & "'"
                     Datos_Cliente = Datos.Sel(Ord)
+                    If Datos_Cliente.Tables(0).Rows.Count = 0 Then MsgBox("Artículo no encontrado") : Fila_Comun = Nothing : Exit Sub
                     Fila_Comun = Datos_Cliente.Tables(0).Rows(0)
             End Select
         End If

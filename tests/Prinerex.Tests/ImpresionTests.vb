@@ -363,6 +363,15 @@ Public Class ImpresionTests
         Assert.Equal("AVISO: No se pudo abrir C:\SOFYSDAT\EMP1\C0000002\" & Path.GetFileName(Hecho), Mensajes.Textos.Single().Split(vbCr)(0))
     End Sub
 
+    ' FUN-CREA-WORD- for a customer that isn't there: the program says so and makes no document.
+    <Fact>
+    Public Sub Plantilla_De_Word_De_Un_Cliente_Que_No_Existe()
+        Using F As New FR_MANT
+            F.Procesa_Funcion("(FUN-CREA-WORD-=|||9999999|CARTA.DOC|CLI)")
+        End Using
+        Assert.Equal("Cliente no encontrado", Mensajes.Textos.Single())
+    End Sub
+
     ' A template that stops the copy half-way (its last field runs into the file's end) leaves no file
     ' open, so the next document is made.
     <Fact>
