@@ -558,9 +558,8 @@ Partial Public Class FR_IMPRIMIR
 
 
             If Glo_PideImpresora Then
-                ' InputBox returns text that is converted to Short. Cancel or a non-number fails
-                ' that conversion.
-                Papel = InputBox("TIPO DE PAPEL 0,1,2,3,....", "TIPO DE PAPEL 0,1,2,3,....", Papel)
+                ' Cancel or a non-number gives 0, the report's own paper size.
+                Papel = Valor(InputBox("TIPO DE PAPEL 0,1,2,3,....", "TIPO DE PAPEL 0,1,2,3,....", Papel))
             End If
 
 

@@ -114,6 +114,24 @@ Public Class ImpresionTests
         End Using
     End Sub
 
+    ' Asked for the paper (DATOSIMPRESORA), an answer left empty, as a cancelled one, previews the
+    ' listing on its own paper, on a company that isn't on SQL Server.
+    <Fact>
+    Public Sub Previa_Sin_Papel_Tecleado()
+        Comun_Publico.Glo_PideImpresora = True
+        Using Pantalla As FR_IMPRIMIR = Abre_Pantalla(), Papel As New Respuestas_Al_Programa("TIPO DE PAPEL", "")
+            Comun_Publico.SqlServer = False
+            Try
+                Pantalla.Tab1.SelectedIndex = 1
+            Finally
+                Comun_Publico.SqlServer = True
+            End Try
+            Dim Previa As CrystalDecisions.CrystalReports.Engine.ReportDocument = Pantalla.CrPanta.ReportSource
+            Assert.Equal(Pantalla.Listado.Text, Previa.FilePath)
+            Assert.Contains("Papel elegido:DefaultPaperSize", Mensajes.Textos)
+        End Using
+    End Sub
+
     ' Exportar PDF, Excel, Word and tab-separated text write their files in EXPORTDIR: the first three
     ' hold the listing's selection; the text file, the note's lines (view VI_CAC_DAC).
     <Fact>
