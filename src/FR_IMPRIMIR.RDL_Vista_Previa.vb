@@ -376,7 +376,7 @@ Partial Public Class FR_IMPRIMIR
 
 		Dir = Par("EXPORTDIR")
 		Dir = Replace(Dir, "!DIR", Glo_Path)
-		If Mid(Dir, Len(Dir), 1) = "\" Then
+		If Len(Dir) > 0 AndAlso Mid(Dir, Len(Dir), 1) = "\" Then
 			Dir = Mid(Dir, 1, Len(Dir) - 1)
 		End If
 		If Dir = "ftp" Then

@@ -168,6 +168,15 @@ Public Class ImpresionTests
         Assert.DoesNotContain(Nombres, Function(N) N.ToUpper().EndsWith(".XLS.XLS"))
     End Sub
 
+    ' With no export folder (EXPORTDIR) the tab of the exports still opens, its file named after the listing.
+    <Fact>
+    Public Sub Exportar_Sin_Carpeta_De_Exportacion()
+        Parametros("EXPORTDIR", "")
+        Using Pantalla As FR_IMPRIMIR = Abre_En_Exportar()
+            Assert.Equal("\CAC_010", Pantalla.Fic_Exportar.Text)
+        End Using
+    End Sub
+
     ' Enviar email exports the PDF and mails it, attached, through the company's SMTP server (a
     ' receiver in the test on 127.0.0.1); with no address nothing is sent and the program says so.
     <Fact>
