@@ -578,7 +578,7 @@ Partial Public Class FR_IMPRIMIR
                 MsgBox("Papel elegido:" & Rpt.PrintOptions.PaperSize.ToString)
             End If
 
-            If Papel <> 0 Then
+            If Papel > 0 Then
                 Rpt.PrintOptions.PaperSize = Papel
             End If
 

@@ -114,6 +114,26 @@ Public Class ImpresionTests
         End Using
     End Sub
 
+    ' A listing whose paper (CFGLIS) is -1 is previewed on the printer's default paper, on a company
+    ' that isn't on SQL Server (CR_Vista_Previa's own path).
+    <Fact>
+    Public Sub Previa_En_El_Papel_Por_Defecto_De_La_Impresora()
+        Using Deshacer As New Deshacer
+            Deshacer.Filas("DELETE FROM CFGLIS WHERE USUCFGLIS = 'XTODOS' AND NOMCFGLIS = 'CAC_010.RPT'",
+                           "INSERT INTO CFGLIS (USUCFGLIS, NOMCFGLIS, DESCFGLIS, COPCFGLIS, VISCFGLIS, PAPCFGLIS) VALUES ('XTODOS', 'CAC_010.RPT', 'ALBARAN', 1, 'S', -1)")
+            Using Pantalla As FR_IMPRIMIR = Abre_Pantalla()
+                Comun_Publico.SqlServer = False
+                Try
+                    Pantalla.Tab1.SelectedIndex = 1
+                Finally
+                    Comun_Publico.SqlServer = True
+                End Try
+                Dim Previa As CrystalDecisions.CrystalReports.Engine.ReportDocument = Pantalla.CrPanta.ReportSource
+                Assert.Equal(CrystalDecisions.Shared.PaperSize.DefaultPaperSize, Previa.PrintOptions.PaperSize)
+            End Using
+        End Using
+    End Sub
+
     ' Asked for the paper (DATOSIMPRESORA), an answer left empty, as a cancelled one, previews the
     ' listing on its own paper, on a company that isn't on SQL Server.
     <Fact>
