@@ -842,7 +842,7 @@ COMP:
                 If Comprueba = "S" Then GoTo Siguiente
 
                 If Not Hubo_Errores_Comunicación Then
-                    If Borra_Totales = "S" Then
+                    If Borra_Totales = "S" And Cont <> 0 Then
                         If rowser("NUMTICBAL") = "S" Then
                             EpelTest.Erase_Totals(1)
                         Else
