@@ -341,7 +341,7 @@ llega:
                                         Else
                                             Ds_Art = Lee_Art_Epelsa(codart, Campos)
                                         End If
-                                        If Mid(Cadena(Ds_Art.Tables(0).Rows(0)("TE1ART")), 1, 8) = "CLIENTE:" Then
+                                        If Ds_Art.Tables(0).Rows.Count > 0 AndAlso Mid(Cadena(Ds_Art.Tables(0).Rows(0)("TE1ART")), 1, 8) = "CLIENTE:" Then
                                             descliente = Valor(Replace(Cadena(Ds_Art.Tables(0).Rows(0)("TE1ART")), "CLIENTE:", ""))
                                             If Not Nada(descliente, True) Then
                                                 If Not Existe_Cli(descliente) Then
@@ -770,7 +770,7 @@ llega:
                                         descrip = Lin_Tick(Lin).Item_Code
                                         Campos = "CODART, DESART, TE1ART, GLOART, UPCART, MEDART"
                                         Ds_Art = Datos.Sel("SELECT " & Campos & " FROM ART WHERE CO1ART = '" & Replace(Cadena(descrip), "'", "''") & "'")
-                                        If Not Error_Datos Then
+                                        If Not Error_Datos AndAlso Ds_Art.Tables(0).Rows.Count > 0 Then
                                             codart = Ds_Art.Tables(0).Rows(0)("CODART")
                                         End If
                                     Else
