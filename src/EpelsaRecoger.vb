@@ -80,11 +80,6 @@ Partial Class Epelsa
                     RegistroDEN_DRR("DOCCAC") = "ALB"
                     RegistroDEN_DRR("TIPCAC") = "0"
                     RegistroDEN_DRR("NUMCAC") = Numero_Ticket_Epelsa_All_Tickets(Dr_BAL("BASBAL"), LineaTXT, Dr_BAL("NUMTICBAL"))
-                    ' Raises the number until no delivery note header with that number exists yet.
-                    Do While (Datos.Existe_Cab(RegistroDEN_DRR("DOCCAC"), RegistroDEN_DRR("TIPCAC"), RegistroDEN_DRR("NUMCAC"), "E"))
-                        RegistroDEN_DRR("NUMCAC") += 1
-                        Dim i As Integer = RegistroDEN_DRR("NUMCAC")
-                    Loop
                     ' Skips lines until a header carries the requested number; item lines of other
                     ' tickets pass by unread.
                     Do While Valor(NumTicket) <> RegistroDEN_DRR("NUMCAC") And Not EOF(1)
@@ -93,9 +88,15 @@ Partial Class Epelsa
                             RegistroDEN_DRR("NUMCAC") = Numero_Ticket_Epelsa_All_Tickets(Dr_BAL("BASBAL"), LineaTXT, Dr_BAL("NUMTICBAL"))
                         End If
                     Loop
-                    ' When the search ends at EOF, or at a later header with another number,
-                    ' reading stops. Only the item lines between the matched header and the next
-                    ' header get stored.
+                    ' The requested number, when a delivery note header has it already, is raised
+                    ' past it, so that ticket is not loaded again.
+                    Do While Valor(NumTicket) = RegistroDEN_DRR("NUMCAC") And Datos.Existe_Cab(RegistroDEN_DRR("DOCCAC"), RegistroDEN_DRR("TIPCAC"), RegistroDEN_DRR("NUMCAC"), "E")
+                        RegistroDEN_DRR("NUMCAC") += 1
+                        Dim i As Integer = RegistroDEN_DRR("NUMCAC")
+                    Loop
+                    ' When the search ends at EOF, at a later header with another number, or at a
+                    ' number already taken, reading stops. Only the item lines between the matched
+                    ' header and the next header get stored.
                     If Valor(NumTicket) = RegistroDEN_DRR("NUMCAC") Then
                         Ticket_Cargado = True
                         Im2 = RegistroDEN_DRR("NUMCAC")
