@@ -55,6 +55,7 @@ Inicio:
             Dos_Decimales = False
             Borra = False
 
+            Totales_Tickets.Clear()
             Totales_Tickets.Add(0)
             Totales_Tickets.Add(4)
 

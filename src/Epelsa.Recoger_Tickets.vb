@@ -54,6 +54,7 @@ Empezar:
         Nom_Fic = ""
         cabecera_cliente = False
 
+        tickets.Clear()
         tickets.Add(0)
         tickets.Add(4)
 
