@@ -561,7 +561,7 @@ OtroFicheros:
 
                                 Cab = New_row("CMO")
 
-                                Doc_Nuevo = ""
+                                Doc_Nuevo = "MOV"
                                 Tip_Nuevo = "0"
                                 Num_Nuevo = Numero_Ticket_Epelsa_All_Tickets(Fil("BASBAL"), Linea, Fil("NUMTICBAL"))
 
@@ -588,7 +588,7 @@ OtroFicheros:
 
                                 Doc = Doc_Nuevo
                                 Tip = Tip_Nuevo
-                                Num = Num_Nuevo
+                                Num = Cab("NUMCMO")
 
                                 Cab_Tic = New_row("CAC")
 

@@ -679,7 +679,7 @@ llega:
                                     Datos.Sql("UPDATE CMO SET ESTCMO = 'X' WHERE DOCCMO = '" & Doc & "' AND TIPCMO = '" & Tip & "' AND NUMCMO = " & Num)
                                 End If
                                 Rowdac = New_row("CMO")
-                                DocMov = ""
+                                DocMov = "MOV"
                                 Dim TipMov As String = "0"
                                 NumMov = Numero_Ticket_Epelsa(rowser("BASBAL"), Cab_Tick)
                                 Rowdac("DOCCMO") = "MOV"
@@ -696,7 +696,7 @@ llega:
                                 Graba("CMO", Rowdac, "A", "")
                                 Doc = DocMov
                                 Tip = TipMov
-                                Num = NumMov
+                                Num = Rowdac("NUMCMO")
 
                                 rowTot = New_row("CAC")
                                 rowTot("DOCCAC") = "TIC"
