@@ -722,8 +722,18 @@ OtroFicheros:
                         End If
                     End While
 
-                    ' El último ticket del fichero: sus totales, que los demás reciben al empezar el siguiente
-                    If Mercancia = "TIC" And Not (Num = "") Then Call Actualiza_Totales_Doc("E", Doc, Tip, Num, -1, False)
+                    ' El último ticket del fichero: sus totales y su cobro, que los demás reciben al empezar el siguiente
+                    If Mercancia = "TIC" And Not (Num = "") Then
+                        Call Actualiza_Totales_Doc("E", Doc, Tip, Num, -1, False)
+                        If Doc = "TIC" AndAlso Sel_Valores("", "SELECT * FROM COB WHERE DOCCOB = @P1 AND TIPCOB = @P2 AND CDCCOB = @P3", Doc, Tip, Num).Tables(0).Rows.Count = 0 Then
+                            DS_Car = Sel_Valores("", "SELECT * FROM CAR WHERE DOCCAR = @P1 AND TIPCAR = @P2 AND CDCCAR = @P3", Doc, Tip, Num)
+                            If DS_Car.Tables(0).Rows.Count > 0 Then
+                                Call Nuevo_Cob_Pag("COB", Doc, Tip, Num, "1", DS_Car.Tables(0).Rows(0).Item("CLICAR"), DS_Car.Tables(0).Rows(0).Item("FECCAR"),
+                                               DS_Car.Tables(0).Rows(0).Item("IMPCAR"), "C", DS_Car.Tables(0).Rows(0).Item("AGECAR"), Cadena(DS_Car.Tables(0).Rows(0).Item("JUSCAR")), "", 0, Cadena(DS_Car.Tables(0).Rows(0).Item("FEVCAR")),
+                                               "1", "", Pos_Cob, Id_Entrega, Fecha_Entrega, 0, 0, 0, Caja_Ticket, Hora_Ticket)
+                            End If
+                        End If
+                    End If
 
                     FileClose(1)
 
