@@ -288,7 +288,7 @@ InicioListado: Previa = "" : Actuales_Copias = CopiasManual : Formula_Sel = ""
 
         If Not Nada(Impresora, False) Then MyReport.PrintOptions.PrinterName = Busca_Impresora(Impresora)
 
-        If Glo_PideImpresora Then Pap = InputBox("TIPO DE PAPEL 0,1,2,3,....", "TIPO DE PAPEL 0,1,2,3,....", Pap)
+        If Glo_PideImpresora Then Pap = Valor(InputBox("TIPO DE PAPEL 0,1,2,3,....", "TIPO DE PAPEL 0,1,2,3,....", Pap))
 
         If Not Pap = 0 Then If Pap = -1 Then MyReport.PrintOptions.PaperSize = CrystalDecisions.Shared.PaperSize.DefaultPaperSize Else MyReport.PrintOptions.PaperSize = Pap
         If Glo_PideImpresora Then MsgBox("Papel elegido:" & MyReport.PrintOptions.PaperSize.ToString)

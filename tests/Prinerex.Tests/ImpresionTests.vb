@@ -68,6 +68,19 @@ Public Class ImpresionTests
         Assert.Equal("S", Impreso())
     End Sub
 
+    ' Asked for the printer and the paper (DATOSIMPRESORA), answers left empty, as cancelled ones, print
+    ' the card on the listing's own printer and paper.
+    <Fact>
+    Public Sub Ficha_Sin_Papel_Tecleado()
+        Comun_Publico.Glo_PideImpresora = True
+        Using Respuestas As New Respuestas_Al_Programa("NOMBRE IMPRESORA", "", "TIPO DE PAPEL", "")
+            Comun_Publico.Imprime("CAC_010.RPT", Seleccion, Seleccion_Sql, "", "", "", "1", False, "", "", "", False, -1)
+        End Using
+        Assert.Equal({"Papel elegido:DefaultPaperSize"}, Mensajes.Textos)
+        Espera_Trabajo()
+        Assert.Equal("S", Impreso())
+    End Sub
+
     ' A delivery note that someone is editing (BLQ) is not printed, with the program's warning.
     <Fact>
     Public Sub Albaran_En_Edicion_No_Se_Imprime()
