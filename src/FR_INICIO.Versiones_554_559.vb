@@ -200,8 +200,8 @@ Partial Public Class FR_INICIO
 
     ''' <summary>
     ''' Step 554 to 555: widens CCO codes to CHAR(6) across many tables and rebuilds the CCO and DCO
-    ''' keys. It creates OPECC and drops the matching columns from OPE. On SQL Server it skips the
-    ''' widening on eight tables when any of them is large.
+    ''' keys. It creates OPECC, copies into it the matching columns of OPE and drops them from OPE.
+    ''' On SQL Server it skips the widening on eight tables when any of them is large.
     ''' </summary>
     Sub Version_554_555()
         Dim MiVersionNueva As String
@@ -435,7 +435,11 @@ Partial Public Class FR_INICIO
         Datos.Sql(Arregla_Sql(CadenaSql), "", False, True)
 
         ' The columns dropped from OPE here match the ones just added to OPECC, with the suffix
-        ' OPE becoming OPECC. This step copies no values from OPE to OPECC.
+        ' OPE becoming OPECC. Their values go first to OPECC, as line 1 of each operator.
+        CadenaSql = "INSERT INTO OPECC (OPEOPECC, LINOPECC, TRLOPECC, TRMOPECC, TRXOPECC, TRJOPECC, TRVOPECC, TRSOPECC, TRDOPECC, FEC1IOPECC, T1IOPECC, T1FOPECC, T2IOPECC, T2FOPECC, TRFIOPECC, FECFIOPECC, TURCOPECC, CCOOPECC, FASOPECC) " &
+            "SELECT CODOPE, 1, TRLOPE, TRMOPE, TRXOPE, TRJOPE, TRVOPE, TRSOPE, TRDOPE, FEC1IOPE, T1IOPE, T1FOPE, T2IOPE, T2FOPE, TRFIOPE, FECFIOPE, TURCOPE, CCOOPE, FASOPE FROM OPE"
+        Datos.Sql(CadenaSql, "", False, True)
+
         CadenaSql = "ALTER TABLE OPE DROP COLUMN TRLOPE "
         Datos.Sql(Arregla_Sql(CadenaSql), "", False, True)
 

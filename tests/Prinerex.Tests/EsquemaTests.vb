@@ -103,4 +103,21 @@ Public Class EsquemaTests
         Comun_Publico.Sql_Valores(Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433||sa|clave", ""), "DROP DATABASE TARIFAS")
     End Sub
 
+    ' The upgrade from 7.554 to 7.555 moves an operator's shifts and cost centre from OPE to the new
+    ' OPECC: the values go with them. OPERARIOS, a company loaded anew as 7.554 had it, goes at the end.
+    <Fact>
+    Public Sub Actualizacion_554_555_Pasa_Los_Datos_De_OPE_A_OPECC()
+        Abre_Base_Nueva("OPERARIOS")
+        Datos.Sql("DROP TABLE OPECC")
+        Datos.Sql("ALTER TABLE OPE ADD FEC1IOPE DATETIME, TRFIOPE CHAR(1), FECFIOPE DATETIME, TURCOPE CHAR(1)")
+        Datos.Sql("INSERT INTO OPE (CODOPE, NOMOPE, TRLOPE, TURCOPE, CCOOPE) VALUES (7, 'ANA', 'S', 'M', 'TALL')")
+        Using Mensajes As New Mensajes_Del_Programa, Inicio As New FR_INICIO
+            Comun_Publico.MiVersion = "7.554"
+            Inicio.Version_554_555()
+        End Using
+        Assert.Equal({"1|S|M|TALL"}, Datos.Sel("SELECT LINOPECC, TRLOPECC, TURCOPECC, CCOOPECC FROM OPECC WHERE OPEOPECC = 7").Tables(0).Rows.Cast(Of DataRow).
+            Select(Function(F) String.Join("|", F.ItemArray.Select(Function(V) Trim(V.ToString())))))
+        Comun_Publico.Sql_Valores(Datos.Genera_Cnn("SQLSERVER|127.0.0.1,1433||sa|clave", ""), "DROP DATABASE OPERARIOS")
+    End Sub
+
 End Class
