@@ -1148,6 +1148,8 @@ Module Datos_Access
             Else
                 Drw = Ds.Tables(0).NewRow
                 For i = 1 To UBound(Datos)
+                    Datos(i) = Replace(Datos(i), "#a#", "(")
+                    Datos(i) = Replace(Datos(i), "#b#", ")")
                     Drw(i - 1) = Datos(i)
                 Next i
                 Ds.Tables(0).Rows.Add(Drw)
