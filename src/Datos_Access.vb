@@ -461,11 +461,12 @@ Module Datos_Access
                 Depura("AccesoDatos: " & Sentencia, False)
                 ComandOledb = New OleDbCommand(Sentencia, Conexion)
                 Try
+                    Ha_grabado = True
                     ComandOledb.ExecuteNonQuery()
                 Catch ex2 As Exception
+                    Ha_grabado = False
                     MsgBox(Sentencia & vbCrLf & ex2.ToString)
                 End Try
-                Ha_grabado = True
             End If
         End If
 
