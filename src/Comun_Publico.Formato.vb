@@ -281,8 +281,8 @@ Partial Module Comun_Publico
                 Else
                     If IsNumeric(Txt) Then
                         ' Val reads only a period as the decimal separator and stops at the first
-                        ' character it cannot use.
-                        vTmp = Format(Val(Txt), Mascara)
+                        ' character it cannot use, so a decimal comma is read as a period.
+                        vTmp = Format(Val(Replace(Txt, ",", ".")), Mascara)
                     Else
                         vTmp = Format(Txt, Mascara)
                     End If

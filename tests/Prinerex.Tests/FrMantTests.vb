@@ -56,6 +56,15 @@ Public Class FrMantTests
                      Comun_Publico.Condicion_Crystal_Sql(Formula))
     End Sub
 
+    ' A number given as text with the decimal comma of the regional settings keeps its decimals under
+    ' a numeric mask (formato), as one with a period does.
+    <Fact>
+    Public Sub Formato_Numero_Con_Coma_Decimal()
+        Assert.Equal("0012,50", Comun_Publico.formato("12,5", "0000.00"))
+        Assert.Equal("0012,50", Comun_Publico.formato("12.5", "0000.00"))
+        Assert.Equal("   12,50", Comun_Publico.formato("12,5", "0.00", 8))
+    End Sub
+
     ' Screen texts are translated with IDITRA in ORDIDITRA order, so a longer phrase listed first wins.
     <Fact>
     Public Sub Idioma_Traduce_En_Orden()
