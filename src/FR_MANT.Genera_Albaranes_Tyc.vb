@@ -134,6 +134,7 @@ Partial Public Class FR_MANT
                 ' These are the same filters as Cabeceras but for this row's single model, so
                 ' lines are handled model by model.
                 Wher = Wher & Construct(Dr1.Item("CODMODE"), "MODDDCTC", "A", False)
+                If Not Nada(Agentes, False) Then Wher = Wher & Construct(Replace(Agentes, ",", "|"), "AGECDCTC", "N", False)
 
                 Sql = "SELECT CLICDCTC,DIECDCTC,FPACDCTC,AGECDCTC,COMCDCTC,FEVCDCTC,FEECDCTC,MARMODE,INVMODE,DDCTC.*,DORTC.* FROM CDCTC, DDCTC, DORTC, MODE WHERE ESTCDCTC < 'X' AND DOCCDCTC = DOCDDCTC AND TIPCDCTC = TIPDDCTC AND SERCDCTC = SERDDCTC AND NUMCDCTC = NUMDDCTC AND DOCPDORTC = DOCDDCTC AND TIPPDORTC = TIPDDCTC AND NUMPDORTC = NUMDDCTC AND LINPDORTC = LINDDCTC AND MODDDCTC = CODMODE" & Wher
                 Ds = Datos.Sel(Sql, "", "", False, False, "", "", False)
@@ -259,6 +260,7 @@ Partial Public Class FR_MANT
                 Wher = Wher & Construct(DieIni & ":" & DieFin, "DIECDCTC", "N", False)
                 Wher = Wher & Construct(FeeIni & ":" & FeeFin, "FEECDCTC", "F", False)
                 Wher = Wher & Construct(Dr1.Item("CODMODE"), "MODDDCTC", "A", False)
+                If Not Nada(Agentes, False) Then Wher = Wher & Construct(Replace(Agentes, ",", "|"), "AGECDCTC", "N", False)
                 ' Second pass: models with INVMODE N, without the DORTC join, so quantities come
                 ' only from C minus S.
                 Sql = "SELECT CLICDCTC,DIECDCTC,FPACDCTC,AGECDCTC,COMCDCTC,FEVCDCTC,FEECDCTC,MARMODE,INVMODE,DDCTC.* FROM CDCTC, DDCTC, MODE WHERE ESTCDCTC < 'X' AND DOCCDCTC = 'PED' AND DOCCDCTC = DOCDDCTC AND TIPCDCTC = TIPDDCTC AND SERCDCTC = SERDDCTC AND NUMCDCTC = NUMDDCTC AND INVMODE = 'N' AND MODDDCTC = CODMODE" & Wher

@@ -436,6 +436,18 @@ Public Class DocumentosTests
         End Using
     End Sub
 
+    ' With agent 1 given, an order of the customer for the same model under agent 2 is not served.
+    <Fact>
+    Public Sub Pedido_De_Otro_Agente_No_Se_Sirve()
+        Using F As FR_MANT = Pedido_De_Tallas(12, 3), M As New Mensajes_Del_Programa, I As New Impresion_Cerrada
+            Deshacer.Filas("DELETE FROM DDCTC WHERE DOCDDCTC = 'PED' AND NUMDDCTC = 990112; DELETE FROM CDCTC WHERE DOCCDCTC = 'PED' AND NUMCDCTC = 990112",
+                           "INSERT INTO CDCTC (DOCCDCTC, TIPCDCTC, SERCDCTC, NUMCDCTC, CLICDCTC, FECCDCTC, FEECDCTC, ESTCDCTC, FPACDCTC, AGECDCTC, DIECDCTC) VALUES ('PED', '0', '', 990112, 3, '2026-12-01', '2026-12-02', 'P', 1, 2, 1)",
+                           "INSERT INTO DDCTC (DOCDDCTC, TIPDDCTC, SERDDCTC, NUMDDCTC, LINDDCTC, MODDDCTC, COLDDCTC, C01DDCTC, S01DDCTC) VALUES ('PED', '0', '', 990112, 1, 'CAMISA12', '01', 1, 0)")
+            F.Procesa_Funcion("(FUN-GENALB-TYC=3|3|0|9999|01/01/2000|31/12/2099||ZZZZZZZZZZ||1||M)")
+            Assert.Equal("Se ha generado 1 líneas de albarán", String.Join(" ## ", M.Textos))
+        End Using
+    End Sub
+
     ' A link with printing (S) offers the documents it made to print (Imprime_doc_Enlace): a note
     ' of customer 2 becomes an invoice of the customer.
     <Fact>
