@@ -265,15 +265,16 @@ Partial Public Class FR_MANT
                 Cond3 = " AND OBSCLA NOT LIKE 'VARIACION TARIFA' "
             End If
 
-            ' The inner join expands each CLA article range into every article inside it. The
-            ' other branch's left join only matches when the range start is itself an article
-            ' code, so range rows come back without an article.
+            ' The inner join expands each CLA article range into every article inside it, except
+            ' the catch-all range from "-" to "ZZZZ...", which joins only its start, so it gives one
+            ' row. The other branch's left join only matches when the range start is itself an
+            ' article code, so range rows come back without an article.
             If Datos = "04" Then
                 Sql = "SELECT CLA.*, " &
                        "CODART,EANART,DESART,ENVART,PROART,FAMART,PV1ART,PV2ART,PV3ART,PV4ART,PV5ART,PV6ART,IVAART,UNCART," &
                        "ISNULL(DT1ART,0) AS DT1ART,IOFART,FOFART,SUBART " &
                        "FROM CLA " &
-                       "INNER JOIN ART ON ARICLA <= CODART AND ARFCLA >= CODART " &
+                       "INNER JOIN ART ON ARICLA <= CODART AND ARFCLA >= CODART AND (ARICLA <> '-' OR ARFCLA NOT LIKE 'ZZZZ%' OR ARICLA = CODART) " &
                        "WHERE " & Quita_and(Construct(">=" & ArtIni, "ARICLA", "A") &
                        Construct("<=" & ArtFin, "ARFCLA", "A")) & Cond_Cli &
                        " AND FEICLA <= '" & Replace(Fecha, "'", "''") & "' AND FEFCLA >= '" & Replace(Fecha, "'", "''") & "'" & Cond3
