@@ -61,8 +61,7 @@ Partial Public Class FR_MANT
                 End If
 
                 ' Primera_Orden, Ultima_Orden and HayOrd change only when a header is created here. If needs
-                ' went only onto a reused order, the components are not loaded and the closing
-                ' message reports no order.
+                ' went only onto a reused order, the closing message reports no order.
                 If Not Anyadir Then
 
                     p_row = Datos.New_row("CFA")
@@ -116,6 +115,12 @@ Partial Public Class FR_MANT
                     ' The need is removed only after its line is saved. Rejected needs remain for
                     ' the next run.
                     Datos.Sql("DELETE FROM NECFAB WHERE CODNECFAB = " & c_row("CODNECFAB"), "", False, True)
+                    ' A reused order is not among the headers created here, which are loaded below: its
+                    ' components and costs are redone now for the added line.
+                    If p_row.Item("NUMCFA") <> Ultima_Orden Then
+                        If Not Comun_Publico.Par("DF1DF2") = "X" Then Comun_Publico.Df1_Df2_Carga_Escandallo(p_row.Item("DOCCFA"), p_row.Item("TIPCFA"), p_row.Item("NUMCFA"), Comun_Publico.Par("WAL"), p_row.Item("CLICFA"), "", 0)
+                        Version7.Actualiza_Cfa(p_row.Item("DOCCFA"), p_row.Item("TIPCFA"), p_row.Item("NUMCFA"), 0)
+                    End If
                 End If
             End If
         Next
