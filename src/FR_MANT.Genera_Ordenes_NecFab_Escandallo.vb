@@ -40,6 +40,9 @@ Partial Public Class FR_MANT
                 ' For GARDANO, a need is added to an existing order when that order has not state
                 ' X, already holds this article, and has no DF3 or DF5 rows yet.
                 If Comun_Publico.Empresa("GARDANO") Then
+                    ' An order reused for an earlier need holds that need's article, so a need with no
+                    ' order of its own goes onto a new header, not onto it.
+                    If Anyadir AndAlso p_row.Item("NUMCFA") <> Ultima_Orden Then Anyadir = False
                     Dim ds As DataSet
                     Dim cmd As String
                     cmd = "SELECT CFA.* FROM CFA INNER JOIN DF1 ON DOCCFA = DOCDF1 AND TIPCFA = TIPDF1 AND NUMCFA = CFADF1 " &
@@ -90,8 +93,8 @@ Partial Public Class FR_MANT
 
                     Ultima_Orden = p_row.Item("NUMCFA")
                     HayOrd = True
-                    ' Once set, Anyadir is never reset, so every later accepted need is added as a
-                    ' further line on this same order instead of opening a new header.
+                    ' Anyadir stays set, so later accepted needs are added as further lines on this
+                    ' same order instead of opening a new header, until one goes onto a reused order.
                     Anyadir = True
                 End If
 
