@@ -135,13 +135,7 @@ Public Class ImpresionTests
             Deshacer.Filas("DELETE FROM CFGLIS WHERE USUCFGLIS = 'XTODOS' AND NOMCFGLIS = 'CAC_010.RPT'",
                            "INSERT INTO CFGLIS (USUCFGLIS, NOMCFGLIS, DESCFGLIS, COPCFGLIS, VISCFGLIS, PAPCFGLIS) VALUES ('XTODOS', 'CAC_010.RPT', 'ALBARAN', 1, 'S', -1)")
             Using Pantalla As FR_IMPRIMIR = Abre_Pantalla()
-                Comun_Publico.SqlServer = False
-                Try
-                    Pantalla.Tab1.SelectedIndex = 1
-                Finally
-                    Comun_Publico.SqlServer = True
-                End Try
-                Dim Previa As CrystalDecisions.CrystalReports.Engine.ReportDocument = Pantalla.CrPanta.ReportSource
+                Dim Previa As CrystalDecisions.CrystalReports.Engine.ReportDocument = Previa_Sin_Sql_Server(Pantalla)
                 Assert.Equal(CrystalDecisions.Shared.PaperSize.DefaultPaperSize, Previa.PrintOptions.PaperSize)
             End Using
         End Using
@@ -153,13 +147,7 @@ Public Class ImpresionTests
     Public Sub Previa_Sin_Papel_Tecleado()
         Comun_Publico.Glo_PideImpresora = True
         Using Pantalla As FR_IMPRIMIR = Abre_Pantalla(), Papel As New Respuestas_Al_Programa("TIPO DE PAPEL", "")
-            Comun_Publico.SqlServer = False
-            Try
-                Pantalla.Tab1.SelectedIndex = 1
-            Finally
-                Comun_Publico.SqlServer = True
-            End Try
-            Dim Previa As CrystalDecisions.CrystalReports.Engine.ReportDocument = Pantalla.CrPanta.ReportSource
+            Dim Previa As CrystalDecisions.CrystalReports.Engine.ReportDocument = Previa_Sin_Sql_Server(Pantalla)
             Assert.Equal(Pantalla.Listado.Text, Previa.FilePath)
             Assert.Contains("Papel elegido:DefaultPaperSize", Mensajes.Textos)
         End Using
@@ -457,6 +445,20 @@ Public Class ImpresionTests
         Dim Hecho As String = Directory.GetFiles(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1", "C0000002"), "DOC*-carta.DOC").Single()
         Assert.Equal("Sr. ACME COMERCIAL SL ." & vbCrLf, File.ReadAllText(Hecho))
     End Sub
+
+    ''' <summary>
+    ''' The preview tab of Pantalla chosen on a company that isn't on SQL Server (CR_Vista_Previa's own
+    ''' path); gives the report it shows.
+    ''' </summary>
+    Private Function Previa_Sin_Sql_Server(Pantalla As FR_IMPRIMIR) As CrystalDecisions.CrystalReports.Engine.ReportDocument
+        Comun_Publico.SqlServer = False
+        Try
+            Pantalla.Tab1.SelectedIndex = 1
+        Finally
+            Comun_Publico.SqlServer = True
+        End Try
+        Return Pantalla.CrPanta.ReportSource
+    End Function
 
     ''' <summary>FR_IMPRIMIR as HER-IM2 opens it on delivery note 1, with its listing chosen.</summary>
     Private Function Abre_Pantalla() As FR_IMPRIMIR
