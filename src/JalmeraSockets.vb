@@ -7,8 +7,13 @@ Module JalmeraSockets
         Dim s As Socket = Nothing
         Dim hostEntry As IPHostEntry = Nothing
 
-        ' Get host related information.
-        hostEntry = Dns.GetHostEntry(server)
+        ' Get host related information; a literal IP address is used as it is, with no reverse lookup.
+        Dim literal As IPAddress = Nothing
+        If IPAddress.TryParse(server, literal) Then
+            hostEntry = New IPHostEntry With {.AddressList = {literal}}
+        Else
+            hostEntry = Dns.GetHostEntry(server)
+        End If
 
         ' Loop through the AddressList to obtain the supported AddressFamily. This is to avoid
         ' an exception that occurs when the host IP Address is not compatible with the address family

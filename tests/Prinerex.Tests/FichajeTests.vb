@@ -254,6 +254,19 @@ Public Class FichajeTests
         Assert.Empty(Mensajes.Textos)
     End Sub
 
+    ' An order server given as a literal address with no name record (SERVFARMA 127.0.0.2, where nothing
+    ' listens): the address is tried as it is, and the failed connection is said and returned, the order unsent.
+    <Fact>
+    Public Sub Pedido_Al_Mayorista_Por_Una_Ip_Sin_Nombre_Dice_Que_No_Conecta()
+        Deshacer.Filas("DELETE FROM PRO WHERE CODPRO = 90", "INSERT INTO PRO (CODPRO, NOMPRO) VALUES (90, 'CENTRO FARMACEUTICO')")
+        Deshacer.Filas("DELETE FROM CPP WHERE NUMCPP = 9901", "INSERT INTO CPP (DOCCPP, TIPCPP, NUMCPP, PROCPP, FECCPP, NRECPP, ENVSNCPP) VALUES ('PED', '0', 9901, 90, '2026-05-04', 'CERRADO', 'N')")
+        Parametros("SERVFARMA", "127.0.0.2:5000")
+
+        Assert.Equal("Connection failed", New FR_MANT().Procesa_Funcion("(FUN-PEDIDOFARM=PED|0|9901)"))
+        Assert.Equal("CERRADO|N", Dato("SELECT CONCAT(TRIM(NRECPP), '|', ENVSNCPP) FROM CPP WHERE NUMCPP = 9901"))
+        Assert.Contains("refused", Mensajes.Textos.Single())
+    End Sub
+
     ' The phone exchange: a call dials the number on the phone (PRINEREX_TELEFONO) and an SMS goes to the
     ' SMS server (PRINEREX_SMS), whatever server the user confirms in the program's prompts.
     <Fact>
