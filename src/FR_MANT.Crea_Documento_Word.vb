@@ -324,12 +324,12 @@ Partial Public Class FR_MANT
                                         If Car = "#" Then
                                             endformu = True
                                         Else
-                                            Linea += 1
-                                            Primera &= Car
+                                            Linea += 3
+                                            Primera &= "##" & Car
                                         End If
                                     Else
-                                        Linea += 1
-                                        Primera &= Car
+                                        Linea += 2
+                                        Primera &= "#" & Car
                                     End If
                                 Else
                                     Linea += 1

@@ -411,6 +411,26 @@ Public Class ImpresionTests
         Assert.Equal("AVISO: No se pudo abrir C:\SOFYSDAT\EMP1\C0000002\" & Path.GetFileName(Hecho), Mensajes.Textos.Single().Split(vbCr)(0))
     End Sub
 
+    ' An expression ###F...### of the template with '#' and '##' in it keeps them, and its result fills the
+    ' expression's width.
+    <Fact>
+    Public Sub Plantilla_De_Word_Con_Almohadillas_En_Una_Expresion()
+        Dim Anterior As String = Directory.GetCurrentDirectory()
+        Directory.CreateDirectory(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1"))
+        File.WriteAllText(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1", "REF.DOC"), "Ref.###FUN-CONCATENAR=N.#1|-##2###." & vbCrLf)
+        Directory.SetCurrentDirectory(Carpeta)
+        Comun_Publico.Glo_Path = "C:\SOFYSDAT\EMP1\"
+        Try
+            Using F As New FR_MANT, R As New Respuestas_Al_Programa("Indique nombre del documento", "ref")
+                F.Procesa_Funcion("(FUN-CREA-WORD-=|||2|REF.DOC|CLI)")
+            End Using
+        Finally
+            Directory.SetCurrentDirectory(Anterior)
+        End Try
+        Dim Hecho As String = Directory.GetFiles(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1", "C0000002"), "DOC*-ref.DOC").Single()
+        Assert.Equal("Ref.   " & "N.#1-##2".PadRight(24) & "   ." & vbCrLf, File.ReadAllText(Hecho))
+    End Sub
+
     ' FUN-CREA-WORD- for a customer that isn't there: the program says so and makes no document.
     <Fact>
     Public Sub Plantilla_De_Word_De_Un_Cliente_Que_No_Existe()
