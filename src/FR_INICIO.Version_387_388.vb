@@ -35,8 +35,8 @@ Partial Public Class FR_INICIO
         If SqlServer Then
             ' NOT NULL DEFAULT 0 fills existing rows with 0. The triggers below subtract VPAGCOB
             ' and VPAGPAG from balances, and a NULL there would turn the balance itself NULL.
-            ' DECIMAL with no precision is DECIMAL(18,0) on SQL Server, so these columns hold
-            ' whole numbers.
+            ' Arregla_Sql gives a DECIMAL with no precision (19,6), as the other money columns,
+            ' so these columns keep the cents.
             Sql(Arregla_Sql("ALTER TABLE COB ADD VPAGCOB DECIMAL NOT NULL DEFAULT 0"), "", False, True)
             Sql(Arregla_Sql("ALTER TABLE PAG ADD VPAGPAG DECIMAL NOT NULL DEFAULT 0"), "", False, True)
         Else
