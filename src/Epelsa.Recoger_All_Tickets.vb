@@ -150,7 +150,7 @@ Inicio:
 
                             If UBound(Ficheros, 1) > 1 Then
                                 MsgBox("AVISO Hay varios ficheros de la balanza " & Fil("CODBAL") & " del día " & Patron & " deberá volver a repetir la operación")
-                                GoTo OtroFicheros
+                                GoTo Siguiente
                             ElseIf UBound(Ficheros, 1) > 0 Then
                                 Fichero = Glo_Path & "EPELSA\" & Ficheros(1)
                                 GoTo OtroFicheros
