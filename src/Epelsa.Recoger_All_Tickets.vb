@@ -90,6 +90,7 @@ Inicio:
                 Cab = Nothing
 
                 Error_Ticket = ""
+                Descargar_Fichero = False
 
                 NumTickets = 0
                 UltRegFicheros = 0
