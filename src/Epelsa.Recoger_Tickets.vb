@@ -79,6 +79,7 @@ Empezar:
                 Rowdac = Nothing
                 cli_error = ""
                 Cont = 0
+                Hubo_Errores_Comunicación = False
                 Vez = 0
                 QuitarNulos(rowser, True, False, "")
                 If Comprueba <> "S" And (Glo_Desarrollo Or Glo_DesarrolloBraletro) AndAlso Mid(rowser("DNSBAL"), 1, 3) <> "192" Then
