@@ -7,13 +7,8 @@ Module JalmeraSockets
         Dim s As Socket = Nothing
         Dim hostEntry As IPHostEntry = Nothing
 
-        ' Get host related information; a literal IP address is used as it is, with no reverse lookup.
-        Dim literal As IPAddress = Nothing
-        If IPAddress.TryParse(server, literal) Then
-            hostEntry = New IPHostEntry With {.AddressList = {literal}}
-        Else
-            hostEntry = Dns.GetHostEntry(server)
-        End If
+        ' Get host related information; an IP address is taken as it is, with no reverse lookup.
+        hostEntry = New IPHostEntry With {.AddressList = Dns.GetHostAddresses(server)}
 
         ' Loop through the AddressList to obtain the supported AddressFamily. This is to avoid
         ' an exception that occurs when the host IP Address is not compatible with the address family

@@ -393,19 +393,7 @@ Public Class ImpresionTests
     ' the working folder, as the program runs (a name with "/" is refused).
     <Fact>
     Public Sub Plantilla_De_Word_Con_Los_Datos_Del_Cliente()
-        Dim Anterior As String = Directory.GetCurrentDirectory()
-        Directory.CreateDirectory(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1"))
-        File.WriteAllText(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1", "CARTA.DOC"), "Sr. @@RZSCLI__________, de @@POBCLI. Tel. @@TELCLI__." & vbCrLf)
-        Directory.SetCurrentDirectory(Carpeta)
-        Comun_Publico.Glo_Path = "C:\SOFYSDAT\EMP1\"
-        Try
-            Using F As New FR_MANT, R As New Respuestas_Al_Programa("Indique nombre del documento", "carta")
-                F.Procesa_Funcion("(FUN-CREA-WORD-=|||2|CARTA.DOC|CLI)")
-            End Using
-        Finally
-            Directory.SetCurrentDirectory(Anterior)
-        End Try
-        Dim Hecho As String = Directory.GetFiles(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1", "C0000002"), "DOC*-carta.DOC").Single()
+        Dim Hecho As String = Documento_De_Word("CARTA.DOC", "Sr. @@RZSCLI__________, de @@POBCLI. Tel. @@TELCLI__." & vbCrLf, "carta")
         Assert.Equal("Sr. ACME COMERCIAL SL , de VALENCIA. Tel. 960000001 ." & vbCrLf, File.ReadAllText(Hecho))
         ' Word, which then opens it, is not on this machine: the program says so.
         Assert.Equal("AVISO: No se pudo abrir C:\SOFYSDAT\EMP1\C0000002\" & Path.GetFileName(Hecho), Mensajes.Textos.Single().Split(vbCr)(0))
@@ -415,21 +403,29 @@ Public Class ImpresionTests
     ' expression's width.
     <Fact>
     Public Sub Plantilla_De_Word_Con_Almohadillas_En_Una_Expresion()
+        Dim Hecho As String = Documento_De_Word("REF.DOC", "Ref.###FUN-CONCATENAR=N.#1|-##2###." & vbCrLf, "ref")
+        Assert.Equal("Ref.   " & "N.#1-##2".PadRight(24) & "   ." & vbCrLf, File.ReadAllText(Hecho))
+    End Sub
+
+    ''' <summary>
+    ''' FUN-CREA-WORD- for customer 2 on the template Plantilla (its text given) of the company, as in
+    ''' Plantilla_De_Word_Con_Los_Datos_Del_Cliente, answered with the name Nombre; gives the document made.
+    ''' </summary>
+    Private Function Documento_De_Word(Plantilla As String, Texto As String, Nombre As String) As String
         Dim Anterior As String = Directory.GetCurrentDirectory()
         Directory.CreateDirectory(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1"))
-        File.WriteAllText(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1", "REF.DOC"), "Ref.###FUN-CONCATENAR=N.#1|-##2###." & vbCrLf)
+        File.WriteAllText(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1", Plantilla), Texto)
         Directory.SetCurrentDirectory(Carpeta)
         Comun_Publico.Glo_Path = "C:\SOFYSDAT\EMP1\"
         Try
-            Using F As New FR_MANT, R As New Respuestas_Al_Programa("Indique nombre del documento", "ref")
-                F.Procesa_Funcion("(FUN-CREA-WORD-=|||2|REF.DOC|CLI)")
+            Using F As New FR_MANT, R As New Respuestas_Al_Programa("Indique nombre del documento", Nombre)
+                F.Procesa_Funcion("(FUN-CREA-WORD-=|||2|" & Plantilla & "|CLI)")
             End Using
         Finally
             Directory.SetCurrentDirectory(Anterior)
         End Try
-        Dim Hecho As String = Directory.GetFiles(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1", "C0000002"), "DOC*-ref.DOC").Single()
-        Assert.Equal("Ref.   " & "N.#1-##2".PadRight(24) & "   ." & vbCrLf, File.ReadAllText(Hecho))
-    End Sub
+        Return Directory.GetFiles(Path.Combine(Carpeta, "C:", "SOFYSDAT", "EMP1", "C0000002"), "DOC*-" & Nombre & ".DOC").Single()
+    End Function
 
     ' FUN-CREA-WORD- for a customer that isn't there: the program says so and makes no document.
     <Fact>
